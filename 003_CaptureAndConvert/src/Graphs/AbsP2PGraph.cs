@@ -1,0 +1,21 @@
+namespace CaptureAndConvert.Graphs
+{
+    public delegate void AyncDelegate();
+
+    /// <summary>
+    /// Init is first, so a new graph's default state is Init.
+    /// </summary>
+    public enum GraphState
+    {
+        Init,
+        Building,
+        Built,
+        Running,
+        Aborting,
+        Complete,
+        Disposed,
+        Error,
+        Paused,
+        Stopped
+    }
+}

@@ -1,0 +1,18 @@
+namespace CaptureAndConvert.Graphs
+{
+  /// <summary>
+  /// The numeric values are out of declaration order, so code that stores or compares these values
+  /// must go by the value and not the position.
+  /// </summary>
+  public enum EITUpdateStatus
+  {
+    NotRunning = 1,
+    NotInitialised = 0,
+    Processsed = 3,
+    ProcessedNoMatch = 2,
+    Updated = 4,
+    Timeout = 5,
+    Failed = 6,
+    IrrelevantService = 7
+  } //enum EITUpdateStatus
+} //namespace CaptureAndConvert.Graphs

@@ -1,0 +1,9 @@
+namespace CaptureAndConvert.Utilities
+{
+  public class WinMmInterface
+  {
+    public WinMmInterface()
+    {
+    }
+  }
+} //namespace CaptureAndConvert.Utilities

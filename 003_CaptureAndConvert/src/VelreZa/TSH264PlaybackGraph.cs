@@ -1,0 +1,21 @@
+using System.Runtime.CompilerServices;
+
+using MPEG4FrameUtility;
+
+namespace CaptureAndConvert.VelreZa
+{
+  /// <summary>
+  /// Holds a raw filter pointer, which must stay null until set.
+  /// </summary>
+  public class TSH264PlaybackGraph : PlaybackGraph
+  {
+    private unsafe IBaseFilter* pLatmDemuxer;
+    private bool isDisposed;
+
+    public unsafe TSH264PlaybackGraph()
+    {
+      this.pLatmDemuxer = null;
+      this.isDisposed = false;
+    }
+  }
+}

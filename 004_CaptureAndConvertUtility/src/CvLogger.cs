@@ -1,0 +1,43 @@
+using System;
+using FenviNor.Log;
+using ElvaRia.Upload.Components.WebServices;
+using System.IO;
+
+namespace CaptureAndConvertUtility
+{
+    /// <summary>
+    /// Writes CaptureAndConvert log files named with the "CacLog" prefix under the application's
+    /// Logs folder.
+    /// </summary>
+    public class CvLogger : LoggerBase
+    {
+
+        public CvLogger()
+        {
+            DirectoryPath = System.IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, @"Logs\CaptureAndConvert\");
+            strLogFileTimeStampFormat = "yyyyMMddHHmmss";
+            this.FilePrefix = "CacLog";
+            // Trace output is also routed into these log files.
+            this.AddToTraceListener = true;  // This is for backward compatibility: so that System.Diagnoistics.Trace is logged into log files directly
+        }
+
+        protected override void AssignAdditionalLogWriter()
+        {
+            // For compatibility with Log file records in older version
+            base.AssignAdditionalLogWriter();
+
+            // A record in CvLog will also be recorded to CaptureAndConvert.Utilities.Logger
+            try
+            {
+                // Add additional log file
+                CaptureAndConvert.Utilities.Logger.AddLogFile(hdlLogWriter);
+            }
+            catch (Exception e)
+            {
+                // A failure to attach the extra writer is reported to the console and does not
+                // stop logging.
+                Console.WriteLine(e.ToString());
+            }
+        }
+    }
+}

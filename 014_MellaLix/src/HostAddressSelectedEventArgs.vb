@@ -1,0 +1,4 @@
+Friend Class HostAddressSelectedEventArgs
+    Inherits EventArgs
+    Public Property SelectedServerAddress As String
+End Class

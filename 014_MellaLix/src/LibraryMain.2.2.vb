@@ -1,0 +1,2 @@
+Partial Class LibraryMain
+End Class

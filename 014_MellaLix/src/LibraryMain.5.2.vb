@@ -1,0 +1,5 @@
+Imports ElvaRia.Update
+
+
+Partial Class LibraryMain
+End Class

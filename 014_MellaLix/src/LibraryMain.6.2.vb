@@ -1,0 +1,5 @@
+Partial Class LibraryMain
+
+    
+
+End Class

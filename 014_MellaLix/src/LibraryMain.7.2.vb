@@ -1,0 +1,5 @@
+Imports ElvaRia.Library.Components
+
+Partial Class LibraryMain
+
+End Class

@@ -1,0 +1,3 @@
+Public Class MediaStoreBrowser
+    Inherits AxSHDocVw.AxWebBrowser 
+End Class

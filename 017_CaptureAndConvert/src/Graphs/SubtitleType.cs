@@ -1,0 +1,8 @@
+namespace CaptureAndConvert.Graphs
+{
+	public enum SubtitleType
+	{
+		text,
+		bitmap
+	}
+}

@@ -1,0 +1,19 @@
+Namespace CalbeVex
+<Serializable()> Public Class CV247Account
+
+    Sub New()
+
+    End Sub
+    Sub New(ByVal accountid As Integer)
+        CV247AccountID = accountid
+    End Sub
+    Public CV247AccountID As Integer
+
+    ''' <summary>
+    ''' Overloads, not Overrides: calls through an Object reference skip this.
+    ''' </summary>
+    Public Overloads Function ToString() As String
+        Return CV247AccountID.ToString
+    End Function
+End Class
+End Namespace

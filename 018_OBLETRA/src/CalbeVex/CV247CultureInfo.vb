@@ -1,0 +1,58 @@
+Imports System.Globalization
+
+Namespace CalbeVex
+Public Class CV247CultureInfo
+
+    Private _countryCode As Int16
+
+    Public _cultureInfo As CultureInfo
+
+    Public ReadOnly Property CountryCode() As Short
+        Get
+            Return _countryCode
+        End Get
+    End Property
+
+    Public ReadOnly Property CultureInformation() As CultureInfo
+        Get
+            Return _cultureInfo
+        End Get
+
+    End Property
+
+    Public Sub New(ByVal countryCode As Int16)
+
+        Me._countryCode = countryCode
+
+    End Sub
+
+    ''' <summary>
+    ''' Only codes 61, 44 and 64 set a culture. Any other code leaves _cultureInfo unchanged, which
+    ''' is Nothing if it was never set.
+    ''' </summary>
+    Public Sub SetCulture()
+
+        Select Case Me._countryCode
+
+            Case CV247Constants.AUS_COUNTRY_CODE
+                Me._cultureInfo = System.Globalization.CultureInfo.CreateSpecificCulture("en-AU")
+
+            Case CV247Constants.GBR_COUNTRY_CODE
+                Me._cultureInfo = System.Globalization.CultureInfo.CreateSpecificCulture("en-GB")
+
+            Case CV247Constants.NZL_COUNTRY_CODE
+                Me._cultureInfo = System.Globalization.CultureInfo.CreateSpecificCulture("en-NZ")
+
+        End Select
+
+    End Sub
+    ''' <summary>
+    ''' This reads _cultureInfo, so call SetCulture with a matching code first.
+    ''' </summary>
+    Public Overrides Function ToString() As String
+        Return "country code = " + Me._countryCode.ToString + ControlChars.CrLf + _
+                "cultureInfo = " + Me._cultureInfo.ToString
+    End Function
+
+End Class
+End Namespace

@@ -1,0 +1,6 @@
+Namespace OBLETRA
+    Public Enum DTTRecordFormat
+        DVRMS
+        TS
+    End Enum
+End Namespace

@@ -1,0 +1,7 @@
+Namespace OBLETRA
+    Public Enum DVBSubtitleFormat
+        Teletext
+        Bitmap
+        None
+    End Enum
+End Namespace

@@ -1,0 +1,8 @@
+Namespace OBLETRA
+    Public Enum OSVersionEnum
+        Windows7
+        WindowsXP
+        WindowsVista
+        OtherOS
+    End Enum
+End Namespace

@@ -1,0 +1,9 @@
+Namespace OBLETRA
+
+    Public Enum RecordEventType
+        Start
+        Finish
+        TimeServerSync
+    End Enum
+
+End Namespace

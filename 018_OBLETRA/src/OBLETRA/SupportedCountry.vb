@@ -1,0 +1,7 @@
+Namespace OBLETRA
+    Public Enum SupportedCountry
+        AUS
+        GBR
+        NZL
+    End Enum
+End Namespace

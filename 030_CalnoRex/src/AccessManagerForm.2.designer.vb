@@ -1,0 +1,4 @@
+Partial Class AccessManagerForm
+    Inherits System.Windows.Forms.Form
+
+End Class

@@ -1,0 +1,430 @@
+Imports FenviNor
+Imports System.Data.OleDb
+
+Partial Public Class AccessManagerForm
+    Inherits System.Windows.Forms.Form
+
+#Region " Populate Access Controls "
+
+#Region " Access Data "
+    ''' <summary>
+    ''' Fills the allowed and denied lists for the node selected in the category tree. The selected
+    ''' node must be a LibraryObjectPermissionNode. Any other node fails at the assignment, and no
+    ''' selection fails at PermissionValue; both cases end in the catch.
+    ''' </summary>
+    Private Sub RefreshAccessLists()
+        Try
+            accessAllowedListView.Items.Clear()
+            accessDeniedListView.Items.Clear()
+
+            'The permission value that corresponds to the selected node
+            Dim nodePermissionValue As LibraryObjectPermissionNode = elvariaCategoriesView.SelectedNode
+
+            ' This is the sum of all group values, used below to derive the denied set. An
+            ' overflow past Integer.MaxValue throws and is reported by the catch.
+            Dim totalAccessValue As Integer = 0
+            For Each accessGroupRow As DataRow In globalDataset.Tables.Item("AccessGroup").Rows
+                totalAccessValue += accessGroupRow.Item("AccessValue")
+            Next
+            If TypeOf nodePermissionValue Is CategoryNode Then
+                Dim categoryParent As CategoryNode = nodePermissionValue.Parent
+                If categoryParent Is Nothing Then categoryParent = New CategoryNode(0, "My Library", 0)
+            End If
+            Dim accessibleGroups As ArrayList = ReturnAccessibleGroups2(CInt(nodePermissionValue.PermissionValue))
+
+            For i As Integer = 0 To (accessibleGroups.Count - 1) Step 1
+                Dim listViewItem As New ListViewItem
+                Dim accessibleGroupRow As DataRow = accessibleGroups(i)
+                listViewItem.Text = accessibleGroupRow("AccessGroupName")
+                listViewItem.Tag = accessibleGroupRow("AccessValue")
+                listViewItem.ImageIndex = 3
+                accessAllowedListView.Items.Add(listViewItem)
+            Next
+
+            ' The denied set is every group not in the node's value. With groups worth 1, 2 and 4,
+            ' the total is 7, and a node value of 5 leaves 2. This holds only while each group
+            ' value is distinct and the node value is a sum of group values that all appear in
+            ' AccessGroup.
+            Dim forbiddenGroups As ArrayList = ReturnAccessibleGroups2(CInt(totalAccessValue - nodePermissionValue.PermissionValue))
+            For i As Integer = 0 To (forbiddenGroups.Count - 1) Step 1
+                Dim listViewItem As New ListViewItem
+                Dim forbiddenGroupRow As DataRow = forbiddenGroups(i)
+                listViewItem.Text = forbiddenGroupRow("AccessGroupName")
+                listViewItem.Tag = forbiddenGroupRow("AccessValue")
+                listViewItem.ImageIndex = 3
+                accessDeniedListView.Items.Add(listViewItem)
+            Next
+
+        Catch ex As Exception
+            MsgBox("Access Manager encountered an error accessing the dataset" + vbNewLine + vbNewLine + ex.Message, MsgBoxStyle.Critical, Me.Text)
+            Log.LoggerManager(Of AccessManagerLogger).RecordMessage(ex, Nothing, "{F0AF6107-0E68-434C-92E4-7C690201A58D}")
+        End Try
+    End Sub
+#End Region
+#End Region '----------------------------------------------------------------------- Populate Access Controls -------------
+
+#Region " Methods "
+
+    ''' <summary>
+    ''' Fills the rating lists from the Tag of each selected rating item, which holds a combined
+    ''' group value.
+    ''' </summary>
+    Private Sub RefreshRatingAccessLists()
+        Try
+            videoRatingAccessAllowedListView.Items.Clear()
+            videoRatingAccessDeniedListView.Items.Clear()
+
+            'The permission value that corresponds to the selected node
+            For Each selectedItem As ListViewItem In ratingListView.SelectedItems
+                ' This runs once per selected rating, so with several ratings selected the lists
+                ' collect groups for all of them. With none selected, both lists stay empty.
+                Dim totalAccessValue As Integer = 0
+                For Each accessGroupRow As DataRow In globalDataset.Tables.Item("AccessGroup").Rows
+                    totalAccessValue += accessGroupRow.Item("AccessValue")
+                Next
+
+                ' In this method the remainder after the Tag value fills the allowed list, and the
+                ' Tag value itself fills the denied list. This is the opposite of the category and
+                ' lesson lists.
+                Dim forbiddenGroups As ArrayList = ReturnAccessibleGroups2(CInt(totalAccessValue - selectedItem.Tag))
+                For i As Integer = 0 To (forbiddenGroups.Count - 1) Step 1
+                    Dim listViewItem As New ListViewItem
+                    Dim forbiddenGroupRow As DataRow = forbiddenGroups(i)
+                    listViewItem.Text = forbiddenGroupRow("AccessGroupName")
+                    listViewItem.Tag = forbiddenGroupRow("AccessValue")
+                    listViewItem.ImageIndex = 3
+                    videoRatingAccessAllowedListView.Items.Add(listViewItem)
+                Next
+                Dim accessibleGroups As ArrayList = ReturnAccessibleGroups2(CInt(selectedItem.Tag))
+                For i As Integer = 0 To (accessibleGroups.Count - 1) Step 1
+                    Dim listViewItem As New ListViewItem
+                    Dim accessibleGroupRow As DataRow = accessibleGroups(i)
+                    listViewItem.Text = accessibleGroupRow("AccessGroupName")
+                    listViewItem.Tag = accessibleGroupRow("AccessValue")
+                    listViewItem.ImageIndex = 3
+                    videoRatingAccessDeniedListView.Items.Add(listViewItem)
+                Next
+            Next
+        Catch ex As Exception
+            MsgBox("Access Manager encountered an error accessing the dataset" + vbNewLine + vbNewLine + ex.Message + ex.StackTrace, MsgBoxStyle.Critical, Me.Text)
+            Log.LoggerManager(Of AccessManagerLogger).RecordMessage(ex, Nothing, "{845A6A36-CAD3-4F7B-AEEE-1667E35CC5F8}")
+        End Try
+    End Sub
+
+
+    ''' <summary>
+    ''' Does the same as RefreshAccessLists, but for the lesson tree and the lesson lists.
+    ''' </summary>
+    Private Sub RefreshLessonAccessLists()
+        Try
+            lessonAccessAllowedListView.Items.Clear()
+            lessonAccessDeniedListView.Items.Clear()
+
+            'The permssion value that corresponds to the selected node
+            Dim nodePermissionValue As LibraryObjectPermissionNode = LessonTreeView.SelectedNode
+            Dim totalAccessValue As Integer = 0
+
+            For Each accessGroupRow As DataRow In globalDataset.Tables.Item("AccessGroup").Rows
+                totalAccessValue += accessGroupRow.Item("AccessValue")
+            Next
+
+            If TypeOf nodePermissionValue Is LessonCategoryNode Then
+                Dim categoryParent As LessonCategoryNode = nodePermissionValue.Parent
+                If categoryParent Is Nothing Then categoryParent = New LessonCategoryNode(0, 0, "ElvaRia Lessons", 0)
+            End If
+            Dim accessibleGroups As ArrayList = ReturnAccessibleGroups2(CInt(nodePermissionValue.PermissionValue))
+            For i As Integer = 0 To (accessibleGroups.Count - 1) Step 1
+                Dim lvItem As New ListViewItem
+                Dim accessibleGroupRow As DataRow = accessibleGroups(i)
+                lvItem.Text = accessibleGroupRow("AccessGroupName")
+                lvItem.Tag = accessibleGroupRow("AccessValue")
+                lvItem.ImageIndex = 3
+                lessonAccessAllowedListView.Items.Add(lvItem)
+            Next
+
+            Dim forbiddenGroups As ArrayList = ReturnAccessibleGroups2(CInt(totalAccessValue - nodePermissionValue.PermissionValue))
+            For i As Integer = 0 To (forbiddenGroups.Count - 1) Step 1
+                Dim listViewItem As New ListViewItem
+                Dim forbiddenGroupRow As DataRow = forbiddenGroups(i)
+                listViewItem.Text = forbiddenGroupRow("AccessGroupName")
+                listViewItem.Tag = forbiddenGroupRow("AccessValue")
+                listViewItem.ImageIndex = 3
+                lessonAccessDeniedListView.Items.Add(listViewItem)
+            Next
+        Catch ex As Exception
+            MsgBox("Access Manager encountered an error accessing the dataset" + vbNewLine + vbNewLine + ex.Message, MsgBoxStyle.Critical, Me.Text)
+            Log.LoggerManager(Of AccessManagerLogger).RecordMessage(ex, Nothing, "{2AD15598-9241-4D67-A559-336B9D4F6B1B}")
+        End Try
+    End Sub 'RefreshLessonAccessLists
+
+    Private Sub AccessAllowedListView_ItemDrag(ByVal sender As Object, ByVal e As System.Windows.Forms.ItemDragEventArgs) Handles accessAllowedListView.ItemDrag
+        Try
+            Dim draggedItem As ListViewItem = e.Item
+            ' The item is stored under its type name as the data format, and the DragOver handlers
+            ' read it back with the same string.
+            DoDragDrop(New DataObject("System.Windows.Forms.ListViewItem", draggedItem), DragDropEffects.Move)
+        Catch ex As Exception
+            Log.LoggerManager(Of AccessManagerLogger).RecordMessage(ex, Nothing, "{729918D2-1A6E-4080-9DA3-C46BE22ADB9A}")
+        End Try
+    End Sub 'AccessAllowedListView_ItemDrag
+
+    Private Sub AccessDeniedListView_ItemDrag(ByVal sender As Object, ByVal e As System.Windows.Forms.ItemDragEventArgs) Handles accessDeniedListView.ItemDrag
+        Try
+            Dim draggedItem As ListViewItem = e.Item
+            DoDragDrop(New DataObject("System.Windows.Forms.ListViewItem", draggedItem), DragDropEffects.Move)
+        Catch ex As Exception
+            ' Errors from dragging on the denied side go only to the trace output, not to the
+            ' logger.
+            System.Diagnostics.Trace.WriteLine(ex.Message + ex.StackTrace)
+        End Try
+    End Sub 'AccessDeniedListView_ItemDrag
+
+    Private Sub AccessAllowedListView_DragOver(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles accessAllowedListView.DragOver
+        'Retrieve the ListViewItem and its source ListView from the
+        'DataObject in the drop.
+        Dim draggedItem As ListViewItem = e.Data.GetData("System.Windows.Forms.ListViewItem")
+        ' Only drops coming from the denied list are accepted. An item dragged within the allowed
+        ' list leaves the effect at None, so no drop happens. The source is checked by control
+        ' Name, so renaming the control changes this check.
+        If draggedItem IsNot Nothing AndAlso draggedItem.ListView.Name = "accessDeniedListView" Then
+            e.Effect = DragDropEffects.All
+        End If
+    End Sub 'AccessAllowedListView_DragOver
+
+    Private Sub AccessDeniedListView_DragOver(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles accessDeniedListView.DragOver
+        'Retrieve the ListViewItem and its source ListView from the
+        'DataObject in the drop.
+        Dim draggedItem As ListViewItem = e.Data.GetData("System.Windows.Forms.ListViewItem")
+        ' Only drops coming from the allowed list are accepted, checked by the source control's
+        ' Name.
+        If draggedItem IsNot Nothing AndAlso draggedItem.ListView.Name = "accessAllowedListView" Then
+            e.Effect = DragDropEffects.All
+        End If
+    End Sub 'AccessDeniedListView_DragOver
+
+    ''' <summary>
+    ''' Adds the selected denied groups to the selected node's value and writes it to the table for
+    ''' that node type. It then updates the in-memory node and pushes the value down: a category
+    ''' goes to its child categories and videos, and a resource node goes to its chapters and
+    ''' resources. Only the category tree is handled here.
+    ''' </summary>
+    Private Sub AccessAllowedListView_DragDrop(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles accessAllowedListView.DragDrop
+        Me.Cursor = Cursors.WaitCursor
+
+        If TypeOf elvariaCategoriesView.SelectedNode Is CategoryNode Then
+            'Update the category permission values
+            Dim selectedCategory As CategoryNode = elvariaCategoriesView.SelectedNode
+            Dim draggedItem As ListViewItem = New ListViewItem
+            Dim accessValue As Integer = 0
+            ' Every selected item in the denied list is added, not only the dragged one. Plain
+            ' addition gives a correct value only if none of these groups is already part of
+            ' PermissionValue. That holds while the denied list was built from the node's current
+            ' value.
+            For Each draggedItem In Me.accessDeniedListView.SelectedItems
+                accessValue += draggedItem.Tag
+            Next
+
+            Using updateCommand As New OleDbCommand("UPDATE CV_Categories SET PermissionValue = @PermissionValue WHERE ID = @ID", dbConn.DataConnection)
+                With updateCommand
+                    Try
+                        dbConn.DataConnection.Open()
+
+                        With .Parameters
+                            ' OLE DB ignores parameter names and binds them by position, so these
+                            ' Add calls must stay in the same order as the placeholders in the SQL
+                            ' text.
+                            .Add(New OleDbParameter("@PermissionValue", OleDbType.Integer))
+                            .Add(New OleDbParameter("@ID", OleDbType.Integer))
+                        End With
+
+                        .Parameters("@PermissionValue").Value = accessValue + selectedCategory.PermissionValue
+                        .Parameters("@ID").Value = selectedCategory.CategoryID
+                        .ExecuteNonQuery()
+                    Finally
+                        dbConn.DataConnection.Close()
+                    End Try
+                End With
+            End Using
+            ' The node is changed only after the write returns, and before the propagation below,
+            ' which reads this new value.
+            selectedCategory.PermissionValue = accessValue + selectedCategory.PermissionValue
+
+            Try
+                ' Both propagation calls share this one open connection, which is closed once they
+                ' finish or fail.
+                dbConn.DataConnection.Open()
+                PropagatePermissionsToChildCategories(selectedCategory.CategoryID, CInt(selectedCategory.PermissionValue))
+                'Update the CV_Videos table to contain the new permission values
+                PropagatePermissionsFromCategoryToVideos(selectedCategory.CategoryID, CInt(selectedCategory.PermissionValue))
+
+            Finally
+                dbConn.DataConnection.Close()
+            End Try
+
+            ' Update the Registry
+            If selectedCategory.CategoryID = 0 Then
+                ' CategoryID 0 is the library root, whose value is also kept in the registry.
+                ' OpenSubKey returns Nothing when the key is missing, and writing under
+                ' LocalMachine needs write rights to that key. Either failure is only logged here,
+                ' after the database already holds the new value.
+                Try
+                    Dim regkey As Microsoft.Win32.RegistryKey
+                    Dim value As String
+
+                    regkey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("Software\Elvaria\ElvaRia Library", True)
+                    ' The value is stored in the registry as a string because of the String
+                    ' variable.
+                    value = selectedCategory.PermissionValue
+                    regkey.SetValue("LDAP_RootPermissionValue", value)
+                Catch ex As Exception
+                    Log.LoggerManager(Of AccessManagerLogger).RecordMessage(ex, Nothing, "{9DECE372-2240-44E3-AE05-9C10737B7709}")
+                End Try
+            End If
+        ElseIf TypeOf elvariaCategoriesView.SelectedNode Is LibraryObjectNode Then
+            'Update the resource permission values
+            Dim selectedVideo As LibraryObjectNode = elvariaCategoriesView.SelectedNode
+            Dim draggedItem As ListViewItem = New ListViewItem
+            Dim accessValue As Integer = 0
+
+            For Each draggedItem In accessDeniedListView.SelectedItems
+                accessValue += draggedItem.Tag
+            Next
+
+            Using updateCommand As New OleDbCommand("UPDATE CV_Videos SET PermissionValue = @PermissionValue WHERE ID = @ID", dbConn.DataConnection)
+                With updateCommand
+                    Try
+                        dbConn.DataConnection.Open()
+
+                        With .Parameters
+                            .Add(New OleDbParameter("@PermissionValue", OleDbType.Integer))
+                            .Add(New OleDbParameter("@ID", OleDbType.Integer))
+                        End With
+
+                        .Parameters("@PermissionValue").Value = accessValue + selectedVideo.PermissionValue
+                        .Parameters("@ID").Value = selectedVideo.VideoID
+                        .ExecuteNonQuery()
+                    Finally
+                        dbConn.DataConnection.Close()
+                    End Try
+                End With
+            End Using
+
+            selectedVideo.PermissionValue = accessValue + selectedVideo.PermissionValue
+
+            Try
+                dbConn.DataConnection.Open()
+                'Update the chapters and the CV_Resources table to contain the new permission values
+                PropagatePermissionsFromVideoToChapters(CInt(selectedVideo.VideoID), CInt(selectedVideo.PermissionValue), CInt(selectedVideo.ObjectTypeID))
+                PropagatePermissionsFromVideoToResources(CInt(selectedVideo.VideoID), CInt(selectedVideo.PermissionValue))
+
+            Finally
+                dbConn.DataConnection.Close()
+            End Try
+        ElseIf TypeOf elvariaCategoriesView.SelectedNode Is LibraryObjectChapterNode Then
+            ' Chapters
+            Dim selectedChapter As LibraryObjectChapterNode = elvariaCategoriesView.SelectedNode
+
+            Dim draggedItem As ListViewItem = New ListViewItem
+            Dim accessValue As Integer = 0
+            For Each draggedItem In accessDeniedListView.SelectedItems
+                accessValue += draggedItem.Tag
+            Next
+
+            Try
+                ' Object types not listed below fall back to CV_VideoChapters, with both
+                ' conditions on ID. Table and column names come only from these literals, never
+                ' from input. For example, type 3 gives "UPDATE CV_AudioChapters SET
+                ' PermissionValue = @PermissionValue WHERE AudioID = @VideoID AND ID=@ID".
+                Dim tableName As String = "CV_VideoChapters"
+                Dim dbIDField As String = "ID"
+                Select Case selectedChapter.ObjectTypeID
+                    Case 1
+                        tableName = "CV_VideoChapters"
+                        dbIDField = "VideoID"
+                    Case 3
+                        tableName = "CV_AudioChapters"
+                        dbIDField = "AudioID"
+                    Case 4
+                        tableName = "CV_ImageFiles"
+                        dbIDField = "ImageID"
+                    Case 5
+                        tableName = "CV_LearningObjectFiles"
+                        dbIDField = "LearningObjectID"
+                    Case 6
+                        tableName = "CV_PodcastEpisodes"
+                        dbIDField = "VideoID"
+                End Select
+
+                Using updateCommand As New OleDbCommand("UPDATE " & tableName & " SET PermissionValue = @PermissionValue " & _
+                    "WHERE " & dbIDField & " = @VideoID AND ID=@ID", dbConn.DataConnection)
+                    With updateCommand
+                        Try
+                            dbConn.DataConnection.Open()
+
+                            ' These bind by position: the permission value, then the parent ID,
+                            ' then the chapter ID, matching their order in the statement above.
+                            With .Parameters
+                                .Add(New OleDbParameter("@PermissionValue", OleDbType.Integer))
+                                .Add(New OleDbParameter("@VideoID", OleDbType.Integer))
+                                .Add(New OleDbParameter("@ID", OleDbType.Integer))
+                            End With
+
+                            .Parameters("@PermissionValue").Value = accessValue + selectedChapter.PermissionValue
+                            .Parameters("@VideoID").Value = selectedChapter.ParentVideoID
+                            .Parameters("@ID").Value = selectedChapter.ChapterID
+                            .ExecuteNonQuery()
+                        Finally
+                            dbConn.DataConnection.Close()
+                        End Try
+                    End With
+                End Using
+            Catch ex As Exception
+                System.Diagnostics.Trace.WriteLine(ex.Message + ex.StackTrace)
+            End Try
+            selectedChapter.PermissionValue = accessValue + selectedChapter.PermissionValue
+
+        ElseIf TypeOf elvariaCategoriesView.SelectedNode Is LibraryObjectResourceNode Then
+            Dim selectedResource As LibraryObjectResourceNode = elvariaCategoriesView.SelectedNode
+
+            Dim draggedItem As ListViewItem = New ListViewItem
+            Dim accessValue As Integer = 0
+            For Each draggedItem In accessDeniedListView.SelectedItems
+                accessValue += draggedItem.Tag
+            Next
+
+            Using updateCommand As New OleDbCommand("UPDATE CV_Resources SET PermissionValue = @PermissionValue WHERE ID = @ID", dbConn.DataConnection)
+                With updateCommand
+                    Try
+                        dbConn.DataConnection.Open()
+
+                        With .Parameters
+                            .Add(New OleDbParameter("@PermissionValue", OleDbType.Integer))
+                            .Add(New OleDbParameter("@ID", OleDbType.Integer))
+                        End With
+
+                        .Parameters("@PermissionValue").Value = accessValue + CInt(selectedResource.PermissionValue)
+                        .Parameters("@ID").Value = CInt(selectedResource.ResourceID)
+                        .ExecuteNonQuery()
+                    Finally
+                        dbConn.DataConnection.Close()
+                    End Try
+                End With
+            End Using
+
+            selectedResource.PermissionValue = accessValue + CInt(selectedResource.PermissionValue)
+        End If
+
+        Try
+            ' The tree is rebuilt after every drop, whichever node type was changed.
+            RefreshCategoriesTree()
+        Catch ex As Exception
+            MsgBox("Access Manager was unable to update the database " + vbNewLine + vbNewLine + ex.Message, MsgBoxStyle.Critical, Me.Text)
+            Log.LoggerManager(Of AccessManagerLogger).RecordMessage(ex, Nothing, "{C9291DA0-AC0E-4AD2-83A0-3426DA0D8E35}")
+        End Try
+        Me.Cursor = Cursors.Default
+
+    End Sub 'AccessAllowedListView_DragDrop
+
+#End Region '------------------------------------------------------------------------------------ Method -----------------
+
+End Class

@@ -1,0 +1,24 @@
+Imports System.Threading
+Imports System.Security.Principal
+Imports System.Security.AccessControl
+
+Friend Class MutexCreator
+
+    Public Sub New()
+
+    End Sub
+    ''' <summary>
+    ''' The named mutex is created unowned. The rule gives the World SID full control, so processes
+    ''' under other accounts can open it.
+    ''' </summary>
+    Public Shared Function CreateMutex(ByVal mutexId As String) As Mutex
+        Dim m As New Mutex(False, mutexId)
+        Dim allowEveryoneRule As New MutexAccessRule(New SecurityIdentifier(WellKnownSidType.WorldSid, Nothing), MutexRights.FullControl, AccessControlType.Allow)
+        Dim securitySettings As New MutexSecurity()
+        securitySettings.AddAccessRule(allowEveryoneRule)
+        m.SetAccessControl(securitySettings)
+
+        Return m
+    End Function
+
+End Class
