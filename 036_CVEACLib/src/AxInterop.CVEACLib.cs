@@ -41,6 +41,15 @@ namespace CVEACLib
         /// <summary>
         /// BOOL StartPreview()
         /// </summary>
+        [System.Runtime.InteropServices.DispIdAttribute(2)]
+        public virtual extern short Circleoffset
+        {
+            [System.Runtime.CompilerServices.MethodImplAttribute(System.Runtime.CompilerServices.MethodImplOptions.InternalCall)]
+            get;
+            [System.Runtime.CompilerServices.MethodImplAttribute(System.Runtime.CompilerServices.MethodImplOptions.InternalCall)]
+            set;
+        }
+        
         [System.Runtime.CompilerServices.MethodImplAttribute(System.Runtime.CompilerServices.MethodImplOptions.PreserveSig | System.Runtime.CompilerServices.MethodImplOptions.InternalCall)]
         [System.Runtime.InteropServices.DispIdAttribute(5)]
         public virtual extern bool StartPreview();

@@ -29,6 +29,9 @@ namespace CVEACLib
         [System.Runtime.InteropServices.DispIdAttribute(-550)]
         void Refresh();
         
+        [System.Runtime.InteropServices.DispIdAttribute(2)]
+        short Circleoffset { get; set; }
+        
         [System.Runtime.CompilerServices.MethodImplAttribute(System.Runtime.CompilerServices.MethodImplOptions.PreserveSig | System.Runtime.CompilerServices.MethodImplOptions.InternalCall)]
         [System.Runtime.InteropServices.DispIdAttribute(5)]
         bool StartPreview();

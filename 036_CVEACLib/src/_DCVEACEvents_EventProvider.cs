@@ -29,7 +29,8 @@ namespace CVEACLib
         
         public void Dispose()
         {
-            Finalize();
+            // The provider has no finalizer of its own (object.Finalize does nothing), and C# refuses
+            // a direct call of it.
             GC.SuppressFinalize(this);
         }
     }
