@@ -40,8 +40,8 @@ Public Class LearningObject
                 'Files
                 Try
                     ' The entry name is appended directly, so targetFolder must end with a
-                    ' separator: "C:\out\" plus "a/b.txt" gives "C:\out\a\b.txt".
-                    Dim targetFileName As String = (targetFolder + zipEntry.FileName).Replace("/", "\")
+                    ' separator: "C:\out\" plus "a/b.txt" gives "C:\out\a\b.txt" (the separator of the system).
+                    Dim targetFileName As String = (targetFolder + zipEntry.FileName).Replace("/"c, Path.DirectorySeparatorChar)
                     ' An entry that resolves outside the target is skipped, not reported, and
                     ' Unzip can still return True.
                     If Not IsWithinFolder(targetFolder, targetFileName) Then Continue For

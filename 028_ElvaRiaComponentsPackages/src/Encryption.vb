@@ -178,4 +178,15 @@ Public Class Encryption
 
     End Function
 
+    Public Shared Function SimpleDecrypt(ByVal str() As Byte) As String
+        Dim encryptor As New Encryption
+        ' The zero padding of DecryptString is dropped with the NUL characters.
+        Return System.Text.Encoding.ASCII.GetString(encryptor.DecryptString(str)).Replace(Chr(0), "")
+    End Function
+
+    Public Shared Function SimpleEncrypt(ByVal str As String) As Byte()
+        Dim encryptor As New Encryption
+        Return encryptor.EncryptString(System.Text.Encoding.ASCII.GetBytes(str))
+    End Function
+
 End Class

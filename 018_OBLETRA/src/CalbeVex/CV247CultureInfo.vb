@@ -20,6 +20,21 @@ Public Class CV247CultureInfo
 
     End Property
 
+    ''' <summary>
+    ''' The .NET culture of the country code; SetCulture must have run for a supported code.
+    ''' </summary>
+    Public ReadOnly Property DotNetCultureInfo() As CultureInfo
+        Get
+            Return _cultureInfo
+        End Get
+    End Property
+
+    Public ReadOnly Property IsCountryCodeNZL() As Boolean
+        Get
+            Return _countryCode = CV247Constants.NZL_COUNTRY_CODE
+        End Get
+    End Property
+
     Public Sub New(ByVal countryCode As Int16)
 
         Me._countryCode = countryCode

@@ -1,6 +1,7 @@
 Imports System.ServiceProcess
 Imports System.Management
 Imports Microsoft.VisualBasic
+Imports OBLETRA
 Namespace CalbeVex
 
 ''' <summary>

@@ -7,7 +7,7 @@ Public Class ProgressManager
 	Inherits MarshalByRefObject
 	Private _progresses As Hashtable = New Hashtable()
 
-	Public Function CreateProvider(ByVal name As String, ByVal kind As String, Optional ByVal minValue As Integer = 0, Optional ByVal maxValue As Integer = 100, Optional ByVal value As Integer = 0) As ITrackProvider
+	Public Function CreateProvider(ByVal name As String, ByVal kind As String, Optional ByVal minValue As Integer = 0, Optional ByVal maxValue As Integer = 100, Optional ByVal value As Integer = 0) As IProgressProvider
 		Dim provider As Progress = New Progress(name, kind, minValue, maxValue, value)
 		' Locking on Me serialises adding with ProviderDisposed removing. Hashtable.Add throws on
 		' a duplicate key.
