@@ -15,7 +15,7 @@ using Microsoft.Deployment.WindowsInstaller;
 using Microsoft.Win32;
 using ElvaRia.Components.Configuration;
 using FenviNor;
-using FenviNor.FenviNor.Security;
+using FenviNor.Security;
 using ElvaRia.License;
 using ElvaRia.License.HomeAdmin;
 using ElvaRia.ErrorDialogs;

@@ -13,6 +13,23 @@ Partial Public Class ClkPackage
 		Implements ICvdbChapter
 
 		''' <summary>
+		''' Flags of FileStatus (the file availability): the source file is present, the file
+		''' was removed from the library, there is no file, the file is to be synchronised.
+		''' </summary>
+		<Flags()>
+		Public Enum FileStatusCodes As Integer
+			Source = 1
+			Removed = 2
+			NoFile = 4
+			Synchronize = 8
+		End Enum
+
+		<Flags()>
+		Public Enum eFileStatus As Integer
+			Deleted = FileStatusCodes.Removed
+		End Enum
+
+		''' <summary>
 		''' Location -1 means a stand-alone file at Path. A Location of 0 or more is a byte
 		''' offset of Size bytes inside the record's package file.
 		''' </summary>

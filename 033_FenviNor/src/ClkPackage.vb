@@ -22,6 +22,51 @@ Partial Public Class ClkPackage
 		LearningObject = 5
 		PodcastEpisodes = 6
 		Undefined = 0
+		' Other names callers use for the same types.
+		Unknown = Undefined
+		Chapter = Video
+		Image = ImageCollection
+		Podcast = PodcastEpisodes
+		dtVideos = Video
+		dtAudios = Audio
+		dtImageCollections = ImageCollection
+		dtLearningObjects = LearningObject
+		dtPodcasts = PodcastEpisodes
+		TYPE_AUDIO = Audio
+		TYPE_LEARNING_OBJECT_IMAGE = ImageCollection
+		TYPE_LEARNING_OBJECT = LearningObject
+	End Enum
+
+	''' <summary>
+	''' HomeStatus values of a record, on the flags of CvDbConstants.HomeStatus.
+	''' </summary>
+	<Flags()>
+	Public Enum HomeStatuses As Integer
+		Synchronized = CvDbConstants.HomeStatus.Synchronized
+		CacheCreated = CvDbConstants.HomeStatus.Cached
+		CacheOnly = CvDbConstants.HomeStatus.[Shared]
+		RemovedLibraryBinaryChapters = 4096
+	End Enum
+
+	''' <summary>
+	''' HomeStatus of a copied record: Imported when the source was synchronized, else Private.
+	''' </summary>
+	Public Enum HomeStatusValue As Integer
+		Imported = HomeStatuses.Synchronized
+		[Private] = HomeStatuses.CacheOnly
+	End Enum
+
+	''' <summary>
+	''' Other names callers use for the flags of AttachedFile.FileStatusCodes.
+	''' </summary>
+	<Flags()>
+	Public Enum FileStates As Integer
+		Source = AttachedFile.FileStatusCodes.Source
+	End Enum
+
+	<Flags()>
+	Public Enum ChapterFileStatuses As Integer
+		Removed = AttachedFile.FileStatusCodes.Removed
 	End Enum
 #End Region
 
@@ -214,7 +259,7 @@ Partial Public Class ClkPackage
 		If (getMissingInfo) Then
 			' GetMissingInfo may copy, decrypt and hash every chapter file, so it runs only
 			' when asked.
-			GetMissingInfo()
+			Me.GetMissingInfo()
 		End If
 	End Sub
 

@@ -32,6 +32,7 @@ Public Class CvDbConstants
     ''' </summary>
     <Flags()>
     Public Enum HomeStatus As Integer
+        None = 0
         Synchronized = 1
         Compressed = 2
         Uploaded = 4
@@ -39,6 +40,29 @@ Public Class CvDbConstants
         CompressError = 16
         Cached = 32
         PendingForUpload = 64
+        Uploadable = 128
+        DvrError = 256
+        WaitingForOnlineSync = 512
+        ElvaRiaOnline = 1024
+        [Shared] = 2048
+    End Enum
+
+    ''' <summary>
+    ''' Undefined (the default 0 of a record) means the record takes its category's permission.
+    ''' </summary>
+    Public Enum ContentPermissionValue As Integer
+        Undefined = 0
+    End Enum
+
+    ''' <summary>
+    ''' The ObjectTypeID values of CV_Videos, as ClkPackage.ObjectType numbers them.
+    ''' </summary>
+    Public Enum CvObjectTypes As Integer
+        Videos = ClkPackage.ObjectType.Video
+        Audios = ClkPackage.ObjectType.Audio
+        ImageCollections = ClkPackage.ObjectType.ImageCollection
+        LearningObjects = ClkPackage.ObjectType.LearningObject
+        PodcastEpisodes = ClkPackage.ObjectType.PodcastEpisodes
     End Enum
 
 End Class

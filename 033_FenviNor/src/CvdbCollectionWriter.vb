@@ -1,4 +1,4 @@
-Imports ClkPackage
+Imports FenviNor.ClkPackage
 Imports CaptureAndConvert.CvUtility
 Imports System.Data.OleDb
 

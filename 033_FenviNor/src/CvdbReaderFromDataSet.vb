@@ -22,7 +22,7 @@ Public Class CvdbReaderFromDataSet
 
     Private Const BYTES_IN_KB As Long = 1024
 
-    Protected dsLib As ElvaRia.Database.ElvaRiaVideo
+    Protected dsLib As ElvaRiaVideo
 
     Private biDirPath As String
 
@@ -102,7 +102,7 @@ Public Class CvdbReaderFromDataSet
         ' skipped, which keeps Add from throwing on the root's key.
         libraryCategoryHash.Add(ROOT_CATEGORY_ID, rootCategory)
 
-        Dim linqResult As IEnumerable(Of ElvaRia.Database.ElvaRiaVideo.CV_CategoriesRow) = Nothing
+        Dim linqResult As IEnumerable(Of ElvaRiaVideo.CV_CategoriesRow) = Nothing
         ' Rows are visited in title order, with ID breaking ties.
         linqResult = (From categoryRow In dsLib.CV_Categories
                           Order By categoryRow.CategoryTitle Ascending, categoryRow.ID Ascending
@@ -277,7 +277,7 @@ Public Class CvdbReaderFromDataSet
 
         ' LoadVideoTable loads only videos whose category exists, so False here also covers a
         ' video with a missing category.
-        Dim videoInfo As ElvaRia.Database.ElvaRiaVideo.CV_VideosRow = (From r In dsLib.CV_Videos Where r.ID = id).FirstOrDefault
+        Dim videoInfo As ElvaRiaVideo.CV_VideosRow = (From r In dsLib.CV_Videos Where r.ID = id).FirstOrDefault
 
         If videoInfo Is Nothing Then
             result = False
@@ -291,7 +291,7 @@ Public Class CvdbReaderFromDataSet
 
     End Function
 
-    Public Function GetRecordMainInfo(Of TCvdbRecord As {ICvdbRecord, New})(recordResult As IEnumerable(Of ElvaRia.Database.ElvaRiaVideo.CV_VideosRow)) As List(Of TCvdbRecord)
+    Public Function GetRecordMainInfo(Of TCvdbRecord As {ICvdbRecord, New})(recordResult As IEnumerable(Of ElvaRiaVideo.CV_VideosRow)) As List(Of TCvdbRecord)
 
         Dim tmpHash As New List(Of Integer)
         Dim recordMainList As New List(Of TCvdbRecord)
@@ -409,7 +409,7 @@ Public Class CvdbReaderFromDataSet
 
     Private Sub LoadVideoChapterInfo(id As Integer, clkPkg As ClkPackage)
 
-        Dim chapterList As OrderedEnumerableRowCollection(Of ElvaRia.Database.ElvaRiaVideo.CV_VideoChaptersRow) = Nothing
+        Dim chapterList As OrderedEnumerableRowCollection(Of ElvaRiaVideo.CV_VideoChaptersRow) = Nothing
         ' Same numbering rule as resources; ChapterNumber only sets the order.
         chapterList = (From chapterRow In dsLib.CV_VideoChapters
                           Where chapterRow.VideoID = id
@@ -593,7 +593,7 @@ Public Class CvdbReaderFromDataSet
 
     Private Sub LoadTagInfo(id As Integer, clkPkg As ClkPackage)
 
-        Dim tagList As IOrderedEnumerable(Of ElvaRia.Database.ElvaRiaVideo.CV_TagsRow) = Nothing
+        Dim tagList As IOrderedEnumerable(Of ElvaRiaVideo.CV_TagsRow) = Nothing
         ' A tag mapped to the same video more than once appears once per mapping.
         tagList = (From tagRow In dsLib.CV_Tags
                    Join mapRow In dsLib.CV_TagMaps On tagRow.ID Equals mapRow.TagID
@@ -814,7 +814,7 @@ Public Class CvdbReaderFromDataSet
     ''' <summary>
     ''' Returns the live DataSet, or Nothing after Dispose.
     ''' </summary>
-    Public ReadOnly Property RawData As ElvaRia.Database.ElvaRiaVideo
+    Public ReadOnly Property RawData As ElvaRiaVideo
         Get
             Return dsLib
         End Get
@@ -825,7 +825,7 @@ Public Class CvdbReaderFromDataSet
         biDirPath = Nothing
         LocalCacheDirPath = String.Empty
 
-        dsLib = New ElvaRia.Database.ElvaRiaVideo()
+        dsLib = New ElvaRiaVideo()
         ' With constraints off, Fill does not check keys or relations. Tables can therefore be
         ' loaded in any order, and rows pointing at missing rows do not throw.
         dsLib.EnforceConstraints = False
@@ -843,7 +843,7 @@ Public Class CvdbReaderFromDataSet
 
     End Sub
 
-    Public Overridable Sub LoadLibraryContent(destDsLib As ElvaRia.Database.ElvaRiaVideo, databaseFilePath As String)
+    Public Overridable Sub LoadLibraryContent(destDsLib As ElvaRiaVideo, databaseFilePath As String)
 
         ' Clears dsLib, the reader's own DataSet, before refilling.
         UnloadLibraryContent()

@@ -354,7 +354,7 @@ Namespace CvCache
 							"WHERE ID = {0} AND ObjectTypeID = {1} AND (HomeStatus \ {2}) MOD 2 = 0 AND (HomeStatus \ {3}) MOD 2 = 1 " & _
 							"AND (HomeUrl = '' OR HomeUrl IS NULL OR HomeEmbeddedLink = '' OR HomeEmbeddedLink = NULL) "
 						strSQL = String.Format(strSQL, intRecordId, _
-							CInt(ObjectType.Video), CInt(HomeStatus.Cached), CInt(HomeStatus.ElvaRiaOnline))
+							CInt(ClkPackage.ObjectType.Video), CInt(HomeStatus.Cached), CInt(HomeStatus.ElvaRiaOnline))
 
 						lpDataProc.Fill(CType(lpDbTransferCopy, DataSet), .CV_Videos.TableName, strSQL)
 					Catch ex As System.Threading.ThreadAbortException

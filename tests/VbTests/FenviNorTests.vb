@@ -1,0 +1,130 @@
+Imports System.IO
+Imports FenviNor
+Imports Xunit
+
+Public Class FenviNorTests
+
+    Private Shared Function NewDir() As String
+        Dim dirPath As String = Path.Combine(Path.GetTempPath(), "FenviNorTests", Guid.NewGuid().ToString())
+        Directory.CreateDirectory(dirPath)
+        Return dirPath
+    End Function
+
+    ''' <summary>
+    ''' A record of the library (ID 7, not licensed) whose chapter is stored encrypted, with a
+    ''' resource beside it.
+    ''' </summary>
+    Private Shared Function NewRecord(dirPath As String, chapterData As Byte()) As ClkPackage
+        Dim chapterPath As String = Path.Combine(dirPath, "1.mp4")
+        File.WriteAllBytes(chapterPath, chapterData)
+        Using crypto As New CvCrypto()
+            crypto.EncryptFile(chapterPath)
+        End Using
+        Dim resourcePath As String = Path.Combine(dirPath, "notes.txt")
+        File.WriteAllText(resourcePath, "river notes")
+        Dim pkg As New ClkPackage() With {.Title = "Rivers", .Description = "About rivers", .Producer = "Studio",
+                                          .ID = 7, .LocationReference = 1, .BinaryPath = dirPath}
+        pkg.Chapters.Add(New ClkPackage.Chapter() With {.Title = "Intro", .Path = chapterPath, .Time = 12})
+        pkg.Resources.Add(New ClkPackage.Resource() With {.Title = "Notes", .Path = resourcePath})
+        Return pkg
+    End Function
+
+    Private Shared Function Pattern(length As Integer) As Byte()
+        Return Enumerable.Range(0, length).Select(Function(i) CByte(i Mod 251)).ToArray()
+    End Function
+
+    <Fact>
+    Public Sub PackageWrittenFromFilesIsReadBackWithItsMetadataAndFileBytes()
+        Dim dirPath As String = NewDir()
+        Dim data As Byte() = Pattern(150000)
+        Dim clkPath As String = Path.Combine(dirPath, "out", "rivers.clk")
+        NewRecord(dirPath, data).WriteClk(clkPath)
+
+        Dim back As New ClkPackage()
+        back.ReadClk(clkPath, Path.Combine(dirPath, "read"))
+        Assert.Equal("Rivers", back.Title)
+        Assert.Equal("About rivers", back.Description)
+        Assert.Equal("Studio", back.Producer)
+        Assert.Equal("Intro", Assert.Single(back.Chapters).Title)
+        Assert.Equal(data, File.ReadAllBytes(back.Chapters(0).Path))
+        Assert.Equal("Notes", Assert.Single(back.Resources).Title)
+    End Sub
+
+    <Fact>
+    Public Sub AttachedFileIsExtractedFromThePackage()
+        Dim dirPath As String = NewDir()
+        Dim clkPath As String = Path.Combine(dirPath, "rivers.clk")
+        NewRecord(dirPath, Pattern(1000)).WriteClk(clkPath)
+
+        Dim back As New ClkPackage()
+        back.ReadClk(clkPath, False)
+        Assert.Equal("river notes", File.ReadAllText(back.Resources(0).Extract()))
+    End Sub
+
+    <Fact>
+    Public Sub LicensedRecordIsNotExported()
+        Dim dirPath As String = NewDir()
+        Dim pkg As ClkPackage = NewRecord(dirPath, Pattern(1000))
+        pkg.LocationReference = 7L * &H23B2L * 3
+        Assert.Throws(Of FileLoadException)(Sub() pkg.WriteClk(Path.Combine(dirPath, "x.clk")))
+    End Sub
+
+    <Fact>
+    Public Sub CryptoEncryptsTheHeadOfLargeFilesOnlyAndDecryptsItBack()
+        Dim dirPath As String = NewDir()
+        Dim data As Byte() = Pattern(CvCrypto.BLOCK_SIZE + 10)
+        Dim bigPath As String = Path.Combine(dirPath, "big.bin")
+        Dim smallPath As String = Path.Combine(dirPath, "small.bin")
+        File.WriteAllBytes(bigPath, data)
+        File.WriteAllBytes(smallPath, Pattern(100))
+        Using crypto As New CvCrypto()
+            crypto.EncryptFile(bigPath)
+            crypto.EncryptFile(smallPath)
+            Dim encrypted As Byte() = File.ReadAllBytes(bigPath)
+            Assert.NotEqual(data.Take(CvCrypto.BLOCK_SIZE), encrypted.Take(CvCrypto.BLOCK_SIZE))
+            Assert.Equal(data.Skip(CvCrypto.BLOCK_SIZE), encrypted.Skip(CvCrypto.BLOCK_SIZE))
+            Assert.Equal(Pattern(100), File.ReadAllBytes(smallPath))
+            Using reader As New CvReader.CvEncryptedFileReader(bigPath)
+                Assert.Equal(data, reader.ReadBytes(reader.DataSize))
+            End Using
+            crypto.DecryptFile(bigPath)
+            Assert.Equal("secret", crypto.DecryptFrom64BaseString(crypto.EncryptTo64BaseString("secret")))
+        End Using
+        Assert.Equal(data, File.ReadAllBytes(bigPath))
+    End Sub
+
+    <Fact>
+    Public Sub Md5OfKnownStringAndFile()
+        Dim filePath As String = Path.Combine(NewDir(), "abc.txt")
+        File.WriteAllText(filePath, "abc")
+        Using calc As New CvCalculator()
+            Assert.Equal("900150983CD24FB0D6963F7D28E17F72", calc.Md5CalcStr("abc"))
+            Assert.Equal("900150983CD24FB0D6963F7D28E17F72", calc.MD5CalcFile(filePath))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub LoggedMessageLandsInTheLogFile()
+        Log.LoggerManager(Of CvLogger).RecordMessage(New IOException("disk gone"), "copy failed", "{TEST-TRACE}")
+        Dim logPath As String = Log.LoggerManager(Of CvLogger).Logger.LogFilePath
+        Log.LoggerManager(Of CvLogger).CloseLogger()
+        Dim text As String = File.ReadAllText(logPath)
+        Assert.Contains("copy failed", text)
+        Assert.Contains("Trace Code: {TEST-TRACE}", text)
+        Assert.Contains("disk gone", text)
+    End Sub
+
+    <Fact>
+    Public Sub TempCleanUpDeletesOnlyExpiredFiles()
+        Dim dirPath As String = NewDir()
+        Dim oldFile As String = Path.Combine(dirPath, "old.tmp")
+        Dim newFile As String = Path.Combine(dirPath, "new.tmp")
+        File.WriteAllText(oldFile, "old")
+        File.WriteAllText(newFile, "new")
+        File.SetLastAccessTime(oldFile, DateTime.Now.AddDays(-2))
+        CvTempFileController.DeleteDirectory(dirPath, True, TimeSpan.FromDays(1))
+        Assert.False(File.Exists(oldFile))
+        Assert.True(File.Exists(newFile))
+    End Sub
+
+End Class
