@@ -189,4 +189,14 @@ Public Class Encryption
         Return encryptor.EncryptString(System.Text.Encoding.ASCII.GetBytes(str))
     End Function
 
+    Public Shared Function MD5Encrypt(ByVal str As String) As String
+        Using md5 As MD5 = MD5.Create()
+            Dim sb As New StringBuilder()
+            For Each b As Byte In md5.ComputeHash(Encoding.UTF8.GetBytes(str))
+                sb.Append(b.ToString("x2"))
+            Next
+            Return sb.ToString()
+        End Using
+    End Function
+
 End Class

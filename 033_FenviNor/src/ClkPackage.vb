@@ -35,6 +35,15 @@ Partial Public Class ClkPackage
 		TYPE_AUDIO = Audio
 		TYPE_LEARNING_OBJECT_IMAGE = ImageCollection
 		TYPE_LEARNING_OBJECT = LearningObject
+		Flash = LearningObject
+		Resource = ImageCollection
+		Presentation = Video
+		videos = Video
+		audios = Audio
+		Library = Undefined
+		' A course (flex icon course) keeps its chapters' titles in "Title" and their parent in VideoID.
+		Course = 2
+		TYPE_FLEX_ICON_COURSE = Course
 	End Enum
 
 	''' <summary>
@@ -68,6 +77,29 @@ Partial Public Class ClkPackage
 	Public Enum ChapterFileStatuses As Integer
 		Removed = AttachedFile.FileStatusCodes.Removed
 	End Enum
+
+	''' <summary>
+	''' A chapter file that is pending for deletion or has been deleted.
+	''' </summary>
+	<Flags()>
+	Public Enum FileStatus As Integer
+		Deleting = AttachedFile.FileStatusCodes.Removed
+	End Enum
+
+	''' <summary>
+	''' HomeStatus flag of a record whose local cache is ready.
+	''' </summary>
+	<Flags()>
+	Public Enum Status As Integer
+		HasReadyCache = CvDbConstants.HomeStatus.Cached
+	End Enum
+
+	Public Class Record
+		<Flags()>
+		Public Enum HomeStatusCode As Integer
+			CompressError = CvDbConstants.HomeStatus.CompressError
+		End Enum
+	End Class
 #End Region
 
 #Region "Class Constant"

@@ -1,6 +1,15 @@
 Public Class CvCategory
     Implements ICvCategory
 
+    ''' <summary>
+    ''' ID of the parent category; -1 for the root, which has none.
+    ''' </summary>
+    Public ReadOnly Property ParentID() As Integer
+        Get
+            Return If(Parent Is Nothing, -1, Parent.ID)
+        End Get
+    End Property
+
     Public Property Parent() As ICvCategory Implements ICvCategory.Parent
     Public Property ID() As Integer Implements ICvCategory.ID
     Public Property Title() As String Implements ICvCategory.Title

@@ -90,8 +90,19 @@ Public Class CvNetEx
     ''' Folder of the library server executable (the service's ImagePath), ending with a separator.
     ''' </summary>
     Public Function GetLibraryServerExecutableDirPath() As String
+        Return GetServiceExecutableDirPath(CvRegConstants.SERVER_SERVICE_KEY_NAME)
+    End Function
+
+    ''' <summary>
+    ''' Folder of the online upload service executable (the service's ImagePath), ending with a separator.
+    ''' </summary>
+    Public Function GetHomeServiceExecutableDirPath() As String
+        Return GetServiceExecutableDirPath(CvRegConstants.HOME_SERVICE_KEY_NAME)
+    End Function
+
+    Private Function GetServiceExecutableDirPath(ByVal serviceKeyName As String) As String
         Dim imagePath As String = Nothing
-        Using regKey As RegistryKey = Registry.LocalMachine.OpenSubKey(CvRegConstants.SERVER_SERVICE_KEY_NAME, False)
+        Using regKey As RegistryKey = Registry.LocalMachine.OpenSubKey(serviceKeyName, False)
             If regKey IsNot Nothing Then
                 imagePath = CStr(regKey.GetValue(CvRegConstants.SERVICE_IMAGE_PATH, String.Empty)).Trim(""""c)
             End If

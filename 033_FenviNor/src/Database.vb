@@ -23,6 +23,12 @@ Public Class Database
         End Set
     End Property
 
+    ''' <summary>
+    ''' True lets Update skip a row that another writer changed meanwhile (a concurrency
+    ''' violation) and go on with the others, instead of failing.
+    ''' </summary>
+    Public Property AcceptConcurrencyIssue() As Boolean
+
     Public Sub New()
         MyBase.New()
     End Sub
@@ -75,6 +81,10 @@ Public Class Database
     ''' Jet hands out the AutoNumber only through @@IDENTITY on the same connection.
     ''' </summary>
     Private Sub OnRowUpdated(ByVal sender As Object, ByVal e As OleDbRowUpdatedEventArgs)
+        If AcceptConcurrencyIssue AndAlso TypeOf e.Errors Is DBConcurrencyException Then
+            e.Status = UpdateStatus.SkipCurrentRow
+            Return
+        End If
         If e.Status <> UpdateStatus.Continue OrElse e.StatementType <> StatementType.Insert Then
             Return
         End If

@@ -602,6 +602,8 @@ Partial Public Class ElvaRiaVideo
 
         Private columnHomeStatus As Global.System.Data.DataColumn
 
+        Private columnObjectTypeID As Global.System.Data.DataColumn
+
         Public Sub New()
             MyBase.New
             Me.TableName = "CV_Categories"
@@ -654,6 +656,12 @@ Partial Public Class ElvaRiaVideo
         Public ReadOnly Property HomeStatusColumn() As Global.System.Data.DataColumn
             Get
                 Return Me.columnHomeStatus
+            End Get
+        End Property
+
+        Public ReadOnly Property ObjectTypeIDColumn() As Global.System.Data.DataColumn
+            Get
+                Return Me.columnObjectTypeID
             End Get
         End Property
 
@@ -710,6 +718,7 @@ Partial Public Class ElvaRiaVideo
             Me.columnCategoryTitle = MyBase.Columns("CategoryTitle")
             Me.columnPermissionValue = MyBase.Columns("PermissionValue")
             Me.columnHomeStatus = MyBase.Columns("HomeStatus")
+            Me.columnObjectTypeID = MyBase.Columns("ObjectTypeID")
         End Sub
 
         Private Sub InitClass()
@@ -723,6 +732,8 @@ Partial Public Class ElvaRiaVideo
             MyBase.Columns.Add(Me.columnPermissionValue)
             Me.columnHomeStatus = New Global.System.Data.DataColumn("HomeStatus", GetType(Integer), Nothing, Global.System.Data.MappingType.Element)
             MyBase.Columns.Add(Me.columnHomeStatus)
+            Me.columnObjectTypeID = New Global.System.Data.DataColumn("ObjectTypeID", GetType(Integer), Nothing, Global.System.Data.MappingType.Element)
+            MyBase.Columns.Add(Me.columnObjectTypeID)
             Me.Constraints.Add(New Global.System.Data.UniqueConstraint("CV_Categories_Primary_Key", New Global.System.Data.DataColumn() {Me.columnID}, true))
             Me.columnID.AutoIncrement = true
             Me.columnID.AutoIncrementSeed = -1
@@ -841,6 +852,23 @@ Partial Public Class ElvaRiaVideo
                 Me(Me.tableCV_Categories.HomeStatusColumn) = value
             End Set
         End Property
+
+        Public Property ObjectTypeID() As Integer
+            Get
+                Try 
+                    Return CType(Me(Me.tableCV_Categories.ObjectTypeIDColumn),Integer)
+                Catch e As Global.System.InvalidCastException
+                    Throw New Global.System.Data.StrongTypingException("The value for column 'ObjectTypeID' in table 'CV_Categories' is DBNull.", e)
+                End Try
+            End Get
+            Set
+                Me(Me.tableCV_Categories.ObjectTypeIDColumn) = value
+            End Set
+        End Property
+
+        Public Function IsObjectTypeIDNull() As Boolean
+            Return Me.IsNull(Me.tableCV_Categories.ObjectTypeIDColumn)
+        End Function
 
         Public Function IsParentIDNull() As Boolean
             Return Me.IsNull(Me.tableCV_Categories.ParentIDColumn)
