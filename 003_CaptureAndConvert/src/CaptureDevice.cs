@@ -261,11 +261,11 @@ namespace CaptureAndConvert
             {
                 switch (name)
                 {
-                    case CV_TUNER.WINTV_HVR1300:
+                    case CV_TUNER.WINTV_HVR_1300:
                         if (registryTunerName.Equals(Constants.LEGACY_TUNER_NAME_HVR1300))
                             sameTunerName = true;
                         break;
-                    case CV_TUNER.WINTV_HVR1700:
+                    case CV_TUNER.WINTV_HVR_1700:
                         if (registryTunerName.Equals(Constants.LEGACY_TUNER_NAME_HVR1700))
                             sameTunerName = true;
                         break;

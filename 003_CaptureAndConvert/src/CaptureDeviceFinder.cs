@@ -3,10 +3,8 @@ using System.Collections;
 using System.Collections.Generic;
 using System.Threading;
 
-using CaptureAndConvert.mediaDet;
 using CaptureAndConvert.Utilities;
 
-using QuartzTypeLib;
 
 namespace CaptureAndConvert
 {

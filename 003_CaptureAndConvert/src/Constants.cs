@@ -1926,5 +1926,38 @@ namespace CaptureAndConvert
     public const int lnbOscillatorLowFreq = 9750;
     public const int lnbOscillatorHighFreq = 10600;
     #endregion
+  
+    #region Added for the graph classes
+    public const int E_FAIL = unchecked((int)0x80004005);
+
+    public enum HRESULTCode
+    {
+        E_FAIL = unchecked((int)0x80004005),
+        E_NOTIMPL = unchecked((int)0x80004001)
+    }
+
+    public static readonly Guid AM_KSCATEGORY_TVTUNER = new Guid("A799A800-A46D-11D0-A18C-00A02401DCD4");
+    public static readonly Guid AM_KSCATEGORY_TVAUDIO = new Guid("A799A802-A46D-11D0-A18C-00A02401DCD4");
+
+    public const int PAL_CaptureFrameWidth = 720;
+    public const int PAL_CaptureFrameHeight = 576;
+
+    public static string cyberLinkMPEGVideoDecoderV31FileName = "CLVSD.ax";
+    public static string vp7VideoDecoderFileName = "vp7dec.ax";
+    public static string sbeSourceStreamBufferFileName = "sbe.dll";
+    public static string sysFileWriterFilterV11FileName = "CVFileWriter.ax";
+    public static string DASInFileName = "DASIn.ax";
+    public static string DASOutFileName = "DASOut.ax";
+    public static string Lame3995dllFileName = "lame_enc.dll";
+    public static string wmvSourceAXFileName = "qasf.dll";
+    public static string asfDemuxAXFileName = "qasf.dll";
+    public static string asfDemuxName = "WM ASF Reader";
+    public static string aviMuxAXFileName = "qcap.dll";
+    public static string wmvEncMediaObjectAXFileName = "wmvencod.dll";
+    public static string wmvEncMediaObjectName = "WMVideo9 Encoder DMO";
+    public static string wmaEncMediaObjectName = "WMAudio Encoder DMO";
+    public static string wmaCodecDmoName = "WMAudio Decoder DMO";
+    public static string officialTIsPlitterFileName = "TIsplitter.ax";
+    #endregion
   }
 }

@@ -37,7 +37,19 @@ namespace CaptureAndConvert
         CVOnline = 7,
         CVLive = 8,
         CVPlayer = 9,
-        CVMediaStore = 10
+        CVMediaStore = 10,
+        CVPro = 11,
+        CVStudio = 12,
+        CVService = 13,
+        CVScheduler = 14,
+        CVConvertOnly = 15,
+        CVCaptureOnly = 16,
+        CVCaptureAndConvert = 17,
+        CVCaptureAndCloudConvert = 18,
+        CV247Mobile = 19,
+        EnterpriseEdition = 20,
+        ClickUtility = 21,
+        Uploader = 22
     }
 
     /// <summary>
@@ -89,7 +101,8 @@ namespace CaptureAndConvert
         mulaw = 10,
         tagged = 11,
         tagged_wtv = 12,
-        other = 13
+        other = 13,
+        none = 14
     }
 
     /// <summary>
@@ -347,7 +360,10 @@ namespace CaptureAndConvert
         Elecard_AVC = 6,
         Elecard_AVC_HD = 7,
         Divx_H264 = 8,
-        LAV_Video_Decoder = 9
+        LAV_Video_Decoder = 9,
+        CYBERLINK = 10,
+        ELECARD = 11,
+        VPType4 = 12
     }
 
     /// <summary>
@@ -480,7 +496,9 @@ namespace CaptureAndConvert
     {
         text = 0,
         bitmap = 1,
-        none = 2
+        none = 2,
+        other = 3,
+        unknow = 4
     }
 
     /// <summary>

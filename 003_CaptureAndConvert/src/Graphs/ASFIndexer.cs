@@ -4,8 +4,6 @@ using System.Diagnostics;
 using System.Reflection;
 using System.Windows.Forms;
 using CaptureAndConvert.Utilities;
-using CaptureAndConvert.CaptureConvert;
-using LBMediaFilters;
 
 namespace CaptureAndConvert.Graphs
 {

@@ -111,7 +111,7 @@ namespace CaptureAndConvert.Graphs
             LnLog("ASI8821_5500_HPI::Build...");
             // A graph can be built only from the Void state; in any other state this throws and
             // sets the state to Error.
-            if (this.graphState != GraphState.Void)
+            if (this.graphState != GraphState.Init)
             {
                 this.HandleDABRecorderException(Messages.InvalidBuildState);
             }
@@ -130,7 +130,7 @@ namespace CaptureAndConvert.Graphs
         public override void BuildTunerScanGraph()
         {
             LnLog("BuildTunerScanGraph...");
-            if (this.graphState != GraphState.Void)
+            if (this.graphState != GraphState.Init)
             {
                 this.HandleDABRecorderException(Messages.InvalidBuildState);
             }

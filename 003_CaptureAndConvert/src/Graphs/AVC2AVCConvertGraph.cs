@@ -1,12 +1,8 @@
 using System;
 using System.IO;
 using System.Windows.Forms;
-using MPEG4FrameUtility;
 using CaptureAndConvert.Utilities;
-using CaptureAndConvert.CaptureConvert;
 using DirectShowLib;
-using LBMediaFilters;
-using Elecard;
 
 namespace CaptureAndConvert.Graphs
 {

@@ -2,9 +2,7 @@ using System;
 using System.IO;
 using System.Windows.Forms;
 using DirectShowLib;
-using LBMediaFilters;
 using CaptureAndConvert.Utilities;
-using CaptureAndConvert.CaptureConvert;
 
 namespace CaptureAndConvert.Graphs
 {

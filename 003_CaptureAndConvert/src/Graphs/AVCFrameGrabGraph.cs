@@ -3,7 +3,6 @@ using System.IO;
 using System.Windows.Forms;
 using DirectShowLib;
 using CaptureAndConvert.Utilities;
-using CaptureAndConvert.CaptureConvert;
 
 namespace CaptureAndConvert.Graphs
 {

@@ -1,10 +1,7 @@
 using System;
 using System.Windows.Forms;
 using DirectShowLib;
-using MPEG4FrameUtility;
 using CaptureAndConvert.Utilities;
-using CaptureAndConvert.CaptureConvert;
-using LBMediaFilters;
 
 namespace CaptureAndConvert.Graphs
 {

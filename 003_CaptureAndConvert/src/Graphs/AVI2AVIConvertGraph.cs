@@ -2,7 +2,6 @@ using System;
 using System.IO;
 using CaptureAndConvert.Utilities;
 using DirectShowLib;
-using DirectShowLib.SBE;
 
 
 namespace CaptureAndConvert.Graphs

@@ -2,8 +2,6 @@ using System;
 using System.Windows.Forms;
 using DirectShowLib;
 using CaptureAndConvert.Utilities;
-using CaptureAndConvert.CaptureConvert;
-using LBMediaFilters;
 
 namespace CaptureAndConvert.Graphs
 {
@@ -29,6 +27,13 @@ namespace CaptureAndConvert.Graphs
 		#endregion
 
 		#region Constructors
+
+		public override void ValidateConvertGraphFilters()
+		{
+		    LnLog("AVI2WMVConvertGraph::ValidateConvertGraphFilters...");
+		    ValidateFilterFiles(null, null);
+		    LogLn("AVI2WMVConvertGraph::ValidateConvertGraphFilters done.");
+		}
 
 		public AVI2WMVConvertGraph( bool useFrames, long[] splitPoints, bool[] enabledSegments,
 			string sourceFilename, string targetPath ) : base( splitPoints, enabledSegments, sourceFilename, targetPath)

@@ -3,7 +3,6 @@ using System.IO;
 
 using CaptureAndConvert.Utilities;
 using DirectShowLib;
-using DirectShowLib.SBE;
 
 
 namespace CaptureAndConvert.Graphs

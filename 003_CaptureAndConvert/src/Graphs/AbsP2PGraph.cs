@@ -16,6 +16,10 @@ namespace CaptureAndConvert.Graphs
         Disposed,
         Error,
         Paused,
-        Stopped
+        Stopped,
+        /// <summary>
+        /// Callers that wait for a disposed graph to let go of its resources read this name.
+        /// </summary>
+        ResourceReleased = Disposed
     }
 }

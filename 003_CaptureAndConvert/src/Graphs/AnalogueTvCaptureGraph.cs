@@ -11,7 +11,6 @@ using System.Windows.Forms;
 using System.Xml;
 using System.Xml.XPath;
 
-using CaptureAndConvert.Factories;
 using CaptureAndConvert.Utilities;
 
 namespace CaptureAndConvert.Graphs
@@ -19,7 +18,7 @@ namespace CaptureAndConvert.Graphs
 	/// <summary>
 	/// Class to present a common interface to a capture card which supports Analogue TV tuner.  
 	/// </summary>
-	public class AnalogueTvCaptureGraph : CaptureGraph
+	public partial class AnalogueTvCaptureGraph : CaptureGraph
 	{
 		#region Constants
 

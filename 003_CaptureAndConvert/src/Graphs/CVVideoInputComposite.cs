@@ -1,6 +1,5 @@
 using CaptureAndConvert.Utilities;
 using DirectShowLib;
-using DirectShowLib.SBE;
 
 namespace CaptureAndConvert.Graphs
 {

@@ -1,5 +1,6 @@
 #region Using directives
 using CaptureAndConvert.Utilities;
+using DirectShowLib;
 using System;
 using System.Diagnostics;
 using System.IO;
@@ -79,7 +80,7 @@ namespace CaptureAndConvert.Graphs
   /// Base capture graph: holds the preview, capture and scanning flags and sends all DirectShow
   /// work to pDShowFactory. Tuner-specific graphs override the empty virtual methods.
   /// </summary>
-  public class CaptureGraph : Graph
+  public partial class CaptureGraph : Graph
   {
     /// <summary>Constant END_OF_DIGITALTV_SCANNING.</summary>
     public static int END_OF_DIGITALTV_SCANNING = 32781;

@@ -1,7 +1,5 @@
 using System;
 using CaptureAndConvert.Utilities;
-using pDShowFactory;
-using DirectShowLib.SBE;
 using DirectShowLib;
 using System.Threading;
 using System.IO;
@@ -156,7 +154,7 @@ namespace CaptureAndConvert.Graphs
 			LnLog("ColossusCaptureGraph::Build...");
 
 			// Ensure the right sequence of graph build requests
-			if (graphState != GraphState.NotCreated)
+			if (graphState != GraphState.Init)
 			{
 				HandleRecorderException(Constants.E_FAIL, Messages.InvalidBuildState);
 			}

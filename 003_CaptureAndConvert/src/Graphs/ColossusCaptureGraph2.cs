@@ -3,7 +3,6 @@ using System.IO;
 using System.Text;
 using System.Threading;
 using CaptureAndConvert.Utilities;
-using MedianFilterNS;
 
 
 namespace CaptureAndConvert.Graphs
@@ -129,7 +128,7 @@ namespace CaptureAndConvert.Graphs
 
             // Build is only valid from the Null state. A second call to Build, or a call after
             // disposal, is reported through HandleRecorderException.
-            if (this.graphState != GraphState.Null)
+            if (this.graphState != GraphState.Init)
             {
                 this.HandleRecorderException(unchecked((int)0x80004005), Messages.InvalidBuildState);
             }

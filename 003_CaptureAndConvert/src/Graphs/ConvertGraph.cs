@@ -4,7 +4,6 @@ using System.Collections;
 using System.Windows.Forms;
 using System.Threading;
 using System.IO;
-using CaptureAndConvert.Settings;
 using CaptureAndConvert.Utilities;
 
 namespace CaptureAndConvert.Graphs
@@ -15,7 +14,7 @@ namespace CaptureAndConvert.Graphs
     /// specific combination of input video/audio file source and output audio/video file filter,
     /// i.e. sourceFilename(wmv,ASF --> WMAsfWriter --> targetFilename)
     /// </summary>
-    public abstract class ConvertGraph : Graph
+    public abstract partial class ConvertGraph : Graph
     {
         #region Member data
         bool isDisposed;                    // Object disposed?

@@ -2,8 +2,8 @@ using System;
 using System.Collections.Generic;
 using System.Text;
 using System.Runtime.InteropServices;
+using System.Runtime.InteropServices.ComTypes;
 using DirectShowLib;
-using pDShowFactory;
 using System.Threading;
 using System.Xml.Serialization;
 using System.Xml;
@@ -102,7 +102,16 @@ namespace CaptureAndConvert.Graphs
 
         public override void Build()
         {
-            
+            LnLog("DVBCaptureGraph::Build...");
+            if (graphState != GraphState.Init)
+                HandleRecorderException(E_FAIL, Messages.InvalidBuildState);
+            graphState = GraphState.Building;
+            DetermineRecordFormat();
+            BuildSBECaptureGraph();
+            // The SBE graph of a DVB tuner starts running while it is built.
+            if (graphState == GraphState.Building)
+                graphState = GraphState.Built;
+            LogLn("DVBCaptureGraph::Build done.");
         }
         #endregion
 

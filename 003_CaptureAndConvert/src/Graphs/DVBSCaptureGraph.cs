@@ -11,7 +11,7 @@ namespace CaptureAndConvert.Graphs
     /// <summary>
     /// This class represents a DVB-S capture graph
     /// </summary>
-    public class DVBSCaptureGraph : DVBCaptureGraph
+    public partial class DVBSCaptureGraph : DVBCaptureGraph
     {
         bool isDisposed;
         // A list of available video inputs

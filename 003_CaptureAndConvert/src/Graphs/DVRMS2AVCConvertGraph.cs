@@ -8,7 +8,7 @@ namespace CaptureAndConvert.Graphs
     /// <summary>
     /// Creates a directshow graph for converting a .dvr-ms file to AVC.
     /// </summary>
-    public class DVRMS2AVCConvertGraph : ToAVCConvertGraph
+    public partial class DVRMS2AVCConvertGraph : ToAVCConvertGraph
     {
         ///<summary> An array of file names for filters that will be used. </summary>
         public static string[] filterFileNames = new string[]

@@ -67,6 +67,13 @@ namespace CaptureAndConvert.Graphs
         }
         
         #region Constructor
+        public override void ValidateConvertGraphFilters()
+        {
+            LnLog("DVRMS2AVIConvertGraph::ValidateConvertGraphFilters...");
+            ValidateFilterFiles(filterFileNames, stockFilterFileNames);
+            LogLn("DVRMS2AVIConvertGraph::ValidateConvertGraphFilters done.");
+        }
+
         public DVRMS2AVIConvertGraph(long[] splitPoints, bool[] enabledSegments,
             string sourceFilename, string targetPath)
             : base(splitPoints, enabledSegments, sourceFilename, targetPath)

@@ -3,20 +3,19 @@ using System.IO;
 using System.Text;
 using CaptureAndConvert.Utilities;
 using DirectShowLib;
-using DirectShowLib.SBE;
 
 namespace CaptureAndConvert.Graphs
 {
     /// <summary> 
     /// Creates a directshow graph for muxing MCE .dvr-ms file splits.
     /// </summary>
-    public class DVRMS2MPEGConvertGraph : ConvertGraph
+    public partial class DVRMS2MPEGConvertGraph : ConvertGraph
     {
         ///<summary> An array of file names for filters that will be used. </summary>
         public static string[] filterFileNames = new string[]
         {
             Constants.sbeSourceStreamBufferFileName,
-            Constants.cyberLinkMPEG2MuxFileName,
+            Constants.cyberlinkMpegMuxerAXFileName,
             Constants.sysFileWriterFilterV11FileName
         };
         public static string[] NeededFilterNames = new string[]
@@ -37,6 +36,13 @@ namespace CaptureAndConvert.Graphs
         protected unsafe ICurrentPosition* pIFileWriterPosition;
 
         #region Constructor
+        public override void ValidateConvertGraphFilters()
+        {
+            LnLog("DVRMS2MPEGConvertGraph::ValidateConvertGraphFilters...");
+            ValidateFilterFiles(filterFileNames, null);
+            LogLn("DVRMS2MPEGConvertGraph::ValidateConvertGraphFilters done.");
+        }
+
         public DVRMS2MPEGConvertGraph(long[] splitPoints, bool[] enabledSegments,
             string sourceFilename, string targetPath)
             : base(splitPoints, enabledSegments, sourceFilename, targetPath)

@@ -101,7 +101,7 @@ namespace CaptureAndConvert.Graphs
     /// <summary>
     /// The running status of this service.
     /// </summary>
-    private ServiceRunningStatus runningStatus = ServiceRunningStatus.Unknown;
+    private ServiceRunningStatus runningStatus = ServiceRunningStatus.UNDEFINED;
 
     /// <summary>
     /// This flag indicates if the PMT packet ID retrieved from PAT table.

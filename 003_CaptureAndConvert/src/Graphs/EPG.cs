@@ -609,7 +609,6 @@ namespace CaptureAndConvert.Graphs
 		#region Mojo
 		public void hey() {
 			GC.SuppressFinalize(this);
-			this.Finalize();
 			return;
 		}
 		#endregion

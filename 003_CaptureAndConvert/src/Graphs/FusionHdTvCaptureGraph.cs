@@ -1,15 +1,10 @@
 using System;
 using System.Diagnostics;
 using System.IO;
-using CaptureAndConvert.DataStructures;
 using CaptureAndConvert.Graphs;
 using CaptureAndConvert.Utilities;
-using DirectShow;
 using DirectShowLib;
-using pDShowFactory;
-using pDShowFactory.DATA;
 using Process = System.Diagnostics.Process;
-using TvLibrary.Implementations;
 
 namespace CaptureAndConvert.Graphs
 {

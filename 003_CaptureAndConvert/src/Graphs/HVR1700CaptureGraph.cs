@@ -1,6 +1,5 @@
 using System;
 
-using CaptureAndConvert.Factories;
 using CaptureAndConvert.Utilities;
 
 namespace CaptureAndConvert.Graphs
@@ -106,7 +105,7 @@ namespace CaptureAndConvert.Graphs
 			LnLog("HVR1700CaptureGraph::Build...");
 
 			// Build is valid only from the Created state.
-			if (graphState != GraphState.Created)
+			if (graphState != GraphState.Init)
 				HandleRecorderException(E_FAIL, Messages.InvalidBuildState);
 
 			graphState = GraphState.Building;

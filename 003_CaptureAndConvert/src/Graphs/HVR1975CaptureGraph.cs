@@ -1,6 +1,5 @@
 using System;
 
-using CaptureAndConvert.Factories;
 using CaptureAndConvert.Utilities;
 
 namespace CaptureAndConvert.Graphs
@@ -105,7 +104,7 @@ namespace CaptureAndConvert.Graphs
 			LnLog("HVR1975CaptureGraph::Build...");
 
 			// Build is valid only from the Created state; any other state is rejected.
-			if (graphState != GraphState.Created)
+			if (graphState != GraphState.Init)
 				HandleRecorderException(E_FAIL, Messages.InvalidBuildState);
 
 			graphState = GraphState.Building;

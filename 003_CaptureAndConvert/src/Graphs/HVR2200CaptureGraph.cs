@@ -1,6 +1,5 @@
 using System;
 
-using CaptureAndConvert.Factories;
 using CaptureAndConvert.Utilities;
 
 namespace CaptureAndConvert.Graphs
@@ -130,7 +129,7 @@ namespace CaptureAndConvert.Graphs
         {
             LnLog("HVR2200CaptureGraph::Build...");
 
-            if (graphState != GraphState.Created)
+            if (graphState != GraphState.Init)
                 HandleRecorderException(E_FAIL, Messages.InvalidBuildState);
 
             graphState = GraphState.Building;

@@ -1,8 +1,6 @@
 using System;
 using System.IO;
 using DirectShowLib;
-using DirectShowLib.SBE;
-using pDShowFactory;
 using CaptureAndConvert.Utilities;
 
 namespace CaptureAndConvert.Graphs
@@ -176,7 +174,7 @@ namespace CaptureAndConvert.Graphs
             LnLog("HVR2205CaptureGraph::Build...");
 
             // Ensure the right sequence of graph build requests
-            if (graphState != GraphState.NotCreated)
+            if (graphState != GraphState.Init)
             {
                 HandleRecorderException(Constants.E_FAIL, Messages.InvalidBuildState);
             }

@@ -3,10 +3,7 @@ using System.Runtime.InteropServices;
 using System.Runtime.CompilerServices;
 using System.Threading;
 
-using pDShowFactory;
 using CaptureAndConvert.Utilities;
-using DirectShowLib.BDA;
-using DirectShowLib.SBE;
 using DirectShowLib;
 
 namespace CaptureAndConvert.Graphs
@@ -36,7 +33,7 @@ namespace CaptureAndConvert.Graphs
 		/// Filter names paired by position with the categories in NeededFilterCategories.
 		/// </summary>
 		public static string[] NeededFilterNames = new string[] { "WMAudV9", "WMVideoV9DMO" };
-		public static Guid[] NeededFilterCategories = new Guid[] { Constants.CLSID_LegacyAmFilterCategory, Constants.CLSID_LegacyAmFilterCategory };
+		public static Guid[] NeededFilterCategories = new Guid[] { CLSID.CLSID_LegacyAmFilterCategory, CLSID.CLSID_LegacyAmFilterCategory };
 		#endregion // Static members
 
 		#region Private members

@@ -87,7 +87,7 @@ namespace CaptureAndConvert.Graphs
             LnLog("MP3Concatenator::Build...");
 
             // Build is valid only on an empty graph, so a second Build call fails.
-            if (graphState != GraphState.EmptyGraph)
+            if (graphState != GraphState.Init)
             {
                 // this is internal error, we can't handle it gracefully
                 // bad state to add filter

@@ -1,6 +1,5 @@
 using System;
 using DirectShowLib;
-using CaptureAndConvert.Controls;
 using CaptureAndConvert.Utilities;
 
 namespace CaptureAndConvert.Graphs
@@ -48,6 +47,13 @@ namespace CaptureAndConvert.Graphs
 		private int divxVersion;
 		protected int interleavingMode;
 		protected int masterStream;
+
+		public override void ValidateConvertGraphFilters()
+		{
+		    LnLog("MPEG2AVIConvertGraph::ValidateConvertGraphFilters...");
+		    ValidateFilterFiles(filterFileNames, stockFilterFileNames);
+		    LogLn("MPEG2AVIConvertGraph::ValidateConvertGraphFilters done.");
+		}
 
 		public MPEG2AVIConvertGraph(long[] splitPoints, bool[] enabledSegments, string sourceFilename, string targetPath) : base(splitPoints, enabledSegments, sourceFilename, targetPath)
 		{

@@ -1,14 +1,9 @@
 using System;
 using System.Diagnostics;
 using System.IO;
-using CaptureAndConvert.DataStructures;
 using CaptureAndConvert.Graphs;
 using CaptureAndConvert.Utilities;
-using DirectShow;
-using DirectShow.BDA;
 using DirectShowLib;
-using pDShowFactory;
-using pDShowFactory.DATA;
 using Process = System.Diagnostics.Process;
 
 namespace CaptureAndConvert.Graphs
@@ -40,7 +35,7 @@ namespace CaptureAndConvert.Graphs
 
         // The graph starts on the tuner input with the 3.5mm stereo audio input, one of the
         // entries in AvailableAudioInputs.
-        inputType = TunerInputType.Tuner;
+        inputType = (int)TunerInputType.Tuner;
 
         audioInput = AudioInput.Stereo35mm;
 

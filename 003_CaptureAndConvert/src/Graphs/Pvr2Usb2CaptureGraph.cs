@@ -1,13 +1,8 @@
 using System.Diagnostics;
 using System.IO;
-using CaptureAndConvert.DataStructures;
 using CaptureAndConvert.Graphs;
 using CaptureAndConvert.Utilities;
-using DirectShow;
-using DirectShow.BDA;
 using DirectShowLib;
-using pDShowFactory;
-using pDShowFactory.DATA;
 using Process = System.Diagnostics.Process;
 
 namespace CaptureAndConvert.Graphs

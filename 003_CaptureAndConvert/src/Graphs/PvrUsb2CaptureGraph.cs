@@ -1,14 +1,9 @@
 using System;
 using System.Diagnostics;
 using System.IO;
-using CaptureAndConvert.DataStructures;
 using CaptureAndConvert.Graphs;
 using CaptureAndConvert.Utilities;
-using DirectShow;
-using DirectShow.BDA;
 using DirectShowLib;
-using pDShowFactory;
-using pDShowFactory.DATA;
 using Process = System.Diagnostics.Process;
 
 namespace CaptureAndConvert.Graphs
@@ -92,7 +87,7 @@ namespace CaptureAndConvert.Graphs
         //set default filename
         this.captureFilename = pDShowFactory.DShowUtility.GetFullPathToDefaultCaptureFile(("capture" + Constants.FILE_EXTENSION_MPG));
 
-        this.inputType = TunerInputType.Tuner;
+        this.inputType = (int)TunerInputType.Tuner;
         audioInput = AudioInput.Stereo35mm;
 
         this.isTunedToAChannel = true;

@@ -1,6 +1,5 @@
 using DirectShowLib;
 using System.IO;
-using CaptureAndConvert.Controls;
 using CaptureAndConvert.Utilities;
 
 namespace CaptureAndConvert.Graphs
@@ -70,6 +69,13 @@ namespace CaptureAndConvert.Graphs
         /// Stays null until assigned elsewhere.
         /// </summary>
         protected IQTSource pQTProperty = null;
+
+		public override void ValidateConvertGraphFilters()
+		{
+		    LnLog("QtConvertGraph::ValidateConvertGraphFilters...");
+		    ValidateFilterFiles(null, stockFilterFileNames);
+		    LogLn("QtConvertGraph::ValidateConvertGraphFilters done.");
+		}
 
 		public QtConvertGraph(
 			long[] splitPoints, bool[] enabledSegments, 

@@ -1,8 +1,6 @@
 using System;
 using System.IO;
-using pDShowFactory;
 using System.Threading;
-using DirectShowLib.SBE;
 using DirectShowLib;
 using CaptureAndConvert.Utilities;
 
@@ -151,7 +149,7 @@ namespace CaptureAndConvert.Graphs
             LnLog("SBESourceGraph::Build...");
 
             // Ensure the right sequence of graph build requests
-            if (graphState != GraphState.NotCreated)
+            if (graphState != GraphState.Init)
             {
                 HandleRecorderException(Constants.E_FAIL, Messages.InvalidBuildState);
             }

@@ -1,6 +1,5 @@
 using System;
 using DirectShowLib;
-using CaptureAndConvert.Controls;
 using CaptureAndConvert.Utilities;
 
 namespace CaptureAndConvert.Graphs
@@ -48,6 +47,13 @@ namespace CaptureAndConvert.Graphs
 		protected long curPosition = 0;
 
 		#region Constructors
+		public override void ValidateConvertGraphFilters()
+		{
+		    LnLog("TSAVC2AVIConvertGraph::ValidateConvertGraphFilters...");
+		    ValidateFilterFiles(filterFileNames, stockFilterFileNames);
+		    LogLn("TSAVC2AVIConvertGraph::ValidateConvertGraphFilters done.");
+		}
+
 		public TSAVC2AVIConvertGraph(
 			long[] splitPoints, bool[] enabledSegments,
 			string sourceFilename, string targetPath) : base(splitPoints, enabledSegments, sourceFilename, targetPath)

@@ -1,7 +1,6 @@
 using System;
 using System.IO;
 using DirectShowLib;
-using CaptureAndConvert.Controls;
 using CaptureAndConvert.Utilities;
 
 namespace CaptureAndConvert.Graphs

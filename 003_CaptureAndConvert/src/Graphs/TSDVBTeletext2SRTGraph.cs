@@ -1,7 +1,6 @@
 using System;
 using System.IO;
 using DirectShowLib;
-using DirectShowLib.SBE;
 
 using CaptureAndConvert.Utilities;
 
@@ -22,6 +21,12 @@ namespace CaptureAndConvert.Graphs
       };
 
       bool isDisposed = false;
+
+      public TSDVBTeletext2SRTGraph(string sourceFilename, string targetPath)
+         : base(new long[0], new bool[1], sourceFilename, targetPath)
+      {
+         this.targetFileExtension = Constants.FILE_EXTENSION_SRT;
+      }
 
       public TSDVBTeletext2SRTGraph()
          : base()
@@ -69,7 +74,7 @@ namespace CaptureAndConvert.Graphs
          // both filters exist in the graph.
          pDShowFactory.AddAsyncFileSource(sourceFilename[0]);
          pDShowFactory.AddElecardMPEGDemux();
-         pDShowFactory.LoadIndexFile(true, indexData, sourceFilename[0]);
+         pDShowFactory.LoadIndexFile(true, this.splitPoints, sourceFilename[0]);
 
          string outFilename = targetPath + targetBasename + targetFileExtension;
          Log(String.Format("Setting output file [{0}].", outFilename));

@@ -1,7 +1,6 @@
 using System;
 using System.IO;
 using DirectShowLib;
-using DirectShowLib.SBE;
 using System.Threading;
 
 using CaptureAndConvert.Utilities;

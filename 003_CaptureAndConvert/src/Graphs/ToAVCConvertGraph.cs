@@ -72,7 +72,20 @@ namespace CaptureAndConvert.Graphs
         /// Each derived graph builds its own filter chain; Run and Transcode rely on the shared
         /// fields above being set before the graph is built.
         /// </summary>
-        protected abstract void BuildFilterGraph();
+        protected virtual void BuildFilterGraph()
+        {
+            this.BuildRenderGraph();
+        }
+
+        public override void Build()
+        {
+            LnLog("ToAVCConvertGraph::Build...");
+            this.graphState = GraphState.Building;
+            this.BuildFilterGraph();
+            if (this.graphState != GraphState.Aborting)
+                this.graphState = GraphState.Built;
+            LogLn("ToAVCConvertGraph::Build done.");
+        }
 
         /// <summary>
         /// constructor

@@ -56,7 +56,20 @@ namespace CaptureAndConvert.Graphs
       
         private bool isDisposed = false;
 
-        protected abstract void BuildFilterGraph();
+        protected virtual void BuildFilterGraph()
+        {
+            this.BuildRenderGraph();
+        }
+
+        public override void Build()
+        {
+            LnLog("ToMP3ConvertGraph::Build...");
+            this.graphState = GraphState.Building;
+            this.BuildFilterGraph();
+            if (this.graphState != GraphState.Aborting)
+                this.graphState = GraphState.Built;
+            LogLn("ToMP3ConvertGraph::Build done.");
+        }
 
         /// <summary>
         /// constructor

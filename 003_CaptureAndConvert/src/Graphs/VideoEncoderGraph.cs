@@ -1,7 +1,5 @@
 using System.Windows.Forms;
 using DirectShowLib;
-using DirectShowLib.SBE;
-using pDShowFactory;
 using CaptureAndConvert.Utilities;
 
 namespace CaptureAndConvert.Graphs
@@ -36,7 +34,7 @@ namespace CaptureAndConvert.Graphs
 		/// </summary>
 		public override void Build()
 		{
-			if(graphState != GraphState.NotCreated)
+			if(graphState != GraphState.Init)
 			{
 				HandleRecorderException(Constants.E_FAIL, Messages.InvalidBuildState);					
 			}

@@ -65,7 +65,7 @@ namespace CaptureAndConvert.Graphs
             LnLog("WMFileStreaming::Build...");
             // Build may run only once, from the Uninitialised state; a second call goes to
             // HandleRecorderException.
-            if (graphState != GraphState.Uninitialised)
+            if (graphState != GraphState.Init)
                 HandleRecorderException(E_FAIL, Messages.InvalidBuildState);
 
             graphState = GraphState.Building;

@@ -1,6 +1,5 @@
 using System;
 using DirectShowLib;
-using DirectShowLib.SBE;
 using System.Runtime.InteropServices;
 
 using CaptureAndConvert.Utilities;
@@ -18,7 +17,7 @@ namespace CaptureAndConvert.Graphs
       /// Filter names looked up at run time, checked alongside the categories below.
       /// </summary>
       public static string[] NeededFilterNames = new string[] { 
-         Constants.wmvSourceName,      
+         Constants.asfFileReader,      
          Constants.wmaEncMediaObjectName,
          Constants.wmvEncMediaObjectName          
       };

@@ -27,9 +27,9 @@ namespace CaptureAndConvert.Graphs
       };
 
       public static string[] NeededFilterNames = new string[] { 
-         Constants.wmvSourceName,
+         Constants.asfFileReader,
          Constants.asfDemuxName,
-         Constants.aviMuxName
+         Constants.aviMuxer
       };
 
       public static Guid[] NeededFilterCategories = new Guid[] { 
@@ -37,6 +37,13 @@ namespace CaptureAndConvert.Graphs
          FilterCategories.CLSID_AVMultiplexerCategory,      
       };      
             
+
+      public override void ValidateConvertGraphFilters()
+      {
+          LnLog("WMV2AVIConvertGraph::ValidateConvertGraphFilters...");
+          ValidateFilterFiles(filterFileNames, stockFilterFileNames);
+          LogLn("WMV2AVIConvertGraph::ValidateConvertGraphFilters done.");
+      }
 
       public WMV2AVIConvertGraph(long[] splitPoints, bool[] enabledSegments, string sourceFilename, string targetPath)
          : base(splitPoints, enabledSegments, sourceFilename, targetPath)

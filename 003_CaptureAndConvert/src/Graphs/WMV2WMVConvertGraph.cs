@@ -1,6 +1,5 @@
 using System;
 using DirectShowLib;
-using DirectShowLib.SBE;
 using System.Runtime.InteropServices;
 
 using CaptureAndConvert.Utilities;
@@ -14,11 +13,11 @@ namespace CaptureAndConvert.Graphs
       };
 
       public static string[] NeededFilterNames = new string[] { 
-         Constants.wmvSourceName,      
+         Constants.asfFileReader,      
          Constants.wmaCodecDmoName,
-         Constants.wmvCodecDmoName,
-         Constants.asfWriterName,
-         Constants.sampleGrabberName           
+         Constants.wmvVideoDecoder,
+         Constants.asfFileWriter,
+         Constants.sampleGrabber           
       };
 
       public static Guid[] NeededFilterCategories = new Guid[] { 

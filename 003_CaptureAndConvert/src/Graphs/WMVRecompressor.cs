@@ -6,7 +6,6 @@ using System.Diagnostics;
 
 using Microsoft.Win32;
 using DirectShowLib;
-using DirectShowLib.SBE;
 
 using CaptureAndConvert.Utilities;
 

@@ -1,10 +1,8 @@
 using System;
 using System.Runtime.InteropServices;
 using CaptureAndConvert.Utilities;
-using pDShowFactory;
 using System.Runtime.CompilerServices;
 using System.Threading;
-using DirectShowLib.SBE;
 using DirectShowLib;
 
 namespace CaptureAndConvert.Graphs
@@ -39,7 +37,7 @@ namespace CaptureAndConvert.Graphs
         /// Guid.Empty is paired with the first name, and the third name has no category.
         /// </summary>
         public static string[] NeededFilterNames = new string[] { "Data Col 0_2", "WMAudV9", "WMVideoV9DMO" };
-		public static Guid[] NeededFilterCategories = new Guid[] { Guid.Empty, Constants.CLSID_LegacyAmFilterCategory};
+		public static Guid[] NeededFilterCategories = new Guid[] { Guid.Empty, CLSID.CLSID_LegacyAmFilterCategory};
 		#endregion // Static members
 
 		#region Private members

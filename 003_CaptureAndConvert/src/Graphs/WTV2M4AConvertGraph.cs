@@ -8,7 +8,7 @@ namespace CaptureAndConvert.Graphs
     /// <summary>
     /// The WTV2M4AConvertGraph class, built from ConvertGraph, converts a WTV to M4A file.
     /// </summary>
-    public class WTV2M4AConvertGraph : ToAVCConvertGraph
+    public partial class WTV2M4AConvertGraph : ToAVCConvertGraph
     {
         #region Static readonly attributes
         /// <summary>

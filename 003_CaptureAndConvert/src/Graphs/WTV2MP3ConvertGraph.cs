@@ -8,7 +8,7 @@ namespace CaptureAndConvert.Graphs
     /// <summary>
     /// The WTV2MP3ConvertGraph class, built from ConvertGraph, converts a WTV to MP3 file.
     /// </summary>
-    public class WTV2MP3ConvertGraph : ToMP3ConvertGraph
+    public partial class WTV2MP3ConvertGraph : ToMP3ConvertGraph
     {
         #region Static readonly attributes
         /// <summary>

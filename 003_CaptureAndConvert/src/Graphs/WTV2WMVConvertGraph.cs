@@ -2,6 +2,7 @@ using System;
 using System.Runtime.InteropServices;
 
 using CaptureAndConvert.Utilities;
+using DirectShowLib;
 
 namespace CaptureAndConvert.Graphs
 {
@@ -29,7 +30,7 @@ namespace CaptureAndConvert.Graphs
                                                 Constants.dShowRuntimeFileName,
                                                 Constants.dShowRuntimeFileName2,
 	                                            Constants.dShowEditingFileName,
-	                                            Constants.officialmpeg2demuxFileName,
+	                                            Constants.mpeg2DemxerAXFileName,
 	                                            Constants.officialTIsPlitterFileName
                                             };
         /// <summary>
@@ -37,9 +38,9 @@ namespace CaptureAndConvert.Graphs
         /// must keep the same length and order.
         /// </summary>
         public static string[] NeededFilterNames = {
-			Constants.ImpegDemuxFilterName,
-			Constants.MPEG2VideoDecoderFilterName,
-			Constants.MPEG2AudioDecoderFilterName,
+			Constants.mpeg2Demxer,
+			Constants.microsoftDTVDVDVideoDecoder,
+			Constants.microsoftDTVDVDAudioDecoder,
 			"CyberlinkDTSDecoder"
         };
 

@@ -34,6 +34,12 @@ namespace CaptureAndConvert.Graphs
         {
 		}
 
+        public WTVDVBSubtitle2SRTGraph(long[] splitPoints, bool[] enabledSegments, string sourceFilename, string targetPath)
+            : base(splitPoints, enabledSegments, sourceFilename, targetPath)
+        {
+            this.targetFileExtension = Constants.FILE_EXTENSION_SRT;
+        }
+
 		/// <summary>
 		/// Validates all the necessary filters for WTVDVBSubtitle2SRTGraph.
 		/// </summary>

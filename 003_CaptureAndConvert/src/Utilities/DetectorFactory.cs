@@ -42,6 +42,24 @@ namespace CaptureAndConvert.Utilities
         public override Hashtable GetProperties() { return processorHT; }
 
         /// <summary>
+        /// Reads every ProcessorProperties value of the Win32_Processor WMI class.
+        /// </summary>
+        public override void QueryForProperties()
+        {
+            this.processorHT = new System.Collections.Hashtable();
+            using (System.Management.ManagementObjectSearcher searcher = new System.Management.ManagementObjectSearcher("SELECT * FROM Win32_Processor"))
+            {
+                foreach (System.Management.ManagementBaseObject mo in searcher.Get())
+                {
+                    foreach (ProcessorProperties pp in Enum.GetValues(typeof(ProcessorProperties)))
+                    {
+                        AddProcessorProperty(pp, Convert.ToString(mo[pp.ToString()]));
+                    }
+                }
+            }
+        }
+
+        /// <summary>
         /// Returns a list of warnings, which is empty unless the profile was created or updated on
         /// this call. Exceptions are logged and swallowed, so a failure also gives an empty list.
         /// </summary>
@@ -413,6 +431,24 @@ namespace CaptureAndConvert.Utilities
             return videoControlHT[vc] as string;
         }
         public override Hashtable GetProperties() { return videoControlHT; }
+
+        /// <summary>
+        /// Reads every VideoAdapterProperties value of the Win32_VideoController WMI class.
+        /// </summary>
+        public override void QueryForProperties()
+        {
+            this.videoControlHT = new System.Collections.Hashtable();
+            using (System.Management.ManagementObjectSearcher searcher = new System.Management.ManagementObjectSearcher("SELECT * FROM Win32_VideoController"))
+            {
+                foreach (System.Management.ManagementBaseObject mo in searcher.Get())
+                {
+                    foreach (VideoAdapterProperties vap in Enum.GetValues(typeof(VideoAdapterProperties)))
+                    {
+                        AddVideoAdapterProperty(vap, Convert.ToString(mo[vap.ToString()]));
+                    }
+                }
+            }
+        }
 
         public override System.Collections.IList CheckDVRSystemRequirements()
         {

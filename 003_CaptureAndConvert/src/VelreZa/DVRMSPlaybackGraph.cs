@@ -1,11 +1,9 @@
 using System.Diagnostics.CodeAnalysis;
 using CaptureAndConvert.Utilities;
 using CaptureAndConvert.Graphs;
-using MedianFilterNS;
 using System.Reflection.Emit;
 using System.Runtime.InteropServices;
 using Microsoft.VisualC;
-using CaptureAndConvertCore.Properties;
 
 namespace CaptureAndConvert.VelreZa
 {

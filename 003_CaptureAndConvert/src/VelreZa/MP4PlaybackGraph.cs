@@ -3,9 +3,7 @@ using System.Reflection.Emit;
 using System.Runtime.InteropServices;
 using Microsoft.VisualC;
 using CaptureAndConvert.Utilities;
-using MedianFilterNS;
 using CaptureAndConvert.Graphs;
-using CaptureAndConvertCore.Properties;
 
 namespace CaptureAndConvert.VelreZa
 {

@@ -7,9 +7,7 @@ using System.Threading;
 using System.Runtime.InteropServices;
 using Microsoft.VisualC;
 using CaptureAndConvert.Utilities;
-using MedianFilterNS;
 using CaptureAndConvert.Graphs;
-using CaptureAndConvertCore.Properties;
 
 namespace CaptureAndConvert.VelreZa
 {
@@ -161,6 +159,7 @@ namespace CaptureAndConvert.VelreZa
         /// </summary>
         public virtual long CurrentPositionRef
         {
+            get { return this.pDShowFactory.GetCurrentPosition(); }
             set
             {
                 // Setting this property seeks instead of storing a value. There is no getter.
@@ -186,6 +185,15 @@ namespace CaptureAndConvert.VelreZa
         public double PlaybackRate
         {
             get { return this.playbackRate; }
+            set
+            {
+                int hr = this.pDShowFactory.SetRate(value);
+                if (hr < 0)
+                {
+                    this.HandleException(hr, "Could not set the playback rate.");
+                }
+                this.playbackRate = value;
+            }
         }
 
         /// <summary>
@@ -234,7 +242,10 @@ namespace CaptureAndConvert.VelreZa
         /// Turn indexing on/off
         /// </summary>
         /// <param name="enableIndex">turn index on if true, off otherwise</param>
-        public abstract void UseIndexFile(bool enableIndex);
+        public virtual void UseIndexFile(bool enableIndex)
+        {
+            this.isIndexDone = !enableIndex;
+        }
 
 
         /// <summary>
@@ -300,14 +311,38 @@ namespace CaptureAndConvert.VelreZa
         /// <summary>
         /// Builds the filter graph, and connects all the filters
         /// </summary>
-        public abstract override void Build(); // prototype
+        public override void Build()
+        {
+            this.LnLog("PlaybackGraph::Build...");
+            this.graphState = GraphState.Building;
+            this.ConnectPlaybackGraphFilters();
+            this.CheckStreamContent();
+            this.durationRef = this.pDShowFactory.GetDuration();
+            this.contentStop = this.durationRef;
+            this.segmentStop = this.durationRef;
+            this.graphState = GraphState.Built;
+            this.LogLn("PlaybackGraph::Build done.");
+        }
 
 
         /// <summary>
         /// Sets up the filter graph and connects all of the DirectShow filters needed
         /// for playback.
         /// </summary>
-        protected abstract void ConnectPlaybackGraphFilters(); // prototype
+        protected virtual void ConnectPlaybackGraphFilters()
+        {
+            int hr = this.pDShowFactory.AddAsyncFileSource(this.sourceVideoFullPath);
+            if (hr < 0)
+            {
+                this.HandleException(hr, "Could not add the source filter.");
+            }
+            hr = this.pDShowFactory.RenderSource();
+            if (hr < 0)
+            {
+                this.HandleException(hr, "Could not render the source.");
+            }
+            this.ConnectVideoRenderer();
+        }
 
 
 

@@ -1,6 +1,5 @@
 using System.Runtime.CompilerServices;
 
-using MPEG4FrameUtility;
 
 namespace CaptureAndConvert.VelreZa
 {

@@ -2,10 +2,8 @@ using System.Reflection.Emit;
 using System.Runtime.InteropServices;
 using Microsoft.VisualC;
 using CaptureAndConvert.Utilities;
-using MedianFilterNS;
 using CaptureAndConvert.Graphs;
 using System.Diagnostics.CodeAnalysis;
-using CaptureAndConvertCore.Properties;
 
 namespace CaptureAndConvert.VelreZa
 {

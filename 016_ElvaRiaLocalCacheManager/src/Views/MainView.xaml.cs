@@ -5,6 +5,7 @@ using ElvaRia.LocalCache.Manager.ModelControllers;
 using ElvaRia.LocalCache.Manager.ViewModelControllers;
 using ElvaRia.LocalCache.Manager.Commands;
 using ElvaRia.Upload.Components;
+using ElvaRia.Upload.Components.Scheduler;
 
 namespace ElvaRia.LocalCache.Manager.Views
 {
@@ -30,11 +31,12 @@ namespace ElvaRia.LocalCache.Manager.Views
             var modelController = (LibraryCategoryController)services.GetService<LibraryCategoryController>();
             var model = (LibraryCategory)modelController.CreateModel(new LibraryCategoryController.Parameter { Id = 0, ParentId = -1 }); //Root folder node. Use dummy id.          
             
-            var mainViewViewModelController = (MainViewViewModelController)services.GetService<MainViewViewModelController>();
+            var errorMessage = new ErrorMessage();
+            var mainViewViewModelController = (IViewModelController)services.GetService<MainViewViewModelController>();
             var viewModel = mainViewViewModelController.CreateViewModel(new MainViewViewModelController.Parameter
                 {
                     CancelAllDownloadCommand = services.GetService<CancelDownloadCommand>(),
-                    ErrorMsg = new ErrorMessage(),
+                    ErrorMsg = errorMessage,
                     Category = model,
                     NotificationMsg = new NotificationMessage(),
                     DownloadSelectedVideosCommand = services.GetService<DownloadCommand>()
@@ -47,11 +49,31 @@ namespace ElvaRia.LocalCache.Manager.Views
             // The loader receives the same root model that was passed as Category, so loaded data
             // lands under the tree's root.
             var libraryDataManager = (ILibraryDataManager)services.GetService<ILibraryDataManager>();
+            libraryDataManager.ProcessAborted += (sender, e) =>
+            {
+                Logger.Log(e.Exception, "Unable to load the library.", "{5C0D8E2A-7B41-4E6F-9A3D-2F1B6C8E4A17}");
+                errorMessage.Message = string.Format("Unable to load the library: {0}", e.Exception.Message);
+            };
             libraryDataManager.LoadLibraryData(param);
 
             //! Force refresh view model, since data are laoded after the data context is set.
             var libraryContentViewModelController = (LibraryContentViewModelController)services.GetService<LibraryContentViewModelController>();
             libraryContentViewModelController.UpdateControlPanelView(true, -1);           
+
+            chkNightlySchedule.IsChecked = services.GetService<VideoDownloadManager>().GetCurrentScheduleType() == ScheduleType.Nightly;
+        }
+
+        /// <summary>
+        /// Downloads run at any time, or only inside the nightly window.
+        /// </summary>
+        private void chkNightlySchedule_Changed(object sender, System.Windows.RoutedEventArgs e)
+        {
+            var downloadManager = BasicServiceProvider.Services.GetService<VideoDownloadManager>();
+            var scheduleType = chkNightlySchedule.IsChecked == true ? ScheduleType.Nightly : ScheduleType.None;
+            if (downloadManager.GetCurrentScheduleType() != scheduleType)
+            {
+                downloadManager.UpdateSchedule(scheduleType);
+            }
         }
 
 

@@ -40,6 +40,9 @@ namespace ElvaRia.Upload.Accelerate.Wpf.ViewModelControllers
 			progressCalc.ProcessProgressed += new EventHandler<ProgressEventArgs>(progressCalculator_ProcessProgressed);
 			// regiter event when progress calculator is enabled
 			progressCalc.RaiseEvent = true;
+
+			var searchProgress = this.GetService<FileSearchProgress>();
+			searchProgress.PropertyChanged += new PropertyChangedEventHandler(searchProgress_PropertyChanged);
 		}
 		
 		/// <summary>

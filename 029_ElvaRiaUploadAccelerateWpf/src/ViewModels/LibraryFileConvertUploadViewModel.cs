@@ -1,5 +1,4 @@
 using System;
-using ElvaRia.Upload.Accelerate.Wpf.Events;
 
 namespace ElvaRia.Upload.Accelerate.Wpf.ViewModels
 {

@@ -1,4 +1,3 @@
-using ElvaRia.Upload.Accelerate.Wpf.Events;
 
 namespace ElvaRia.Upload.Accelerate.Wpf.ViewModels
 {

@@ -1,7 +1,6 @@
 using System;
 using System.Linq;
 using System.Text;
-using ElvaRia.Upload.Accelerate.Wpf.Events;
 
 namespace ElvaRia.Upload.Accelerate.Wpf.ViewModels
 {

@@ -7,12 +7,7 @@ using System.Collections.Generic;
 using DirectShowLib;
 using System.Timers;
 
-using Loader;
-using Loader.MP4;
-using Loader.AVC;
-using Loader.General;
 using CaptureAndConvert.Utilities;
-using CaptureAndConvert.Exceptions;
 
 namespace ElvaRia.Player
 {

@@ -1,0 +1,128 @@
+using System;
+using System.Collections;
+
+namespace CaptureAndConvert.Utilities
+{
+    /// <summary>
+    /// Detects the Windows version and, from it, which codecs Windows brings along:
+    /// Vista and later carry the MP3 decoder DMO and the MPEG-2 decoder, Windows 7 and later the
+    /// MP4 (H.264/AAC) decoders.
+    /// </summary>
+    public class OperatingSystemDetector : DVRSystemDetector
+    {
+        private Hashtable osHT = new Hashtable();
+
+        private static bool IsWindows
+        {
+            get { return Environment.OSVersion.Platform == PlatformID.Win32NT; }
+        }
+
+        private static Version OSVersion
+        {
+            get { return Environment.OSVersion.Version; }
+        }
+
+        public int MajorVersion
+        {
+            get { return OSVersion.Major; }
+        }
+
+        public int MinorVersion
+        {
+            get { return OSVersion.Minor; }
+        }
+
+        /// <summary>
+        /// The number in the service pack name, e.g. 1 for "Service Pack 1"; 0 without one.
+        /// </summary>
+        public int ServicePackMajorNumber
+        {
+            get { return ServicePackPart(0); }
+        }
+
+        public int ServicePackMinorNumber
+        {
+            get { return ServicePackPart(1); }
+        }
+
+        private static int ServicePackPart(int index)
+        {
+            string sp = Environment.OSVersion.ServicePack ?? "";
+            int start = sp.IndexOfAny("0123456789".ToCharArray());
+            if (start < 0)
+                return 0;
+            string[] parts = sp.Substring(start).Split('.');
+            int value;
+            return index < parts.Length && int.TryParse(parts[index], out value) ? value : 0;
+        }
+
+        public bool IsVersionEarlierThanVista
+        {
+            get { return !IsWindows || OSVersion.Major < 6; }
+        }
+
+        public bool IsWindows7
+        {
+            get { return IsWindows && OSVersion.Major == 6 && OSVersion.Minor == 1; }
+        }
+
+        /// <summary>
+        /// Windows Server 2016 reports version 10.0 with a server product type (ProductType 3).
+        /// </summary>
+        public bool IsWindowsServer2016
+        {
+            get
+            {
+                if (!IsWindows || OSVersion.Major != 10)
+                    return false;
+                if (osHT.Count == 0)
+                    QueryForProperties();
+                return Convert.ToString(osHT[OperatingSystemProperties.ProductType]) == "3";
+            }
+        }
+
+        public bool SupportMP3DecoderDMO()
+        {
+            return !IsVersionEarlierThanVista;
+        }
+
+        public bool SupportNativeMPEGVideoDecoder()
+        {
+            return !IsVersionEarlierThanVista;
+        }
+
+        public bool SupportNativeMP4VideoDecoder()
+        {
+            return IsWindows && (OSVersion.Major > 6 || (OSVersion.Major == 6 && OSVersion.Minor >= 1));
+        }
+
+        public override Hashtable GetProperties() { return osHT; }
+
+        public override IList CheckDVRSystemRequirements()
+        {
+            IList results = new ArrayList();
+            if (IsVersionEarlierThanVista)
+                results.Add("An Operating System earlier than Windows Vista is detected.");
+            return results;
+        }
+
+        /// <summary>
+        /// Reads every OperatingSystemProperties value of the Win32_OperatingSystem WMI class.
+        /// </summary>
+        public override void QueryForProperties()
+        {
+            osHT = new Hashtable();
+            using (System.Management.ManagementObjectSearcher searcher = new System.Management.ManagementObjectSearcher("SELECT * FROM Win32_OperatingSystem"))
+            {
+                foreach (System.Management.ManagementBaseObject mo in searcher.Get())
+                {
+                    foreach (OperatingSystemProperties osp in Enum.GetValues(typeof(OperatingSystemProperties)))
+                    {
+                        if (!osHT.Contains(osp))
+                            osHT.Add(osp, Convert.ToString(mo[osp.ToString()]));
+                    }
+                }
+            }
+        }
+    }
+}

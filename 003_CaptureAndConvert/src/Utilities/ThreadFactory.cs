@@ -1,0 +1,21 @@
+using System;
+using System.Threading;
+
+namespace CaptureAndConvert.Utilities
+{
+    /// <summary>
+    /// Creates the worker threads of the graphs, with or without a start argument.
+    /// </summary>
+    public static class ThreadFactory
+    {
+        public static Thread CreateThread(ThreadStart start)
+        {
+            return new Thread(start);
+        }
+
+        public static Thread CreateThread(ParameterizedThreadStart start)
+        {
+            return new Thread(start);
+        }
+    }
+}

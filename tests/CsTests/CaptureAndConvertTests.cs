@@ -1,0 +1,129 @@
+using System;
+using System.IO;
+using System.Threading;
+using CaptureAndConvert;
+using CaptureAndConvert.Graphs;
+using CaptureAndConvert.Utilities;
+using Xunit;
+
+namespace CsTests
+{
+    public class CaptureAndConvertTests
+    {
+        private static string TempFile(string ext)
+        {
+            return Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") + ext);
+        }
+
+        [Fact]
+        public void EpgXmlIsReadBackWithItsChannelAndPrograms()
+        {
+            XmlEPG epg = new XmlEPG();
+            epg.EPGChannel.SID = 4164;
+            epg.EPGChannel.DefaultAuthority = "fp.bbc.co.uk";
+            EPG show = new EPG();
+            show.ID = "1";
+            show.Title = "News";
+            show.StartTimeStampGPS = 1000000;
+            show.StopTimeStampGPS = 1001800;
+            epg.EPGList.Add(show);
+            FileInfo file = new FileInfo(TempFile(".xml"));
+            try
+            {
+                DirectShowUtils.Instance().WriteXmlEPG(file, epg);
+                XmlEPG read = DirectShowUtils.Instance().ReadXmlEPG(file);
+                Assert.Equal(4164, read.EPGChannel.SID);
+                Assert.Equal("fp.bbc.co.uk", read.EPGChannel.DefaultAuthority);
+                Assert.Equal("News", read.GetEPGItem("1").Title);
+                Assert.Equal(show.StartTimeStampUTC, read.EPGList[0].StartTimeStampUTC);
+            }
+            finally
+            {
+                file.Delete();
+            }
+        }
+
+        [Fact]
+        public void EpgCridIsValidOnlyAsAuthorityReference()
+        {
+            Assert.True(DirectShowUtils.Instance().IsEPGCridValid("/ABC123"));
+            Assert.False(DirectShowUtils.Instance().IsEPGCridValid("ABC123"));
+        }
+
+        [Fact]
+        public void RegistryValueIsReadBackPerTuner()
+        {
+            // 64-bit Windows always has the 32-bit view's WOW6432Node key; Mono's registry starts empty.
+            Microsoft.Win32.Registry.LocalMachine.CreateSubKey(Constants.REG_SUBKEY_ElvaRia).Close();
+            DirectShowUtils.Instance().Init(ApplicationSource.CVService);
+            RegistryEditor.Instance().Write((byte)3, "TestValue", "42");
+            Assert.Equal("42", RegistryEditor.Instance().Read((byte)3, "TestValue"));
+        }
+
+        [Fact]
+        public void LoggerWritesToItsLogFile()
+        {
+            string path = TempFile(".log");
+            var writer = Logger.CreateANewLogFileAndAddToTraceListener(path);
+            Logger.Log(writer, "capture started");
+            Logger.CloseLogFileAndRemoveFromTraceListener(writer);
+            Assert.Contains("capture started", File.ReadAllText(path));
+            File.Delete(path);
+        }
+
+        [Fact]
+        public void ConversionOfMissingSourceIsRefused()
+        {
+            Assert.Throws<FileNotFoundException>(() =>
+                new MPEG2AVIConvertGraph(new long[0], new bool[] { true }, TempFile(".mpg"), Path.GetTempPath()));
+        }
+
+        [Fact]
+        public void ConversionGraphIsBuiltRunAndStoppedThroughTheStandIn()
+        {
+            string source = TempFile(".mpg");
+            File.WriteAllBytes(source, new byte[16]);
+            try
+            {
+                MPEG2AVIConvertGraph graph = new MPEG2AVIConvertGraph(new long[0], new bool[] { true }, source, Path.GetTempPath());
+                Assert.Equal(GraphState.Init, graph.State);
+                graph.Build();
+                Assert.Equal(GraphState.Built, graph.State);
+                graph.Start();
+                for (int i = 0; i < 50 && graph.State != GraphState.Running; i++)
+                    Thread.Sleep(20);
+                Assert.Equal(GraphState.Running, graph.State);
+                graph.Stop();
+                Assert.Equal(GraphState.Aborting, graph.State);
+            }
+            finally
+            {
+                File.Delete(source);
+            }
+        }
+
+        [Fact]
+        public void CaptureGraphIsBuiltRunAndStoppedThroughTheStandIn()
+        {
+            CaptureDevice device = new CaptureDevice(CV_TUNER.WINTV_HVR_1300, 0, 0, 0, typeof(HVR1300CaptureGraph), null);
+            device.AddFilterInfo(new FilterInfo(DirectShowLib.FilterCategory.CLSID_VideoInputDeviceCategory, "WinTV HVR-1300 Capture", @"@device:pnp:\\?\pci#ven_14f1"));
+            CaptureGraph graph = GraphCreator.CreateCaptureGraph(ApplicationSource.ALROTIAService, IntPtr.Zero, device, TunerInput.Composite);
+            Assert.IsType<HVR1300CaptureGraph>(graph);
+            graph.Build();
+            Assert.Equal(GraphState.Built, graph.State);
+            graph.Start();
+            Assert.Equal(GraphState.Running, graph.State);
+            graph.Stop();
+            for (int i = 0; i < 50 && graph.State != GraphState.Stopped; i++)
+                Thread.Sleep(20);
+            Assert.Equal(GraphState.Stopped, graph.State);
+        }
+
+        [Fact]
+        public void TunerSearchRefusesWithoutDirectShowRuntime()
+        {
+            CaptureDeviceFinder finder = new CaptureDeviceFinder();
+            Assert.Throws<MissingComponentException>(() => finder.FindAllTuners(ApplicationSource.ALROTIAService, 44));
+        }
+    }
+}
