@@ -288,7 +288,6 @@ Public Class CvImageProcessor
     End Sub
 
     Private Shared Sub CreateAviFrameImage(ByVal sourceVideoFilePath As String, ByVal frameImageFilePath As String, ByVal streamTime As Double)
-#If CAPTURE_AND_CONVERT Then
         Dim sizFrame As System.Drawing.Size = Size.Empty
 
         sizFrame = GetAviVideoFrameSize(sourceVideoFilePath)
@@ -304,9 +303,6 @@ Public Class CvImageProcessor
                 sourceVideoFilePath, frameImageFilePath, streamTime, _
                     sizFrame.Width, sizFrame.Height)
         End If
-#Else
-        Throw New NotSupportedException("Frame grabs need CaptureAndConvert.Utilities.DirectShowUtils.")
-#End If
     End Sub
 
     ''' <summary>
@@ -315,32 +311,20 @@ Public Class CvImageProcessor
     ''' <param name="sourceFilePath">The source video file path.</param>
     ''' <returns>The AVI video frame size of an AVI file.</returns>
     Private Shared Function GetAviVideoFrameSize(ByVal sourceFilePath As String) As System.Drawing.Size
-#If CAPTURE_AND_CONVERT Then
         Dim sizFrame As System.Drawing.Size = Size.Empty
 
         sizFrame = CaptureAndConvert.Utilities.DirectShowUtils.Instance().GetVideoFrameSize(sourceFilePath)
         Return sizFrame
-#Else
-        Throw New NotSupportedException("Frame grabs need CaptureAndConvert.Utilities.DirectShowUtils.")
-#End If
     End Function
 
     Private Shared Sub CreateWmvFrameImage(ByVal sourceVideoFilePath As String, ByVal frameImageFilePath As String, ByVal streamTime As Double)
-#If CAPTURE_AND_CONVERT Then
         ' Only DEFAULT_IMAGE_WIDTH is passed for the WMV grab.
         CaptureAndConvert.Utilities.DirectShowUtils.GetWMVVideoFrame(CaptureAndConvert.ApplicationSource.ClickUtility, sourceVideoFilePath, streamTime, DEFAULT_IMAGE_WIDTH, frameImageFilePath)
-#Else
-        Throw New NotSupportedException("Frame grabs need CaptureAndConvert.Utilities.DirectShowUtils.")
-#End If
     End Sub
 
     Private Shared Sub CreateFrameImageMP4(ByVal sourceVideoFilePath As String, ByVal frameImageFilePath As String, ByVal streamTime As Double)
-#If CAPTURE_AND_CONVERT Then
         ' MP4 frames are grabbed through DirectShowUtils, which receives DEFAULT_IMAGE_HEIGHT.
         CaptureAndConvert.Utilities.DirectShowUtils.GetAVideoFrameMP4(CaptureAndConvert.ApplicationSource.ClickUtility, sourceVideoFilePath, frameImageFilePath, streamTime, DEFAULT_IMAGE_HEIGHT)
-#Else
-        Throw New NotSupportedException("Frame grabs need CaptureAndConvert.Utilities.DirectShowUtils.")
-#End If
     End Sub
     ''' <summary>
     ''' ffmpeg counts as available only when the file exists and is not empty.
