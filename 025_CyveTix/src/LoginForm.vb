@@ -156,11 +156,11 @@ Public Class LoginForm
         Dim docName As String = "TermsOfUseExchange.rtf"
 
         Try
-            Dim docPath As String = IO.Path.Combine(Application.StartupPath, docName)
+            Dim docPath As String = System.IO.Path.Combine(Application.StartupPath, docName)
 
             ' A missing terms file is ignored without any message. Process.Start opens the file
             ' with its associated application.
-            If (IO.File.Exists(docPath)) Then
+            If (System.IO.File.Exists(docPath)) Then
                 System.Diagnostics.Process.Start(docPath)
             End If
 

@@ -33,7 +33,7 @@ Public Class MainForm
 
     Private WithEvents signOutBrowser As System.Windows.Forms.WebBrowser = Nothing
 
-    Public Shared ReadOnly Property DatabasePath() As String
+    Public Shared ReadOnly Property LibraryDatabasePath() As String
         Get
             Return _dbPath
         End Get
@@ -67,7 +67,7 @@ Public Class MainForm
 
     Public ReadOnly Property MasterExchangeSeries() As IEnumerable(Of VideoSeries)
         Get
-            SyncLock (_series)
+            SyncLock (_seriesLock)
                 Return _series
             End SyncLock
         End Get

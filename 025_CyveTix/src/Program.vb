@@ -25,9 +25,9 @@ Public Class Program
 
 		Dim loginForm As OnlineLoginForm = New OnlineLoginForm()
 
-        ' Main window runs only after a successful sign-in; otherwise Main goes straight to
-        ' closing the logs.
-        If loginForm.ShowDialog() = DialogResult.OK Then
+        ' Main window runs only after a successful sign-in; when the browser sign-in is closed
+        ' without one, the user name and password sign-in is offered instead.
+        If loginForm.ShowDialog() = DialogResult.OK OrElse New LoginForm().ShowDialog() = DialogResult.OK Then
             Application.Run(New MainForm())
         End If
         CloseLogManagers()
