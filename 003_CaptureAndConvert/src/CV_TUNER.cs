@@ -23,6 +23,7 @@ namespace CaptureAndConvert
         TBS_6280,
         TBS_6904,
         BGT_3620,
+        ElvaRiaRecorder,
         Other
     }
 }

@@ -49,7 +49,11 @@ namespace CaptureAndConvert
         CV247Mobile = 19,
         EnterpriseEdition = 20,
         ClickUtility = 21,
-        Uploader = 22
+        Uploader = 22,
+        Recorder = 23,
+        ExternalSource = 24,
+        CaptureEncoder = 25,
+        SubtitleCreator = 26
     }
 
     /// <summary>
@@ -160,7 +164,10 @@ namespace CaptureAndConvert
         dvrms = 1,
         ts = 2,
         wtv = 4,
-        mp3 = 8
+        mp3 = 8,
+        ES = 16,
+        MPEG2Program = 32,
+        TransportStream = 64
     }
 
     /// <summary>

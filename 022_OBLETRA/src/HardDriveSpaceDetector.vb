@@ -321,8 +321,8 @@ Public Class HardDriveSpaceDetector : Implements IDisposable
 
             Dim writer As System.Xml.XmlTextWriter = Nothing
             Try
-                Dim hdSpaceData As New XmlHardDriveSpace(hdDriveRootPath, _totalDiskStorage, hdSpaceInByte)
-                CalbeVex.Instance().WriteXmlObject(New System.IO.FileInfo(System.IO.Path.Combine(_tunerCaptureProcess.CaptureDirectoryInfo.FullName, "DiskSpace.xml")), hdSpaceData, GetType(XmlHardDriveSpace))
+                Dim hdSpaceData As New HardDriveSpace(hdDriveRootPath, _totalDiskStorage, hdSpaceInByte)
+                CalbeVex.Instance().WriteXmlObject(New System.IO.FileInfo(System.IO.Path.Combine(_tunerCaptureProcess.CaptureDirectoryInfo.FullName, "DiskSpace.xml")), hdSpaceData, GetType(HardDriveSpace))
             Catch ex As Exception
                 Log("Encountered an exception in save disk sapce size.")
             Finally

@@ -74,6 +74,7 @@ Module Main
                 dvbt.TSID = tunerArg.TSID
                 dvbt.SID = tunerArg.SID
                 dvbt.CaptureEPG = tunerArg.CaptureEPG
+                dvbt.ShowSharingEnabled = tunerArg.ShowSharingEnabled
                 dvbt.IgnoreEPGScanError = tunerArg.IgnoreEPGScanError
                 dvbt.NumberOfAttemptedRecordingErrors = tunerArg.NumberOfAttemptedRecordingErrors
             ElseIf tunerArg.TunerSource.IsDABT Then
@@ -91,6 +92,7 @@ Module Main
                 dvbs.TSID = tunerArg.TSID
                 dvbs.SID = tunerArg.SID
                 dvbs.CaptureEPG = tunerArg.CaptureEPG
+                dvbs.ShowSharingEnabled = tunerArg.ShowSharingEnabled
                 dvbs.IgnoreEPGScanError = tunerArg.IgnoreEPGScanError
                 dvbs.NumberOfAttemptedRecordingErrors = CInt(args(17))
             End If

@@ -118,7 +118,7 @@ Namespace OBLETRA
       Log("Full path to capture file: " & CaptureFileInfo.FullName)
       Log("Full path to capture xml: " & CaptureXmlFileInfo.FullName)
 
-      LogFileSizeCheckTimer = New Threading.Timer(AddressOf OnCheckLogFileSize, Nothing, 60000, 24 * 60 * 60 * 1000)
+      LogFileSizeCheckTimer = New Threading.Timer(New TimerCallback(AddressOf OnCheckLogFileSize), Nothing, 60000, 24 * 60 * 60 * 1000)
 
       _waitForHDSpaceMRE = New ManualResetEvent(False)
 

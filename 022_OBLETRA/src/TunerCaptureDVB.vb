@@ -5,6 +5,7 @@ Imports System.IO
 Imports System.Threading
 Imports System.Xml
 Imports System.Xml.Linq
+Imports EITUpdateStatus = CaptureAndConvert.Graphs.EITUpdateStatus
 
 Namespace OBLETRA
 ''' <summary>
@@ -370,7 +371,7 @@ Public Class TunerCaptureDVB
 
                 ' Transport stream recordings get a list entry at once with stop time 0. The stop
                 ' path writes it again with the real stop ticks.
-                If Me._captureGraph.RecordFormat = DTTRecordFormat.TransportStream Then
+                If Me._captureGraph.RecordFormat = CaptureAndConvert.DTTRecordFormat.TransportStream Then
                     Me.WriteRecordedFile(CaptureFileInfo, 0)
                 End If
                 Me._tvReceptionLogger = New TunerReceptionLog(Me.TunerScheduleRecordingStopTime)
@@ -589,7 +590,7 @@ Public Class TunerCaptureDVB
         Dim targetXmlFileName As String = Nothing
         'Not a fake wtv file nor dvbs tuner and cloud 24-7 is on or transpont stream indexing is enabled
         If isValidWTVFile AndAlso CV247ExtensionModule.IsDVBTOrDVBS(Me.TunerCaptureSource) Then
-            If Me._captureGraph.RecordFormat = DTTRecordFormat.TransportStream Then
+            If Me._captureGraph.RecordFormat = CaptureAndConvert.DTTRecordFormat.TransportStream Then
                 ' Transport stream needs Cloud 24/7 enabled, or a valid subtitle with a PID above
                 ' 0.
                 If CalbeVex.Instance().IsCloud247Enabled() OrElse
@@ -597,7 +598,7 @@ Public Class TunerCaptureDVB
                       CInt(Me.TuningSchedule.DVBTunerService().SubtitlePID) > 0) Then
                     targetXmlFileName = "WTV_Capture.xml"
                 End If
-            ElseIf Me._captureGraph.RecordFormat = DTTRecordFormat.MPEG2Program Then
+            ElseIf Me._captureGraph.RecordFormat = CaptureAndConvert.DTTRecordFormat.MPEG2Program Then
                 'perform ts_indexing.xml transfer
                 'only transfer this if the recording is successfully stopped
                 If stopTimeTicks > 0 Then

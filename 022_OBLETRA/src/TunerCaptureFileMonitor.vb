@@ -1,5 +1,5 @@
-Imports OBLETRA.CaptureAndConvert
-Imports OBLETRA.CaptureAndConvert.Graphs
+Imports CaptureAndConvert
+Imports CaptureAndConvert.Graphs
 Imports CalbeVex
 Imports System.Threading
 Imports System.IO

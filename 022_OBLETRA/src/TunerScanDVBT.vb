@@ -103,7 +103,7 @@ Public Class TunerScanDVBT
             _captureGraph = CalbeVex.Instance().CreateTunerScanGraph(AppSource, captureDevice, AddressOf EventHandler, AddressOf FailureHandler, _logger)
 
             ' start building graph
-            _captureGraph.ScanTunerServices()
+            _captureGraph.ScanTunerServices(Nothing)
 
             ' Set before the stop check so that a concurrent StopAndDisposeDShowGraph leaves its
             ' wait loop. If a stop is already underway, Running is not reported, so it cannot

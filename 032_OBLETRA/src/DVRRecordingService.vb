@@ -2,6 +2,7 @@ Imports CalbeVex
 
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
 Public Class DVRRecordingService
+  Inherits System.ServiceProcess.ServiceBase
 
 
   Sub New()
@@ -45,10 +46,9 @@ Public Class DVRRecordingService
   <System.Diagnostics.DebuggerStepThrough()> _
   Private Sub InitializeComponent()
     Me.CanShutdown = True
+    Me.CanPauseAndContinue = True
     Me.ServiceName = "ElvaRia DVR Record Service"
   End Sub
-
-  Public Property CanShutdown() As Boolean
 
   Protected Overrides Sub OnStart(ByVal args() As String)
     ' Initialize must come before OnStart.

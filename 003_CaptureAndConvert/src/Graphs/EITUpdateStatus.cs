@@ -13,6 +13,12 @@ namespace CaptureAndConvert.Graphs
     Updated = 4,
     Timeout = 5,
     Failed = 6,
-    IrrelevantService = 7
+    IrrelevantService = 7,
+    Ok = 8,
+    NoUpdates = 9,
+    NoEvent = 10,
+    WaitLonger = 11,
+    ErrorCheckLog = 12,
+    BadUpdate = 13
   } //enum EITUpdateStatus
 } //namespace CaptureAndConvert.Graphs

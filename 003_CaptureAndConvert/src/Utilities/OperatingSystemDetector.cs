@@ -81,6 +81,59 @@ namespace CaptureAndConvert.Utilities
             }
         }
 
+        /// <summary>
+        /// Not Windows NT, or a version none of the known Windows releases has
+        /// (5.0-5.2, 6.0-6.3, 10.0).
+        /// </summary>
+        public bool IsUnknownWindowsVersion
+        {
+            get
+            {
+                if (!IsWindows)
+                    return true;
+                int major = OSVersion.Major, minor = OSVersion.Minor;
+                return !((major == 5 && minor <= 2) || (major == 6 && minor <= 3) || (major == 10 && minor == 0));
+            }
+        }
+
+        public bool IsWindows2000
+        {
+            get { return IsWindows && OSVersion.Major == 5 && OSVersion.Minor == 0; }
+        }
+
+        public bool IsWindowsXP
+        {
+            get { return IsWindows && OSVersion.Major == 5 && OSVersion.Minor == 1; }
+        }
+
+        public bool IsWindowsServer2003
+        {
+            get { return IsWindows && OSVersion.Major == 5 && OSVersion.Minor == 2; }
+        }
+
+        /// <summary>
+        /// Vista and Server 2008 share version 6.0; the product type tells the workstation (1).
+        /// </summary>
+        public bool IsWindowsVista
+        {
+            get { return IsWindows && OSVersion.Major == 6 && OSVersion.Minor == 0 && !IsServerProduct; }
+        }
+
+        public bool IsWindowsServer2008
+        {
+            get { return IsWindows && OSVersion.Major == 6 && OSVersion.Minor == 0 && IsServerProduct; }
+        }
+
+        private bool IsServerProduct
+        {
+            get
+            {
+                if (osHT.Count == 0)
+                    QueryForProperties();
+                return Convert.ToString(osHT[OperatingSystemProperties.ProductType]) != "1";
+            }
+        }
+
         public bool SupportMP3DecoderDMO()
         {
             return !IsVersionEarlierThanVista;

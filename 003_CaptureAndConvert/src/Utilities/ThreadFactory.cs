@@ -17,5 +17,13 @@ namespace CaptureAndConvert.Utilities
         {
             return new Thread(start);
         }
+
+        /// <summary>
+        /// Runs the work on a thread pool thread.
+        /// </summary>
+        public static bool QueueUserWorkItem(ThreadStart work)
+        {
+            return ThreadPool.QueueUserWorkItem(state => work());
+        }
     }
 }

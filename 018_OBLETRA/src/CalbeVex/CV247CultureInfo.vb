@@ -35,6 +35,15 @@ Public Class CV247CultureInfo
         End Get
     End Property
 
+    ''' <summary>
+    ''' The ISO 3166 three-letter code of the country, e.g. "NZL"; SetCulture must have run.
+    ''' </summary>
+    Public ReadOnly Property GetCountryAlphaName3() As String
+        Get
+            Return New RegionInfo(_cultureInfo.Name).ThreeLetterISORegionName
+        End Get
+    End Property
+
     Public Sub New(ByVal countryCode As Int16)
 
         Me._countryCode = countryCode

@@ -15,6 +15,7 @@ Public Class CV247IPCMessage
 
     Public Const OBLETRA_C2S_SET_DVBT_TV_RECEPTION As String = "OBLETRA::SetDTTTvReception"
     Public Const OBLETRA_C2S_EIT_EPG_FAILED As String = "OBLETRA::EITEPGFailed"
+    Public Const OBLETRA_C2S_TUNER_WORK_STATE As String = "OBLETRA::TunerWorkState"
 
 End Class
 End Namespace

@@ -15,7 +15,7 @@ Namespace OBLETRA.Utility
     ''' formatting, tuner capture folders, disk space and the 24-7 settings. Callers reach it as
     ''' CalbeVex.Instance(), CalbeVex.CalbeVex.Instance() or Utility.CalbeVex.Instance().
     ''' </summary>
-    Public Class CalbeVex
+    Partial Public Class CalbeVex
         Implements IDisposable
 
         Private Const REG_CV247_KEY As String = "SOFTWARE\ElvaRia\ElvaRia 24-7"
@@ -26,7 +26,7 @@ Namespace OBLETRA.Utility
         Private Shared ReadOnly _syncRoot As New Object()
 
         Private _cvCultureInfo As CV247CultureInfo
-        Private _busyCursor As Cursor = Cursors.WaitCursor
+        Private _busyCursor As Cursor
         Private _logFile As TextWriterTraceListener
 
         Private Sub New()
@@ -441,7 +441,7 @@ Namespace OBLETRA.Utility
             Catch ex As Exception
                 Log("Busy cursor not loaded: " & ex.Message)
             End Try
-            Cursor.Current = _busyCursor
+            Cursor.Current = If(_busyCursor, Cursors.WaitCursor)
         End Sub
 
 #End Region

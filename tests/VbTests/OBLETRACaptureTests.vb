@@ -1,0 +1,117 @@
+Imports System.IO
+Imports System.IO.Pipes
+Imports System.Threading
+Imports CaptureAndConvert
+Imports OBLETRA
+Imports Xunit
+
+' 022's capture program (CV247CaptureCMD.exe) and 032's record service engine.
+Public Class OBLETRACaptureTests
+
+    ''' <summary>
+    ''' A composite capture whose graph stop only records that the job was told to stop.
+    ''' </summary>
+    Private Class WatchedCapture
+        Inherits TunerCaptureComposite
+        Public ReadOnly Stopped As New ManualResetEvent(False)
+        Public Overrides Sub StopAndDisposeDShowGraph()
+            Stopped.Set()
+        End Sub
+        Public Sub GraphEvent(ByVal evCode As Integer, ByVal param1 As Integer)
+            EventHandler(evCode, param1, 0)
+        End Sub
+    End Class
+
+    Private Shared Function ParseArguments(ByVal ParamArray args As String()) As TunerArgument
+        Dim mainModule As Type = GetType(TunerArgument).Assembly.GetType("OBLETRA.Main")
+        Return DirectCast(mainModule.GetMethod("CreateTunerArgument").Invoke(Nothing, New Object() {args}), TunerArgument)
+    End Function
+
+    <Fact>
+    Public Sub ArgumentsSelectTheJobAndAShortListIsRefused()
+        Dim arg As TunerArgument = ParseArguments("2", "Other", "DVBT", "ScheduleCapture", "2026-01-05T20:00:00", "2026-01-05T21:00:00",
+                                                  "t2.wtv", "S", "C", "t2.txt", "177500", "4115", "1", "7", "True", "True", "False", "3")
+        Assert.Equal(TunerActions.ScheduleCapture, arg.TunerAction)
+        Assert.True(arg.TunerSupportTimeshifting())
+        Assert.Equal(New DateTime(2026, 1, 5, 21, 0, 0), arg.ActionStoptime)
+        Assert.Equal(7, arg.SID)
+        Assert.Equal("t2.log", arg.LogFile)
+        ' Only skipandwait reads the EPG and error arguments.
+        Assert.Equal(0, arg.NumberOfAttemptedRecordingErrors)
+        ' A DVB-T job needs all 18 arguments.
+        Assert.Null(ParseArguments("2", "Other", "DVBT", "ScanDVBT", "x", "x", "t2.wtv", "S", "C", "t2.txt"))
+    End Sub
+
+    <Fact>
+    Public Sub DiskFullGraphEventStopsTheJob()
+        Dim capture As New WatchedCapture()
+        capture.GraphEvent(810, 0)
+        Assert.False(capture.Stopped.WaitOne(500))
+        ' EC 810 with HRESULT_FROM_WIN32(ERROR_DISK_FULL).
+        capture.GraphEvent(810, -2147024784)
+        Assert.True(capture.Stopped.WaitOne(5000))
+    End Sub
+
+    <Fact>
+    Public Sub PipeCommandReachesTheCaptureProgram()
+        Dim folder As String = Path.Combine(Path.GetTempPath(), "obletra_pipe_" & Guid.NewGuid().ToString("N"))
+        Dim capture As New WatchedCapture With {.TunerFriendlyID = 3, .CaptureFileInfo = New FileInfo(Path.Combine(folder, "t3.mpg")),
+                                                .ServerPipeName = "obletra_test_" & Guid.NewGuid().ToString("N").Substring(0, 8),
+                                                .LogFileName = Path.Combine(folder, "t3.log")}
+        ' The capture program greets its client on start; here that is its own pipe.
+        capture.ClientPipeName = capture.ServerPipeName
+        capture.Init()
+        Try
+            Using client As New AppModule.NamedPipes.ClientPipeConnection(capture.ServerPipeName, ".")
+                client.Connect()
+                client.Write("OBLETRA::StopAndDisposeCaptureGraph")
+                Assert.Equal("OK", client.Read())
+            End Using
+            Assert.True(capture.Stopped.WaitOne(5000))
+        Finally
+            capture.ExitProcess()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ServiceRunsAScheduledRecordingThroughTheCaptureProgram()
+        Dim folder As String = Path.Combine(Path.GetTempPath(), "obletra_rec_" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(folder)
+        Dim utility As OBLETRA.Utility.CalbeVex = CalbeVex.CalbeVex.Instance()
+        Dim queueFile As FileInfo = utility.GetWatchXMLQueueDVRAction(utility.GetALROTIAFileWatchDirectory().FullName, 6)
+        Dim queue As New XmlDVRTunerAction With {.TunerDisplayName = "Other"}
+        queue.ItemQueue.Add(New TunerConfig.Tuner With {.ID = 1, .Action = TunerActions.ScheduleCapture, .VideoSource = TunerInput.DVBT,
+                                                        .Frequency = 177500, .ONID = 4115, .TSID = 1, .SID = 7, .SubChannel = "News",
+                                                        .StartTime = utility.ToDateTimeString_ISO8601(DateTime.Now.AddSeconds(2)),
+                                                        .StopTime = utility.ToDateTimeString_ISO8601(DateTime.Now.AddSeconds(6))})
+        utility.WriteXmlDVRTunerAction(queue, DVR_STAKEHOLDER.NONE, 6)
+
+        DVRActionLog.Instance.LogDirectory = New DirectoryInfo(folder)
+        Dim log As TextWriterTraceListener = DVRActionLog.Instance.CreateServiceLog("service")
+        Dim manager As ServicesManager = ServicesManager.Default
+        manager.CaptureDirectory = folder
+        manager.PollInterval = 500
+        manager.Initialize()
+        manager.OnStart()
+        Try
+            Dim logFile As String = Path.Combine(folder, "service.log")
+            Dim deadline As DateTime = DateTime.Now.AddSeconds(40)
+            While Not File.ReadAllText(logFile).Contains("Recording T6 finished") AndAlso DateTime.Now < deadline
+                Thread.Sleep(500)
+            End While
+            Dim text As String = File.ReadAllText(logFile)
+            Assert.Contains("Recording T6: capture program started", text)
+            Assert.Contains("sent: ALROTIA::StartScheduleCapture", text)
+            Assert.Contains("Recording T6 finished: capture program exit code 0", text)
+            ' The capture program wrote its own log and the outcome into the tuner's queue.
+            Assert.NotEmpty(Directory.GetFiles(folder, "T6_*_capture.log"))
+            Assert.Equal(TunerWorkStates.IsRecordingStopped, utility.ReadXmlDVRTunerAction(queueFile).ItemQueue(0).Status)
+        Finally
+            manager.OnEnd()
+            manager.Uninitialize()
+            CalbeVex.CalbeVex.CloseLogFileAndRemoveFromTraceListener(log)
+            queueFile.Delete()
+        End Try
+    End Sub
+
+End Class
