@@ -37,7 +37,7 @@ Partial Public Class AccessManagerForm
         'This call is required by the Windows Form Designer.
         InitializeComponent()
 
-        Me.dbConn = New FenviNor.Database(FenviNor.CvLibraryServerInfo.DatabaseFilePath)
+        Me.dbConn = New FenviNor.Database(CvLibraryServerInfo.DatabaseFilePath)
         ' Retrieve the country code
         _countryCode = ElvaRia.Resources.CountryCode
 
@@ -271,15 +271,6 @@ Partial Public Class AccessManagerForm
         Me.ldapGroupsTreeView.ExpandAll()
 
     End Sub
-
-    ' escapes a value for use inside an LDAP search filter
-    Private Shared Function EscapeLdapFilterValue(ByVal value As String) As String
-        If value Is Nothing Then Return value
-        ' Backslash is escaped first; if it came later it would re-escape the backslashes the
-        ' other replacements add. Example: a*b(1) becomes a\2ab\281\29. Nothing is returned as
-        ' Nothing, and an empty string stays empty.
-        Return value.Replace("\", "\5c").Replace("*", "\2a").Replace("(", "\28").Replace(")", "\29").Replace(ChrW(0), "\00")
-    End Function
 
     ''' <summary>
     ''' Returns True when the directory holds at least one group matching the value. Active

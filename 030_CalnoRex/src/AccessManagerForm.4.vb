@@ -362,6 +362,224 @@ Partial Public Class AccessManagerForm
 
     End Sub
 
+    ''' <summary>
+    ''' Reloads profiles.xml into mappingDataset and the profile names into profileBox.
+    ''' </summary>
+    Private Sub RefreshProfiles()
+        mappingDataset = New DataSet("Mappings")
+        mappingDataset.ReadXml(CvLibraryServerInfo.ProfileConfigurationFilePath)
+        profileBox.Items.Clear()
+        If mappingDataset.Tables.Contains("Mapping") Then
+            For Each mappingRow As DataRow In mappingDataset.Tables("Mapping").Rows
+                profileBox.Items.Add(mappingRow("ProfileName"))
+            Next
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Shows the mappings of the selected profile. The Active Directory profile cannot be edited or
+    ''' deleted.
+    ''' </summary>
+    Private Sub profileBox_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles profileBox.SelectedIndexChanged
+        If mappingDataset Is Nothing OrElse Not mappingDataset.Tables.Contains("Mapping") Then Return
+        For Each mappingRow As DataRow In mappingDataset.Tables("Mapping").Rows
+            If mappingRow("ProfileName") = profileBox.SelectedItem Then
+                profileTextBox.Text = CStr(mappingRow("ProfileName"))
+                member_mapped_textbox.Text = CStr(mappingRow("Mapped_member"))
+                memberOf_mapped_textbox.Text = CStr(mappingRow("Mapped_memberOf"))
+                cn_mapped_textbox.Text = CStr(mappingRow("Mapped_cn"))
+                samAccountName_mapped_textbox.Text = CStr(mappingRow("Mapped_sAMAccountName"))
+                groupFilterStringTextBox.Text = CStr(mappingRow("Mapped_groupFilter"))
+                userFilterStringBox.Text = CStr(mappingRow("Mapped_userFilter"))
+            End If
+        Next
+        editButton.Enabled = Not (profileBox.SelectedItem = "Active Directory")
+        deleteButton.Enabled = editButton.Enabled
+    End Sub
+
+    Private Sub newProfileButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles newProfileButton.Click
+        isEditingProfile = False
+        profileTextBox.Text = ""
+        member_mapped_textbox.Text = ""
+        memberOf_mapped_textbox.Text = ""
+        cn_mapped_textbox.Text = ""
+        samAccountName_mapped_textbox.Text = ""
+        groupFilterStringTextBox.Text = ""
+        userFilterStringBox.Text = ""
+        OpenProfileEditor()
+    End Sub
+
+    Private Sub editButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles editButton.Click
+        isEditingProfile = True
+        OpenProfileEditor()
+    End Sub
+
+    ''' <summary>
+    ''' The reverse of cancelButton_Click: the mappings open for typing (the name only for a new
+    ''' profile), and Save and Cancel take the places of Delete and Edit.
+    ''' </summary>
+    Private Sub OpenProfileEditor()
+        member_mapped_textbox.ReadOnly = False
+        memberOf_mapped_textbox.ReadOnly = False
+        cn_mapped_textbox.ReadOnly = False
+        samAccountName_mapped_textbox.ReadOnly = False
+        groupFilterStringTextBox.ReadOnly = False
+        userFilterStringBox.ReadOnly = False
+        profileTextBox.ReadOnly = isEditingProfile
+
+        newProfileButton.Enabled = False
+        setDefaultButton.Enabled = False
+        profileBox.Enabled = False
+        deleteButton.Visible = False
+        editButton.Visible = False
+
+        saveProfileButton.Left = 152
+        saveProfileButton.Visible = True
+        saveProfileButton.Enabled = True
+        cancelProfileButton.Visible = True
+        cancelProfileButton.Enabled = True
+        saveProfileButton.BringToFront()
+        cancelProfileButton.BringToFront()
+    End Sub
+
+    ''' <summary>
+    ''' Writes the edited profile (or a new one) to profiles.xml and closes the editor.
+    ''' </summary>
+    Private Sub saveProfileButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles saveProfileButton.Click
+        Try
+            Dim mappingTable As DataTable = mappingDataset.Tables("Mapping")
+            Dim mappingRow As DataRow = Nothing
+            If isEditingProfile Then
+                For Each profileRow As DataRow In mappingTable.Rows
+                    If profileRow("ProfileName") = profileBox.SelectedItem Then mappingRow = profileRow
+                Next
+            Else
+                mappingRow = mappingTable.NewRow
+                mappingTable.Rows.Add(mappingRow)
+            End If
+
+            mappingRow("ProfileName") = profileTextBox.Text.Trim
+            mappingRow("Mapped_member") = member_mapped_textbox.Text.Trim
+            mappingRow("Mapped_memberOf") = memberOf_mapped_textbox.Text.Trim
+            mappingRow("Mapped_cn") = cn_mapped_textbox.Text.Trim
+            mappingRow("Mapped_sAMAccountName") = samAccountName_mapped_textbox.Text.Trim
+            mappingRow("Mapped_groupFilter") = groupFilterStringTextBox.Text.Trim
+            mappingRow("Mapped_userFilter") = userFilterStringBox.Text.Trim
+            mappingDataset.WriteXml(CvLibraryServerInfo.ProfileConfigurationFilePath)
+
+            cancelButton_Click(sender, e)
+        Catch ex As Exception
+            MsgBox("Access Manager was unable to save the profile " & vbCrLf & vbCrLf & ex.Message, MsgBoxStyle.Critical, Me.Text)
+            Log.LoggerManager(Of AccessManagerLogger).RecordMessage(ex, Nothing, "{5D0E7C41-2F6B-4B7A-9C3E-8A1F0D2B6E57}")
+        End Try
+    End Sub
+
+    Private Sub deleteButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles deleteButton.Click
+        If MsgBoxResult.No = MsgBox("Are you sure you want to remove : " & vbCrLf & vbCrLf & profileBox.SelectedItem, MsgBoxStyle.YesNo, Me.Text) Then
+            Exit Sub
+        End If
+        Try
+            For Each profileRow As DataRow In mappingDataset.Tables("Mapping").Select()
+                If profileRow("ProfileName") = profileBox.SelectedItem Then profileRow.Delete()
+            Next
+            mappingDataset.WriteXml(CvLibraryServerInfo.ProfileConfigurationFilePath)
+
+            cancelButton_Click(sender, e)
+        Catch ex As Exception
+            MsgBox("Access Manager was unable to delete the profile " & vbCrLf & vbCrLf & ex.Message, MsgBoxStyle.Critical, Me.Text)
+            Log.LoggerManager(Of AccessManagerLogger).RecordMessage(ex, Nothing, "{8B3A51D2-64C9-4E0F-A7B5-1C9E2F4D6A38}")
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Makes the selected profile the one the library uses (registry LDAP_Profile), as the
+    ''' Active Directory / eDirectory choice does for those two.
+    ''' </summary>
+    Private Sub setDefaultButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles setDefaultButton.Click
+        Try
+            Try
+                Dim regkey As Microsoft.Win32.RegistryKey
+                regkey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("Software\Elvaria\ElvaRia Library", True)
+                regkey.SetValue("LDAP_Profile", profileBox.SelectedItem)
+            Catch ex As Exception
+                Log.LoggerManager(Of AccessManagerLogger).RecordMessage(ex, Nothing, "{2C7F9A13-5E8B-4D60-B1A4-9F3E7D2C8B05}")
+            End Try
+
+            currentProfileUsedLabel.Text = profileBox.SelectedItem
+
+            SetProfileVariables()
+        Catch ex As Exception
+            MsgBox("Access Manager encountered an error " + vbCrLf + vbCrLf + ex.Message, MsgBoxStyle.Critical, Me.Text)
+            Log.LoggerManager(Of AccessManagerLogger).RecordMessage(ex, Nothing, "{E41B6D08-93A2-4F5C-8D17-6B0C5A9E3F21}")
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Test Profile: on each LDAP host, looks for one user matching the user filter and one group
+    ''' matching the group filter shown, and reports whether they carry the mapped attributes.
+    ''' </summary>
+    Private Sub diagnoseButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles diagnoseButton.Click
+        Dim userFound, memberFound, memberOfFound, cnFound, samFound As Boolean
+        Me.Cursor = Cursors.WaitCursor
+        HostResultListView.Items.Clear()
+        For Each hostInfo As LdapHostInfo In AccessManagerConfigurationManager.ReadLDAPHostsListFromXML()
+            Try
+                Using entry As New DirectoryEntry(hostInfo.Address, hostInfo.UserName, hostInfo.Password, AuthenticationTypes.None)
+                    Using userSearcher As New DirectorySearcher(entry, "(" & userFilterStringBox.Text & ")")
+                        Dim userResult As SearchResult = userSearcher.FindOne()
+                        If userResult IsNot Nothing Then
+                            userFound = True
+                            memberOfFound = memberOfFound OrElse userResult.Properties.Contains(memberOf_mapped_textbox.Text)
+                            cnFound = cnFound OrElse userResult.Properties.Contains(cn_mapped_textbox.Text)
+                            samFound = samFound OrElse userResult.Properties.Contains(samAccountName_mapped_textbox.Text)
+                        End If
+                    End Using
+                    Using groupSearcher As New DirectorySearcher(entry, "(" & groupFilterStringTextBox.Text & ")")
+                        Dim groupResult As SearchResult = groupSearcher.FindOne()
+                        If groupResult IsNot Nothing Then memberFound = memberFound OrElse groupResult.Properties.Contains(member_mapped_textbox.Text)
+                    End Using
+                End Using
+                HostResultListView.Items.Add(hostInfo.Address & " : OK")
+            Catch ex As Exception
+                HostResultListView.Items.Add(hostInfo.Address & " : " & ex.Message)
+                Log.LoggerManager(Of AccessManagerLogger).RecordMessage(ex, Nothing, "{7A2E4C90-1B6D-4F83-95E2-3D8C0B7A4F16}")
+            End Try
+        Next
+        userFilterResult.Text = If(userFound, "Found", "Not found")
+        memberAttributeResult.Text = If(memberFound, "Found", "Not found")
+        memberOfAttributeResult.Text = If(memberOfFound, "Found", "Not found")
+        cnAttributeResult.Text = If(cnFound, "Found", "Not found")
+        sAMAccountNameAttributeResult.Text = If(samFound, "Found", "Not found")
+        Me.Cursor = Cursors.Default
+    End Sub
+
+    ''' <summary>
+    ''' Apply: the library service reads these LDAP settings, so it is started if it is not
+    ''' running; Apply stays off until the next change.
+    ''' </summary>
+    Private Sub saveButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles saveButton.Click
+        If Not CvServiceStopper.IsServiceRunning(LIBRARY_SERIVCE_NAME) Then
+            CvServiceStopper.StartService(LIBRARY_SERIVCE_NAME)
+        End If
+        saveButton.Enabled = False
+    End Sub
+
+    ''' <summary>
+    ''' Check Permission (hidden, with TextBox1 and TextBox2): whether the user named in TextBox1
+    ''' holds the permission value in TextBox2.
+    ''' </summary>
+    Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
+        Try
+            Using manager As New AccessManager(dbConn.DataConnection)
+                manager.RefreshDataset()
+                MsgBox(TextBox1.Text & " : " & manager.DoesUserHavePermission(TextBox1.Text, CInt(TextBox2.Text)), MsgBoxStyle.Information, Me.Text)
+            End Using
+        Catch ex As Exception
+            MsgBox("Access Manager encountered an error " + vbCrLf + vbCrLf + ex.Message, MsgBoxStyle.Critical, Me.Text)
+            Log.LoggerManager(Of AccessManagerLogger).RecordMessage(ex, Nothing, "{B6C0E2F7-4A19-4D3B-8E65-0F7A1C9D2B48}")
+        End Try
+    End Sub
+
     Private Sub userNameTextBox_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles userNameTextBox.KeyDown
         If e.KeyCode = Keys.Enter Then
         End If

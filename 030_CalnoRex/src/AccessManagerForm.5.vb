@@ -157,7 +157,7 @@ Partial Public Class AccessManagerForm
         End Try
     End Sub 'RefreshLessonAccessLists
 
-    Private Sub AccessAllowedListView_ItemDrag(ByVal sender As Object, ByVal e As System.Windows.Forms.ItemDragEventArgs) Handles accessAllowedListView.ItemDrag
+    Private Sub AccessAllowedListView_ItemDrag(ByVal sender As Object, ByVal e As System.Windows.Forms.ItemDragEventArgs) Handles accessAllowedListView.ItemDrag, lessonAccessAllowedListView.ItemDrag, videoRatingAccessAllowedListView.ItemDrag
         Try
             Dim draggedItem As ListViewItem = e.Item
             ' The item is stored under its type name as the data format, and the DragOver handlers
@@ -168,7 +168,7 @@ Partial Public Class AccessManagerForm
         End Try
     End Sub 'AccessAllowedListView_ItemDrag
 
-    Private Sub AccessDeniedListView_ItemDrag(ByVal sender As Object, ByVal e As System.Windows.Forms.ItemDragEventArgs) Handles accessDeniedListView.ItemDrag
+    Private Sub AccessDeniedListView_ItemDrag(ByVal sender As Object, ByVal e As System.Windows.Forms.ItemDragEventArgs) Handles accessDeniedListView.ItemDrag, lessonAccessDeniedListView.ItemDrag, videoRatingAccessDeniedListView.ItemDrag
         Try
             Dim draggedItem As ListViewItem = e.Item
             DoDragDrop(New DataObject("System.Windows.Forms.ListViewItem", draggedItem), DragDropEffects.Move)
@@ -424,6 +424,187 @@ Partial Public Class AccessManagerForm
         Me.Cursor = Cursors.Default
 
     End Sub 'AccessAllowedListView_DragDrop
+
+#Region " Lesson and rating lists "
+
+    Private Sub LessonTreeView_AfterSelect(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeViewEventArgs) Handles LessonTreeView.AfterSelect
+        RefreshLessonAccessLists()
+    End Sub
+
+    Private Sub RatingListView_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles ratingListView.SelectedIndexChanged
+        RefreshRatingAccessLists()
+    End Sub
+
+    ''' <summary>
+    ''' The list each lesson or rating list takes drops from.
+    ''' </summary>
+    Private Function PairedListView(ByVal listView As Object) As ListView
+        If listView Is lessonAccessAllowedListView Then Return lessonAccessDeniedListView
+        If listView Is lessonAccessDeniedListView Then Return lessonAccessAllowedListView
+        If listView Is videoRatingAccessAllowedListView Then Return videoRatingAccessDeniedListView
+        If listView Is videoRatingAccessDeniedListView Then Return videoRatingAccessAllowedListView
+        Return Nothing
+    End Function
+
+    ''' <summary>
+    ''' As AccessAllowedListView_DragOver: only items dragged from the paired list are accepted.
+    ''' </summary>
+    Private Sub PairedListView_DragOver(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles lessonAccessAllowedListView.DragOver, lessonAccessDeniedListView.DragOver, videoRatingAccessAllowedListView.DragOver, videoRatingAccessDeniedListView.DragOver
+        Dim draggedItem As ListViewItem = e.Data.GetData("System.Windows.Forms.ListViewItem")
+        If draggedItem IsNot Nothing AndAlso draggedItem.ListView Is PairedListView(sender) Then
+            e.Effect = DragDropEffects.All
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Ctrl+A selects every item of the list, as in accessAllowedListView_KeyDown.
+    ''' </summary>
+    Private Sub PairedListView_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles lessonAccessAllowedListView.KeyDown, lessonAccessDeniedListView.KeyDown, videoRatingAccessAllowedListView.KeyDown, videoRatingAccessDeniedListView.KeyDown
+        If e.Control And e.KeyCode = Keys.A Then
+            For Each lvi As ListViewItem In CType(sender, ListView).Items
+                lvi.Selected = True
+            Next
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' The sum of the group values (Tags) of the selected items.
+    ''' </summary>
+    Private Function SelectedGroupsValue(ByVal sourceListView As ListView) As Integer
+        Dim accessValue As Integer = 0
+        For Each draggedItem As ListViewItem In sourceListView.SelectedItems
+            accessValue += draggedItem.Tag
+        Next
+        Return accessValue
+    End Function
+
+    Private Sub LessonAccessAllowedListView_DragDrop(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles lessonAccessAllowedListView.DragDrop
+        Dim selectedNode As LibraryObjectPermissionNode = LessonTreeView.SelectedNode
+        SetLessonPermissionValue(selectedNode, CInt(selectedNode.PermissionValue) Or SelectedGroupsValue(lessonAccessDeniedListView), True)
+    End Sub
+
+    Private Sub LessonAccessDeniedListView_DragDrop(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles lessonAccessDeniedListView.DragDrop
+        Dim selectedNode As LibraryObjectPermissionNode = LessonTreeView.SelectedNode
+        SetLessonPermissionValue(selectedNode, CInt(selectedNode.PermissionValue) And Not SelectedGroupsValue(lessonAccessAllowedListView), False)
+    End Sub
+
+    ''' <summary>
+    ''' Writes the new value of a lesson category or lesson, as AccessAllowedListView_DragDrop does
+    ''' for content: a category then passes the value on to its lessons and child categories
+    ''' (added when granted, as a mask when removed). The lists are then rebuilt.
+    ''' </summary>
+    Private Sub SetLessonPermissionValue(ByVal selectedNode As LibraryObjectPermissionNode, ByVal permissionValue As Integer, ByVal granted As Boolean)
+        Me.Cursor = Cursors.WaitCursor
+        Try
+            Dim sql As String
+            Dim id As Integer
+            If TypeOf selectedNode Is LessonCategoryNode Then
+                sql = "UPDATE CV_LessonCategories SET PermissionValue = @PermissionValue WHERE ID = @ID"
+                id = CType(selectedNode, LessonCategoryNode).CategoryID
+            Else
+                sql = "UPDATE CV_Lessons SET PermissionValue = @PermissionValue WHERE LessonID = @ID"
+                id = CType(selectedNode, LessonNode).LessonID
+            End If
+
+            Using updateCommand As New OleDbCommand(sql, dbConn.DataConnection)
+                Try
+                    dbConn.DataConnection.Open()
+                    ' Bound by position, in the order of the placeholders.
+                    updateCommand.Parameters.Add(New OleDbParameter("@PermissionValue", OleDbType.Integer))
+                    updateCommand.Parameters.Add(New OleDbParameter("@ID", OleDbType.Integer))
+                    updateCommand.Parameters("@PermissionValue").Value = permissionValue
+                    updateCommand.Parameters("@ID").Value = id
+                    updateCommand.ExecuteNonQuery()
+
+                    If TypeOf selectedNode Is LessonCategoryNode Then
+                        If granted Then
+                            PropagatePermissionsToChildLessons(id, permissionValue)
+                            PropagatePermissionsToChildLessonCategories(id, permissionValue)
+                        Else
+                            PropagatePermissionsToChildLessonsRemove(id, permissionValue)
+                            PropagatePermissionsToChildLessonCategoriesRemove(id, permissionValue)
+                        End If
+                    End If
+                Finally
+                    dbConn.DataConnection.Close()
+                End Try
+            End Using
+            selectedNode.PermissionValue = permissionValue
+
+            RefreshDataset()
+            refreshLessonTreeView()
+            RefreshLessonAccessLists()
+        Catch ex As Exception
+            MsgBox("Access Manager was unable to update the database " + vbNewLine + vbNewLine + ex.Message, MsgBoxStyle.Critical, Me.Text)
+            Log.LoggerManager(Of AccessManagerLogger).RecordMessage(ex, Nothing, "{9E4B7C12-3D6A-4F85-A0B9-2C7E1D5F8A36}")
+        End Try
+        Me.Cursor = Cursors.Default
+    End Sub
+
+    ''' <summary>
+    ''' The rating lists are the other way round: a rating's Tag holds its denied groups, so a drop
+    ''' on the allowed list takes the groups out of it.
+    ''' </summary>
+    Private Sub VideoRatingAccessAllowedListView_DragDrop(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles videoRatingAccessAllowedListView.DragDrop
+        Dim draggedValue As Integer = SelectedGroupsValue(videoRatingAccessDeniedListView)
+        For Each ratingItem As ListViewItem In ratingListView.SelectedItems
+            SetRatingPermissionValue(ratingItem, CInt(ratingItem.Tag) And Not draggedValue, True)
+        Next
+        LoadRatingPermissionValues(LoadRatingPermissionsFromDatabase())
+        RefreshRatingAccessLists()
+    End Sub
+
+    Private Sub VideoRatingAccessDeniedListView_DragDrop(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles videoRatingAccessDeniedListView.DragDrop
+        Dim draggedValue As Integer = SelectedGroupsValue(videoRatingAccessAllowedListView)
+        For Each ratingItem As ListViewItem In ratingListView.SelectedItems
+            SetRatingPermissionValue(ratingItem, CInt(ratingItem.Tag) Or draggedValue, False)
+        Next
+        LoadRatingPermissionValues(LoadRatingPermissionsFromDatabase())
+        RefreshRatingAccessLists()
+    End Sub
+
+    ''' <summary>
+    ''' Stores a rating's denied groups in CV_AccessRatings, then passes the groups still allowed on
+    ''' to the videos of that rating and their chapters (added when granted, as a mask when denied).
+    ''' </summary>
+    Private Sub SetRatingPermissionValue(ByVal ratingItem As ListViewItem, ByVal deniedValue As Integer, ByVal granted As Boolean)
+        Me.Cursor = Cursors.WaitCursor
+        Try
+            Dim ratingText As String = ratingItem.Text.Trim
+            If (String.Compare(_countryCode, "64", True) = 0) Then ratingText = ConvertNZRatingToAURating(ratingText)
+
+            Dim totalAccessValue As Integer = 0
+            For Each accessGroupRow As DataRow In globalDataset.Tables.Item("AccessGroup").Rows
+                totalAccessValue += accessGroupRow.Item("AccessValue")
+            Next
+
+            Using updateCommand As New OleDbCommand("UPDATE CV_AccessRatings SET PermissionValue = @PermissionValue WHERE Title = @Title", dbConn.DataConnection)
+                Try
+                    dbConn.DataConnection.Open()
+                    updateCommand.Parameters.Add(New OleDbParameter("@PermissionValue", OleDbType.Integer))
+                    updateCommand.Parameters.Add(New OleDbParameter("@Title", OleDbType.VarWChar))
+                    updateCommand.Parameters("@PermissionValue").Value = deniedValue
+                    updateCommand.Parameters("@Title").Value = ratingText
+                    updateCommand.ExecuteNonQuery()
+
+                    If granted Then
+                        PropagateRatingPermission(ratingText, totalAccessValue - deniedValue)
+                    Else
+                        PropagateRatingPermissionRemove(ratingText, totalAccessValue - deniedValue)
+                    End If
+                Finally
+                    dbConn.DataConnection.Close()
+                End Try
+            End Using
+            ratingItem.Tag = deniedValue
+        Catch ex As Exception
+            MsgBox("Access Manager was unable to update the database " + vbNewLine + vbNewLine + ex.Message, MsgBoxStyle.Critical, Me.Text)
+            Log.LoggerManager(Of AccessManagerLogger).RecordMessage(ex, Nothing, "{D2A6F8C3-71E4-4B09-95C8-4E3B0A7D1F62}")
+        End Try
+        Me.Cursor = Cursors.Default
+    End Sub
+
+#End Region
 
 #End Region '------------------------------------------------------------------------------------ Method -----------------
 

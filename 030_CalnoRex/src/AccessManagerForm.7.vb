@@ -474,6 +474,70 @@ Partial Public Class AccessManagerForm
     ''' <summary>
     ''' Same rules as SelectCategoryNodes, applied to LessonCategoryNode in LessonTreeView.
     ''' </summary>
+    ''' <summary>
+    ''' Rebuilds LessonTreeView from the LessonCategories and Lessons tables of globalDataset, which
+    ''' the caller reloads, and keeps the selection and expansion, as RefreshCategoriesTree does for
+    ''' the content tree.
+    ''' </summary>
+    Private Sub refreshLessonTreeView()
+        Try
+            Dim selectedLessonCategoryNodes As New ArrayList
+            Dim expandedLessonCategoryNodes As New ArrayList
+            Dim selectedLessonNodes As New ArrayList
+            Dim expandedLessonNodes As New ArrayList
+            If LessonTreeView.Nodes.Count > 0 Then
+                Dim oldRootNode As LibraryObjectPermissionNode = CType(LessonTreeView.Nodes(0), LibraryObjectPermissionNode)
+                ReturnSelectedLessonCategoryNodes(oldRootNode, selectedLessonCategoryNodes)
+                ReturnExpandedLessonCategoryNodes(oldRootNode, expandedLessonCategoryNodes)
+                ReturnSelectedLessonNodes(oldRootNode, selectedLessonNodes)
+                ReturnExpandedLessonNodes(oldRootNode, expandedLessonNodes)
+            End If
+
+            LessonTreeView.BeginUpdate()
+            LessonTreeView.Nodes.Clear()
+            ' The root's value is the OR of the top-level lesson categories' values.
+            Dim permissionValue As Integer = 0
+            For Each lessonCategoryRow As DataRow In globalDataset.Tables("LessonCategories").Select("ParentID='0'")
+                permissionValue = CInt(lessonCategoryRow.Item("PermissionValue")) Or permissionValue
+            Next
+            Dim lessonRootNode As New LessonCategoryNode(0, 0, "ElvaRia Lessons", permissionValue)
+            LessonTreeView.Nodes.Add(lessonRootNode)
+            AddLessonCategoryNodes(lessonRootNode)
+            LessonTreeView.EndUpdate()
+            lessonRootNode.Expand()
+
+            ExpandLessonCategoryNodes(lessonRootNode, expandedLessonCategoryNodes)
+            SelectLessonCategoryNodes(lessonRootNode, selectedLessonCategoryNodes)
+            ExpandLessonNodes(lessonRootNode, expandedLessonNodes)
+            SelectLessonNodes(lessonRootNode, selectedLessonNodes)
+            If LessonTreeView.SelectedNode Is Nothing Then LessonTreeView.SelectedNode = lessonRootNode
+        Catch ex As Exception
+            LessonTreeView.EndUpdate()
+            MsgBox("Access Manager encountered an error accessing the database" & vbCrLf & vbCrLf & ex.Message, MsgBoxStyle.OkOnly + MsgBoxStyle.Critical, Me.Text)
+            FenviNor.Log.LoggerManager(Of AccessManagerLogger).RecordMessage(ex, Nothing, "{3F8D2A61-C70B-4E94-B2D5-7A1E6C0F9B83}")
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Adds the child lesson categories of parentNode, each with its own subtree, then the lessons
+    ''' filed directly under parentNode. Categories show icon 0 (3 when expanded), lessons icon 2.
+    ''' </summary>
+    Private Sub AddLessonCategoryNodes(ByVal parentNode As LessonCategoryNode)
+        For Each lessonCategoryRow As DataRow In globalDataset.Tables("LessonCategories").Select("ParentID='" & CStr(parentNode.CategoryID) & "'")
+            Dim lessonCategoryNode As LessonCategoryNode = CvTransformer.TransformToLessonCategoryNode(lessonCategoryRow)
+            lessonCategoryNode.ImageIndex = 0
+            lessonCategoryNode.SelectedImageIndex = 0
+            AddLessonCategoryNodes(lessonCategoryNode)
+            parentNode.Nodes.Add(lessonCategoryNode)
+        Next
+        For Each lessonRow As DataRow In globalDataset.Tables("Lessons").Select("CategoryID='" & CStr(parentNode.CategoryID) & "'")
+            Dim lessonNode As LessonNode = CvTransformer.TransformToLessonNode(lessonRow)
+            lessonNode.ImageIndex = 2
+            lessonNode.SelectedImageIndex = 2
+            parentNode.Nodes.Add(lessonNode)
+        Next
+    End Sub
+
     Private Sub SelectLessonCategoryNodes(ByVal currentNode As LibraryObjectPermissionNode, ByVal selectedNodeList As ArrayList)
         If TypeOf (currentNode) Is LessonCategoryNode Then
 

@@ -480,6 +480,25 @@ Partial Public Class AccessManagerForm
             End Try
         End Sub
 
+        Private Sub RefactorLessonPermissionValues(ByVal removedAccessValue As Integer)
+            Try
+                Using cmd As OleDbCommand = New OleDbCommand("UPDATE CV_Lessons SET PermissionValue = PermissionValue - (@PermissionValue BAND PermissionValue)", dbConn.DataConnection)
+                    Try
+                        dbConn.DataConnection.Open()
+                        cmd.Parameters.Add(New OleDbParameter("@PermissionValue", OleDbType.Integer))
+                        cmd.Parameters("@PermissionValue").Value = removedAccessValue
+                        cmd.ExecuteNonQuery()
+                    Finally
+                        dbConn.DataConnection.Close()
+                    End Try
+                End Using
+            Catch ex As System.Exception
+                MsgBox("Access Manager was unable to update the database " & vbCrLf & vbCrLf & ex.Message, MsgBoxStyle.Critical, Text)
+                Log.LoggerManager(Of AccessManagerLogger).RecordMessage(ex, Nothing, "{0C5B8E27-A94F-4D16-83E0-6F2D9B1A7C54}")
+            End Try
+        End Sub
+
+
 #End Region
 
     End Class

@@ -111,6 +111,50 @@ Partial Public Class AccessManagerForm
 
     End Sub
 
+    ''' <summary>
+    ''' Starts and saves a new host, depending on its caption, the way EditHostBtn_Click edits one.
+    ''' While adding, Remove Host acts as Cancel; after saving, its cancel branch puts the buttons
+    ''' back and reloads the list, and the new host is selected.
+    ''' </summary>
+    Private Sub AddHostButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles AddHostButton.Click
+        If AddHostButton.Text = "Add LDAP Host" Then
+            HostComboBox.DropDownStyle = ComboBoxStyle.Simple
+            HostComboBox.Text = ""
+            userNameTextBox.Text = ""
+            passwordTextBox.Text = ""
+            userNameTextBox.Enabled = True
+            passwordTextBox.Enabled = True
+            AddHostButton.Text = "Save Host Info"
+            RemoveHostButton.Text = "Cancel"
+            RemoveHostButton.Enabled = True
+            RemoveHostButton.Location = New Point(608, 40)
+            EditHostButton.Visible = False
+            refreshButton.Enabled = False
+            refreshButton.Visible = False
+        Else
+            Dim newLdapHostInfo As New LdapHostInfo
+            newLdapHostInfo.Address = HostComboBox.Text.Trim
+            newLdapHostInfo.UserName = userNameTextBox.Text.Trim
+            newLdapHostInfo.Password = passwordTextBox.Text.Trim
+
+            AccessManagerConfigurationManager.AddLdapHostToXml(newLdapHostInfo)
+
+            RemoveHost_Click(RemoveHostButton, e)
+            HostComboBox.SelectedIndex = HostComboBox.Items.Count - 1
+            RemoveHostButton.Enabled = True
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Reloads HostComboBox with the addresses stored in hosts.xml; the caller picks the selection.
+    ''' </summary>
+    Private Sub RefreshHostList()
+        HostComboBox.Items.Clear()
+        For Each hostInfo As LdapHostInfo In AccessManagerConfigurationManager.ReadLDAPHostsListFromXML()
+            HostComboBox.Items.Add(hostInfo.Address)
+        Next
+    End Sub
+
     Private Sub HostComboBox_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles HostComboBox.SelectedIndexChanged
         Try
             ' The XML file is read again on every selection, so the fields show what is stored on

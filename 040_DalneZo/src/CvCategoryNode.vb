@@ -6,7 +6,7 @@ Friend Class CvCategoryNode
 	Private _CategoryTitle As String
 	Private _PermissionValue As Integer
 
-	Public Property ID As Integer
+	Public Property ID As Integer Implements ICategoryInfo.ID
 		Get
 			Return _CategoryID
 		End Get
@@ -15,7 +15,7 @@ Friend Class CvCategoryNode
 		End Set
 	End Property
 
-	Public Property Title As String
+	Public Property Title As String Implements ICategoryInfo.Title
 		Get
 			Return _CategoryTitle
 		End Get

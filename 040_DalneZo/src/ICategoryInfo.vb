@@ -1,4 +1,6 @@
 Friend Interface ICategoryInfo
+    Property ID As Integer
+    Property Title As String
 #Region "PERMISSION AND HOMESTATUS"
     Property PermissionValue As Integer
 

@@ -43,7 +43,6 @@ Public Class PodCastForm
     ''' True once it has acted on it.
     ''' </summary>
     Private continueDownload As Boolean = True
-    Private managerLog As New Log
     ''' <summary>
     ''' Seconds elapsed in the current download; this is the divisor for the average rate.
     ''' </summary>

@@ -174,11 +174,10 @@ Friend Class PodcastInfoManager
 
 	Public Function GetRootCategoryPermission() As Integer
 		Dim result As Integer = 0
-		Using dsLib As FenviNor.ElvaRiaVideo = Nothing
+		Using dsLib As New FenviNor.ElvaRiaVideo With {.EnforceConstraints = False}
 			Dim strSQL As String
 			Try
 				strSQL = "SELECT * FROM CV_Categories;"
-				dsLib = New FenviNor.ElvaRiaVideo With {.EnforceConstraints = False}
 				Dim dataSource As System.Data.DataSet = dsLib
                 dbConn.Fill(dataSource, "CV_Categories", strSQL)
 
@@ -225,9 +224,8 @@ Friend Class PodcastInfoManager
 
 	Public Function AddCategory(ByVal parentID As Integer, ByVal categoryInfo As ICategoryInfo) As Integer
 		Dim strSQL As String = Nothing
-		Using dsLib As FenviNor.ElvaRiaVideo = Nothing
+		Using dsLib As New FenviNor.ElvaRiaVideo With {.EnforceConstraints = False}
 			Try
-				dsLib = New FenviNor.ElvaRiaVideo With {.EnforceConstraints = False}
 				Dim dataSource As System.Data.DataSet = dsLib
 				Dim categoryRow = dsLib.CV_Categories.NewCV_CategoriesRow()
 				categoryRow.CategoryTitle = categoryInfo.Title
@@ -255,9 +253,8 @@ Friend Class PodcastInfoManager
 
 		Dim strSQL As String = Nothing
 
-		Using dsLib As FenviNor.ElvaRiaVideo = Nothing
+		Using dsLib As New FenviNor.ElvaRiaVideo With {.EnforceConstraints = False}
 			Try
-				dsLib = New FenviNor.ElvaRiaVideo With {.EnforceConstraints = False}
 				Dim dataSource As System.Data.DataSet = dsLib
 
 				' Only this category's channels are loaded, so the same feed URL in another

@@ -1,0 +1,56 @@
+Imports System.IO
+Imports CalnoRex
+Imports Microsoft.Win32
+Imports Xunit
+
+Public Class CalnoRexTests
+
+    <Fact>
+    Public Sub GroupBitsDecideContentAndLessonPermission()
+        Using manager As New AccessManager(Nothing)
+            ' A node allows groups 1 and 4 (value 5): a user in group 4 is in, one in group 2 is not.
+            Assert.True(manager.DoesUserHavePermission(4, 5))
+            Assert.False(manager.DoesUserHavePermission(2, 5))
+            Assert.False(manager.DoesUserHavePermission(6, 0))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub WithNothingCachedNoUserHasAnyPermissionOrRating()
+        Using manager As New AccessManager(Nothing)
+            Assert.False(manager.DoesUserHavePermission("kim", 1))
+            Assert.Equal(0, manager.GetUserPermission("kim"))
+            Assert.False(manager.DoesUserHaveRatingsPermission("kim", 3))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub LdapHostsAreSavedInHostsXmlAndReadBackWithTheirPasswords()
+        ' The configuration folder follows the library database path, read once (remoteDatabasePath here).
+        Dim key As RegistryKey = Registry.LocalMachine.CreateSubKey("SOFTWARE\ElvaRia\ElvaRia Library")
+        Dim setHere As Boolean = String.IsNullOrEmpty(CStr(key.GetValue("remoteDatabasePath")))
+        If setHere Then key.SetValue("remoteDatabasePath", Path.Combine(Path.GetTempPath(), "CalnoRexTests", "CVDB.mdb"))
+        Dim hostsFile As String
+        Try
+            hostsFile = CvLibraryServerInfo.HostConfigurationFilePath
+        Finally
+            If setHere Then key.DeleteValue("remoteDatabasePath", False)
+            key.Close()
+        End Try
+        Dim address As String = "LDAP://dc" & Guid.NewGuid().ToString("N") & ".school.test/DC=school,DC=test"
+        Dim host As New LdapHostInfo With {.Address = address, .UserName = "CN=Reader", .Password = "pa55"}
+
+        AccessManagerConfigurationManager.AddLdapHostToXml(host)
+        Dim saved As LdapHostInfo = AccessManagerConfigurationManager.ReadLDAPHostsListFromXML().Single(Function(h) h.Address = address)
+        Assert.Equal("CN=Reader", saved.UserName)
+        Assert.Equal("pa55", saved.Password)
+
+        ' An update finds the stored host by its old values and keeps the password hidden on disk.
+        Dim changed As New LdapHostInfo With {.Address = address, .UserName = "CN=Reader", .Password = "n3w"}
+        Assert.True(AccessManagerConfigurationManager.UpdateLdapHostFromXml(saved, changed))
+        Assert.False(AccessManagerConfigurationManager.UpdateLdapHostFromXml(saved, changed))
+        Assert.Equal("n3w", AccessManagerConfigurationManager.ReadLDAPHostsListFromXML().Single(Function(h) h.Address = address).Password)
+        Assert.DoesNotContain("n3w", File.ReadAllText(hostsFile))
+    End Sub
+
+End Class
