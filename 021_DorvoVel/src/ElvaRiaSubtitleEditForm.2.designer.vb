@@ -2,7 +2,7 @@ Partial Class ElvaRiaSubtitleEditForm
     Inherits System.Windows.Forms.Form
 
     Private WithEvents pnlPlayer As SuibianPanel
-    Private WithEvents dsSubtitle As ElvaRia.Cv4Subtitle.CvSubtitleSet
+    Private WithEvents dsSubtitle As DorvoVel.CvSubtitleSet
     Private WithEvents trkProgress As System.Windows.Forms.TrackBar
     Private WithEvents btnPlayOrPause As System.Windows.Forms.Button
     Private WithEvents btnStop As System.Windows.Forms.Button

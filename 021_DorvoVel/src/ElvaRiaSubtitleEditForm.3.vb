@@ -87,6 +87,7 @@ Partial Friend Class ElvaRiaSubtitleEditForm
                 Exit Sub
             End If
             RestoreAutoSavedData()
+            ctrlFile.StartAutoSaveProcess()
             LoadUserSettings()
             ' The process count starts one below the load total.
             intProcCount = intNumProcOnLoad - 1
@@ -492,6 +493,7 @@ Partial Friend Class ElvaRiaSubtitleEditForm
                 ' the edit entry and details are refreshed.
                 blSuspendDataGridUpdate = True
                 ctrlFile.LoadCurrentSubtitleData()
+                UpdateConflictStatus()
                 CurrentEditMode = EditMode.Add
                 blSuspendDataGridUpdate = False
                 UpdateCurrentMovieSubtitleEditEntry()

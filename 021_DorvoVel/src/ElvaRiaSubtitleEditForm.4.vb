@@ -173,6 +173,7 @@ Partial Friend Class ElvaRiaSubtitleEditForm
 
                 ' Attent to open and import subtitle file.
                 ctrlFile.AppendSubtitleData(dlgImportOpenFile.FileName)
+                UpdateConflictStatus()
 
                 ' Grid updates resume once the append has returned, so later edits show in the
                 ' grid again.

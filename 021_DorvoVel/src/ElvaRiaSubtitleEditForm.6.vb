@@ -57,7 +57,7 @@ Partial Friend Class ElvaRiaSubtitleEditForm
                     Throw ex
                 Catch ex As Exception
                     ' An error on one row is recorded and the scan goes on to the next row.
-                    RecordMessage(ex, "Error occurred while going to the previous subtitle item." & vbNewLine & _
+                    CvLog.RecordMessage(ex, "Error occurred while going to the previous subtitle item." & vbNewLine & _
                                           "Index: " & CStr(intCntIndex), _
                                           "{43643E84-147F-4a97-8FE9-3425EC14676E}")
                 End Try
@@ -65,7 +65,7 @@ Partial Friend Class ElvaRiaSubtitleEditForm
         Catch ex As Threading.ThreadAbortException
             Throw ex
         Catch ex As Exception
-            RecordMessage(ex, "Error occurred while going to the next conflict subtitle row.", _
+            CvLog.RecordMessage(ex, "Error occurred while going to the next conflict subtitle row.", _
                           "{88922900-EE99-49f7-9363-FF132D9A3671}")
         End Try
 
@@ -92,7 +92,7 @@ Partial Friend Class ElvaRiaSubtitleEditForm
         Catch ex As Threading.ThreadAbortException
             Throw ex
         Catch ex As Exception
-            RecordMessage(ex, "Error occurred while changing the repeat playback selected section option.", _
+            CvLog.RecordMessage(ex, "Error occurred while changing the repeat playback selected section option.", _
                           "{92E470E0-E865-4b9a-B6EC-61C370126FC0}")
         End Try
 
@@ -118,7 +118,7 @@ Partial Friend Class ElvaRiaSubtitleEditForm
         Catch ex As Threading.ThreadAbortException
             Throw ex
         Catch ex As Exception
-            RecordMessage(ex, "Error occurred while clicking current time label.", _
+            CvLog.RecordMessage(ex, "Error occurred while clicking current time label.", _
                           "{FAD55207-5F0C-4474-9569-634A3E8BA439}")
         End Try
 
@@ -131,7 +131,7 @@ Partial Friend Class ElvaRiaSubtitleEditForm
         Catch ex As Threading.ThreadAbortException
             Throw ex
         Catch ex As Exception
-            RecordMessage(ex, "Error occurred while clicking start time label.", _
+            CvLog.RecordMessage(ex, "Error occurred while clicking start time label.", _
                           "{40F12A6B-68F0-47a9-A1B4-3041CBC4A083}")
         End Try
 
@@ -150,7 +150,7 @@ Partial Friend Class ElvaRiaSubtitleEditForm
         Catch ex As Threading.ThreadAbortException
             Throw ex
         Catch ex As Exception
-            RecordMessage(ex, "Error occurred while clicking edit start time link label.", _
+            CvLog.RecordMessage(ex, "Error occurred while clicking edit start time link label.", _
                           "{05C6C43A-8ADD-408f-8D7C-3152C20794BE}")
         End Try
 
@@ -163,7 +163,7 @@ Partial Friend Class ElvaRiaSubtitleEditForm
         Catch ex As Threading.ThreadAbortException
             Throw ex
         Catch ex As Exception
-            RecordMessage(ex, "Error occurred while clicking end time label.", _
+            CvLog.RecordMessage(ex, "Error occurred while clicking end time label.", _
                           "{2F40CDFA-C03D-47ff-920A-E4CAAD11AE4D}")
         End Try
 
@@ -182,7 +182,7 @@ Partial Friend Class ElvaRiaSubtitleEditForm
         Catch ex As Threading.ThreadAbortException
             Throw ex
         Catch ex As Exception
-            RecordMessage(ex, "Error occurred while clicking edit end time link label.", _
+            CvLog.RecordMessage(ex, "Error occurred while clicking edit end time link label.", _
                           "{CC60B2DC-7E5C-4a8f-9016-9801DC5C34E7}")
         End Try
 
@@ -235,7 +235,7 @@ Partial Friend Class ElvaRiaSubtitleEditForm
             SetSubtitleEditInfoText()
 
         Catch ex As Exception
-            RecordMessage(ex, "Error occurred while the editor text area got focus.", _
+            CvLog.RecordMessage(ex, "Error occurred while the editor text area got focus.", _
                           "{405B52FD-B91B-44a7-AEAA-4904C241DC1B}")
         Finally
             mutMainProcess.ReleaseMutex()
@@ -292,7 +292,7 @@ Partial Friend Class ElvaRiaSubtitleEditForm
         Catch ex As Threading.ThreadAbortException
             Throw ex
         Catch ex As Exception
-            RecordMessage(ex, "Error occurred while handling text editor key down event.", _
+            CvLog.RecordMessage(ex, "Error occurred while handling text editor key down event.", _
                           "{82B02D9C-C99D-4465-9B8A-88D8DDB60B11}")
         End Try
 
@@ -305,7 +305,7 @@ Partial Friend Class ElvaRiaSubtitleEditForm
         Catch ex As Threading.ThreadAbortException
             Throw ex
         Catch ex As Exception
-            RecordMessage(ex, "Error occurred while handling text editor lost focus event.", _
+            CvLog.RecordMessage(ex, "Error occurred while handling text editor lost focus event.", _
                           "{A8A49356-29ED-47ef-B669-BF71A20B872D}")
         End Try
 
@@ -352,7 +352,7 @@ Partial Friend Class ElvaRiaSubtitleEditForm
         Catch ex As Threading.ThreadAbortException
             Throw ex
         Catch ex As Exception
-            RecordMessage(ex, "Error occurred while the editor text area content changed.", _
+            CvLog.RecordMessage(ex, "Error occurred while the editor text area content changed.", _
                           "{3A2F1FD9-CD57-4166-B8C1-0CC73E94FEF2}")
         Finally
             blSuspendUiUpdate = blLastSuspendState
@@ -367,7 +367,7 @@ Partial Friend Class ElvaRiaSubtitleEditForm
         Catch ex As Threading.ThreadAbortException
             Throw ex
         Catch ex As Exception
-            RecordMessage(ex, "Error occurred while pressing the stop playing selected section button.", _
+            CvLog.RecordMessage(ex, "Error occurred while pressing the stop playing selected section button.", _
                           "{14A583B6-3DAC-41f0-8C55-35E71563AE2B}")
         End Try
 
@@ -383,7 +383,7 @@ Partial Friend Class ElvaRiaSubtitleEditForm
                 lblUndoChanged.Visible = False
             End If
         Catch ex As Exception
-            RecordMessage(ex, "Error occurred while undoing the changes.", _
+            CvLog.RecordMessage(ex, "Error occurred while undoing the changes.", _
                           "{B00D98BD-5DA7-4f29-AF9D-0223BD86E912}")
         End Try
 
@@ -406,7 +406,7 @@ Partial Friend Class ElvaRiaSubtitleEditForm
         Catch ex As Threading.ThreadAbortException
             Throw ex
         Catch ex As Exception
-            RecordMessage(ex, "Error occurred while trying to save edit content.", _
+            CvLog.RecordMessage(ex, "Error occurred while trying to save edit content.", _
                           "{A880ACA2-CEEC-4ff9-91C7-A256C519DAE6}")
         End Try
 
@@ -421,7 +421,7 @@ Partial Friend Class ElvaRiaSubtitleEditForm
         Catch ex As Threading.ThreadAbortException
             Throw ex
         Catch ex As Exception
-            RecordMessage(ex, "Error occurred while trying to cancel edit content.", _
+            CvLog.RecordMessage(ex, "Error occurred while trying to cancel edit content.", _
                           "{2C9D07D6-3FA0-4aba-8D1B-9619B7901A9A}")
         End Try
 
@@ -468,7 +468,7 @@ Partial Friend Class ElvaRiaSubtitleEditForm
         Catch ex As Threading.ThreadAbortException
             Throw ex
         Catch ex As Exception
-            RecordMessage(ex, "Error occurred while removing selected subtitle items.", _
+            CvLog.RecordMessage(ex, "Error occurred while removing selected subtitle items.", _
                           "{8F2EE81C-7B4A-45c8-938F-0F97FE780A70}")
         Finally
             '' Restore the previous state when change the text caused.
@@ -512,7 +512,7 @@ Partial Friend Class ElvaRiaSubtitleEditForm
         Catch ex As Threading.ThreadAbortException
             Throw ex
         Catch ex As Exception
-            RecordMessage(ex, "Error occurred while getting form by form type ID." & vbNewLine & _
+            CvLog.RecordMessage(ex, "Error occurred while getting form by form type ID." & vbNewLine & _
                           "Form Type ID: " & lpStrFormTypeID, _
                           "{D94B84DB-203F-4d25-9C03-6D04876E2686}")
             Return Nothing
@@ -544,7 +544,7 @@ Partial Friend Class ElvaRiaSubtitleEditForm
                 Catch ex As Threading.ThreadAbortException
                     Throw ex
                 Catch ex As Exception
-                    RecordMessage(ex, "Error occurred while getting opened option form." & vbNewLine & _
+                    CvLog.RecordMessage(ex, "Error occurred while getting opened option form." & vbNewLine & _
                                          "Form ID: " & lpStrFormTypeID, _
                                          "{B0F33435-0AE4-461f-8890-D5C4375295F8}")
                 End Try
@@ -586,7 +586,7 @@ Partial Friend Class ElvaRiaSubtitleEditForm
         Catch ex As Threading.ThreadAbortException
             Throw ex
         Catch ex As Exception
-            RecordMessage(ex, "Error occurred while displaying an option form." & vbNewLine & _
+            CvLog.RecordMessage(ex, "Error occurred while displaying an option form." & vbNewLine & _
                           "Form ID: " & lpStrFormTypeID, _
                           "{03A1437D-EA67-4209-9774-A58C921DF3CA}")
         End Try
@@ -654,7 +654,7 @@ Partial Friend Class ElvaRiaSubtitleEditForm
         Catch ex As Threading.ThreadAbortException
             Throw ex
         Catch ex As Exception
-            RecordMessage(ex, "Error occurred while handling cntPlayer state changed event.", _
+            CvLog.RecordMessage(ex, "Error occurred while handling cntPlayer state changed event.", _
                           "{B9341C2C-9CEA-4571-A743-FA4DD3ECB13B}")
         End Try
 
@@ -673,7 +673,7 @@ Partial Friend Class ElvaRiaSubtitleEditForm
         Catch ex As Threading.ThreadAbortException
             Throw ex
         Catch ex As Exception
-            RecordMessage(ex, "Error occurred while handling playback rate change event.", _
+            CvLog.RecordMessage(ex, "Error occurred while handling playback rate change event.", _
                           "{A2813B5A-87BD-4b16-B7A1-537D9B99F058}")
         End Try
 
@@ -699,7 +699,7 @@ Partial Friend Class ElvaRiaSubtitleEditForm
         Catch ex As Threading.ThreadAbortException
             Throw ex
         Catch ex As Exception
-            RecordMessage(ex, "Error occurred while handling current time changed event.", _
+            CvLog.RecordMessage(ex, "Error occurred while handling current time changed event.", _
                           "{5CB9BBEA-31C8-4205-AF67-924088B7DBB4}")
         End Try
 
@@ -748,7 +748,7 @@ Partial Friend Class ElvaRiaSubtitleEditForm
         Catch ex As Threading.ThreadAbortException
             Throw ex
         Catch ex As Exception
-            RecordMessage(ex, "Error occurred while handling start time changed event.", _
+            CvLog.RecordMessage(ex, "Error occurred while handling start time changed event.", _
                           "{93F73CCC-0572-45ce-BB4B-A069AC4E8D24}")
         End Try
 

@@ -540,6 +540,7 @@ Partial Friend Class ElvaRiaSubtitleEditForm
                     End If
 
             End Select
+            UpdateConflictStatus()
         Catch threadEx As ThreadAbortException
             Throw threadEx
         Catch ex As Exception

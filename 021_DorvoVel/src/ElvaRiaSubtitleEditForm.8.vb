@@ -22,13 +22,6 @@ Partial Friend Class ElvaRiaSubtitleEditForm
 
 #Region "Properties of Form Objects"
 
-    ''' <summary>
-    ''' The current edit mode this form is working on
-    ''' </summary>
-    ''' <value></value>
-    ''' <returns></returns>
-    ''' <remarks></remarks>
-    Private Property CurrentEditMode() As EditMode
 
 #End Region
 
@@ -352,6 +345,7 @@ Partial Friend Class ElvaRiaSubtitleEditForm
                     End If
 
                     dsSubtitle.CvSubtitleItem.AcceptChanges()
+                    UpdateConflictStatus()
 
                     ' Position and the grid selection below use intListIndex as a row index, so
                     ' both rely on the grid listing rows in table order.

@@ -40,6 +40,7 @@ Partial Class ElvaRiaSubtitleEditForm
                     ' be merged with whatever is loaded.
                     ctrlFile.ClearSubtitleData()
                     ctrlFile.AppendSubtitleData(ctrlFile.AutoSavedFilePath)
+                    UpdateConflictStatus()
 
                     ' Auto-saving restarts only after the restored data is in place.
                     ctrlFile.StartAutoSaveProcess()
@@ -139,6 +140,7 @@ Partial Class ElvaRiaSubtitleEditForm
                 If ctrlFile.SourceSubtitleFilePath.Length > 0 AndAlso File.Exists(ctrlFile.SourceSubtitleFilePath) Then
                     State = "Loading subtitle data..."
                     ctrlFile.LoadCurrentSubtitleData()
+                    UpdateConflictStatus()
                 End If
 
                 State = "Loading video..."

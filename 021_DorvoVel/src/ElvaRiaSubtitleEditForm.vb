@@ -18,10 +18,10 @@ Partial Friend Class ElvaRiaSubtitleEditForm
     Friend WithEvents Label1 As System.Windows.Forms.Label
 
     ''' <summary>
-    ''' Both events are Private, so only code inside this class can raise or handle them.
+    ''' Both events are Friend, so the splash screen can follow the loading progress.
     ''' </summary>
-    Private Event StateChanged As StateChangedEventHandler
-    Private Event ProcessProgressChanged As ProcessProgressChangedEventHandler
+    Friend Event StateChanged As StateChangedEventHandler
+    Friend Event ProcessProgressChanged As ProcessProgressChangedEventHandler
 
     Private Const MAX_ACTIVITY_INDICATOR_VALUE As Integer = 3
 

@@ -4,4 +4,5 @@
 Interface ICvPlayerController
     Sub ConnectToPlayer(ByVal lpCntPlayer As PlayerControl.CvPlayer)
     Sub DisconnectFromPlayer()
+    Property MainPlayer As PlayerControl.CvPlayer
 End Interface

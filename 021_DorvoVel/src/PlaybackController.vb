@@ -72,7 +72,7 @@ Friend Class PlaybackController
                     Catch exp As ThreadAbortException
                         Throw exp
                     Catch exp As Exception
-                        RecordMessage(exp, "Error occurred while changing Property RepeatSelectedSection.", "{D81D46B5-6255-4a8c-AC4B-1C284258E861}")
+                        CvLog.RecordMessage(exp, "Error occurred while changing Property RepeatSelectedSection.", "{D81D46B5-6255-4a8c-AC4B-1C284258E861}")
                     Finally
                         mutProcess.ReleaseMutex()
                     End Try
@@ -80,7 +80,7 @@ Friend Class PlaybackController
             Catch exp As ThreadAbortException
                 Throw exp
             Catch exp As Exception
-                RecordMessage(exp, "Error occurred while changing Property RepeatSelectedSection.", "{C5C3A932-592B-4976-B7E9-00DCAF1BA652}")
+                CvLog.RecordMessage(exp, "Error occurred while changing Property RepeatSelectedSection.", "{C5C3A932-592B-4976-B7E9-00DCAF1BA652}")
             End Try
         End Set
     End Property
@@ -97,7 +97,7 @@ Friend Class PlaybackController
                     Catch exp As ThreadAbortException
                         Throw exp
                     Catch exp As Exception
-                        RecordMessage(exp, "Error occurred while changeing selected section start time.", "{7DA60B75-F2D4-4f87-8EB5-ECB350EF3562}")
+                        CvLog.RecordMessage(exp, "Error occurred while changeing selected section start time.", "{7DA60B75-F2D4-4f87-8EB5-ECB350EF3562}")
                     Finally
                         mutProcess.ReleaseMutex()
                     End Try
@@ -105,7 +105,7 @@ Friend Class PlaybackController
             Catch exp As ThreadAbortException
                 Throw exp
             Catch exp As Exception
-                RecordMessage(exp, "Error occurred while changeing selected section start time.", "{C767F4DE-4356-4aa7-9D5B-383F5108CF3E}")
+                CvLog.RecordMessage(exp, "Error occurred while changeing selected section start time.", "{C767F4DE-4356-4aa7-9D5B-383F5108CF3E}")
             End Try
         End Set
     End Property
@@ -128,7 +128,7 @@ Friend Class PlaybackController
                     Catch exp As ThreadAbortException
                         Throw exp
                     Catch exp As Exception
-                        RecordMessage(exp, "Error occurred while changing selected section length.", "{8BD4E7C6-E83F-449f-93E1-F651060AA86A}")
+                        CvLog.RecordMessage(exp, "Error occurred while changing selected section length.", "{8BD4E7C6-E83F-449f-93E1-F651060AA86A}")
                     Finally
                         mutProcess.ReleaseMutex()
                     End Try
@@ -136,7 +136,7 @@ Friend Class PlaybackController
             Catch exp As ThreadAbortException
                 Throw exp
             Catch exp As Exception
-                RecordMessage(exp, "Error occurred while changing selected section length.", "{B20D7705-F8E1-4514-90A4-0CBBA396F155}")
+                CvLog.RecordMessage(exp, "Error occurred while changing selected section length.", "{B20D7705-F8E1-4514-90A4-0CBBA396F155}")
             End Try
         End Set
     End Property
@@ -193,7 +193,7 @@ Friend Class PlaybackController
         End Set
     End Property
 
-    Friend Property MainPlayer As CvPlayer
+    Friend Property MainPlayer As CvPlayer Implements ICvPlayerController.MainPlayer
         Get
             Return cntPlayer
         End Get
@@ -250,7 +250,7 @@ Friend Class PlaybackController
         Catch exp As ThreadAbortException
             Throw exp
         Catch exp As Exception
-            RecordMessage(exp, "Error occurred while starting monitoring playback speed.", "{46BCA983-2D1C-4d09-9C12-6E1AFE4629A8}")
+            CvLog.RecordMessage(exp, "Error occurred while starting monitoring playback speed.", "{46BCA983-2D1C-4d09-9C12-6E1AFE4629A8}")
         End Try
     End Sub
 
@@ -260,7 +260,7 @@ Friend Class PlaybackController
         Catch exp As ThreadAbortException
             Throw exp
         Catch exp As Exception
-            RecordMessage(exp, "Error occurred while stopping monitoring playback speed.", "{E337279F-2FC8-4920-A30E-1F4929A16488}")
+            CvLog.RecordMessage(exp, "Error occurred while stopping monitoring playback speed.", "{E337279F-2FC8-4920-A30E-1F4929A16488}")
         End Try
     End Sub
 #End Region
@@ -328,7 +328,7 @@ Friend Class PlaybackController
                     Catch exp As ThreadAbortException
                         Throw exp
                     Catch exp As Exception
-                        RecordMessage(exp, "Error occurred while fast moving the current position.", "{22EDC771-8831-41d8-9315-CA0313242FE1}")
+                        CvLog.RecordMessage(exp, "Error occurred while fast moving the current position.", "{22EDC771-8831-41d8-9315-CA0313242FE1}")
                     Finally
                         mutProcess.ReleaseMutex()
                     End Try
@@ -354,7 +354,7 @@ Friend Class PlaybackController
                     Catch exp As ThreadAbortException
                         Throw exp
                     Catch exp As Exception
-                        RecordMessage(exp, "Error occurred while slowing down the the current progress.", "{89FD0B60-7290-4622-8A67-9012B1E0BDB3}")
+                        CvLog.RecordMessage(exp, "Error occurred while slowing down the the current progress.", "{89FD0B60-7290-4622-8A67-9012B1E0BDB3}")
                     Finally
                         mutProcess.ReleaseMutex()
                     End Try
@@ -385,7 +385,7 @@ Friend Class PlaybackController
                     Catch exp As ThreadAbortException
                         Throw exp
                     Catch exp As Exception
-                        RecordMessage(exp, "Error occurred while monitoring the current playback section.", "{74D0BA17-DF1B-49cb-AB72-6C8C193AC7F9}")
+                        CvLog.RecordMessage(exp, "Error occurred while monitoring the current playback section.", "{74D0BA17-DF1B-49cb-AB72-6C8C193AC7F9}")
                     Finally
                         mutProcess.ReleaseMutex()
                     End Try
@@ -403,7 +403,7 @@ Friend Class PlaybackController
         Catch exp As ThreadAbortException
             Throw exp
         Catch exp As Exception
-            RecordMessage(exp, "Error occurred while handling monitor callback or timeout event.", "{94409EB0-D234-44ab-854B-9E38A61FA3A4}")
+            CvLog.RecordMessage(exp, "Error occurred while handling monitor callback or timeout event.", "{94409EB0-D234-44ab-854B-9E38A61FA3A4}")
         End Try
     End Sub
 
@@ -438,7 +438,7 @@ Friend Class PlaybackController
                 Catch exp As ThreadAbortException
                     Throw exp
                 Catch exp As Exception
-                    RecordMessage(exp, "Error occurred while handling pause monitor callback or timeout event.", "{A6F1D29F-90DA-470d-B59B-9264D1550C44}")
+                    CvLog.RecordMessage(exp, "Error occurred while handling pause monitor callback or timeout event.", "{A6F1D29F-90DA-470d-B59B-9264D1550C44}")
                 Finally
                     mutProcess.ReleaseMutex()
                 End Try
@@ -446,7 +446,7 @@ Friend Class PlaybackController
         Catch exp As ThreadStartException
             Throw exp
         Catch exp As Exception
-            RecordMessage(exp, "Error occurred while handling pause monitor callback or timeout event.", "{6B293CCD-CF81-401a-8AEE-969D9AE4F7A0}")
+            CvLog.RecordMessage(exp, "Error occurred while handling pause monitor callback or timeout event.", "{6B293CCD-CF81-401a-8AEE-969D9AE4F7A0}")
         End Try
     End Sub
 
@@ -458,7 +458,7 @@ Friend Class PlaybackController
         Catch exp As ThreadStartException
             Throw exp
         Catch exp As Exception
-            RecordMessage(exp, "Error occurred  while registering the monitor wait.", "{67D85789-16ED-4af4-A3C0-1FDBB362B74A}")
+            CvLog.RecordMessage(exp, "Error occurred  while registering the monitor wait.", "{67D85789-16ED-4af4-A3C0-1FDBB362B74A}")
         End Try
     End Sub
 
@@ -470,7 +470,7 @@ Friend Class PlaybackController
         Catch exp As ThreadAbortException
             Throw exp
         Catch exp As Exception
-            RecordMessage(exp, "Error occurred while unregistering the monitor wait.", "{D2B7F531-6A42-40d0-B664-863B7CF459D6}")
+            CvLog.RecordMessage(exp, "Error occurred while unregistering the monitor wait.", "{D2B7F531-6A42-40d0-B664-863B7CF459D6}")
         End Try
     End Sub
 #End Region

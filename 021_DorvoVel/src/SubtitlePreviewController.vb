@@ -69,7 +69,7 @@ Friend Class SubtitlePreviewController : Inherits CvController : Implements ICvP
         End Get
     End Property
 
-    Friend Property MainPlayer() As CvPlayer
+    Friend Property MainPlayer() As CvPlayer Implements ICvPlayerController.MainPlayer
         Get
             Return cntPlayer
         End Get

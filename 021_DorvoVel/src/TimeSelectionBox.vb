@@ -69,11 +69,14 @@ Friend Class TimeSelectionBox
     ''' <summary>
     ''' Get the time value of this time selection box
     ''' </summary>
-    Public ReadOnly Property TimeTicks() As Long
+    Public Property TimeTicks() As Long
         Get
             ' A tick is 100 ns, so 1.5 s reads as 15,000,000.
             Return Me.intTime.Ticks
         End Get
+        Set(ByVal value As Long)
+            Me.Time = New TimeSpan(value)
+        End Set
     End Property
 
     ''' <summary>

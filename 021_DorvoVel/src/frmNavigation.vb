@@ -32,7 +32,7 @@ Friend Class frmNavigation
     ''' <summary>
     ''' Instance of the main player.
     ''' </summary>
-    Friend Property MainPlayer() As PlayerControl.CvPlayer
+    Friend Property MainPlayer() As PlayerControl.CvPlayer Implements ICvPlayerController.MainPlayer
         Get
             Return Me.cntPlayer
         End Get

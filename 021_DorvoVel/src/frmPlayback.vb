@@ -24,7 +24,7 @@ Partial Friend Class frmPlayback
     ''' Setting this replaces the current player. Nothing or a disposed player leaves the old one
     ''' connected.
     ''' </summary>
-    Friend Property MainPlayer() As CvPlayer
+    Friend Property MainPlayer() As CvPlayer Implements ICvPlayerController.MainPlayer
         Get
             ' May be Nothing when no player is connected.
             Return Me.cntPlayer

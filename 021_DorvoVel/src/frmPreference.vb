@@ -35,7 +35,7 @@ Friend Class frmPreference
     ''' Returns or sets the reference of main player.
     ''' </summary>
     ''' <remarks></remarks>
-    Friend Property MainPlayer() As DorvoVel.PlayerControl.CvPlayer
+    Friend Property MainPlayer() As DorvoVel.PlayerControl.CvPlayer Implements ICvPlayerController.MainPlayer
         Get
             Return cntPlayer
         End Get

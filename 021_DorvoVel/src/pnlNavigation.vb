@@ -9,7 +9,7 @@ Friend Class pnlNavigation
 
     Private cntPlayer As CvPlayer
 
-    Friend Property MainPlayer() As CvPlayer
+    Friend Property MainPlayer() As CvPlayer Implements ICvPlayerController.MainPlayer
         Get
             Return cntPlayer
         End Get

@@ -23,7 +23,7 @@ Friend Class pnlPlayback
     ''' Assigning goes through ConnectToPlayer, so Nothing or a disposed player is ignored and the
     ''' current connection stays.
     ''' </summary>
-    Friend Property MainPlayer As CvPlayer
+    Friend Property MainPlayer As CvPlayer Implements ICvPlayerController.MainPlayer
         Get
             Return cntPlayer
         End Get

@@ -85,7 +85,7 @@ Friend Class CvPlaybackControl
                 ' other errors.
                 Throw ex
             Catch ex As Exception
-                ElvaRia.Components.CommonFolder.CvLog.RecordMessage(ex, _
+                CvLog.RecordMessage(ex, _
                     "Error occurred while setting navigation speed scale.", _
                     "{EB558B2D-D926-4ca5-8461-B94903B97A78}")
             End Try
@@ -162,7 +162,7 @@ Friend Class CvPlaybackControl
             Catch ex As Threading.ThreadAbortException
                 Throw ex
             Catch ex As Exception
-                ElvaRia.Components.CommonFolder.CvLog.RecordMessage(ex, _
+                CvLog.RecordMessage(ex, _
                     "Error occurred while setting fast forward speed.", _
                     "{XX:CHANGE}")
             End Try
@@ -177,7 +177,7 @@ Friend Class CvPlaybackControl
             Catch ex As Threading.ThreadAbortException
                 Throw ex
             Catch ex As Exception
-                ElvaRia.Components.CommonFolder.CvLog.RecordMessage(ex, _
+                CvLog.RecordMessage(ex, _
                     "Error occurred while stopping fast forward speed.", _
                     "{XX:CHANGE}")
             End Try
@@ -193,7 +193,7 @@ Friend Class CvPlaybackControl
             Catch ex As Threading.ThreadAbortException
                 Throw ex
             Catch ex As Exception
-                ElvaRia.Components.CommonFolder.CvLog.RecordMessage(ex, _
+                CvLog.RecordMessage(ex, _
                     "Error occurred while fast forwarding a step.", _
                     "{XX:CHANGE}")
             End Try
@@ -222,7 +222,7 @@ Friend Class CvPlaybackControl
             Catch ex As Threading.ThreadAbortException
                 Throw ex
             Catch ex As Exception
-                ElvaRia.Components.CommonFolder.CvLog.RecordMessage(ex, _
+                CvLog.RecordMessage(ex, _
                     "Error occurred while setting playback speed.", _
                     "{692E15B6-A2C7-425b-AF4C-E3D240B3C88F}")
             End Try
@@ -243,7 +243,7 @@ Friend Class CvPlaybackControl
             Catch ex As Threading.ThreadAbortException
                 Throw ex
             Catch ex As Exception
-                ElvaRia.Components.CommonFolder.CvLog.RecordMessage(ex, _
+                CvLog.RecordMessage(ex, _
                     "Error occurred while setting playback sound pitch rate." & _
                     vbCrLf & "Rate: " & dblNewPitchRate, _
                     "{60359494-CB98-4e15-8A5A-317F2DF35A35}")

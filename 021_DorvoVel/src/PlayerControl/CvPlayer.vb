@@ -472,7 +472,7 @@ Namespace PlayerControl
                     Else
                         Return PlayerState.Paused
                     End If
-                ElseIf Me.cntPlayer.State = CaptureAndConvert.VelreZa.PlayerState.Running Then
+                ElseIf Me.cntPlayer.State = CaptureAndConvert.VelreZa.PlayerState.Playing Then
                     Return PlayerState.Playing
                 ElseIf Me.cntPlayer.State = CaptureAndConvert.VelreZa.PlayerState.Stopped Then
                     Return PlayerState.Stopped
