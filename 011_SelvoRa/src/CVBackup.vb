@@ -87,7 +87,7 @@ Public Class CVBackup
         Dim accessRule As New MutexAccessRule _
         (New System.Security.Principal.SecurityIdentifier( _
         System.Security.Principal.WellKnownSidType.WorldSid, Nothing), _
-        MutexRights.FullControl, Security.AccessControl.AccessControlType.Allow)
+        MutexRights.FullControl, System.Security.AccessControl.AccessControlType.Allow)
 
         'Creates security for mutex access
         Dim mutexSecurity As New MutexSecurity()
@@ -96,7 +96,11 @@ Public Class CVBackup
         ' can open and wait on the same mutex. SetAccessControl throws if this process may not
         ' change the mutex's security. That exception makes IsBackupInOtherProcess report True,
         ' and makes BeginBackup abort.
-        globalMutex.SetAccessControl(mutexSecurity)
+        Try
+            globalMutex.SetAccessControl(mutexSecurity)
+        Catch ex As PlatformNotSupportedException
+            ' Mutex security exists on Windows only; elsewhere the mutex stays as created.
+        End Try
 
         Return globalMutex
 

@@ -232,9 +232,9 @@ Public Class CVBackupForm
                 MsgBox(strMsg, MsgBoxStyle.Exclamation, "ElvaRia Backup Utility")
                 Exit Sub
             End If
-            ' Records whether the checkbox was enabled, not whether it was ticked.
-            ' RestoreBackupForm later applies this value to the schedule group box.
-            Me.scheduleEnabledBeforeBackupProcess = Me.scheduleCheckBox.Enabled
+            ' Records whether scheduling was ticked; RestoreBackupForm later applies this value to
+            ' the schedule group box, which follows the tick.
+            Me.scheduleEnabledBeforeBackupProcess = Me.scheduleCheckBox.Checked
             Me.beginBackupButton.Enabled = False
             ' The progress group stays enabled because the Cancel Backup button sits inside it.
             Me.backupProgressGroupBox.Enabled = True

@@ -179,7 +179,11 @@ Public Class CvBackupConfiguration
         Dim mutexAll As New MutexAccessRule(New SecurityIdentifier(WellKnownSidType.WorldSid, Nothing), MutexRights.FullControl, AccessControlType.Allow)
         Dim msec As New MutexSecurity()
         msec.AddAccessRule(mutexAll)
-        result.SetAccessControl(msec)
+        Try
+            result.SetAccessControl(msec)
+        Catch ex As PlatformNotSupportedException
+            ' Mutex security exists on Windows only; elsewhere the mutex stays as created.
+        End Try
 
         Return result
     End Function

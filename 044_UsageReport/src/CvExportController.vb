@@ -74,7 +74,7 @@ Friend Class CvExportController
     ''' <summary>
     ''' The temp file controller is disposed before the base class.
     ''' </summary>
-    Protected Overridable Sub Dispose(ByVal disposing As Boolean)
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
         If ctrlTmpFile IsNot Nothing Then
             ctrlTmpFile.Dispose()
         End If

@@ -288,7 +288,7 @@ Class CvRequestDataParser
             If minute < 0 Then
                 minute = 0
             End If
-            result = New DateTime(1, 1, 1, hourString, minuteString, 0)
+            result = New DateTime(1, 1, 1, hour, minute, 0)
 
         End If
         Return result
