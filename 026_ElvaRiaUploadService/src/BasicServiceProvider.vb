@@ -119,11 +119,11 @@ Friend Class BasicServiceProvider
     End Sub
 
     ''' <summary>
-    ''' Returns the Data folder under the directory of the process's main module, creating the
-    ''' folder if it does not exist.
+    ''' Returns the Data folder under the service's own directory (under Mono the process's main
+    ''' module is the runtime, not the service), creating the folder if it does not exist.
     ''' </summary>
     Private Shared Function GetDataStoreDirectory() As String
-        Dim directoryPath As String = System.IO.Path.Combine(System.IO.Path.GetDirectoryName(System.Diagnostics.Process.GetCurrentProcess().MainModule.FileName), "Data")
+        Dim directoryPath As String = System.IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Data")
         If Not System.IO.Directory.Exists(directoryPath) Then
             System.IO.Directory.CreateDirectory(directoryPath)
         End If

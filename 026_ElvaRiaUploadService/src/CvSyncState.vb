@@ -17,6 +17,9 @@ Friend Class CvSyncState
        Private Property LocalCacheDataPath As String Implements ILibraryServerInfo.LocalCacheDataPath
        Private Property HomeUser As CvHomeUser Implements ILibraryServerInfo.HomeUser
        Private Property Licence As CvLicense Implements ILibraryServerInfo.Licence
+       Private ReadOnly Property RecordHomeBitMaskIsActive As Integer = CvDbConstants.HomeStatus.Synchronized Implements ILibraryServerInfo.RecordHomeBitMaskIsActive
+       Private ReadOnly Property RecordHomeBitMaskIsResourceChecksumAvailable As Integer = 512 Implements ILibraryServerInfo.RecordHomeBitMaskIsResourceChecksumAvailable
+       Private ReadOnly Property RecordHomeBitMaskIsCategoryDeleted As Integer = 1024 Implements ILibraryServerInfo.RecordHomeBitMaskIsCategoryDeleted
 
        ''' <summary>
        ''' The GUID that identifies the stored list of per-record cache locations. Changing it

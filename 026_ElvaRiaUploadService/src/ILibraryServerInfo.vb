@@ -19,4 +19,11 @@ Friend Interface ILibraryServerInfo
 
     Property Licence As CvLicense
 
+    ''' <summary>
+    ''' HomeStatus bits of a record: shared with Home, resource checksums known, category deleted.
+    ''' </summary>
+    ReadOnly Property RecordHomeBitMaskIsActive As Integer
+    ReadOnly Property RecordHomeBitMaskIsResourceChecksumAvailable As Integer
+    ReadOnly Property RecordHomeBitMaskIsCategoryDeleted As Integer
+
 End Interface

@@ -181,7 +181,7 @@ Public Class OnlineBackupManager
                 Return backupResult
             End If
 
-            Dim remoteCVDBFileIdentifier As String = [String].Format("CVDB_{0}.mdb", _customerInfo.CustomerGuid.ToUpper())
+            Dim remoteCVDBFileIdentifier As String = [String].Format("CVDB_{0}.mdb", _customerInfo.CustomerGuid.ToString().ToUpper())
             Dim processor As Files.FileUploadProcessor = New Files.FileUploadProcessor(Nothing)
             processor.TargetContainer = DEFAULT_CVDB_ONLINE_BACKUP_CONTAINER
             processor.FileIdentifier = remoteCVDBFileIdentifier

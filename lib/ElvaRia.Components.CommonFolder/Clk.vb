@@ -42,9 +42,7 @@ Namespace ElvaRia.Components.CommonFolder
     ''' the checksum that identifies it.
     ''' </summary>
     Partial Public Class CLKChapter
-        Public Property Title As String
-        Public Property Path As String
-        Public Property Checksum As String
+        Inherits CLKFileItem
     End Class
 
 End Namespace

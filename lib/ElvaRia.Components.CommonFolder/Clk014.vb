@@ -161,7 +161,7 @@ Namespace ElvaRia.Components.CommonFolder
         Public Property Duration As Integer
     End Class
 
-    ''' <summary>A resource file of a package: title, path relative to the .clk folder, checksum.</summary>
+    ''' <summary>A file of a package (a resource, or the base of a chapter): title, path relative to the .clk folder, checksum.</summary>
     Public Class CLKFileItem
         Public Property Title As String
         Public Property Path As String

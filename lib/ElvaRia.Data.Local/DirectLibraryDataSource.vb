@@ -69,6 +69,11 @@ Namespace ElvaRia.Data.Local
             Reload(RawData.CV_Categories, Function(row) True, "SELECT * FROM CV_Categories;")
         End Sub
 
+        ''' <summary>All records' own rows (after records were added outside this source).</summary>
+        Public Sub LoadRecordBriefContent()
+            Reload(RawData.CV_Videos, Function(row) True, "SELECT * FROM CV_Videos;")
+        End Sub
+
         ''' <summary>The record's own row and its main items (chapters, audio, images, episodes, files).</summary>
         Public Sub LoadRecordBriefContent(ByVal recordId As Integer, ByVal objectType As ClkPackage.ObjectType)
             Reload(RawData.CV_Videos, Function(row) CInt(row("ID")) = recordId, String.Format("SELECT * FROM CV_Videos WHERE ID={0};", recordId))

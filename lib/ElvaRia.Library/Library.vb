@@ -8,12 +8,19 @@ Namespace ElvaRia.Library.Components
     <Flags()>
     Public Enum LibraryRecordStatus As Integer
         None = 0
+        ''' <summary>Uploaded and done online: the bit FenviNor.CvDbConstants.HomeStatus.Uploaded.</summary>
+        CompleteSuccess = 4
+        ''' <summary>The record's files were downloaded into the library.</summary>
         FileDownloaded = 128
-        CompleteSuccess = 256
     End Enum
 
+    ''' <summary>
+    ''' FileStatus bits of a chapter file.
+    ''' </summary>
+    <Flags()>
     Public Enum LibraryFileStatus As Integer
         Available = 0
+        ''' <summary>The library binary may be removed (its copy is online): delete required.</summary>
         BinaryDataRemoved = 1
     End Enum
 

@@ -10,6 +10,8 @@ Namespace ElvaRia.License
     Public Class CustomInfo
         Public Property Key As String
         Public Property Country As String
+        ''' <summary>The licensee's name as registered (library registry value "School Name").</summary>
+        Public Property SchoolName As String
     End Class
 
     ''' <summary>

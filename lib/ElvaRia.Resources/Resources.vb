@@ -84,6 +84,20 @@ Namespace ElvaRia
             Dim code As String = path.Substring(path.LastIndexOf("/"c) + 1)
             Return If(code.Length > 0, code, Nothing)
         End Function
+
+        ''' <summary>
+        ''' The short link of a video on ElvaRia Online: appSettings "OnlineLinkBase" (else the
+        ''' product site) followed by the tracking code, the last segment GetTrackingCode reads back.
+        ''' </summary>
+        Public Shared Function GetOnlineLink(ByVal trackingCode As String) As String
+            Dim linkBase As String = If(ConfigurationManager.AppSettings("OnlineLinkBase"), String.Format("http://{0}/", Resources.LocalWebSite))
+            Return linkBase.TrimEnd("/"c) & "/" & trackingCode
+        End Function
+
+        ''' <summary>The web dashboard of the local cache; appSettings "LocalCacheDashboardUrl", else the product site's local cache page.</summary>
+        Public Shared Function GetLocalCacheOnlineDashboardUrl() As String
+            Return If(ConfigurationManager.AppSettings("LocalCacheDashboardUrl"), String.Format("http://{0}/localcache/", Resources.LocalWebSite))
+        End Function
     End Class
 
     Public Class RatingHelper

@@ -29,7 +29,7 @@ Friend Class CvLibraryDatabaseFileChangeMonitor
     ''' Check period in milliseconds.
     ''' </summary>
     Const MONITOR_WAIT_TIME As Integer = 60000
-    Protected libInfo As ElvaRia.Upload.Components.ILibraryServerInfo = CvSyncState.LibraryInfo
+    Protected libInfo As ILibraryServerInfo = CvSyncState.LibraryInfo
 
     Private _dataAccessToken As Integer
     Private _processTimer As Threading.Timer

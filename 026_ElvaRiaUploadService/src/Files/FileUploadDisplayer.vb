@@ -20,7 +20,7 @@ Namespace Files
                 If (_msg = value) Then Return
                 _msg = value
 
-                Log.ServiceLog.RecordMessage(msg:=_msg)
+                Log.ServiceLog.RecordMessage(Message:=_msg)
             End Set
         End Property
 

@@ -31,18 +31,15 @@ Namespace Log
             MyBase.New()
         End Sub
 
-        Public Shared Shadows Sub RecordMessage(ByVal lpEx As Exception, ByVal lpStrMsg As String, ByVal lpStrTraceCode As String, ByVal intReqMsgLvl As Integer)
-            Call RecordMessage(lpEx, lpStrMsg, lpStrTraceCode)
-        End Sub
-
         ''' <summary>
         ''' Shadows hides the base RecordMessage for calls made through ServiceLog. The message is
         ''' written to the main log first, then only its text, without the exception, is broadcast.
+        ''' The level some callers pass is not used.
         ''' </summary>
-        Public Shared Shadows Sub RecordMessage(ByVal lpEx As Exception, ByVal lpStrMsg As String, ByVal lpStrTraceCode As String)
-            LoggerManager(Of ServiceLogger).RecordMessage(lpEx, lpStrMsg, lpStrTraceCode)
+        Public Shared Shadows Sub RecordMessage(Optional ByVal lpEx As Exception = Nothing, Optional ByVal Message As String = Nothing, Optional ByVal [GUID] As String = Nothing, Optional ByVal intReqMsgLvl As Integer = 0)
+            LoggerManager(Of ServiceLogger).RecordMessage(lpEx, Message, [GUID])
 
-            Call ServiceIPC.ServiceStateBroadcaster.SendMessage(lpStrMsg)
+            Call ServiceIPC.ServiceStateBroadcaster.SendMessage(Message)
         End Sub
 
     End Class

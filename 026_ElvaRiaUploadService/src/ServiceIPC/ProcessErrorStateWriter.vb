@@ -5,7 +5,7 @@ Namespace ServiceIPC
 
       Private Const MAX_NUMBER_STATE_RECORDED As Integer = 40
 
-      Private Shared stateSerializer As New ProcessErrorStateSerializer
+      Private Shared serializer As New ProcessErrorStateSerializer
 
       Public Shared Sub Write(ByVal state As ProcessError)
          Try
@@ -15,7 +15,7 @@ Namespace ServiceIPC
                IO.Directory.CreateDirectory(StateSerializer(Of ProcessError).StorageDirPath)
             End If
 
-            stateSerializer.SerializeState(state)
+            serializer.SerializeState(state)
          Catch ex As Exception
             Return
          End Try

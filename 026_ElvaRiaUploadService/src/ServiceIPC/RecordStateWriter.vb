@@ -4,7 +4,7 @@ Namespace ServiceIPC
 
       Private Const MAX_NUMBER_STATE_RECORDED As Integer = 40
 
-      Private Shared stateSerializer As New RecordStateSerializer
+      Private Shared serializer As New RecordStateSerializer
 
       Public Shared Sub Write(ByVal state As RecordState)
          Try
@@ -14,7 +14,7 @@ Namespace ServiceIPC
                IO.Directory.CreateDirectory(StateSerializer(Of RecordState).StorageDirPath)
             End If
 
-            stateSerializer.SerializeState(state)
+            serializer.SerializeState(state)
          Catch ex As Exception
             Return
          End Try

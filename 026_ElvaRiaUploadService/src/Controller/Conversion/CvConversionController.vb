@@ -117,7 +117,7 @@ Namespace Controller.Conversion
         ''' <summary>
         ''' Does not wait for the worker thread. Stop waits up to 10 seconds.
         ''' </summary>
-        Public Sub Abort()
+        Public Sub Abort() Implements IProcedureController.Abort
             Me.StopProcedure(False)
         End Sub
 
@@ -166,7 +166,7 @@ Namespace Controller.Conversion
 
         End Sub
 
-        Public ReadOnly Property Running() As Boolean Implements IProcedureController.Running
+        Public ReadOnly Property Running() As Boolean
             Get
                 ' An unstarted thread counts as running, because only Stopped and Aborted are
                 ' excluded.

@@ -88,11 +88,11 @@ Namespace Controller.FileAccess
         ''' Abort the process synchronously
         ''' </summary>
         ''' <remarks></remarks>
-        Public Sub Abort()
+        Public Sub Abort() Implements ISyncProcedureController.Abort
             Me.StopProcedure(False)
         End Sub
 
-        Public Sub [Stop]()
+        Public Sub [Stop]() Implements ISyncProcedureController.Stop
             Me.StopProcedure(True)
         End Sub
 

@@ -18,6 +18,20 @@ Namespace Controller.FileAccess
             ProductList = New Dictionary(Of String, ProductLicense)
         End Sub
 
+        ''' <summary>
+        ''' Validates the installed licence with the licence server on a background thread; the
+        ''' handlers below fill or empty ProductList with the outcome.
+        ''' </summary>
+        Public Shared Function StartValidateLicences() As Threading.Thread
+            Using license As New FenviNor.CvLicense
+                Dim validator As New ProductLicenceValidator(license.Name, license.Key)
+                AddHandler validator.ProcessStarted, AddressOf Validator_ProcessStarted
+                AddHandler validator.ProcessAborted, AddressOf Validator_ProcessAborted
+                AddHandler validator.ProcessCompleted, AddressOf Validator_ProcessCompleted
+                Return validator.Start()
+            End Using
+        End Function
+
         Private Shared Sub Validator_ProcessStarted(ByVal sender As Object, ByVal e As System.EventArgs)
 
         End Sub

@@ -98,7 +98,7 @@ Namespace Controller.LicensedRecordManagement
 
                 ' Each invoker is disposed in its own Try, so one failure is logged and the rest
                 ' are still disposed.
-                For Each controller In Me.controllerList
+                For Each controller As IScheduleInvoker In Me.controllerList
 
                     Try
 

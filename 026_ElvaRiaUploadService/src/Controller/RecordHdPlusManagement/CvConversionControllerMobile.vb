@@ -422,10 +422,10 @@ Namespace Controller.RecordHdPlusManagement
                 ' The log entries include the chapter ID and checksum only when FileId is
                 ' positive.
                 If chapterId > 0 Then
-                    NetworkLogger.RecordMessage(Nothing, String.Format("File may not be able to upload to the remote server. Chapter ID: {0}; Chapter Checksum: {1}; File: {2}; {3} ({4})", chapterId, fileUploader.FileChecksum, fileUploader.SourceFilePath, Me.ConversionType, Me.DestinationLocation.ToString()), Nothing)
+                    NetworkLog.RecordMessage(Nothing, String.Format("File may not be able to upload to the remote server. Chapter ID: {0}; Chapter Checksum: {1}; File: {2}; {3} ({4})", chapterId, fileUploader.FileChecksum, fileUploader.SourceFilePath, Me.ConversionType, Me.DestinationLocation.ToString()), Nothing)
                     ServiceLog.RecordMessage(exUpload, String.Format("Error occurred while uploading file. Chapter ID: {0}; Chapter Checksum: {1}; File: {2}; {3} ({4})", chapterId, fileUploader.FileChecksum, fileUploader.SourceFilePath, Me.ConversionType, Me.DestinationLocation.ToString()), "{81622A09-9764-4C4C-B9DF-AE595E850420}")
                 Else
-                    NetworkLogger.RecordMessage(Nothing, String.Format("File may not be able to upload to the remote server. File: {0}; {1} ({2})", fileUploader.SourceFilePath, Me.ConversionType, Me.DestinationLocation.ToString()), "{C48F6BD1-7DCD-4F0F-BA60-DD0A27743D7B}")
+                    NetworkLog.RecordMessage(Nothing, String.Format("File may not be able to upload to the remote server. File: {0}; {1} ({2})", fileUploader.SourceFilePath, Me.ConversionType, Me.DestinationLocation.ToString()), "{C48F6BD1-7DCD-4F0F-BA60-DD0A27743D7B}")
                     ServiceLog.RecordMessage(exUpload, String.Format("Error occurred while uploading file. File: {0}; {1} ({2})", fileUploader.SourceFilePath, Me.ConversionType, Me.DestinationLocation.ToString()), "{B5AD8BC9-F9DE-4988-8971-8892313D8CBF}")
                 End If
 
@@ -477,7 +477,7 @@ Namespace Controller.RecordHdPlusManagement
 
                 If finished Then
                     ServiceLog.RecordMessage(Nothing, String.Format("Upload finished. Chapter ID: {0}; Chapter Checksum: {1}; {2} ({3})", chapterId, fileUploader.FileChecksum, Me.ConversionType, Me.DestinationLocation.ToString()), "{0869D78F-1820-437a-BA15-45B655ECB3A1}")
-                    NetworkLogger.RecordMessage(Nothing, String.Format("Upload finished. Chapter ID: {0}; Chapter Checksum: {1}; {2} ({3})", chapterId, fileUploader.FileChecksum, Me.ConversionType, Me.DestinationLocation.ToString()), "{38C59CC5-DD1D-485C-9250-B44F0123DB3F}")
+                    NetworkLog.RecordMessage(Nothing, String.Format("Upload finished. Chapter ID: {0}; Chapter Checksum: {1}; {2} ({3})", chapterId, fileUploader.FileChecksum, Me.ConversionType, Me.DestinationLocation.ToString()), "{38C59CC5-DD1D-485C-9250-B44F0123DB3F}")
 
                     ' The converted file is deleted only after a confirmed upload and when
                     ' KeepConvertedFile is false. Its attributes are reset first because
@@ -784,7 +784,7 @@ Namespace Controller.RecordHdPlusManagement
             Try
                 originalMsg = String.Format("Conversion ({0}) for {1} was aborted.", Me.ConversionType, Me.DestinationLocation.ToString())
                 originalMsg = String.Format("{0}{1}{2}{1}{3}", originalMsg, vbCrLf, ClkPackageRead.GetInfo(chapter), exCnv.ToString)
-                ConversionLogger.RecordMessage(Nothing, originalMsg, "{C17318CD-DA10-4629-85D7-24B646E11C78}")
+                ConversionLog.RecordMessage(Nothing, originalMsg, "{C17318CD-DA10-4629-85D7-24B646E11C78}")
             Catch tae As Threading.ThreadAbortException
                 Throw
             Catch ex As Exception
@@ -863,7 +863,7 @@ Namespace Controller.RecordHdPlusManagement
             Try
                 Dim chapterId As Integer = CInt(converter.Tag)
                 ServiceLog.RecordMessage(Nothing, String.Format("Starting conversion ({0}) for {1}: {2}", Me.ConversionType, Me.DestinationLocation.ToString(), converter.SourceChapterInfo), "{9BA17ACC-6E2C-48F6-A548-F523E8171C16}")
-                ConversionLogger.RecordMessage(Nothing, String.Format("Start converting file {0}", converter.SourceChapterInfo), "{7002BACA-E72D-4E9B-8D5E-831006BADF71}")
+                ConversionLog.RecordMessage(Nothing, String.Format("Start converting file {0}", converter.SourceChapterInfo), "{7002BACA-E72D-4E9B-8D5E-831006BADF71}")
                 Dim fileState As String = Nothing
                 fileState = String.Format("Conversion started for {0}", Me.ConversionType)
                 FileStateBroadcaster.SendFileState(chapterId, 0, fileState)

@@ -195,8 +195,9 @@ Friend Class CvSyncRecordMobileHost
 #End Region
 #Region "Properties and controller events"
     Private Function IsLicensedForMobile() As Boolean
-        ' Mobile sync is enabled only when the licence product list holds exactly this key.
-        Return ProductLicenceManager.ProductList.ContainsKey("LibraryHd+")
+        ' Mobile sync is enabled only when the licence product list holds a licence under this key;
+        ' validation adds the key with Nothing when the product is not licensed.
+        Return ProductLicenceManager.ProductList.ContainsKey("LibraryHd+") AndAlso ProductLicenceManager.ProductList("LibraryHd+") IsNot Nothing
     End Function
 
     Private Sub CvSyncRecordMobileControllerHost_OnProcedureStarted(ByVal sender As Object, ByVal e As System.EventArgs)

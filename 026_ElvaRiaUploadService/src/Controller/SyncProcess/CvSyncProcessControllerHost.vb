@@ -100,11 +100,11 @@ Namespace Controller.SyncProcess
                 ' last-sync time in place.
                 syncData.WriteLastSyncDateTimeUTC(DateTime.UtcNow)
             Catch exp As Threading.ThreadAbortException
-                OnProcedureAborted(New CvEventArgs(, exp))
+                OnProcedureAborted(New CvEventArgs(Nothing, exp))
                 Throw
             Catch ex As Exception
                 ServiceLog.RecordMessage(ex, , "{DE6AD93F-219A-4E9C-A5B6-9277A0F5BBBC}")
-                OnProcedureAborted(New CvEventArgs(, ex))
+                OnProcedureAborted(New CvEventArgs(Nothing, ex))
             Finally
                 ' Runs on every exit. controllers is Nothing if the failure came before
                 ' CreateControllers returned, and DisposeControllers accepts that.

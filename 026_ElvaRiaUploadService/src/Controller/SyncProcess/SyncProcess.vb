@@ -220,7 +220,7 @@ Namespace Controller.SyncProcess
 		''' </summary>
 		Private Sub StopMonitoring()
 			Try
-				For Each controller In controllerList
+				For Each controller As IScheduleInvoker In controllerList
 					Try
 						controller.Dispose()
 					Catch ex As ThreadAbortException

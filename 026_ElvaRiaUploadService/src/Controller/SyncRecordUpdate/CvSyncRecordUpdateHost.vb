@@ -249,7 +249,7 @@ Namespace Controller.SyncRecordUpdate
         ''' <returns></returns>
         ''' <remarks></remarks>
         Private Function DoesChapterNeedSync(ByVal chapter As FenviNor.ClkPackage.Chapter, ByVal checksum As Guid, ByVal location As ElvaRia.Upload.Components.Controller.Database.DataLocations) As Boolean
-            Return Me.GetService(Of ElvaRia.Upload.Components.Controller.Database.FileSyncManager).IsDataSync(checksum.ToUpper, True, location)
+            Return Me.GetService(Of ElvaRia.Upload.Components.Controller.Database.FileSyncManager).IsDataSync(checksum.ToString("N").ToUpper, True, location)
         End Function
 
         ''' <summary>
@@ -271,7 +271,7 @@ Namespace Controller.SyncRecordUpdate
             'Compute the converted file path
             Dim tempFileController As FenviNor.CvTempFileController = Me.GetService(Of FenviNor.CvTempFileController)
 
-            convFilePath = ElvaRia.Upload.Components.Data.FilePathFinder.GetConvertedFilePath(sourcePath, checksum.ToUpper, location, FenviNor.ClkPackage.ObjectType.Video)
+            convFilePath = ElvaRia.Upload.Components.Data.FilePathFinder.GetConvertedFilePath(sourcePath, checksum.ToString("N").ToUpper, location, FenviNor.ClkPackage.ObjectType.Video)
             convFileInfo = New IO.FileInfo(convFilePath)
 
             ' A zero-length file is treated as missing. The converted file is preferred over the
@@ -283,7 +283,7 @@ Namespace Controller.SyncRecordUpdate
 
                 Return destPath
             Else
-                convFilePath = ElvaRia.Upload.Components.Data.FilePathFinder.GetCachedFilePath(sourcePath, checksum.ToUpper, location)
+                convFilePath = ElvaRia.Upload.Components.Data.FilePathFinder.GetCachedFilePath(sourcePath, checksum.ToString("N").ToUpper, location)
                 convFileInfo = New IO.FileInfo(convFilePath)
 
                 If convFileInfo.Exists AndAlso convFileInfo.Length > 0 Then
