@@ -12,7 +12,6 @@ using System.Runtime.InteropServices;
 using System.Resources;
 using AxSHDocVw;
 using mshtml;
-using SHDocVw;
 using MsHtmHstInterop;
 
 namespace ElvaRia.Components.Net
@@ -76,7 +75,27 @@ namespace ElvaRia.Components.Net
 
         #region Events
 
-        public event ElvaRiaWebBrowserErrorHandler BrowserError;
+        private ElvaRiaWebBrowserErrorHandler m_evhBrowserError;
+        private ElvaRiaWebBrowserErrorEventArgs m_evUnheardError;
+
+        /// <summary>
+        /// A load failure is raised in the constructor, before anyone can subscribe, so an error
+        /// nobody heard is passed to the first handler as it subscribes.
+        /// </summary>
+        public event ElvaRiaWebBrowserErrorHandler BrowserError
+        {
+            add
+            {
+                m_evhBrowserError += value;
+                if (m_evUnheardError != null)
+                {
+                    ElvaRiaWebBrowserErrorEventArgs e = m_evUnheardError;
+                    m_evUnheardError = null;
+                    value(null, e);
+                }
+            }
+            remove { m_evhBrowserError -= value; }
+        }
         public event ElvaRiaWebBrowserDocumentCompletedHandler DocumentCompleted;
         public event ElvaRiaWebBrowserNavigatingHandler Navigating;
         public event ElvaRiaWebBrowserNavigationErrorHandler NavigationError;
@@ -422,11 +441,15 @@ namespace ElvaRia.Components.Net
 
         protected void OnBrowserError(ElvaRiaWebBrowserErrorEventArgs e)
         {
-            if (BrowserError != null)
+            if (m_evhBrowserError != null)
             {
                 // Handlers always get a null sender, so they cannot tell which control raised the
                 // event.
-                BrowserError(null, e);
+                m_evhBrowserError(null, e);
+            }
+            else
+            {
+                m_evUnheardError = e;
             }
         }
 

@@ -8,10 +8,8 @@ using System.Web;
 using System.Globalization;
 using XPTable.Models;
 using XPTable.Editors;
-using XPTable.Renderers;
 using XPTable.Events;
 using FenviNor;
-using ElvaRia.License;
 using ElvaRia.MediaStore.Components;
 using ElvaRia.MediaStore.Manager.Helpers;
 using System.Linq;
@@ -415,6 +413,9 @@ namespace ElvaRia.MediaStore.Manager
 					setStateWithException(DownloadItemState.Failed, new Exception(err));
 					return;
 				}
+				// The response holds the bytes from the seek offset on, so the whole length also
+				// counts the bytes already on disk.
+				ContentLength += BytesRead;
 			}
 			catch (Exception ex)
 			{
@@ -652,7 +653,7 @@ namespace ElvaRia.MediaStore.Manager
                     // then update the downloaded file's data
                     // int the package.
                     //
-                    pkg.ReadClk(filePath, ignore: false);
+                    pkg.ReadClk(filePath, extractContent: false);
                     string assetId = AssetId;
                     // This throws when the service returns no asset, which fails the whole import
                     // before anything is copied.
@@ -931,7 +932,7 @@ namespace ElvaRia.MediaStore.Manager
 
             using (ClkPackage pkg = new ClkPackage())
             {
-                pkg.ReadClk(filePath, ignore: false);
+                pkg.ReadClk(filePath, extractContent: false);
 
                 // An empty title after reading is taken to mean the file is unreadable. Throwing
                 // here makes BeginImportToShareFolder mark the item Failed.

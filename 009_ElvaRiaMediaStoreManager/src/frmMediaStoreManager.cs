@@ -13,11 +13,9 @@ using ElvaRia.Components.CommonFolder;
 using ElvaRia.Components.Configuration;
 using ElvaRia.Components.Net;
 using ElvaRia.MediaStore.Components.DownloadManager;
-using ElvaRia.MediaStore.Components.MediaStoreUtilities;
 using ElvaRia.MediaStore.Manager.Enums;
 using ElvaRia.MediaStore.Manager.Helpers;
 using ElvaRia.MediaStore.Manager.StoreService;
-using ElvaRia.Base;
 
 
 using FenviNor;
@@ -217,6 +215,7 @@ namespace ElvaRia.MediaStore.Manager
             this.picDownloads.Size = new System.Drawing.Size(95, 33);
             this.picDownloads.TabIndex = 4;
             this.picDownloads.TabStop = false;
+            this.picDownloads.Click += new System.EventHandler(this.lblDownloads_Click);
             // 
             // picScrollMove
             // 
@@ -233,6 +232,10 @@ namespace ElvaRia.MediaStore.Manager
             this.lblDragHandle.Name = "lblDragHandle";
             this.lblDragHandle.Size = new System.Drawing.Size(100, 23);
             this.lblDragHandle.TabIndex = 2;
+            this.lblDragHandle.Click += new System.EventHandler(this.lblDragHandle_Click);
+            this.lblDragHandle.MouseDown += new System.Windows.Forms.MouseEventHandler(this.lblDragHandle_MouseDown);
+            this.lblDragHandle.MouseUp += new System.Windows.Forms.MouseEventHandler(this.lblDragHandle_MouseUp);
+            this.lblDragHandle.MouseMove += new System.Windows.Forms.MouseEventHandler(this.lblDragHandle_MouseMove);
             // 
             // pnlBrowserPanel
             // 
@@ -1092,6 +1095,8 @@ namespace ElvaRia.MediaStore.Manager
         {
             lblCurtain.Show();
             picLoading.Show();
+            lblMessage.Text = Model.ErrorMessage;
+            lblMessage.Show();
 
             if (showAjaxLoader)
             {

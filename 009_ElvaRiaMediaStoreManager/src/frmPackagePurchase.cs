@@ -1,8 +1,5 @@
 using System.Windows.Forms;
-using ElvaRia.Base;
-using ElvaRia.Base.Logging;
 using ElvaRia.MediaStore.Components;
-using ElvaRia.MediaStore.Manager.Base;
 using ElvaRia.MediaStore.Manager.Enums;
 using ElvaRia.MediaStore.Manager.StoreService;
 using Microsoft.VisualBasic;
