@@ -1,6 +1,5 @@
 using System;
 using FenviNor.Log;
-using ElvaRia.Upload.Components.WebServices;
 using System.IO;
 
 namespace CaptureAndConvertUtility
@@ -19,6 +18,16 @@ namespace CaptureAndConvertUtility
             this.FilePrefix = "CacLog";
             // Trace output is also routed into these log files.
             this.AddToTraceListener = true;  // This is for backward compatibility: so that System.Diagnoistics.Trace is logged into log files directly
+        }
+
+        /// <summary>
+        /// The shared logger of this kind, as the processors call it on the class.
+        /// </summary>
+        public static LoggerBase Logger { get { return LoggerManager<CvLogger>.Logger; } }
+
+        public static void RecordMessage(Exception ex, string message, string traceCode)
+        {
+            LoggerManager<CvLogger>.RecordMessage(ex, message, traceCode);
         }
 
         protected override void AssignAdditionalLogWriter()

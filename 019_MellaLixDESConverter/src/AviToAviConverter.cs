@@ -9,6 +9,11 @@ namespace MellaLix.DESConverter
 	public partial class AviToAviConverter : VideoConverter
 	{		
 		private bool				disposed;
+
+		public AviToAviConverter(ClipEntry[] srcClipEntries, string targetClipName, SupportedCompressors videoCompressor, ConvertPath convertPath)
+			: base(srcClipEntries, targetClipName, videoCompressor, convertPath)
+		{
+		}
 		#region IDisposable Implementation
 		/// <summary> 
 		/// Clean up any resources being used.

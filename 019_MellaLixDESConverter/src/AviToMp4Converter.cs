@@ -7,6 +7,11 @@ namespace MellaLix.DESConverter
     {
         private bool disposed = false;
 
+        public AviToMp4Converter(ClipEntry[] srcClipEntries, string targetClipName, SupportedCompressors videoCompressor, ConvertPath convertPath)
+            : base(srcClipEntries, targetClipName, videoCompressor, convertPath)
+        {
+        }
+
         /// <summary>
         /// base.Dispose sits in finally so it runs even if derived cleanup throws. On repeat calls
         /// the base is skipped, but the completion trace is still written.

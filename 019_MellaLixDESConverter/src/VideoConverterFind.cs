@@ -54,6 +54,39 @@ namespace MellaLix.DESConverter
         }
 
         /// <summary>
+        /// Checks the source clips and finds the convert path from the first kept clip's streams
+        /// to the target compressor and extension. False with msg set when a clip is refused, no
+        /// clip is kept or the path is not supported.
+        /// </summary>
+        public unsafe bool FindConvertPath(ref String msg)
+        {
+	        bool sameVideoSubType = false;
+	        bool sameAudioSubType = false;
+	        if (!ValidateSourceClip(this.srcClipNames, ref msg, &sameVideoSubType, &sameAudioSubType))
+		        return false;
+	        if (this.srcClipEntries.Count == 0)
+	        {
+		        msg = VideoConverterMessages.SourceClipContainsNoStream;
+		        return false;
+	        }
+	        ClipEntry first = (ClipEntry)this.srcClipEntries[0];
+	        if (ConvertPath.supportedConvertPaths == null)
+		        ConvertPath.GetSupportedConvertPaths();
+	        this.currentConvertPath = new ConvertPath(first.GetVideoStreamSubtype().ToString(),
+	                                                  first.ContainsAudioStream() ? first.GetAudioStreamSubtype().ToString() : "NULL",
+	                                                  (int)this.videoCompressor,
+	                                                  System.IO.Path.GetExtension(this.targetClipName).ToLower());
+	        this.currentConvertPath.CreateConvertPath();
+	        if (!this.currentConvertPath.IsCurrentConvertPathSupported())
+	        {
+		        msg = VideoConverterMessages.UnsupportedConvertPath;
+		        return false;
+	        }
+	        this.currentConvertPath.SetUseSmartRecompression(sameVideoSubType);
+	        return true;
+        }
+
+        /// <summary>
         /// Entries are disposed only when disposing is true. The list is then cleared, so a second
         /// call disposes nothing. The disposed flag is set on both paths.
         /// </summary>

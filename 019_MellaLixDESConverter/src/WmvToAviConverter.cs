@@ -7,6 +7,11 @@ namespace MellaLix.DESConverter
     {
         private bool disposed = false;
 
+        public WmvToAviConverter(ClipEntry[] srcClipEntries, string targetClipName, SupportedCompressors videoCompressor, ConvertPath convertPath)
+            : base(srcClipEntries, targetClipName, videoCompressor, convertPath)
+        {
+        }
+
 
         /// <summary>
         /// base.Dispose runs in finally even if derived cleanup throws. The completion trace is

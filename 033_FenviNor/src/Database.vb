@@ -40,7 +40,7 @@ Public Class Database
     ''' <summary>
     ''' Loads the rows of sql into table tableName of ds, returns the number of rows added.
     ''' </summary>
-    Public Function Fill(ByVal ds As DataSet, ByVal tableName As String, ByVal sql As String) As Integer
+    Public Function Fill(ByRef ds As DataSet, ByVal tableName As String, ByVal sql As String) As Integer
         If Me.isDisposed Then
             Throw New ObjectDisposedException(Me.GetType().Name)
         End If

@@ -377,7 +377,7 @@ namespace SimpleTaskProcessor
                 }
                 else
                 {
-                    rlt = string.Format("{0}->{1}", this.GetCategoryPath(lpCate.Parent), lpCate.Title);
+                    rlt = string.Format("{0}->{1}", this.GetCategoryPath((CvCategory)lpCate.Parent), lpCate.Title);
                 }
             }
 

@@ -55,7 +55,7 @@ Namespace ElvaRia.Upload.Components
     End Interface
 
     Public Interface IProgressDisplayer
-        Property Message() As String
+        Inherits IDisplayer
         Property Progress() As Double
     End Interface
 
@@ -105,7 +105,7 @@ Namespace ElvaRia.Upload.Components
         ''' Takes the token, waiting at most timeout milliseconds (Timeout.Infinite waits for
         ''' ever); False when it stayed taken.
         ''' </summary>
-        Public Shared Function AcquireAccess(ByRef token As Integer, ByVal timeout As Integer) As Boolean
+        Public Shared Function AcquireAccess(ByRef token As Integer, Optional ByVal timeout As Integer = Threading.Timeout.Infinite) As Boolean
             Dim waited As New Stopwatch()
             waited.Start()
             Do

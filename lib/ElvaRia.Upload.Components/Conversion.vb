@@ -9,11 +9,16 @@ Namespace ElvaRia.Upload.Components.Conversion
     ''' <summary>
     ''' Raised by the conversion engine when it fails.
     ''' </summary>
+    <Serializable()>
     Public Class AlroTiaError
         Inherits ApplicationException
 
         Public Sub New(ByVal message As String, Optional ByVal innerException As Exception = Nothing)
             MyBase.New(message, innerException)
+        End Sub
+
+        Protected Sub New(ByVal info As System.Runtime.Serialization.SerializationInfo, ByVal context As System.Runtime.Serialization.StreamingContext)
+            MyBase.New(info, context)
         End Sub
     End Class
 
@@ -27,9 +32,6 @@ Namespace ElvaRia.Upload.Components.Conversion
             ProfileLocalCnv = 1
         End Enum
 
-        Public Class GraphSettings
-            Public Property EnableCustomizedProfile As Boolean
-        End Class
 
         Private Const PROFILE_FILE_NAME As String = "Profiles.xml"
 
@@ -48,9 +50,9 @@ Namespace ElvaRia.Upload.Components.Conversion
             File.Copy(source, ProfileConfigureFilePath, True)
         End Sub
 
-        Public Shared Function GetGraphSettings() As GraphSettings
+        Public Shared Function GetGraphSettings() As ConversionGraphSettings
             Dim root = LoadProfiles()
-            Return New GraphSettings With {.EnableCustomizedProfile = root IsNot Nothing AndAlso CStr(root.@EnableCustomizedProfile) = "true"}
+            Return New ConversionGraphSettings With {.EnableCustomizedProfile = root IsNot Nothing AndAlso CStr(root.@EnableCustomizedProfile) = "true"}
         End Function
 
         ''' <summary>
@@ -67,6 +69,10 @@ Namespace ElvaRia.Upload.Components.Conversion
             If Not File.Exists(ProfileConfigureFilePath) Then Return Nothing
             Return XElement.Load(ProfileConfigureFilePath)
         End Function
+    End Class
+
+    Public Class ConversionGraphSettings
+        Public Property EnableCustomizedProfile As Boolean
     End Class
 
     Public Class CvMediaConvertFactory

@@ -38,6 +38,17 @@ Namespace ElvaRia.Upload.Components.Controller.Database
         MediumRes = 43
         MediumResHigh = 44
         HighRes = 45
+        [Default] = 50
+        US = 51
+        ' Where cached copies and online formats of a record are kept.
+        Preview1 = 52
+        Preview2 = 53
+        Preview3 = 54
+        Preview4 = 55
+        Mobile = 56
+        Tablet = 57
+        Online = 58
+        Padding01 = 59
     End Enum
 
     ''' <summary>

@@ -14,6 +14,8 @@ Namespace ElvaRia.Upload.Components.au.com.elvaria.home
     Public Class CustomerInfo
         Public Property CustomerGuid As Guid
         Public Property CustomerName As String
+        Public Property CountryCode As String
+        Public Property CustomerCrmId As Integer
     End Class
 
     ''' <summary>

@@ -9,7 +9,6 @@ using CaptureAndConvert.Graphs;
 using ElvaRia.Components.MediaEditor;
 using FenviNor;
 using FenviNor.Log;
-using ElvaRia.Upload.Service;
 using ElvaRia.Upload.Components.Conversion;
 using ElvaRia.Upload;
 using ElvaRia.Components.MediaEditor.VideoConversion;

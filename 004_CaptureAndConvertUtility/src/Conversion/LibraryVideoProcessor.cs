@@ -8,7 +8,6 @@ using CaptureAndConvert.Utilities;
 using CaptureAndConvertUtility.Conversion;
 using FenviNor;
 using FenviNor.Log;
-using ElvaRia.Upload.Components.WebServices;
 
 using System.IO;
 namespace CaptureAndConvertUtility.Conversion
