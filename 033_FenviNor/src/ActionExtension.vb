@@ -8,6 +8,11 @@ Imports FenviNor.Log
 ''' </summary>
 Public Module ActionExtension
 
+    ''' <summary>
+    ''' The program's main window, given before it is shown.
+    ''' </summary>
+    Public Property BaseForm As System.Windows.Forms.Form
+
     <Extension()>
     Public Sub TryToDo(ByVal action As Action)
         Try

@@ -392,6 +392,15 @@ Partial Public Class ClkPackage
 		Dim hdlSubtitle As ClkPackage.ChapterSubtitle
 		Dim hdlThumbnail As ClkPackage.AttachedFile
 
+		''' <summary>
+		''' The chapter's place in its record's order.
+		''' </summary>
+		Public ReadOnly Property ToI As Integer
+			Get
+				Return Number
+			End Get
+		End Property
+
 		Property Time() As Integer
 			Set(value As Integer)
 				intDuration = value

@@ -44,6 +44,21 @@ Partial Public Class ClkPackage
 		' A course (flex icon course) keeps its chapters' titles in "Title" and their parent in VideoID.
 		Course = 2
 		TYPE_FLEX_ICON_COURSE = Course
+		WbtExe = Course
+		Record = Video
+		VideoFile = Video
+		VideoPresentation = Video
+		AudioPresentation = Audio
+		AudioObject = Audio
+		Images = ImageCollection
+		Image_Package = ImageCollection
+		PowerPointSlides = 7
+		RelatedDocument = 8
+		' Library tree nodes that are no records; their names make the nodes' keys.
+		Category = 100
+		Content = 101
+		Series = 102
+		CLK_PRESENTATION = Series
 	End Enum
 
 	''' <summary>
@@ -93,6 +108,15 @@ Partial Public Class ClkPackage
 	Public Enum Status As Integer
 		HasReadyCache = CvDbConstants.HomeStatus.Cached
 	End Enum
+
+	''' <summary>
+	''' The record part of this package.
+	''' </summary>
+	Public ReadOnly Property CvdbRecord As CvdbRecord
+		Get
+			Return Me
+		End Get
+	End Property
 
 	Public Class Record
 		<Flags()>

@@ -12,6 +12,12 @@ Public Class CvCategory
 
     Public Property Parent() As ICvCategory Implements ICvCategory.Parent
     Public Property ID() As Integer Implements ICvCategory.ID
+    Public ReadOnly Property Name() As String
+        Get
+            Return Title
+        End Get
+    End Property
+
     Public Property Title() As String Implements ICvCategory.Title
     Public Property HomeStatus() As Integer Implements ICvCategory.HomeStatus
     Public Property PermissionValue() As Integer Implements ICvCategory.PermissionValue

@@ -33,6 +33,19 @@ Public Class CvNetEx
         End Using
     End Function
 
+    ''' <summary>
+    ''' The installed service of that name, Nothing when there is none.
+    ''' </summary>
+    Public Function GetServiceController(ByVal serviceName As String) As System.ServiceProcess.ServiceController
+        For Each service As System.ServiceProcess.ServiceController In System.ServiceProcess.ServiceController.GetServices()
+            If String.Equals(service.ServiceName, serviceName, StringComparison.OrdinalIgnoreCase) Then
+                Return service
+            End If
+            service.Dispose()
+        Next
+        Return Nothing
+    End Function
+
     Public Function GetLibraryServerDatabasePath() As String
         If IsLocalLibraryServer() Then
             Return GetLibraryValue(CvRegConstants.LIBRARY_LOCAL_DATABASE_PATH)

@@ -3,7 +3,7 @@ Imports System.Net.Sockets
 Imports System.IO
 Imports System.Threading
 Imports FenviNor.Log
-Friend Class SyncSocket
+Public Class SyncSocket
     Implements IDisposable
 #Region "IDisposable Support"
     'To detect redundant calls
@@ -46,6 +46,13 @@ Friend Class SyncSocket
     Public Sub New(ByVal lpServerIP As String)
         cntServerIP = lpServerIP
         cntClient = Nothing
+    End Sub
+
+    ''' <summary>
+    ''' The data path of the library server is not needed by the connection itself.
+    ''' </summary>
+    Public Sub New(ByVal lpServerIP As String, ByVal dataPath As String)
+        Me.New(lpServerIP)
     End Sub
     Friend Function TestConnection(ByVal lpStrIpAddr As String) As Boolean
         Try
@@ -140,7 +147,7 @@ Friend Class SyncSocket
         End Try
         Return vsResult
     End Function
-    Friend Function StartConnection20() As String
+    Public Function StartConnection20() As String
         cntClient = ConnectToServer()
         Dim vsResult As String = ""
         If cntClient Is Nothing Then Return vsResult
