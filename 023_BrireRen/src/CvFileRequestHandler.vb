@@ -145,7 +145,7 @@ Friend Class CvFileRequestHandler
 
         Dim sqlCategory As String = Nothing
 
-        Dim library As New ElvaRia.Data.Local.Database
+        Dim library As New Database
         Dim oleConn As OleDbConnection = library.GetConnection()
 
         Dim xmlDoc As XmlDocument = Nothing
@@ -319,7 +319,7 @@ Friend Class CvFileRequestHandler
 
         Dim sqlVideo As String = Nothing
 
-        Dim library As New ElvaRia.Data.Local.Database
+        Dim library As New Database
         Dim oleConn As OleDbConnection = library.GetConnection()
 
         Dim xmlDoc As XmlDocument = Nothing

@@ -131,7 +131,7 @@ Friend Class CvHomeServiceController
             If Not String.IsNullOrEmpty(scheduleFilePath) AndAlso IO.File.Exists(scheduleFilePath) Then
                 Dim scheduleSetting As ScheduleSettings = manager.GetScheduleSettings(scheduleFilePath)
                 If scheduleSetting IsNot Nothing Then
-                    Return scheduleSetting.Frequency <> ScheduleType.Never
+                    Return scheduleSetting.Frequency <> ScheduleFrequency.Never
                 End If
             End If
         End Using

@@ -235,9 +235,9 @@ Class CvVideoDetailsAdapter
             ' Flag bits are tested in SQL as (HomeStatus \ bit) MOD 2 = 1. E.g. 36 \ 4 = 9 is odd,
             ' so bit 4 is set, and 36 \ 32 = 1, so bit 32 is set.
             If ElvaRia.Settings.Default.EnableWirelessGenerator Then
-                strSql = String.Format("SELECT * FROM CV_Videos WHERE ObjectTypeID=1 AND (((HomeStatus \ {0}) MOD 2 = 1 AND (HomeStatus \ {1}) MOD 2 = 1) OR (HomeStatus \ {2}) MOD 2 = 1) " & CInt(1), 4, 32)
+                strSql = String.Format("SELECT * FROM CV_Videos WHERE ObjectTypeID=1 AND (((HomeStatus \ {0}) MOD 2 = 1 AND (HomeStatus \ {1}) MOD 2 = 1) OR (HomeStatus \ {2}) MOD 2 = 1) ", CInt(1), 4, 32)
             Else
-                strSql = String.Format("SELECT * FROM CV_Videos WHERE ObjectTypeID=1 AND (HomeStatus \ {0}) MOD 2 = 1 AND (HomeStatus \ {1}) MOD 2 = 1 " & CInt(1), 4)
+                strSql = String.Format("SELECT * FROM CV_Videos WHERE ObjectTypeID=1 AND (HomeStatus \ {0}) MOD 2 = 1 AND (HomeStatus \ {1}) MOD 2 = 1 ", CInt(1), 4)
             End If
 
 

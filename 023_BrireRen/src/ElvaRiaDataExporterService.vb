@@ -260,7 +260,7 @@ Public Class ElvaRiaDataExporterService
             dtImageCollection.Columns.Add("Description")
             dtImageCollection.Columns.Add("Subject")
 
-            Dim RenvoVelServerDb As New RenvoVelHelper.Database
+            Dim RenvoVelServerDb As New Database
             cn = RenvoVelServerDb.GetConnection()
             cn.Open()
 

@@ -805,7 +805,7 @@ Public Class Service1
 
             For Each record As CvdbRecord In cvdbRecords
                 ' Only Image_Package records are checked, and all others are kept.
-                If (record.Package_Type <> FenviNor.ClkPackage.ObjectType.Image_Package) Then
+                If (record.Package_Type <> FenviNor.ClkPackage.ObjectType.ImageCollection) Then
                     Continue For
                 End If
 
@@ -960,8 +960,15 @@ Public Class Service1
     ''' stopped.
     ''' </summary>
     Private Sub stopServer()
-        Dim ServicesToCheck() As ServiceProcess.ServiceController = _
-            System.ServiceProcess.ServiceController.GetServices()
+        Dim ServicesToCheck() As ServiceProcess.ServiceController
+        Try
+            ServicesToCheck = System.ServiceProcess.ServiceController.GetServices()
+        Catch ex As NotImplementedException
+            ' mono-service has no service manager to ask: the service stops itself (OnStop runs).
+            Me.Stop()
+            ServerLog.Log("ElvaRia Publisher Service stopped")
+            Exit Sub
+        End Try
         Dim ServiceToControl As ServiceProcess.ServiceController
         For Each ServiceToControl In ServicesToCheck
 

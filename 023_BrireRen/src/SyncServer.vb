@@ -812,7 +812,7 @@ Class SyncServer
 
     Private Sub SendCurrentProfileName(ByVal handler As Socket)
         Try
-            Dim binaryData As Byte() = BitConverter.GetBytes(CInt(ElvaRia.Components.ProfileManager.Configuration.CurrentProfile))
+            Dim binaryData As Byte() = BitConverter.GetBytes(CInt(ElvaRia.Components.ProfileManager.Configuration.ServerProfile))
 
             handler.Send(binaryData)
         Catch ex As Exception
@@ -826,7 +826,7 @@ Class SyncServer
         If Not String.IsNullOrEmpty(instruction(1)) Then
             profileType = CInt([Enum].Parse(GetType(ElvaRia.Components.ProfileManager.Profiles), instruction(1)))
         Else
-            profileType = ElvaRia.Components.ProfileManager.Configuration.CurrentProfile
+            profileType = ElvaRia.Components.ProfileManager.Configuration.ServerProfile
         End If
 
         Dim baseInstallPath As String = ""
@@ -2395,9 +2395,9 @@ Class SyncServer
             Dim xmlData As Byte() = Nothing
 
             If Search.CvLibraryContentUsageManager.RankingEnabled Then
-                Data.CvLibraryXmlCache.GetIndexSearchXml(cmd, permissionValue, username, searchKeywordList, searchFieldList)
+                xmlData = Data.CvLibraryXmlCache.GetIndexSearchXml(cmd, permissionValue, username, searchKeywordList, searchFieldList)
             Else
-                Data.CvLibraryXmlCache.GetIndexSearchXml(cmd, permissionValue, searchKeywordList, searchFieldList)
+                xmlData = Data.CvLibraryXmlCache.GetIndexSearchXml(cmd, permissionValue, searchKeywordList, searchFieldList)
             End If
             If xmlData IsNot Nothing Then
                 handler.Send(xmlData)

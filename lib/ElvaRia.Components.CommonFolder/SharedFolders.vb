@@ -43,8 +43,9 @@ Namespace ElvaRia.Components.CommonFolder
         End Function
 
 #Region "IConvertible (the folder number)"
+        ' Int32, so Visual Basic's CInt(Object) reads the number through ToInt32.
         Private Function GetTypeCode() As TypeCode Implements IConvertible.GetTypeCode
-            Return TypeCode.Object
+            Return TypeCode.Int32
         End Function
         Private Function ToInt32(provider As IFormatProvider) As Integer Implements IConvertible.ToInt32
             Return FolderId

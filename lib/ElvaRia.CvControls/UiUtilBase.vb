@@ -86,6 +86,23 @@ Namespace ElvaRia.CvControls
             Return CType(value, T)
         End Function
 
+        ''' <summary>Reads a property of the target on its UI thread, untyped (Nothing when the control is gone).</summary>
+        Public Shared Function GetControlProperty(ByVal target As Control, ByVal propertyName As String) As Object
+            Return GetControlProperty(Of Object)(target, propertyName)
+        End Function
+
+        ''' <summary>Sets the target's Text to e.Value on its UI thread.</summary>
+        Public Shared Sub UpdateControlTextContent(ByVal target As Control, ByVal e As UiEventArgs)
+            If e Is Nothing Then Return
+            UpdateControlContent(target, New UiEventArgs("Text", Nothing, If(e.Value Is Nothing, String.Empty, e.Value.ToString()), e.RefreshControl))
+        End Sub
+
+        ''' <summary>Calls the target's parameterless method e.ActionName on its UI thread.</summary>
+        Public Shared Sub PerformControlAction(ByVal target As Control, ByVal e As UiEventArgs)
+            If e Is Nothing Then Return
+            UpdateControlContent(target, New UiEventArgs(Nothing, e.ActionName, Nothing, e.RefreshControl))
+        End Sub
+
         Private Shared Function ReadProperty(ByVal target As Control, ByVal propertyName As String) As Object
             Return target.GetType().InvokeMember(propertyName, BindingFlags.GetProperty Or BindingFlags.Public Or BindingFlags.Instance, Nothing, target, New Object() {})
         End Function

@@ -353,6 +353,20 @@ Namespace ElvaRia.Data.Local
             ApplyToRecordsOf(categoryId, permissionValue)
         End Sub
 
+        ''' <summary>Moves one record into a category, with the category's permission.</summary>
+        Public Sub MoveRecord(ByVal recordId As Integer, ByVal destinationCategoryId As Integer, ByVal permissionValue As Integer)
+            Dim record = CType(FindRow(RawData.CV_Videos, recordId), ElvaRiaVideo.CV_VideosRow)
+            If record Is Nothing Then Throw New ArgumentException(String.Format("Record {0} is not loaded.", recordId))
+            record.CategoryID = destinationCategoryId
+            record.PermissionValue = permissionValue
+            Save(RawData.CV_Videos)
+        End Sub
+
+        ''' <summary>Deletes an (emptied) category.</summary>
+        Public Sub RemoveCategory(ByVal categoryId As Integer)
+            DeleteRow(RawData.CV_Categories, categoryId)
+        End Sub
+
         ''' <summary>Moves the records of a category into another category, with its permission.</summary>
         Public Sub MoveRecordContent(ByVal categoryId As Integer, ByVal destinationCategoryId As Integer, ByVal permissionValue As Integer, ByVal homeStatus As Integer)
             For Each record In RawData.CV_Videos.Where(Function(r) r.RowState <> DataRowState.Deleted AndAlso r.CategoryID = categoryId).ToList()

@@ -257,3 +257,195 @@ Namespace ElvaRia.Upload.Components.Extensions
     End Module
 
 End Namespace
+
+Namespace ElvaRia.Upload.Components
+
+    Partial Public Class VideoUtility
+
+        ''' <summary>
+        ''' The play length of an audio file in seconds (milliseconds when inMilliseconds is set):
+        ''' MP4/M4A from the movie header, MP3 from its first frame's bit rate over the file's audio
+        ''' bytes; 0 when it can't be read.
+        ''' </summary>
+        Public Shared Function GetAudioDuration(ByVal filePath As String, Optional ByVal inMilliseconds As Boolean = False) As Double
+            Dim seconds As Double = 0
+            Select Case System.IO.Path.GetExtension(filePath).ToLowerInvariant()
+                Case ".mp4", ".m4a"
+                    seconds = GetVideoDuration(filePath, False)
+                Case ".mp3"
+                    seconds = GetMp3Duration(filePath)
+            End Select
+            Return If(inMilliseconds, seconds * 1000, seconds)
+        End Function
+
+        Private Shared ReadOnly Mp3Mpeg1Layer3Bitrates As Integer() = {0, 32, 40, 48, 56, 64, 80, 96, 112, 128, 160, 192, 224, 256, 320, 0}
+        Private Shared ReadOnly Mp3Mpeg2Layer3Bitrates As Integer() = {0, 8, 16, 24, 32, 40, 48, 56, 64, 80, 96, 112, 128, 144, 160, 0}
+
+        ''' <summary>Constant bit rate estimate: audio bytes (after an ID3v2 tag) * 8 / bit rate of the first frame.</summary>
+        Private Shared Function GetMp3Duration(ByVal filePath As String) As Double
+            Dim data As Byte() = File.ReadAllBytes(filePath)
+            Dim start As Integer = 0
+            If data.Length > 10 AndAlso data(0) = AscW("I"c) AndAlso data(1) = AscW("D"c) AndAlso data(2) = AscW("3"c) Then
+                start = 10 + ((data(6) And &H7F) << 21 Or (data(7) And &H7F) << 14 Or (data(8) And &H7F) << 7 Or (data(9) And &H7F))
+            End If
+            For index As Integer = start To data.Length - 4
+                If data(index) = &HFF AndAlso (data(index + 1) And &HE6) = &HE2 Then
+                    Dim mpeg1 As Boolean = (data(index + 1) And &H8) <> 0
+                    Dim bitrateIndex As Integer = data(index + 2) >> 4
+                    Dim kbps As Integer = If(mpeg1, Mp3Mpeg1Layer3Bitrates(bitrateIndex), Mp3Mpeg2Layer3Bitrates(bitrateIndex))
+                    If kbps = 0 Then Continue For
+                    Return (data.Length - index) * 8.0 / (kbps * 1000.0)
+                End If
+            Next
+            Return 0
+        End Function
+
+        ''' <summary>The link without its query (signature, expiry), e.g. for the file name it names.</summary>
+        Public Shared Function GetUriWithoutQuery(ByVal link As String) As Uri
+            Dim uri As New Uri(link)
+            Return New Uri(uri.GetLeftPart(UriPartial.Path))
+        End Function
+
+        ''' <summary>What a signed video download link names: quality folder, file name and expiry.</summary>
+        Public Class VideoDownloadFileInfo
+            Public Property FileName As String
+            ''' <summary>The frame height of the folder the file is in ("720" in .../720/x.mp4); 0 when none.</summary>
+            Public Property Quality As Integer
+            ''' <summary>The link's Expires value (Unix seconds); 0 when absent.</summary>
+            Public Property Expires As Long
+        End Class
+
+        Public Shared Function ParseVideoDownloadLink(ByVal link As String) As VideoDownloadFileInfo
+            Dim uri As New Uri(link)
+            Dim result As New VideoDownloadFileInfo With {.FileName = System.IO.Path.GetFileName(uri.AbsolutePath)}
+            Dim segments As String() = uri.AbsolutePath.Trim("/"c).Split("/"c)
+            If segments.Length >= 2 Then
+                Dim quality As Integer
+                If Integer.TryParse(segments(segments.Length - 2), quality) Then result.Quality = quality
+            End If
+            For Each pair As String In uri.Query.TrimStart("?"c).Split("&"c)
+                Dim parts As String() = pair.Split("="c)
+                Dim expires As Long
+                If parts.Length = 2 AndAlso String.Equals(parts(0), "Expires", StringComparison.OrdinalIgnoreCase) AndAlso Long.TryParse(parts(1), expires) Then result.Expires = expires
+            Next
+            Return result
+        End Function
+
+    End Class
+
+End Namespace
+
+Namespace ElvaRia.Upload.Components.Controller.Configuration
+
+    Partial Public Class CacheServerInfoManager
+
+        ''' <summary>This computer's full DNS name (host.domain), or its host name when it is in no domain.</summary>
+        Public Shared Function GetDefaultHostName() As String
+            Dim domain As String = GetComputerDomain()
+            Dim host As String = System.Net.Dns.GetHostName()
+            Return If(domain Is Nothing, host, String.Format("{0}.{1}", host, domain))
+        End Function
+
+        ''' <summary>The DNS domain this computer is in; Nothing when it is in none.</summary>
+        Public Shared Function GetComputerDomain() As String
+            Dim domain As String = System.Net.NetworkInformation.IPGlobalProperties.GetIPGlobalProperties().DomainName
+            Return If(String.IsNullOrEmpty(domain), Nothing, domain)
+        End Function
+
+        ''' <summary>Stores the address players use for the local cache server (HKLM ...\ElvaRia Home CacheServerAddress).</summary>
+        Public Sub SetDefaultCacheServerAddress(ByVal address As String)
+            Using key As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.CreateSubKey(FenviNor.CvRegConstants.HOME_KEY_NAME)
+                key.SetValue(FenviNor.CvRegConstants.HOME_LOCAL_SERVER_ADDRESS, If(address, String.Empty))
+            End Using
+        End Sub
+
+    End Class
+
+End Namespace
+
+Namespace ElvaRia.Upload.Components.Net
+
+    ''' <summary>A user name and password in clear (for the proxy configuration file).</summary>
+    Public Class PlainCredential
+        Public Property Domain As String
+        Public Property UserName As String
+        Public Property Password As String
+    End Class
+
+    Public Class ProxyServerInfo
+        Public Property Address As String
+        Public Property Port As Integer
+        Public Property BypassOnLocal As Boolean
+    End Class
+
+    Public Class AutomaticConfigurationScriptInfo
+        Public Property ScriptPath As String
+        Public Property BypassOnLocal As Boolean
+    End Class
+
+    ''' <summary>The library server's proxy settings, which its services read from ProxyManager.ConfigurationFilePath.</summary>
+    Public Class ProxyConfiguration
+        Public Property UseProxy As Boolean
+        Public Property ManualProxy As ProxyServerInfo
+        Public Property UseAutoConfiguredScript As Boolean
+        Public Property AutomaticConfigurationScriptInfo As AutomaticConfigurationScriptInfo
+        Public Property UseDefaultCredential As Boolean
+        Public Property LibraryCredential As PlainCredential
+    End Class
+
+    Public NotInheritable Class ProxyManager
+
+        ''' <summary>CommonApplicationData\ElvaRia\ProxyConfiguration.xml</summary>
+        Public Shared ReadOnly Property ConfigurationFilePath As String
+            Get
+                Return System.IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "ElvaRia", "ProxyConfiguration.xml")
+            End Get
+        End Property
+
+        Public Shared Sub SaveProxyConfiguration(ByVal configuration As ProxyConfiguration)
+            Directory.CreateDirectory(System.IO.Path.GetDirectoryName(ConfigurationFilePath))
+            Dim serializer As New System.Xml.Serialization.XmlSerializer(GetType(ProxyConfiguration))
+            Using stream As FileStream = File.Create(ConfigurationFilePath)
+                serializer.Serialize(stream, configuration)
+            End Using
+        End Sub
+
+        Public Shared Function LoadProxyConfiguration() As ProxyConfiguration
+            If Not File.Exists(ConfigurationFilePath) Then Return Nothing
+            Dim serializer As New System.Xml.Serialization.XmlSerializer(GetType(ProxyConfiguration))
+            Using stream As FileStream = File.OpenRead(ConfigurationFilePath)
+                Return CType(serializer.Deserialize(stream), ProxyConfiguration)
+            End Using
+        End Function
+    End Class
+
+End Namespace
+
+Namespace ElvaRia.Upload.Components.Conversion
+
+    Partial Public Class RecordResolutionResolver
+
+        ''' <summary>The quality a frame height is offered in (fileType is kept for the caller's log; the bucket depends on height only).</summary>
+        Public Function GetHighestQualityLocation(ByVal frameHeight As Integer, ByVal fileType As String) As Controller.Database.DataLocations
+            If frameHeight >= 1080 Then Return Controller.Database.DataLocations.Cv_1080p
+            If frameHeight >= 720 Then Return Controller.Database.DataLocations.Cv_720p
+            If frameHeight >= 480 Then Return Controller.Database.DataLocations.Cv_480p
+            If frameHeight >= 360 Then Return Controller.Database.DataLocations.Cv_360p
+            Return Controller.Database.DataLocations.Cv_240p
+        End Function
+
+        ''' <summary>The frame height of a quality location (1080 for Cv_1080p ...); 0 for other locations.</summary>
+        Public Function GetResolutionByDataLocation(ByVal location As Controller.Database.DataLocations) As Integer
+            Select Case location
+                Case Controller.Database.DataLocations.Cv_1080p : Return 1080
+                Case Controller.Database.DataLocations.Cv_720p : Return 720
+                Case Controller.Database.DataLocations.Cv_480p : Return 480
+                Case Controller.Database.DataLocations.Cv_360p : Return 360
+                Case Controller.Database.DataLocations.Cv_240p : Return 240
+                Case Else : Return 0
+            End Select
+        End Function
+
+    End Class
+
+End Namespace

@@ -213,3 +213,15 @@ namespace ElvaRia.Upload.Forms.ServerConnection.Models
         public bool ShareCreated { get; set; }
     }
 }
+
+namespace ElvaRia.Upload.Forms
+{
+    /// <summary>Log category of the upload forms: its logger is shared with the host's main logger.</summary>
+    public class CvLogger : FenviNor.Log.LoggerBase
+    {
+    }
+
+    public class CvLog : FenviNor.Log.LoggerManager<CvLogger>
+    {
+    }
+}

@@ -3,7 +3,7 @@ Imports FenviNor
 
 Namespace Data
     Friend Module LibraryDataSourceQuery
-        Public Sub LoadAdditionalTables(ByVal datasource As LibraryDataSource, ByVal dbConn As Database)
+        Public Sub LoadAdditionalTables(ByVal datasource As LibraryDataSource, ByVal dbConn As FenviNor.Database)
             Dim strSQL As String = Nothing
 
             Dim rawData As ElvaRiaVideo = datasource.RawData

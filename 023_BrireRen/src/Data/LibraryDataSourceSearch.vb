@@ -5,7 +5,7 @@ Module LibraryDataSourceSearch
 
     Sub AddSearchResultTable(ByVal datasource As LibraryDataSource, ByVal destDsLib As DataSet, ByVal tableName As String, ByVal searchKeywordList As List(Of String), ByVal objectType As FenviNor.ClkPackage.ObjectType, ByVal searchFieldList As List(Of Search.CvSearchFields))
         '21 April 2014. Change searching process to Linq and optimise
-        If objectType = FenviNor.ClkPackage.ObjectType.Record OrElse Not searchFieldList.Contains(Search.CvSearchFields.Subtitle) Then
+        If objectType = FenviNor.ClkPackage.ObjectType.Video OrElse Not searchFieldList.Contains(Search.CvSearchFields.Subtitle) Then
             Dim recordIDList As New List(Of Integer) 'Keep videoid having subtitle only. So that we do not need to check this in TagMap, Series, ... etc.
             ' With an empty keyword list, AddRecordTable is never called, so no table is added.
             If searchKeywordList.Count > 0 Then
@@ -203,7 +203,7 @@ Module LibraryDataSourceSearch
                                   Select recordRow.recordRow).Distinct
 
             Next
-        ElseIf objectType = FenviNor.ClkPackage.ObjectType.Record Then
+        ElseIf objectType = FenviNor.ClkPackage.ObjectType.Video Then
             For Each keyword In keywordList
                 Dim tempList = From videoRow In datasource.RawData.CV_VideoChapters
                                Join recordRow In returnRecordRow
