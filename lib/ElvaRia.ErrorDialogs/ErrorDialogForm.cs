@@ -21,7 +21,7 @@ namespace ElvaRia.ErrorDialogs
     {
         private readonly PictureBox iconBox = new PictureBox { Location = new Point(12, 12), Size = new Size(32, 32) };
         private readonly Label titleLabel = new Label { Location = new Point(56, 12), Size = new Size(360, 22), Font = new Font(SystemFonts.DefaultFont, FontStyle.Bold) };
-        private readonly TextBox messageTextBox = new TextBox { Location = new Point(56, 38), Size = new Size(360, 96), Multiline = true, ReadOnly = true, BorderStyle = BorderStyle.None, ScrollBars = ScrollBars.Vertical };
+        private readonly TextBox messageTextBox = new TextBox { Location = new Point(56, 38), Size = new Size(360, 96), Multiline = true, ReadOnly = true, TabStop = false, BorderStyle = BorderStyle.None, ScrollBars = ScrollBars.Vertical };
         private readonly LinkLabel knowledgeBaseLinkLabel = new LinkLabel { Location = new Point(56, 142), Size = new Size(260, 20) };
         private readonly Button okButton = new Button { Location = new Point(336, 140), Size = new Size(80, 26), Text = "OK", DialogResult = DialogResult.OK };
 

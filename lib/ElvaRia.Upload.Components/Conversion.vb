@@ -1,4 +1,6 @@
 Imports System.IO
+Imports ElvaRia.Components.MediaEditor
+Imports ElvaRia.Components.MediaEditor.VideoConversion
 Imports System.Threading
 Imports System.Xml.Linq
 Imports FenviNor
@@ -130,15 +132,32 @@ Namespace ElvaRia.Upload.Components.Conversion
             Wait()
         End Sub
 
+        ''' <summary>
+        ''' Converts through the converter front-end (ElvaRia.Components.MediaEditor over the
+        ''' CaptureAndConvert graphs): MP3 for an .mp3 destination, else H.264 MP4; the output is
+        ''' moved to DestinationFilePath.
+        ''' </summary>
         Protected Overrides Sub Run(ByVal parameter As Object)
             OnProcedureStarted(EventArgs.Empty)
             Try
-                Dim engine = MediaConversionEngine.Current
-                If engine Is Nothing Then Throw New AlroTiaError("No media conversion engine is installed on this machine.")
-                engine.Convert(SourceFilePath, DestinationFilePath, Location, ProfileType, Sub(p)
-                                                                                             Progress = p
-                                                                                             signal.Set()
-                                                                                         End Sub, Function() Stopping)
+                Dim context As New ConversionContext With {
+                    .Strategy = If(String.Equals(Path.GetExtension(DestinationFilePath), ".mp3", StringComparison.OrdinalIgnoreCase), ConversionStrategy.Mp3, ConversionStrategy.Mp4Encode),
+                    .ApplicationSource = CaptureAndConvert.ApplicationSource.Uploader,
+                    .SourceFileNames = {SourceFilePath},
+                    .TargetDirectory = Path.GetDirectoryName(DestinationFilePath)}
+                Directory.CreateDirectory(context.TargetDirectory)
+                Using converter = VideoConverterFactory.CreateConverter(context)
+                    Dim services As New System.ComponentModel.Design.ServiceContainer()
+                    services.AddService(GetType(IProgressMonitor), New ProgressMonitor(Me, converter))
+                    converter.Run(services)
+                    If converter.Aborted Then Throw New AlroTiaError("The conversion was stopped.")
+                    Dim output = converter.OutputFileNames.FirstOrDefault()
+                    If output Is Nothing OrElse Not File.Exists(output) Then Throw New AlroTiaError("The conversion wrote no file.")
+                    If Not String.Equals(Path.GetFullPath(output), Path.GetFullPath(DestinationFilePath), StringComparison.OrdinalIgnoreCase) Then
+                        File.Copy(output, DestinationFilePath, True)
+                        File.Delete(output)
+                    End If
+                End Using
                 Progress = 100
                 signal.Set()
                 OnProcedureFinished(EventArgs.Empty)
@@ -150,19 +169,40 @@ Namespace ElvaRia.Upload.Components.Conversion
             End Try
         End Sub
 
+        ''' <summary>
+        ''' Passes the converter's progress on (Progress, SignalHandle) and stops the converter
+        ''' once Stop was asked for.
+        ''' </summary>
+        Private Class ProgressMonitor
+            Implements IProgressMonitor
+
+            Private ReadOnly owner As CvMediaConvertAlternative
+            Private ReadOnly converter As IVideoConverter
+
+            Public Sub New(ByVal owner As CvMediaConvertAlternative, ByVal converter As IVideoConverter)
+                Me.owner = owner
+                Me.converter = converter
+            End Sub
+
+            Public Property Minimum As Integer = 0 Implements IProgressMonitor.Minimum
+            Public Property Maximum As Integer = 100 Implements IProgressMonitor.Maximum
+
+            Public Property Value As Integer Implements IProgressMonitor.Value
+                Get
+                    Return CInt(owner.Progress)
+                End Get
+                Set(ByVal value As Integer)
+                    owner.Progress = value
+                    owner.signal.Set()
+                    If owner.Stopping Then converter.Stop()
+                End Set
+            End Property
+        End Class
+
         Protected Overrides Sub Dispose(ByVal disposing As Boolean)
             If disposing AndAlso RegisteredWaitHandle IsNot Nothing Then RegisteredWaitHandle.Unregister(Nothing)
             MyBase.Dispose(disposing)
         End Sub
-    End Class
-
-    ''' <summary>
-    ''' The engine that performs conversions; Nothing where none is installed.
-    ''' </summary>
-    Public MustInherit Class MediaConversionEngine
-        Public Shared Property Current As MediaConversionEngine
-
-        Public MustOverride Sub Convert(ByVal sourceFilePath As String, ByVal destinationFilePath As String, ByVal location As DataLocations, ByVal profileType As Integer, ByVal progress As Action(Of Double), ByVal stopRequested As Func(Of Boolean))
     End Class
 
     ''' <summary>

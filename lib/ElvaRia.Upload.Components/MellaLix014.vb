@@ -449,3 +449,96 @@ Namespace ElvaRia.Upload.Components.Conversion
     End Class
 
 End Namespace
+
+Namespace ElvaRia.Upload.Components
+
+    ''' <summary>
+    ''' 014 (LocalCacheServerInfoPanel): the account's local cache server address kept on the Home service.
+    ''' The web method names are this part's reading of the panel's texts; without a Home service both calls fail.
+    ''' </summary>
+    Partial Public Class CvHomeUser
+
+        ''' <summary>Sends CacheServerAddress to the Home service; throws when the service refuses or cannot be reached.</summary>
+        Public Sub SaveRemoteHomeSettingInfo()
+            Using service As New au.com.elvaria.home.HomeService() With {.Proxy = Proxy}
+                If Not service.SaveLocalCacheServerAddress(UserName, Password, If(CacheServerAddress, String.Empty)) Then
+                    Throw New InvalidOperationException("The remote server did not accept the local cache server settings.")
+                End If
+            End Using
+        End Sub
+
+        ''' <summary>Reads the account's cache server address from the Home service into CacheServerAddress; False on any failure.</summary>
+        Public Function LoadSecuritySettingFromHome() As Boolean
+            Try
+                Using service As New au.com.elvaria.home.HomeService() With {.Proxy = Proxy}
+                    CacheServerAddress = service.GetLocalCacheServerAddress(UserName, Password)
+                End Using
+                Return True
+            Catch ex As Exception
+                Return False
+            End Try
+        End Function
+    End Class
+
+End Namespace
+
+Namespace ElvaRia.Upload.Components.au.com.elvaria.home
+
+    Partial Public Class HomeService
+        <System.Web.Services.Protocols.SoapDocumentMethod("http://home.elvaria.com.au/SaveLocalCacheServerAddress")>
+        Public Function SaveLocalCacheServerAddress(ByVal userName As String, ByVal password As String, ByVal address As String) As Boolean
+            Return CBool(Invoke("SaveLocalCacheServerAddress", New Object() {userName, password, address})(0))
+        End Function
+
+        <System.Web.Services.Protocols.SoapDocumentMethod("http://home.elvaria.com.au/GetLocalCacheServerAddress")>
+        Public Function GetLocalCacheServerAddress(ByVal userName As String, ByVal password As String) As String
+            Return CStr(Invoke("GetLocalCacheServerAddress", New Object() {userName, password})(0))
+        End Function
+    End Class
+
+End Namespace
+
+Namespace ElvaRia.Upload.Components.Net.Download
+
+    ''' <summary>014 AsyncVideoDownloader: the error of the last Execute (Nothing when it finished or was cancelled).</summary>
+    Partial Public Class VideoDownloader
+        Private _error As Exception
+
+        Public ReadOnly Property [Error] As Exception
+            Get
+                Return _error
+            End Get
+        End Property
+
+        Private Sub RecordDownloadError(ByVal sender As Object, ByVal e As System.ComponentModel.AsyncCompletedEventArgs) Handles Me.DownloadExceptionThrown
+            _error = e.Error
+        End Sub
+    End Class
+
+End Namespace
+
+Namespace ElvaRia.Upload.Components.Data
+
+    Partial Public Class CacheFileUtility
+        ''' <summary>014: True when the local cache under rootDirPath holds a video file of this chapter checksum (any line).</summary>
+        Public Shared Function IsVideoLocalCacheFileExisted(ByVal rootDirPath As String, ByVal checksum As String) As Boolean
+            Return EnumerateLocalCacheVideoFiles(rootDirPath, checksum).Any()
+        End Function
+    End Class
+
+End Namespace
+
+Namespace ElvaRia.Upload.Components.Controller.Database
+
+    Partial Public Class RecordSyncManager
+        ''' <summary>
+        ''' 014 UiController (tablet sync menu): a record's files at a location can be synced when it has chapter
+        ''' checksums and the location is a real one (not Invalid/Original).
+        ''' </summary>
+        Public Function IsRecordFileEligibleForSync(ByVal recordId As Integer, ByVal checksums As IEnumerable(Of String), ByVal location As DataLocations) As Boolean
+            If checksums Is Nothing OrElse location = DataLocations.Invalid OrElse location = DataLocations.Original Then Return False
+            Return checksums.Any(Function(c) Not String.IsNullOrEmpty(c))
+        End Function
+    End Class
+
+End Namespace

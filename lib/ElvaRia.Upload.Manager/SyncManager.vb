@@ -79,6 +79,7 @@ Namespace ElvaRia.Upload.Manager
 
         Private Sub LoadRecords()
             recordListView.Items.Clear()
+            statusLabel.LinkArea = New LinkArea(0, 0)
             Dim dataSource = GetHostService(Of DirectLibraryDataSource)()
             If dataSource Is Nothing Then
                 statusLabel.Text = "The library data is not available."
