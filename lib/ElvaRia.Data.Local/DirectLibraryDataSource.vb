@@ -21,6 +21,12 @@ Namespace ElvaRia.Data.Local
         Function IsBinaryDeleted(ByVal recordId As Integer) As Boolean
         Function IsBinaryReadyToDelete(ByVal recordId As Integer) As Boolean
         Sub BeginDeletion(ByVal state As LibraryContentDeletionState)
+        ''' <summary>The deletion still pending (Nothing when there is none).</summary>
+        Function GetState() As LibraryContentDeletionState
+        ''' <summary>Starts or resumes the deletion of state's records.</summary>
+        Sub Delete(ByVal state As LibraryContentDeletionState)
+        ''' <summary>Stops a deletion in progress.</summary>
+        Sub EndDeletion()
     End Interface
 
     ''' <summary>The records whose binary files a deletion removes.</summary>

@@ -287,6 +287,16 @@ Namespace ElvaRia.Data.Local
 
         Public Property LoadTimeout As Integer = 10000
 
+        ''' <summary>
+        ''' Ticks of the last write of the library database file (0 when it is missing).
+        ''' </summary>
+        Public ReadOnly Property LastWriteTime As Long
+            Get
+                Dim filePath As String = LibraryInfo.DatabaseFilePath
+                Return If(System.IO.File.Exists(filePath), System.IO.File.GetLastWriteTime(filePath).Ticks, 0L)
+            End Get
+        End Property
+
         Public Function GetLibraryDataSource(ByVal refresh As Boolean) As T
             SyncLock syncRoot
                 If refresh OrElse current Is Nothing Then
