@@ -126,6 +126,8 @@ Namespace ElvaRia.Upload.Components.Net.Download
     ''' been cancelled (Abort from another thread).
     ''' </summary>
     Public Class VideoDownloader
+        Implements IDisposable
+
         Private ReadOnly url As String
         Private client As TimeoutWebClient
 
@@ -170,6 +172,10 @@ Namespace ElvaRia.Upload.Components.Net.Download
 
         Public Sub Abort()
             client?.CancelAsync()
+        End Sub
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+            client?.Dispose()
         End Sub
 
         Private Class TimeoutWebClient

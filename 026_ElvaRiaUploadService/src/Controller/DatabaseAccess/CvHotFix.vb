@@ -9,13 +9,19 @@ Namespace Controller.DatabaseAccess
     ''' chapter file. IsInBadChecksumList tells converters to skip such chapters.
     ''' </summary>
     Friend Class CvHotFix
-        Inherits CvDatabaseController
+        Implements IDisposable
 
         ''' <summary>MD5 of zero bytes: what a chapter whose file was missing was given.</summary>
         Private Const EMPTY_FILE_CHECKSUM As String = "D41D8CD98F00B204E9800998ECF8427E"
 
+        ''' <summary>
+        ''' The database is opened by the hot fix itself, so a database that cannot be opened is
+        ''' one of the failures it logs.
+        ''' </summary>
         Public Sub New(ByVal parentProvider As IServiceProvider)
-            MyBase.New(False, parentProvider)
+        End Sub
+
+        Public Sub Dispose() Implements IDisposable.Dispose
         End Sub
 
         Public Function IsInBadChecksumList(ByVal checksum As String) As Boolean
@@ -37,13 +43,14 @@ Namespace Controller.DatabaseAccess
         ''' </summary>
         Public Sub ProcessChecksumHotFix()
             Try
-                Using ds As New ElvaRiaVideo()
+                Dim libInfo = CvSyncState.LibraryInfo
+                Using hdlDbConn As New FenviNor.Database() With {.IsReadOnly = False, .DataSource = libInfo.DatabasePath}, ds As New ElvaRiaVideo()
                     ds.EnforceConstraints = False
                     hdlDbConn.Fill(ds, ds.CV_VideoChapters.TableName, "SELECT * FROM CV_VideoChapters")
                     Dim fixedCount As Integer = 0
                     Using calculator As New CvCalculator()
                         For Each chapter In ds.CV_VideoChapters.Where(Function(c) IsInBadChecksumList(c.Checksum))
-                            Dim filePath = Path.Combine(libInfo.BinaryDataPath, chapter.ID & chapter.FileExtension)
+                            Dim filePath = Path.Combine(libInfo.BinaryDataPath, "Files\", String.Format("{0}{1}", chapter.ID, chapter.FileExtension))
                             If Not File.Exists(filePath) OrElse New FileInfo(filePath).Length = 0 Then Continue For
                             chapter.Checksum = calculator.MD5CalcFile(filePath).ToUpperInvariant()
                             fixedCount += 1
