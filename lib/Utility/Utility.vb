@@ -1,40 +1,5 @@
-' helper 17 pending: classes of product libraries whose owners (lib/...) were still working, written from
-' 023's calls. Each block names the lib it belongs to; move it there (same names) and delete it here.
-Imports System.IO
 Imports System.Runtime.CompilerServices
-Imports System.Threading
 
-' ---- 044 UsageReport (helper 7): ranking types, compile-only; nothing in 023 starts the usage manager ----
-Namespace Global.UsageReport
-    Public Class CvRankingInfoSet
-        Public Property AffinityGroups As IEnumerable(Of CvAffinityGroup)
-        Public Property OverallRankingList As List(Of CvRecordAccessCountInfo)
-    End Class
-    Public Class CvAffinityGroup
-        Public Property Members As IEnumerable(Of CvAffinityGroupMember)
-    End Class
-    Public Class CvAffinityGroupMember
-        Public Property Elements As IEnumerable(Of CvRecordAccessCountInfo)
-        Public Property Rank As Double
-    End Class
-End Namespace
-
-' ---- interim forms of members asked of their owners (lead: FenviNor.CvNetEx) ----
-Namespace Global.ElvaRia.Upload.Components
-
-    Public Module InterimMemberExtensions
-        <Extension()>
-        Public Function GetServiceController(ByVal net As FenviNor.CvNetEx, ByVal serviceName As String) As System.ServiceProcess.ServiceController
-            Try
-                Return System.ServiceProcess.ServiceController.GetServices().FirstOrDefault(Function(s) s.ServiceName = serviceName)
-            Catch
-                Return Nothing
-            End Try
-        End Function
-    End Module
-End Namespace
-
-' ---- 044 (helper 7): grouping of users' record rankings, interim ----
 Namespace Global.Utility
     Public Module EnumerableStatistics
         <Extension()>
