@@ -53,7 +53,21 @@ namespace CaptureAndConvert
         Recorder = 23,
         ExternalSource = 24,
         CaptureEncoder = 25,
-        SubtitleCreator = 26
+        SubtitleCreator = 26,
+        IntegratedUnlicensed = 27,
+        StandaloneUnlicensed = 28,
+        CVPublisher = 29,
+        Publisher = CVPublisher,
+        Provider = 30,
+        LibraryApplication = 31,
+        DvrCaptureAndEdit = 40,
+        DVRService = 41,
+        ScheduleAdd = 42,
+        ElvaRiaDVBWTV2SRT = 43,
+        DVR = 44,
+        DigitalVideoRecorder = DVR,
+        ElvaRiaDigitalVideoRecorder = DVR,
+        DEFAULT = Unknown
     }
 
     /// <summary>
@@ -106,7 +120,13 @@ namespace CaptureAndConvert
         tagged = 11,
         tagged_wtv = 12,
         other = 13,
-        none = 14
+        none = 14,
+        OGG = 15,
+        AAC_LDDuration = 16,
+        Unknown = 17,
+        NO_AUDIO = none,
+        Aac = aac,
+        PCM_uncompressed = pcm
     }
 
     /// <summary>
@@ -265,14 +285,22 @@ namespace CaptureAndConvert
         AudioOnly = 1,
         VideoOnly = 2,
         NoStreaming = 4,
-        Disabled = 8
+        Disabled = 8,
+        None = 16,
+        Shared = 32,
+        CVLive = 64,
+        CVLiveStreamingServer = 128,
+        CVMP4Server = 256,
+        RecordedVideo = 512
     }
 
     public enum LiveStreamingQuality
     {
         Low = 0,
         Medium = 1,
-        High = 2
+        High = 2,
+        VeryGood = 3,
+        Best = 4
     }
 
     public enum MCE_Filters
@@ -308,7 +336,8 @@ namespace CaptureAndConvert
         CVHigh_720p_MP = 15,
         CVHigh_1080p_MP = 16,
         CVLibrary_SD = 17,
-        CVLibrary_HD = 18
+        CVLibrary_HD = 18,
+        Baseline = 19
     }
 
     /// <summary>
@@ -522,7 +551,9 @@ namespace CaptureAndConvert
         HDMI = 5,
         Component = 6,
         AnalogueTV = 7,
-        DVBS = 8
+        DVBS = 8,
+        SubChannelID = DVBT,
+        DigitalTV = DVBT
     }
 
     public enum VMR
@@ -554,7 +585,11 @@ namespace CaptureAndConvert
         WTVTeletext2SRT = 13,
         WTVSubtitle2SRT = 14,
         MP3 = 15,
-        other = 16
+        other = 16,
+        MP4 = MP4Part14,
+        MOV = 17,
+        WMV = 18,
+        wsx = 19
     }
 
     public enum VideoDecoder

@@ -157,11 +157,11 @@ Friend Class CVPackageImporterAsync
                                                                                     .RecordId = NewRecordID
                                                                                 })
                                                                             Catch ex As Exception
-                                                                                GeneralLogger.RecordMessage(ex, Nothing, "{02AF0EDE-292E-477A-A85F-90B0E7D1EEB2}")
+                                                                                GeneralLog.RecordMessage(ex, Nothing, "{02AF0EDE-292E-477A-A85F-90B0E7D1EEB2}")
                                                                             End Try
                                                                         End Sub)
                                          Catch exAbort As Exception
-                                             Me.OnImportAborted(New ProcessAbortedEventArgs With {.Exception = exAbort})
+                                             Me.OnImportAborted(New ProcessAbortedEventArgs(exAbort))
                                          Finally
                                              Me.CVMovieFile = Nothing
                                          End Try
@@ -275,7 +275,7 @@ Friend Class CVPackageImporterAsync
                         newVideoHomeStatus = 1
                     End If
                 Catch ex As Exception
-                    GeneralLogger.RecordMessage(ex, Nothing, "{8F1E33FF-DBDC-4972-82B6-B456BFE3D574}")
+                    GeneralLog.RecordMessage(ex, Nothing, "{8F1E33FF-DBDC-4972-82B6-B456BFE3D574}")
                 End Try
             End If
 
@@ -416,7 +416,7 @@ Friend Class CVPackageImporterAsync
                 'ignore this error
             End Try
         Catch ex As Exception
-            GeneralLogger.RecordMessage(ex, Nothing, "{4A1866C6-A73B-4708-AE39-AD92BD723744}")
+            GeneralLog.RecordMessage(ex, Nothing, "{4A1866C6-A73B-4708-AE39-AD92BD723744}")
         End Try
     End Sub
 
@@ -453,7 +453,7 @@ Friend Class CVPackageImporterAsync
                     Dim chapterTitle As String = CStr(row("ChapterTitle"))
                     Dim extension As String = IO.Path.GetExtension(chapterFileName).ToLower()
 
-                    Dim extractDisplayer As IProgressDisplayer =
+                    Dim extractDisplayer As ElvaRia.Upload.Components.IProgressDisplayer =
                             mainDisplayer.GetDisplayer("chapter_extract_" & chapterFileName)
                     Dim extractionTitle As String = "Chapter " & chapterOrder
 
@@ -473,7 +473,7 @@ Friend Class CVPackageImporterAsync
                     UpdatePermission(dbConn, chapterNumber, chapterId)
                     UpdateChecksum(dbConn, chapterId, row)
 
-                    Dim importDisplayer As IProgressDisplayer = mainDisplayer.GetDisplayer("chapter_import_" & _
+                    Dim importDisplayer As ElvaRia.Upload.Components.IProgressDisplayer = mainDisplayer.GetDisplayer("chapter_import_" & _
                                                                                            chapterFileName)
                     CopyFileToLibrary(extractedTempFile, chapterId, extension, importDisplayer, extractionTitle)
                     CvTempFileController.DeleteFile(extractedTempFile)
@@ -561,7 +561,7 @@ Friend Class CVPackageImporterAsync
 
                         End If
                         viewModel.EmptySpace = GetDiskSpace()
-                        Dim displayer As IProgressDisplayer = mainDisplayer.GetDisplayer("resource_" & fileName)
+                        Dim displayer As ElvaRia.Upload.Components.IProgressDisplayer = mainDisplayer.GetDisplayer("resource_" & fileName)
 
                         Dim title As String = String.Format("Resource {0}", resourceOrder)
                         ctrlPkg.CopyWithDisplayer(fileName, resourceFileLocation, displayer, title)
@@ -614,7 +614,7 @@ Friend Class CVPackageImporterAsync
     End Function
 
     Private Sub CopyFileByBuffer(ByVal srcFilePath As String, ByVal destFilePath As String,
-                                 ByVal deleteDestFile As Boolean, ByVal displayer As IProgressDisplayer, ByVal title As String)
+                                 ByVal deleteDestFile As Boolean, ByVal displayer As ElvaRia.Upload.Components.IProgressDisplayer, ByVal title As String)
         Try
             If deleteDestFile Then
                 If IO.File.Exists(destFilePath) Then
@@ -705,7 +705,7 @@ Friend Class CVPackageImporterAsync
                 Dim subtitlefileLocation As String = System.IO.Path.Combine(LibraryMain.DataPath, _
                     "Subtitles\" & chapterId & subtitleExtension)
 
-                Dim displayer As IProgressDisplayer = mainDisplayer.GetDisplayer("chapter_subtitle_" & currentSubtitleFile)
+                Dim displayer As ElvaRia.Upload.Components.IProgressDisplayer = mainDisplayer.GetDisplayer("chapter_subtitle_" & currentSubtitleFile)
                 displayer.Message = "Copying subtitle..."
 
                 ctrlPkg.CopyWithDisplayer(currentSubtitleFile, subtitlefileLocation, displayer, Nothing)
@@ -748,7 +748,7 @@ Friend Class CVPackageImporterAsync
     End Sub
 
     Private Sub CopyFileToLibrary(ByVal sourceFilePath As String, ByVal chapterId As Integer,
-                                  ByVal extension As String, ByVal displayer As IProgressDisplayer, ByVal title As String)
+                                  ByVal extension As String, ByVal displayer As ElvaRia.Upload.Components.IProgressDisplayer, ByVal title As String)
         Dim copyTarget As String = System.IO.Path.Combine(LibraryMain.DataPath, "Files\" &
                                                           chapterId & extension)
         CopyFileByBuffer(sourceFilePath, copyTarget, True, displayer, title)
@@ -788,7 +788,7 @@ Friend Class CVPackageImporterAsync
             End If
 
         Catch ex As Exception
-            GeneralLogger.RecordMessage(ex, Nothing, "{E8C5CD0B-FAD9-4D7D-AE50-C56D11F0B7B4}")
+            GeneralLog.RecordMessage(ex, Nothing, "{E8C5CD0B-FAD9-4D7D-AE50-C56D11F0B7B4}")
         End Try
         Return 0
     End Function

@@ -84,7 +84,7 @@ Friend Class CvRecordLicenceController
 
     Private Shared Sub Validator_ProcessCompleted(sender As Object, e As ContentValidationEventArgs)
         Try
-            Dim dataSource As ILibraryDataSource = DirectCast(sender, LocalContentValidator).DataSource
+            Dim dataSource As ElvaRiaVideo = DirectCast(sender, LocalContentValidator).DataSource
 
             Dim licensedRecordList As IEnumerable(Of ElvaRiaVideo.CV_VideosRow) = LocalLicenceRepository.GetLicensedRecordList(dataSource)
             Dim validRecordList As IEnumerable(Of ElvaRiaVideo.CV_VideosRow) = CvRecordLicenceController.GetValidRecordList(e.Results)

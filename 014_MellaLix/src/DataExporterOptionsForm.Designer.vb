@@ -27,7 +27,7 @@ Partial Class DataExporterOptionsForm
     'Do not modify it using the code editor.
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
-        Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(MellaLix.DataExporterOptionsForm))
+        Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(Global.MellaLix.DataExporterOptionsForm))
         Me.okButton = New System.Windows.Forms.Button
         Me.closeButton = New System.Windows.Forms.Button
         Me.applyButton = New System.Windows.Forms.Button

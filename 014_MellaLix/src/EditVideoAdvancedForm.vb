@@ -2,6 +2,7 @@ Option Strict On
 Option Explicit On
 Option Infer Off
 
+Imports System
 Imports System.IO
 Imports ElvaRia.Upload.Components
 Imports ElvaRia.Upload.Components.Extensions

@@ -72,10 +72,10 @@ Friend Class LibraryChapterDataEntry
         Dim cacheFilePath As String = Nothing
 
         ' 1. 先在 Cache 地方找找能否找到
-        Dim locationTypes As Database.DataLocations() = [Enum].GetValues(GetType(Database.DataLocations))
-        ' Locations are tried in enum order, skipping None, and the first existing file wins.
+        Dim locationTypes As ElvaRia.Upload.Components.Controller.Database.DataLocations() = [Enum].GetValues(GetType(ElvaRia.Upload.Components.Controller.Database.DataLocations))
+        ' Locations are tried in enum order, skipping Invalid, and the first existing file wins.
         For Each locationType In locationTypes
-            If locationType <> Database.DataLocations.None Then
+            If locationType <> ElvaRia.Upload.Components.Controller.Database.DataLocations.Invalid Then
 
                 Dim bpath As String = Nothing
                 ' LocalCachePath, when set, replaces DataPath as the cache root.

@@ -12,7 +12,7 @@ Friend Module LibraryDataSourceUpdateExtension
     <System.Runtime.CompilerServices.Extension()>
     Public Sub LoadCategoryDetails(ByVal datasource As LibraryDataSource, ByVal categoryID As Integer)
         Dim rawData As DataSet = datasource.RawData
-        Using conn As Database = New Database(datasource.DatabaseFilePath)
+        Using conn As FenviNor.Database = New FenviNor.Database(datasource.DatabaseFilePath)
             Dim strSQL As String = Nothing
             ' The Integer is formatted straight into the SQL text, so only digits and a minus sign
             ' can reach the query.
@@ -27,7 +27,7 @@ Friend Module LibraryDataSourceUpdateExtension
     <System.Runtime.CompilerServices.Extension()>
     Public Sub LoadCategoryDetails(ByVal datasource As LibraryDataSource)
         Dim rawData As DataSet = datasource.RawData
-        Using conn As Database = New Database(datasource.DatabaseFilePath)
+        Using conn As FenviNor.Database = New FenviNor.Database(datasource.DatabaseFilePath)
             Dim strSQL As String = Nothing
             strSQL = "SELECT * FROM CV_Categories;"
             conn.Fill(rawData, "CV_Categories", strSQL)
@@ -39,7 +39,7 @@ Friend Module LibraryDataSourceUpdateExtension
     <System.Runtime.CompilerServices.Extension()>
     Public Sub LoadRecordDetails(ByVal datasource As LibraryDataSource, ByVal recordId As Integer)
         Dim rawData As DataSet = datasource.RawData
-        Using conn As Database = New Database(datasource.DatabaseFilePath)
+        Using conn As FenviNor.Database = New FenviNor.Database(datasource.DatabaseFilePath)
             'Below is Record Information (Classic)
             LoadRecordInfo(datasource, recordId, conn)
         End Using
@@ -50,7 +50,7 @@ Friend Module LibraryDataSourceUpdateExtension
     <System.Runtime.CompilerServices.Extension()>
     Public Sub LoadRecordDetails(ByVal datasource As LibraryDataSource)
         Dim rawData As DataSet = datasource.RawData
-        Using conn As Database = New Database(datasource.DatabaseFilePath)
+        Using conn As FenviNor.Database = New FenviNor.Database(datasource.DatabaseFilePath)
             Dim strSQL As String = Nothing
             ' This loads every row of CV_Videos, unlike the overload that takes a recordId.
             strSQL = "SELECT * FROM CV_Videos;"
@@ -64,7 +64,7 @@ Friend Module LibraryDataSourceUpdateExtension
         Dim rawData As DataSet = datasource.RawData
         ' One connection serves the video, series and tag queries, and the tag query depends on
         ' the maps loaded just before it.
-        Using conn As Database = New Database(datasource.DatabaseFilePath)
+        Using conn As FenviNor.Database = New FenviNor.Database(datasource.DatabaseFilePath)
             'Below is Record Information (Classic)
             LoadRecordInfo(datasource, recordId, conn)
 
@@ -92,7 +92,7 @@ Friend Module LibraryDataSourceUpdateExtension
     <Runtime.CompilerServices.Extension()> _
     Public Sub LoadVideoDetails(ByVal datasource As LibraryDataSource, ByVal videoId As Integer)
         Dim rawData As DataSet = datasource.RawData
-        Using conn As Database = New Database(datasource.DatabaseFilePath)
+        Using conn As FenviNor.Database = New FenviNor.Database(datasource.DatabaseFilePath)
             'Below is Record Information (Classic)
             LoadRecordInfo(datasource, videoId, conn)
 
@@ -122,7 +122,7 @@ Friend Module LibraryDataSourceUpdateExtension
     <System.Runtime.CompilerServices.Extension()>
     Public Sub LoadAudioChapterDetails(ByVal datasource As LibraryDataSource, ByVal recordId As Integer)
         Dim rawData As DataSet = datasource.RawData
-        Using conn As Database = New Database(datasource.DatabaseFilePath)
+        Using conn As FenviNor.Database = New FenviNor.Database(datasource.DatabaseFilePath)
             Dim strSQL As String = String.Format("SELECT * FROM CV_AudioChapters WHERE AudioID={0};", recordId)
             conn.Fill(rawData, datasource.RawData.CV_AudioChapters.TableName, strSQL)
         End Using
@@ -140,7 +140,7 @@ Friend Module LibraryDataSourceUpdateExtension
     <Runtime.CompilerServices.Extension()> _
     Public Sub LoadAudioChapterDetails(ByVal datasource As LibraryDataSource, ByVal recordId As Integer, ByVal audioId As Integer)
         Dim rawData As DataSet = datasource.RawData
-        Using conn As Database = New Database(datasource.DatabaseFilePath)
+        Using conn As FenviNor.Database = New FenviNor.Database(datasource.DatabaseFilePath)
             Dim strSQL As String = Nothing
             ' A positive audioId selects one chapter by its own ID and recordId is ignored. 0 or a
             ' negative value loads every chapter whose AudioID is recordId.
@@ -158,7 +158,7 @@ Friend Module LibraryDataSourceUpdateExtension
     Public Sub LoadImageFileDetails(ByVal datasource As LibraryDataSource, ByVal imageCollectionId As Integer)
         ' no filtering by image id to get all images corresponding to the given image collection id
         Dim rawData As DataSet = datasource.RawData
-        Using conn As Database = New Database(datasource.DatabaseFilePath)
+        Using conn As FenviNor.Database = New FenviNor.Database(datasource.DatabaseFilePath)
             Dim strSQL As String = Nothing
             strSQL = String.Format("SELECT * FROM CV_ImageFiles WHERE ImageID={0};", imageCollectionId)
             conn.Fill(rawData, datasource.RawData.CV_ImageFiles.TableName, strSQL)
@@ -169,7 +169,7 @@ Friend Module LibraryDataSourceUpdateExtension
     <System.Runtime.CompilerServices.Extension()> _
     Public Sub LoadImageFileDetails(ByVal datasource As LibraryDataSource, ByVal imageCollectionId As Integer, ByVal imageId As Integer)
         Dim rawData As DataSet = datasource.RawData
-        Using conn As Database = New Database(datasource.DatabaseFilePath)
+        Using conn As FenviNor.Database = New FenviNor.Database(datasource.DatabaseFilePath)
             Dim strSQL As String = Nothing
             ' A positive imageId selects one file by ID. Otherwise every file of the collection is
             ' loaded, matched on the ImageID column.
@@ -186,7 +186,7 @@ Friend Module LibraryDataSourceUpdateExtension
     <Runtime.CompilerServices.Extension()> _
     Public Sub LoadPodcastEpisodeDetails(ByVal datasource As LibraryDataSource, ByVal podcastId As Integer)
         Dim rawData As DataSet = datasource.RawData
-        Using conn As Database = New Database(datasource.DatabaseFilePath)
+        Using conn As FenviNor.Database = New FenviNor.Database(datasource.DatabaseFilePath)
             Dim strSQL As String = Nothing
             ' Podcast episodes are keyed by the VideoID column, so podcastId is the parent video's
             ' ID.
@@ -199,7 +199,7 @@ Friend Module LibraryDataSourceUpdateExtension
     <System.Runtime.CompilerServices.Extension()>
     Public Sub LoadVideoChapterDetails(ByVal datasource As LibraryDataSource, ByVal recordId As Integer)
         Dim rawData As DataSet = datasource.RawData
-        Using conn As Database = New Database(datasource.DatabaseFilePath)
+        Using conn As FenviNor.Database = New FenviNor.Database(datasource.DatabaseFilePath)
             Dim strSQL As String = Nothing
             strSQL = String.Format("SELECT * FROM CV_VideoChapters WHERE VideoID={0};", recordId)
             conn.Fill(rawData, datasource.RawData.CV_VideoChapters.TableName, strSQL)
@@ -218,7 +218,7 @@ Friend Module LibraryDataSourceUpdateExtension
     <Runtime.CompilerServices.Extension()> _
     Public Sub LoadVideoChapterDetails(ByVal datasource As LibraryDataSource, ByVal recordId As Integer, ByVal videoId As Integer)
         Dim rawData As DataSet = datasource.RawData
-        Using conn As Database = New Database(datasource.DatabaseFilePath)
+        Using conn As FenviNor.Database = New FenviNor.Database(datasource.DatabaseFilePath)
             Dim strSQL As String = Nothing
             ' A positive videoId selects one chapter by ID. Otherwise every chapter of recordId is
             ' loaded, matched on the VideoID column.
@@ -235,7 +235,7 @@ Friend Module LibraryDataSourceUpdateExtension
     <Runtime.CompilerServices.Extension()> _
     Public Sub LoadResourceDetails(ByVal datasource As LibraryDataSource, ByVal recordId As Integer)
         Dim rawData As DataSet = datasource.RawData
-        Using conn As Database = New Database(datasource.DatabaseFilePath)
+        Using conn As FenviNor.Database = New FenviNor.Database(datasource.DatabaseFilePath)
             Dim strSQL As String = Nothing
             strSQL = String.Format("SELECT * FROM CV_Resources WHERE VideoID={0};", recordId)
             conn.Fill(rawData, "CV_Resources", strSQL)
@@ -246,7 +246,7 @@ Friend Module LibraryDataSourceUpdateExtension
     <Runtime.CompilerServices.Extension()> _
     Public Sub LoadResourceDetails(ByVal datasource As ILibraryDataSource, ByVal recordId As Integer, ByVal resourceId As Integer)
         Dim rawData As DataSet = datasource.RawData
-        Using conn As Database = New Database(datasource.DatabaseFilePath)
+        Using conn As FenviNor.Database = New FenviNor.Database(datasource.DatabaseFilePath)
             Dim strSQL As String = Nothing
             ' A positive resourceId selects one resource by ID. Otherwise every resource of
             ' recordId is loaded.
@@ -266,7 +266,7 @@ Friend Module LibraryDataSourceUpdateExtension
     ''' <param name="videoId">The videoId to get the 100% information from</param>
     ''' <param name="dbConn">The open dbconn</param>
     ''' <remarks></remarks>
-    Private Sub LoadRecordInfo(ByVal datasource As LibraryDataSource, ByVal videoId As Integer, ByVal dbConn As Database)
+    Private Sub LoadRecordInfo(ByVal datasource As LibraryDataSource, ByVal videoId As Integer, ByVal dbConn As FenviNor.Database)
         ' The caller owns and disposes dbConn. This helper only fills CV_Videos with the single
         ' row.
         Dim rawData As DataSet = datasource.RawData
@@ -282,7 +282,7 @@ Friend Module LibraryDataSourceUpdateExtension
     ''' <param name="seriesId">The seriesID to load</param>
     ''' <param name="dbConn">The open dbconn</param>
     ''' <remarks></remarks>
-    Private Sub LoadSeriesInfo(ByVal datasource As LibraryDataSource, ByVal seriesId As Integer, ByVal dbConn As Database)
+    Private Sub LoadSeriesInfo(ByVal datasource As LibraryDataSource, ByVal seriesId As Integer, ByVal dbConn As FenviNor.Database)
         Dim rawData As DataSet = datasource.RawData
         ' A SeriesID of 0 or less means the video has no series, so no query is issued.
         If seriesId > 0 Then
@@ -303,7 +303,7 @@ Friend Module LibraryDataSourceUpdateExtension
     ''' <param name="recordId">The videoId to load the tag info for.</param>
     ''' <param name="dbConn">The open dbconn</param>
     ''' <remarks></remarks>
-    Private Sub LoadTagInfo(ByVal datasource As LibraryDataSource, ByVal recordId As Integer, ByVal dbConn As Database)
+    Private Sub LoadTagInfo(ByVal datasource As LibraryDataSource, ByVal recordId As Integer, ByVal dbConn As FenviNor.Database)
         ' The caller owns dbConn. The steps below must stay in order: clear the cache, fill the
         ' maps, then query the tags.
         Dim rawData As DataSet = datasource.RawData
@@ -411,7 +411,7 @@ Friend Module LibraryDataSourceUpdateExtension
     '''Note: conn.Update() already calls AcceptChanges()</summary>
     Private Sub UpdateTable(ByVal datasource As ILibraryDataSource, ByVal tableName As String)
         Dim rawData As DataSet = datasource.RawData
-        Using conn As Database = New Database(datasource.DatabaseFilePath)
+        Using conn As FenviNor.Database = New FenviNor.Database(datasource.DatabaseFilePath)
             ' This is set on a connection that exists only for this one Update call.
             conn.AcceptConcurrencyIssue = True
             conn.Update(rawData, tableName)

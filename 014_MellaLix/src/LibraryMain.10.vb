@@ -1,3 +1,4 @@
+Imports System
 Imports ElvaRia.PlayerComponent
 Imports ElvaRia.Data.Local
 Imports ElvaRia.Library.Components.DVRPackage
@@ -371,7 +372,7 @@ Partial Public Class LibraryMain
 
     Private Sub RefreshTreeViewInThread()
         ' The refresh runs on a thread-pool thread. Nothing here waits for it to finish.
-        Threading.ThreadPool.QueueUserWorkItem(Sub() RefreshTreeView())
+        Threading.ThreadPool.QueueUserWorkItem(Sub() RefreshTreeView(Me.GetService(Of DirectLibraryDataSource)()))
     End Sub
 
     Private Function GetTreeRootName() As String

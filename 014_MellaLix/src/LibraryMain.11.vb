@@ -201,7 +201,7 @@ Partial Public Class LibraryMain
                 End If
             End If
         Catch ex As Exception
-            Log.RecordMessage(ex, , "{BFE57590-E12B-4906-8855-3D7C16D16EBB}")
+            GeneralLog.RecordMessage(ex, , "{BFE57590-E12B-4906-8855-3D7C16D16EBB}")
         End Try
     End Sub
 
@@ -237,7 +237,7 @@ Partial Public Class LibraryMain
                         existingDataProvider.Dispose()
                     End If
                 Catch ex As Exception
-                    Log.RecordMessage(ex, , "{38901E70-B504-45D1-841F-28B6F9BA50C4}")
+                    GeneralLog.RecordMessage(ex, , "{38901E70-B504-45D1-841F-28B6F9BA50C4}")
                 Finally
                     ' A Mutex can only be released by the thread that acquired it, so the
                     ' release stays inside the branch that got it, on the same thread as the
@@ -405,7 +405,7 @@ Partial Public Class LibraryMain
 
             TryToHideFrontPagePanel()
         Catch ex As Exception
-            Log.RecordMessage(ex, , "{7B83A2B5-02D6-4E20-8720-F9EDDADEC771}")
+            GeneralLog.RecordMessage(ex, , "{7B83A2B5-02D6-4E20-8720-F9EDDADEC771}")
         Finally
             ' Restored in Finally so a failure in any branch does not leave the busy cursor
             ' showing.
@@ -458,7 +458,7 @@ Partial Public Class LibraryMain
                     End If
 
                 Catch ex As Exception
-                    Log.RecordMessage(ex, , "{D8376927-C2A9-4C79-9725-2423D6DF3153}")
+                    GeneralLog.RecordMessage(ex, , "{D8376927-C2A9-4C79-9725-2423D6DF3153}")
                 End Try
             End If
         End If
@@ -485,7 +485,7 @@ Partial Public Class LibraryMain
                 Me.node = treeNode
             End If
         Catch ex As Exception
-            Log.RecordMessage(ex, , "{D378C82F-B8C5-4068-8F40-B44866F39654}")
+            GeneralLog.RecordMessage(ex, , "{D378C82F-B8C5-4068-8F40-B44866F39654}")
         End Try
     End Sub
 

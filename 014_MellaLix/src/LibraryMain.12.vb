@@ -366,7 +366,7 @@ Partial Public Class LibraryMain
             AddHandler syncStructureMenuItem.Click, AddressOf menuSyncStructure_OnClick
 
             'To Check what the current config is.
-            If OrganizeContentForm.ShowOrganizeOption Then
+            If DataOrganization.OrganizeContentForm.ShowOrganizeOption Then
                 foldermenu.MenuItems.Add(New MenuItem("-"))
                 'create the organise content menu
                 Dim OrganiseContentMenuItem As New MenuItem

@@ -1,3 +1,4 @@
+Imports System
 Imports ElvaRia.Actions
 Imports ElvaRia.Components.CommonFolder
 Imports System.Net.Mail

@@ -1,3 +1,4 @@
+Imports System
 Imports System.Data.OleDb
 Imports ElvaRia
 

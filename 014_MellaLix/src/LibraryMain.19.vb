@@ -1,3 +1,4 @@
+Imports System
 Imports System.IO
 Imports ElvaRia
 Imports ElvaRia.CvControls.Interfaces

@@ -79,7 +79,7 @@ Partial Public Class LibraryMain
     ''' <summary>
     ''' Shared, so a proxy stored here applies to every form in the process.
     ''' </summary>
-    Private Shared _currentProxy As Net.IWebProxy = Nothing
+    Private Shared _currentProxy As System.Net.IWebProxy = Nothing
     ''' <summary>
     ''' Private and Shared, so no code outside this class can take a lock on this object.
     ''' </summary>

@@ -25,9 +25,9 @@ Partial Public Class LibraryMain
 
     ''' <summary>
     ''' Each Remove variant passes its own resource list and add-resource label to
-    ''' RemoveResourceFromLibrary. Only this one is bound to the Delete Resource menu item.
+    ''' RemoveResourceFromLibrary.
     ''' </summary>
-    Private Sub RemoveResource() Handles DeleteResourceMenuItem.Click
+    Private Sub RemoveResource()
         Dim listview = videoResourcesListView
         Dim label = addResourceLabel
         Dim datasource = Me.GetService(Of DirectLibraryDataSource)()

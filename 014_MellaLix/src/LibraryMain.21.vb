@@ -386,7 +386,7 @@ ByVal datasource As ILibraryDataSource) As PodcastEpisode
             MsgBox(String.Format("Error whilst initializing the ElvaRia Publisher temporary directory. Error: -1050{0}" & vbCrLf & _
                               "Error: {1}{2}" & vbCrLf & _
                               "Please contact your system administrator.{3}{4}" & _
-                              "For more information please visit ", Chr(13), ex.Message, Chr(13), Chr(13), Chr(13)) & Resources.HelpSupport, MsgBoxStyle.Exclamation, Me.Text)
+                              "For more information please visit ", Chr(13), ex.Message, Chr(13), Chr(13), Chr(13)) & ElvaRia.Resources.HelpSupport, MsgBoxStyle.Exclamation, Me.Text)
             Exit Sub
          End Try
 

@@ -1,5 +1,6 @@
 #Region " Imports "
 
+Imports System
 Imports System.IO
 Imports System.Data.OleDb
 Imports System.Text

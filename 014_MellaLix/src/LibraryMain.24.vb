@@ -1,3 +1,4 @@
+Imports System
 Imports ElvaRia
 Imports ElvaRia.Components
 Imports ElvaRia.Components.MediaEditor
@@ -76,7 +77,7 @@ Partial Public Class LibraryMain
                     'Refresh the text fields with the new (updated) values
                     RefreshAudioDetails(selectedRecordId, dLib)
                     'Select the item on the Library Treeview
-                    RefreshTreeNode(selectedRecordId, recordTitle, libraryTreeView.SelectedNode)
+                    RefreshTreeNode(selectedRecordId, recordTitle, libraryTreeView.SelectedNode, libraryTreeView.SelectedNode.ImageIndex)
                 End If
             End If
 
@@ -132,7 +133,7 @@ Partial Public Class LibraryMain
                     RefreshAudioDetails(selectedRecordId, dLib)
 
                     'Select the item on the Library Treeview
-                    RefreshTreeNode(selectedRecordId, recordTitle, libraryTreeView.SelectedNode)
+                    RefreshTreeNode(selectedRecordId, recordTitle, libraryTreeView.SelectedNode, libraryTreeView.SelectedNode.ImageIndex)
                 End If
             End If
 
@@ -186,7 +187,7 @@ Partial Public Class LibraryMain
                     'Refresh the text fields with the new (updated) values
                     RefreshPodcastChannelDetails(selectedRecordId, dLib)
                     'Select the item on the Library Treeview
-                    RefreshTreeNode(selectedRecordId, recordTitle, libraryTreeView.SelectedNode)
+                    RefreshTreeNode(selectedRecordId, recordTitle, libraryTreeView.SelectedNode, libraryTreeView.SelectedNode.ImageIndex)
                 End If
             End If
 
@@ -233,7 +234,7 @@ Partial Public Class LibraryMain
 #Region "Library Treeview->Main-Level Menu Buttons->Edit chapters"
     Private Sub MnuEditChapters_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
         Try
-            Dim objClkPackage As ElvaRia.Components.CommonFolder.CLK = Nothing
+            Dim objClkPackage As FenviNor.ClkPackage = Nothing
             Dim fileNames As List(Of String) = Nothing
             Dim chapterIds As List(Of Integer) = Nothing
             Dim localCacheFolder As String = Nothing
@@ -438,7 +439,7 @@ Partial Public Class LibraryMain
                 RefreshTreeView(dLib)
 
                 ' Expand the Treeview objects up to the video they're after, as if we expand everything, it looks wrong if there are a lot of folders
-                ExpandTreeViewObject(node.Tag)
+                ExpandTreeViewObject(node.Tag, node.ImageIndex)
                 If Not String.IsNullOrEmpty(DuplicatedID) Then
                     'if a duplicate event was completed, then highlight the duplicated file
                     SelectItemFromLibraryTree(DuplicatedID)

@@ -25,11 +25,6 @@ Partial Public Class LibraryMain
     Inherits System.Windows.Forms.Form
     Implements ElvaRia.CvControls.Interfaces.ILibraryTreeView, System.IServiceProvider
 
-    ''' <summary>
-    ''' This holds the tags of videos that must not be dragged, and is checked with Contains against
-    ''' a node's Tag.
-    ''' </summary>
-    Public Property InvalidVideos As List(Of Integer)
 
     Private Sub AudioShiftResourceDownButton_Click(sender As System.Object, e As System.EventArgs) Handles audioShiftResourceDownButton.Click
         Try

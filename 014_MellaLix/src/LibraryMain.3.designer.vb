@@ -2971,7 +2971,14 @@ Partial Class LibraryMain
         Me.imageFilesGroupBox.ResumeLayout(False)
         Me.imageResourcesGroupBox.ResumeLayout(False)
         Me.previewLearningObjectPanel.ResumeLayout(False)
-        CType(Me.LOPreviewAxWebBrowser, System.ComponentModel.ISupportInitialize).EndInit()
+        ' Without a registered ActiveX web browser (no COM host) the learning object preview stays hidden and
+        ' the form still opens; the preview's Navigate calls are inside Try blocks.
+        Try
+            CType(Me.LOPreviewAxWebBrowser, System.ComponentModel.ISupportInitialize).EndInit()
+        Catch browserException As System.Runtime.InteropServices.COMException
+            Me.LOPreviewAxWebBrowser.Enabled = False
+            Me.LOPreviewAxWebBrowser.Visible = False
+        End Try
         Me.loDetailsGroupBox.ResumeLayout(False)
         Me.loDetailsGroupBox.PerformLayout()
         Me.loResourcesGroupBox.ResumeLayout(False)

@@ -13,7 +13,6 @@ Imports ElvaRia.Library.Components
 Imports ElvaRia.Library.Components.Projects
 Imports ElvaRia.Services
 Imports ElvaRia.Services.Dialogs
-Imports Interop
 
 Imports DervConfig = MellaLix.Converter.DerivativeConfig
 

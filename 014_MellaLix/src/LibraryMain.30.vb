@@ -172,7 +172,7 @@ Partial Public Class LibraryMain
                                         Dim importWorker As New System.ComponentModel.BackgroundWorker
                                         AddHandler importWorker.DoWork, AddressOf BackgroundWorkerForDirectoriesImport_DoWork
                                         AddHandler importWorker.RunWorkerCompleted, AddressOf BackgroundWorkerForDirectoriesImport_RunWorkerCompleted
-                                        importWorker.RunWorkerAsync()
+                                        importWorker.RunWorkerAsync(New Object() {dirInfo, destinationNode, fileImportProgressForm})
                                     End If
                                 ' No ends the whole drop, so entries after this directory are not
                                 ' processed.

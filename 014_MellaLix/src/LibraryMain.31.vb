@@ -155,17 +155,17 @@ Partial Public Class LibraryMain
             ' Both handlers are closures over the local variables importResult and isEncoded
             ' of this loop pass. Only the completed handler sets isEncoded, and that is the
             ' value the wait loop below polls.
-            AddHandler transcoder.TranscodingError, Sub(trans As DVRVideoTranscoder, ex As System.Exception)
+            AddHandler transcoder.TranscodingError, Sub(videoTranscodeErr As String)
                                                         '3.1.1 Handle transcoding error. Log it, cancel the transcoder and move on to the next file.
-                                                        importResult = "ERROR: Transcoding of video failed. Reason: " & ex.Message & ". Stack: " & ex.StackTrace
-                                                        Log.LoggerManager(Of ImportLogger).RecordMessage(ex, importResult, "{6A60187A-04F8-461A-BB94-B294121D4254}")
+                                                        importResult = "ERROR: Transcoding of video failed. Reason: " & videoTranscodeErr
+                                                        Log.LoggerManager(Of ImportLogger).RecordMessage(Nothing, importResult, "{6A60187A-04F8-461A-BB94-B294121D4254}")
                                                         progressForm.WriteToLog(importResult)
-                                                        trans.Cancel()
+                                                        transcoder.Cancel()
                                                         progressForm.IncrementProgress()
                                                     End Sub
 
             AddHandler transcoder.TranscodingCompleted,
-                Sub(trans As DVRVideoTranscoder)
+                Sub(sourceClkPkg As ClkPackage, tempVideoAndChapterData As ClkPackage, transcodingForm As frmDVRVideoTranscodingProgress)
                     '3.2 Handle transcoding complete. Log it and move on to the next file.
                     importResult = "Transcoding of video completed successfully."
                     Log.LoggerManager(Of ImportLogger).RecordMessage(Nothing, importResult, "{85A6EDEE-FC3F-4091-96E7-5658E3B2F169}")
@@ -304,7 +304,7 @@ Partial Public Class LibraryMain
                         ' are validated again before the tree view is refreshed.
                         Dim fLicenseManager As Subscriptions = New Subscriptions(isLocalManager, LibraryDatabasePath, InvalidVideos.Count)
                         If fLicenseManager.Renew() Then
-                            Dim libraryDataSource = ElvaRia.ServiceProviderExtension.GetService(Of DirectLibraryDataSource)(Me)
+                            Dim libraryDataSource = ElvaRia.Upload.Components.ServiceProviderExtension.GetService(Of DirectLibraryDataSource)(Me)
                             libraryDataSource.LoadAllLibraryContent()
                             ValidateLicensedVideos(libraryDataSource)
                             RefreshTreeViewInThread()
@@ -598,7 +598,7 @@ Partial Public Class LibraryMain
 
 
                     AddHandler itemAdd.Click, AddressOf ImageAddFile
-                    AddHandler itemOpen.Click, AddressOf ImageOpenFile
+                    AddHandler itemOpen.Click, AddressOf imageFilesListView_DoubleClick
                     AddHandler itemDelete.Click, AddressOf ImageRemoveFile
                     AddHandler itemRename.Click, AddressOf ImageRenameFile
                     imageFilesListView.ContextMenu = popupMenu
@@ -658,11 +658,6 @@ Partial Public Class LibraryMain
 #End Region
 
 #Region "file and video import"
-    ''' <summary>
-    ''' Holds the IDs of videos whose licences are invalid. The expiry check and the export both
-    ''' read it, so it must be set before the timer ticks.
-    ''' </summary>
-    Public Property InvalidVideos As System.Collections.Generic.List(Of Integer)
 #End Region
 
 End Class

@@ -1,3 +1,4 @@
+Imports System
 Imports System.Data.OleDb
 Imports System.IO
 Imports System.ComponentModel
@@ -547,7 +548,7 @@ Partial Public Class LibraryMain
         End If
     End Sub
 
-    Private Sub MenuItem5_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem5.Click
+    Private Sub MenuItem5_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem5.Click, MergeChaptersMenuItem.Click
         Try
             ' Merging is allowed only when LocationRef is an exact multiple of the record id times
             ' 8379. Id 0 makes this 0, so Mod throws DivideByZeroException, which the catch shows

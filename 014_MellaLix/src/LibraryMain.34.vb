@@ -145,7 +145,7 @@ Partial Public Class LibraryMain
                                 End If
                             End If
                         Catch ex As Exception
-                            Log.RecordMessage(ex, Nothing, "{1194A513-A4B9-4077-BA9E-D5C078431B02}")
+                            GeneralLog.RecordMessage(ex, Nothing, "{1194A513-A4B9-4077-BA9E-D5C078431B02}")
                         End Try
 
                         ' The clip change goes ahead only when the file is playable. If the
@@ -167,7 +167,7 @@ Partial Public Class LibraryMain
             e.ContinueChanging = False
 
         Catch ex As Exception
-            Log.RecordMessage(ex, Nothing, "{AED64023-E6D9-4282-A127-0E0A54C6E151}")
+            GeneralLog.RecordMessage(ex, Nothing, "{AED64023-E6D9-4282-A127-0E0A54C6E151}")
         End Try
 
     End Sub
@@ -182,7 +182,7 @@ Partial Public Class LibraryMain
             ' initialization error.
             Throw tae
         Catch ex As Exception
-            Log.RecordMessage(ex, "Error occurred while InitializeSubtitleEditorComponents.", "{6A672D81-C94C-40D6-911B-F76AE1386888}")
+            GeneralLog.RecordMessage(ex, "Error occurred while InitializeSubtitleEditorComponents.", "{6A672D81-C94C-40D6-911B-F76AE1386888}")
         End Try
     End Sub
 
@@ -325,7 +325,7 @@ Partial Public Class LibraryMain
         Catch tae As ThreadAbortException
             Throw tae
         Catch ex As Exception
-            Log.RecordMessage(ex, "Error occurred while starting to edit subtitles.", "{F35B95BC-7695-4753-8FC0-B814285F67FF}")
+            GeneralLog.RecordMessage(ex, "Error occurred while starting to edit subtitles.", "{F35B95BC-7695-4753-8FC0-B814285F67FF}")
         End Try
 
     End Sub
@@ -354,7 +354,7 @@ Partial Public Class LibraryMain
             End If
 
         Catch ex As Exception
-            Log.RecordMessage(ex, "Error occurred while cleaning up the temp video files for subtitle editor.", "{19113035-08F7-463F-A36C-1C0A5DCD4A2E}")
+            GeneralLog.RecordMessage(ex, "Error occurred while cleaning up the temp video files for subtitle editor.", "{19113035-08F7-463F-A36C-1C0A5DCD4A2E}")
         End Try
 
     End Sub
@@ -404,7 +404,7 @@ Partial Public Class LibraryMain
             End If
 
         Catch ex As Exception
-            Log.RecordMessage(ex, Nothing, "{B367D7EF-0E60-4DE8-9342-2A3DB100BE6A}")
+            GeneralLog.RecordMessage(ex, Nothing, "{B367D7EF-0E60-4DE8-9342-2A3DB100BE6A}")
         End Try
     End Sub
 
@@ -418,7 +418,7 @@ Partial Public Class LibraryMain
             End If
 
         Catch ex As Exception
-            Log.RecordMessage(ex, Nothing, "{B401EFE7-697F-4ADB-863A-FFC2D9F6C039}")
+            GeneralLog.RecordMessage(ex, Nothing, "{B401EFE7-697F-4ADB-863A-FFC2D9F6C039}")
         End Try
     End Sub
 
@@ -627,7 +627,7 @@ Partial Public Class LibraryMain
                 ' already exists in the library, so the import still succeeds.
                 UpdateClkImportInfo(srcNode, srcClk, newRecordId)
             Catch ex As Exception
-                Log.RecordMessage(ex, Nothing, "{A03436EF-C127-4258-A79D-209627434A6F}")
+                GeneralLog.RecordMessage(ex, Nothing, "{A03436EF-C127-4258-A79D-209627434A6F}")
             End Try
 
             ' The shared source node is removed only once the new record node has been
@@ -695,7 +695,7 @@ Partial Public Class LibraryMain
                 prevLiteDataStore.DeleteAsset(assetId)
             End If
         Catch ex As Exception
-            Log.RecordMessage(ex, Nothing, "{F0F56785-1661-497E-9E53-2E96B8749C8E}")
+            GeneralLog.RecordMessage(ex, Nothing, "{F0F56785-1661-497E-9E53-2E96B8749C8E}")
         End Try
     End Sub
 

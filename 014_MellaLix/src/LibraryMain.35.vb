@@ -40,7 +40,7 @@ Partial Public Class LibraryMain
             ' Failures to start label editing are logged, not shown.
             libraryTreeView.SelectedNode.BeginEdit()
         Catch ex As Exception
-            Log.RecordMessage(ex, Nothing, "{39929893-C12C-49EB-AEDD-58120ACABBA0}")
+            GeneralLog.RecordMessage(ex, Nothing, "{39929893-C12C-49EB-AEDD-58120ACABBA0}")
         End Try
     End Sub
 
@@ -54,7 +54,7 @@ Partial Public Class LibraryMain
         ElseIf srcNode.Tag Is MediaStoreSubFolder.Instance Then
             MoveSubfolderCLKContents(srcNode)
         Else
-            Log.RecordMessage(Nothing, "Invalid move operation for the selected item", "{8BA0D643-7261-417F-A253-38D0E5E36564}")
+            GeneralLog.RecordMessage(Nothing, "Invalid move operation for the selected item", "{8BA0D643-7261-417F-A253-38D0E5E36564}")
         End If
     End Sub
 
@@ -148,7 +148,7 @@ Partial Public Class LibraryMain
             Return targetCategoryNode.Nodes.Cast(Of TreeNode). _
                 FirstOrDefault(Function(n) n.Text = srcFolderName AndAlso CInt(n.Tag) > 0)
         Catch ex As Exception
-            Log.RecordMessage(ex, Nothing, "{0AC25D5B-461D-4E72-944E-77A7C53F2A95}")
+            GeneralLog.RecordMessage(ex, Nothing, "{0AC25D5B-461D-4E72-944E-77A7C53F2A95}")
 
         End Try
 
@@ -178,7 +178,7 @@ Partial Public Class LibraryMain
             End If
 
         Catch ex As Exception
-            Log.RecordMessage(ex, Nothing, "{03BC4D66-EDEA-4570-849A-7C4F170C0133}")
+            GeneralLog.RecordMessage(ex, Nothing, "{03BC4D66-EDEA-4570-849A-7C4F170C0133}")
         End Try
 
         Return Nothing
@@ -361,7 +361,7 @@ Partial Public Class LibraryMain
                         System.IO.File.Delete(sOtherExts)
                     End If
                 Catch Ex As Exception
-                    Log.RecordMessage(Ex, Nothing, "{1B8EA16F-C118-4030-8687-B6EDDE54C4B3}")
+                    GeneralLog.RecordMessage(Ex, Nothing, "{1B8EA16F-C118-4030-8687-B6EDDE54C4B3}")
                 End Try
             Next
 
@@ -391,7 +391,7 @@ Partial Public Class LibraryMain
                     End If
 
                 Catch Ex As Exception
-                    Log.RecordMessage(Ex, Nothing, "{4E110AFD-B227-4C3F-A48D-FAFA9F3EC2F6}")
+                    GeneralLog.RecordMessage(Ex, Nothing, "{4E110AFD-B227-4C3F-A48D-FAFA9F3EC2F6}")
                 End Try
             Next
 
@@ -419,7 +419,7 @@ Partial Public Class LibraryMain
                         System.IO.File.Delete(DataPath & "CoverImages\" & oDR3("CoverImageFile"))
                     End If
                 Catch ex As Exception
-                    Log.RecordMessage(ex, Nothing, "{7AE5796A-C810-4600-B3A9-9BC07E776CD2}")
+                    GeneralLog.RecordMessage(ex, Nothing, "{7AE5796A-C810-4600-B3A9-9BC07E776CD2}")
                 End Try
             Next
             oDS3.Dispose()
@@ -431,7 +431,7 @@ Partial Public Class LibraryMain
             cn.Dispose()
             cn = Nothing
         Catch Ex As Exception
-            Log.RecordMessage(Ex, Nothing, "{6B1FA26A-42EE-43C8-8D5A-F62AA7F31638}")
+            GeneralLog.RecordMessage(Ex, Nothing, "{6B1FA26A-42EE-43C8-8D5A-F62AA7F31638}")
         End Try
 
         Try
@@ -463,7 +463,7 @@ Partial Public Class LibraryMain
             oCmd3.Dispose()
 
         Catch ex As Exception
-            Log.RecordMessage(ex, Nothing, "{77A0D741-A320-4ADD-ACB2-3BE95AB0FDAD}")
+            GeneralLog.RecordMessage(ex, Nothing, "{77A0D741-A320-4ADD-ACB2-3BE95AB0FDAD}")
         End Try
     End Sub
 
@@ -478,7 +478,7 @@ Partial Public Class LibraryMain
                 System.IO.File.Delete(filePath)
             End If
         Catch ex As Exception
-            Log.RecordMessage(ex, Nothing, "{93926383-8A87-42A3-BF03-793F6D0CC607}")
+            GeneralLog.RecordMessage(ex, Nothing, "{93926383-8A87-42A3-BF03-793F6D0CC607}")
         End Try
     End Sub
 

@@ -306,7 +306,7 @@ Partial Public Class LibraryMain
                     End If
 
                     If video.Chapters IsNot Nothing Then
-                        Dim selectedChapter As Chapter = (From c In video.Chapters Where c.Checksum = chapterChecksum Select c).FirstOrDefault()
+                        Dim selectedChapter As VideoChapter = (From c In video.Chapters Where c.Checksum = chapterChecksum Select c).FirstOrDefault()
 
                         If selectedChapter IsNot Nothing Then
                             ' Picks the highest available quality, from 1080p down to 240p. A

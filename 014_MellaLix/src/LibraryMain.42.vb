@@ -555,7 +555,7 @@ Partial Public Class LibraryMain
     End Function
 
     '获取 Library 的子窗体
-    Private Function GetLibraryChildForm(Of T As {New, Form})(ByVal lpObjFrmTag As Object, ByVal ctrPara() As Object) As T
+    Private Function GetLibraryChildForm(Of T As {New, Form})(ByVal lpObjFrmTag As Object, ByVal ParamArray ctrPara() As Object) As T
         ' Reuses an owned form of type T when one exists; otherwise it creates, tags, centres and
         ' owns a new one. ThreadAbortException is rethrown, and any other error returns Nothing.
         Dim result As T = Nothing

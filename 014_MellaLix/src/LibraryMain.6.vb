@@ -5,12 +5,12 @@ Imports ElvaRia.Library.Api.Client.Factory
 Imports ElvaRia.Library.Components.Client
 Imports ElvaRia.Library.Components.Client.Factory
 #End If
+Imports ElvaRia
 
 Partial Public Class LibraryMain
     Inherits System.Windows.Forms.Form
     Implements ElvaRia.CvControls.Interfaces.ILibraryTreeView
 #Region "ContextMenu Handlers"
-    Private Property chaptersListView As ListView
     Friend WithEvents chaptersListViewContextMenu As ContextMenuStrip
     Friend WithEvents PlayChapterMenuItem As ToolStripMenuItem
     Friend WithEvents ToolStripMenuItem1 As ToolStripSeparator
@@ -41,7 +41,6 @@ Partial Public Class LibraryMain
     Friend WithEvents lblSeries As System.Windows.Forms.Label
     Friend WithEvents txtSeriesName As System.Windows.Forms.TextBox
     Friend WithEvents MergeCLKToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
-    Dim contentNodeList As Dictionary(Of String, System.Windows.Forms.TreeNode)
 
     ''' <summary>
     ''' Reports whether the object described by objList is already shown. An empty list sums to zero

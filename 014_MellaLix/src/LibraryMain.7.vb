@@ -107,7 +107,7 @@ Partial Public Class LibraryMain
 
         ' This lookup goes through GetService on this form, so it only finds the user because
         ' InitializeServices ran first in this constructor.
-        Dim homeUser As CvHomeUser = ElvaRia.ServiceProviderExtension.GetService(Of CvHomeUser)(Me)
+        Dim homeUser As CvHomeUser = ElvaRia.Upload.Components.ServiceProviderExtension.GetService(Of CvHomeUser)(Me)
         If homeUser IsNot Nothing Then
             Try
                 ' Takes the first run of digits in the user name, so "teacher42b7" gives 42. A
@@ -293,6 +293,9 @@ Partial Public Class LibraryMain
         Dim cvCrypto As New FenviNor.CvCrypto()
         services.AddService(GetType(FenviNor.CvCrypto), cvCrypto)
 
+        ' UiController asks for the server setting manager to tell whether the server is reachable.
+        services.AddService(GetType(IServerSettingManager), New ServerSettingManager())
+
         Dim tempFileController As New FenviNor.CvTempFileController(System.IO.Path.GetTempPath(), "ElvaRia\ElvaRia Library\Desktop")
         services.AddService(GetType(FenviNor.CvTempFileController), tempFileController)
 
@@ -318,8 +321,9 @@ Partial Public Class LibraryMain
 
         ' The same proxy object is registered as IWebProxy and handed to CvHomeAdmin, so both use
         ' one setting.
+        ' Without a library proxy (homeUser.Proxy is Nothing) none is registered: GetService gives Nothing = no proxy.
         Dim proxySetting As IWebProxy = homeUser.Proxy
-        services.AddService(GetType(IWebProxy), proxySetting)
+        If proxySetting IsNot Nothing Then services.AddService(GetType(IWebProxy), proxySetting)
 
         Dim homeAdmin As New CvHomeAdmin() With {.Proxy = proxySetting}
         services.AddService(GetType(CvHomeAdmin), homeAdmin)
@@ -367,7 +371,7 @@ Partial Public Class LibraryMain
             AddHandler validator.ProcessAborted, AddressOf ProxyValidator_ProcessAborted
 
             ' Validation runs on a thread-pool thread; the constructor does not wait for it.
-            ThreadPool.QueueUserWorkItem(AddressOf validator.Start)
+            ThreadPool.QueueUserWorkItem(Sub(state) validator.Run())
         Catch ex As Exception
             System.Console.WriteLine(ex.ToString())
         End Try
@@ -396,7 +400,7 @@ Partial Public Class LibraryMain
             End If
             If (CvUiUtil.ShowMessage(Me, msg, Me.Text, MessageBoxButtons.YesNo, MessageBoxIcon.Warning, MessageBoxDefaultButton.Button1) = DialogResult.Yes) Then
                 ' Opens the options form on its "Network" page.
-                Dim form As ConfigurationOptionForm = Me.GetLibraryChildForm(Of ConfigurationOptionForm)(Nothing, LibraryMain.isLocalManager, "Network")
+                Dim form As Options.ConfigurationOptionForm = Me.GetLibraryChildForm(Of Options.ConfigurationOptionForm)(Nothing, LibraryMain.isLocalManager, "Network")
                 Me.ShowChildForm(form, True)
             End If
         End If

@@ -77,7 +77,7 @@ Partial Public Class LibraryMain
 
             ' This flag chooses between the two setup paths. Local mode reads settings from the
             ' registry, and remote mode asks the server over SyncSocket.
-            isLocalManager = ElvaRia.Library.Components.LibraryInfoReader.IsLibraryServer
+            isLocalManager = LibraryInfoReader.IsLibraryServer
 
             CreateSplashScreen()
 
@@ -180,7 +180,7 @@ Partial Public Class LibraryMain
                 Try
                     ' The default database path is used only when the reader throws. An empty
                     ' result is kept as it is.
-                    LibraryDatabasePath = ElvaRia.Library.Components.LibraryInfoReader.DatabaseFilePath
+                    LibraryDatabasePath = LibraryInfoReader.DatabaseFilePath
                 Catch exp As Exception
                     ' Use the default path.
                     LibraryDatabasePath = Application.StartupPath & "\CVDB.mdb"
@@ -891,7 +891,7 @@ Partial Public Class LibraryMain
             If (hasValidDataSource) Then
                 ' dataSource is resolved only when the data source is valid. Every use of it below
                 ' sits under the same condition.
-                dataSource = ElvaRia.ServiceProviderExtension.GetService(Of DirectLibraryDataSource)(Me)
+                dataSource = ElvaRia.Upload.Components.ServiceProviderExtension.GetService(Of DirectLibraryDataSource)(Me)
                 TryToDo(
                     Sub()
 
@@ -1053,7 +1053,8 @@ Partial Public Class LibraryMain
             CopyLicenceFromExecutablePath()
             ' BaseForm is set before the licence validation and remote service start below.
             UiInvokeExtension.BaseForm = Me
-            ElvaRia.Library.Api.Services.ProductLicenceManager.StartValidateLicences()
+            ProductLicenceManager.StartValidateLicences()
+            RemoteService.Instance.SharedDirPath = System.IO.Path.Combine(DataPath, "Shared")
             RemoteService.Instance.InitializeService()
             ' The handler is attached after InitializeService, so Added events raised before this
             ' line do not reach RemoteServiceAdded.

@@ -13,6 +13,7 @@ Imports ElvaRia.Data.Local
 Imports ElvaRia.Library.PdfReportGenerator
 Imports ElvaRia.Library.DownloadService.Ui.Classic
 
+Imports FenviNor
 Imports FenviNor.Log
 Imports ElvaRia.Cache.Manager
 Imports ElvaRia.Components.Configuration

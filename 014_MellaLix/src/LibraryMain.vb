@@ -6,6 +6,10 @@ Imports System.ComponentModel.Design
 Imports ElvaRia.CvControls.Interfaces
 Imports ElvaRia.Library.DownloadService.Ui.Classic
 Imports DigitalVideoRecorder
+Imports ElvaRia.Update
+Imports ElvaRia.Library.Components
+Imports ElvaRia.Data
+Imports ElvaRia.Library.Components.Client
 
 Partial Public Class LibraryMain
     Inherits System.Windows.Forms.Form
@@ -43,36 +47,6 @@ Partial Public Class LibraryMain
     ''' </summary>
     Private audioPlayer As AxMediaPlayer.AxMediaPlayer
 
-    Friend WithEvents chaptersListViewContextMenu As System.Windows.Forms.ContextMenuStrip
-    Friend WithEvents PlayChapterMenuItem As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents ToolStripMenuItem1 As System.Windows.Forms.ToolStripSeparator
-    Friend WithEvents AddChapterMenuItem As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents DeleteChapterMenuItem As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents ToolStripMenuItem2 As System.Windows.Forms.ToolStripSeparator
-    Friend WithEvents RenameChapterMenuItem As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents ToolStripMenuItem3 As System.Windows.Forms.ToolStripSeparator
-    Friend WithEvents EditSubtitlesMenuItem As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents ResourceListViewContextMenu As System.Windows.Forms.ContextMenuStrip
-    Friend WithEvents OpenResourceMenuItem As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents SaveResourceMenuItem As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents ToolStripMenuItem4 As System.Windows.Forms.ToolStripSeparator
-    Friend WithEvents AddResourceMenuItem As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents DeleteResourceMenuItem As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents ToolStripMenuItem5 As System.Windows.Forms.ToolStripSeparator
-    Friend WithEvents RenameResurceMenuItem As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents CLKContextMenuStrip As System.Windows.Forms.ContextMenuStrip
-    Friend WithEvents MoveCLKToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents RefreshCLKToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents DeleteCLKToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents EditCLKToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents RenameCLKToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents updateCheckerMenuItem As System.Windows.Forms.MenuItem
-    Friend WithEvents pnlNotificationBar As System.Windows.Forms.Panel
-    Friend WithEvents MergeChaptersMenuItem As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents mnuLocalCacheManager As System.Windows.Forms.MenuItem
-    Friend WithEvents lblSeries As System.Windows.Forms.Label
-    Friend WithEvents txtSeriesName As System.Windows.Forms.TextBox
-    Friend WithEvents MergeCLKToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
     ''' <summary>
     ''' ServiceContainer.AddService throws ArgumentException when the same service type is
     ''' registered twice, so each type can be added only once per container.

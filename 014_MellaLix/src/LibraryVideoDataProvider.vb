@@ -113,7 +113,7 @@ Friend Class LibraryVideoDataProvider
 
 			' When no DirectLibraryDataSource service is registered, the record is read
 			' directly from the library database and data path.
-			Dim serviceOfLocalLibrary = ElvaRia.Upload.Components.IServiceProviderExtension.GetService(Of ElvaRia.Data.Local.DirectLibraryDataSource)(Me)
+			Dim serviceOfLocalLibrary = ElvaRia.Upload.Components.ServiceProviderExtension.GetService(Of ElvaRia.Data.Local.DirectLibraryDataSource)(Me)
 			If serviceOfLocalLibrary Is Nothing Then
 				hdlClkPkg.ReadLibraryRecord(False, intNewRecordId, LibraryMain.LibraryDatabasePath, LibraryMain.DataPath)
 			Else

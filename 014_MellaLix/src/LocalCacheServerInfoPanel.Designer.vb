@@ -30,8 +30,8 @@ Partial Class LocalCacheServerInfoPanel
         Me.grpLocalCacheServer = New System.Windows.Forms.GroupBox
         Me.lblLocalCacheServerAddress = New System.Windows.Forms.Label
         Me.lblProcessStatus = New System.Windows.Forms.Label
-        Me.pnlServiceLoginSetting = New MellaLix.ServiceLoginSettingPanel
-        Me.pnlSsoSetting = New MellaLix.SsoSettingPanel
+        Me.pnlServiceLoginSetting = New Global.MellaLix.ServiceLoginSettingPanel
+        Me.pnlSsoSetting = New Global.MellaLix.SsoSettingPanel
         Me.grpLocalCacheServer.SuspendLayout()
         Me.SuspendLayout()
         '
@@ -137,6 +137,6 @@ Partial Class LocalCacheServerInfoPanel
     Private WithEvents grpLocalCacheServer As GroupBox
     Private WithEvents lblProcessStatus As System.Windows.Forms.Label
     Private WithEvents lblLocalCacheServerAddress As Label
-    Private WithEvents pnlServiceLoginSetting As MellaLix.ServiceLoginSettingPanel
-    Private WithEvents pnlSsoSetting As MellaLix.SsoSettingPanel
+    Private WithEvents pnlServiceLoginSetting As Global.MellaLix.ServiceLoginSettingPanel
+    Private WithEvents pnlSsoSetting As Global.MellaLix.SsoSettingPanel
 End Class

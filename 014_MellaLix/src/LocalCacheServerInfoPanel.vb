@@ -1,3 +1,4 @@
+Imports System
 Imports ElvaRia.Options
 Imports ElvaRia.Upload.Components
 Imports System.Collections.Generic

@@ -14,7 +14,7 @@ Partial Class MediaStoreForm
     'Required by the Windows Form Designer
     Private components As System.ComponentModel.IContainer
 
-    Friend WithEvents AxWebBrowser1 As MellaLix.MediaStoreBrowser
+    Friend WithEvents AxWebBrowser1 As Global.MellaLix.MediaStoreBrowser
 
     'NOTE: The following procedure is required by the Windows Form Designer
     'It can be modified using the Windows Form Designer.  

@@ -134,7 +134,7 @@ Class ProcedureControllerBase
         End Get
     End Property
 
-    Public Sub WaitForFinished() Implements IProcedureController.WaitForFinished
+    Public Sub WaitForFinished()
         ' Joins with no timeout, so this blocks until Run returns.
         If Running Then hdlThdProc.Join()
     End Sub

@@ -1,6 +1,7 @@
 Imports ElvaRia.License
 Imports ElvaRia.License.Validator
 Imports ElvaRia.Update
+Imports ElvaRia.Library.Api.Client
 
 Friend Class ProductLicenceManager
 

@@ -90,7 +90,7 @@ Public Class ProxySettingPanel
         rdoAutoProxyConfigure.Checked = proxyObject.IsAutoConfiguratedProxyEnabled
         txtlAutoProxyConfigureFilePath.Text = proxyObject.GetAutoConfiguredScriptFilePath
         Dim cvp As System.Net.NetworkCredential = Nothing
-        Using CvCredentialHelper As New FenviNor.FenviNor.Security.CvCredentialController
+        Using CvCredentialHelper As New FenviNor.Security.CvCredentialController
             cvp = CvCredentialHelper.GetLibraryPlainCredential
             ' The box is checked only when a credential exists and its user name is not empty.
             chkRequireAuthenticate.Checked = (Not cvp Is Nothing) AndAlso (Not cvp.UserName Is Nothing) AndAlso (cvp.UserName.Length > 0)
@@ -128,7 +128,7 @@ Public Class ProxySettingPanel
         proxyObject.SetLibraryProxyPort(txtManualProxyPort.Text)
         proxyObject.SetAutoConfiguredProxyEnabledStatus(rdoAutoProxyConfigure.Checked)
         proxyObject.SetAutoConfiguredScriptFilePath(txtlAutoProxyConfigureFilePath.Text)
-        Dim CvCredentialHelper As New FenviNor.FenviNor.Security.CvCredentialController
+        Dim CvCredentialHelper As New FenviNor.Security.CvCredentialController
         ' When authentication is off, the stored credential is overwritten with empty strings.
         If chkRequireAuthenticate.Checked Then
             CvCredentialHelper.SetLibraryPlainCredential(txtAuthenticateUserName.Text, txtAuthenticatePassword.Text)

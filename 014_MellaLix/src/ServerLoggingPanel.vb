@@ -69,13 +69,13 @@ Class ServerLoggingPanel
     Private Sub SetServerLogEnableStatus(ByVal enabled As Boolean)
         Dim intStatus As Integer = -1
         Dim strSQL As String = Nothing
-        Dim oDB As Database = Nothing
+        Dim oDB As FenviNor.Database = Nothing
 
         Try
             ' Option 3 stores 1 for enabled and 0 for disabled.
             If enabled = True Then intStatus = 1 Else intStatus = 0
 
-            oDB = New Database(LibraryMain.LibraryDatabasePath)
+            oDB = New FenviNor.Database(LibraryMain.LibraryDatabasePath)
 
             strSQL = String.Format("UPDATE CV_Options SET OptionValue = {0} WHERE OptionID = 3", intStatus)
             oDB.ExecuteNonQuery(strSQL)
@@ -92,10 +92,10 @@ Class ServerLoggingPanel
         Dim obj As Object = Nothing
         Dim intStatus As Integer = -1
         Dim strSQL As String = Nothing
-        Dim oDB As Database = Nothing
+        Dim oDB As FenviNor.Database = Nothing
 
         Try
-            oDB = New Database(LibraryMain.LibraryDatabasePath)
+            oDB = New FenviNor.Database(LibraryMain.LibraryDatabasePath)
             strSQL = "SELECT OptionValue FROM CV_Options WHERE OptionID = 3"
             obj = oDB.ExecuteScalar(strSQL)
 

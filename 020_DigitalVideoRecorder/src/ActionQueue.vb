@@ -128,6 +128,28 @@ Public Class ActionQueue : Inherits AbstractService : Implements IDisposable
         LogLn("ActionQueue:OnStart DONE.")
     End Sub
 
+    ''' <summary>
+    ''' Attaches (or detaches) OnAddTunerAction to the tuner control's AddTunerAction.
+    ''' </summary>
+    Public Sub SetDVRControllerEvents(ByVal tunerFriendlyID As Byte, ByVal attach As Boolean)
+        If attach Then
+            AddHandler CDVRRecordControl.Instance(tunerFriendlyID).AddTunerAction, AddressOf OnAddTunerAction
+        Else
+            RemoveHandler CDVRRecordControl.Instance(tunerFriendlyID).AddTunerAction, AddressOf OnAddTunerAction
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Attaches (or detaches) OnAddTunerAction to the schedule dialog's AddTunerAction.
+    ''' </summary>
+    Public Sub SetScheduleItemManagerEvents(ByVal tunerFriendlyID As Byte, ByVal attach As Boolean)
+        If attach Then
+            AddHandler addScheduleItemForManagedCPP.Instance(tunerFriendlyID).AddTunerAction, AddressOf OnAddTunerAction
+        Else
+            RemoveHandler addScheduleItemForManagedCPP.Instance(tunerFriendlyID).AddTunerAction, AddressOf OnAddTunerAction
+        End If
+    End Sub
+
     Protected Sub OnAddTunerAction(ByVal sender As Object, ByVal e As EventArgs)
         LnLog("OnAddTunerAction...")
         Dim tunerScheduleItem As TunerScheduleItem = CType(sender, TunerScheduleItem)
@@ -529,7 +551,7 @@ Public Class ActionQueue : Inherits AbstractService : Implements IDisposable
     End Sub
 
     Public Function IsTunerSupportExternalInput() As Boolean
-        Return DirectShowUtils.Instance.IsTunerSupportExternalInput(Me.GetTunerName())
+        Return DirectShowUtils.Instance.TunerSupportExternalInput(Me.GetTunerName())
     End Function
 
     Public Function GetTunerDisplayName() As String

@@ -24,19 +24,10 @@ Imports System.Collections.Generic
 
 Partial Public Class CDVRMultipleCaptureDevices
     Inherits System.Windows.Forms.Form
-    Public Shared Event LowHDSpace As LowHDSpaceHander
 
-    ''' <summary>
-    ''' 1024 * 1024 * 1024 * 1.5 = 1,610,612,736 bytes (1.5 GiB). Above this, space counts as
-    ''' high. Between LowHDSpaceLowBound (exclusive) and this value (inclusive), it counts as a
-    ''' warning.
-    ''' </summary>
-    Private Const LowHDSpaceUpperBound As ULong = 1024 * 1024 * 1024 * 1.5
 
 #Region "Video Conversion Fields"
 
-    Private Property LowHDSpaceLowBound As ULong
-    Private Property AbortAllConversion As Boolean
 
 
 #End Region
@@ -142,7 +133,7 @@ Partial Public Class CDVRMultipleCaptureDevices
                 base.CVTrayIcon.Text = "Hard drive space is less than " & CalbeVex.Instance().GetFormattedHDSpace(LowHDSpaceLowBound) & "."
                 base.CVTrayIcon.ShowBalloon(CVSystemTrayBallonTooltip.EBalloonIcon.Warning, base.CVTrayIcon.Text, "ElvaRia Digital Video Recorder")
                 Log("Raising OnLowHDSpaceEvent...")
-                RaiseEvent LowHDSpace(freeSpace)
+                RaiseEvent LowHDSpaceEvent(freeSpace)
                 Log("Raised OnLowHDSpaceEvent.")
             End If
             Return hdspace

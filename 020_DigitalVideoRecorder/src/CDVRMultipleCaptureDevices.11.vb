@@ -89,17 +89,17 @@ Partial Public Class CDVRMultipleCaptureDevices
 
             ' MP3 and M4A files are always audio, without opening the file.
             If String.Compare(Path.GetExtension(sourceWTVFilePath), CaptureAndConvert.Constants.FILE_EXTENSION_MP3, True) = 0 OrElse String.Compare(Path.GetExtension(sourceWTVFilePath), CaptureAndConvert.Constants.FILE_EXTENSION_M4A, True) = 0 Then
-                Return TranscodeMode.Audio
+                Return TranscodeMode.TranscodeAudio
             ElseIf String.Compare(Path.GetExtension(sourceWTVFilePath), CaptureAndConvert.Constants.FILE_EXTENSION_MP4, True) = 0 OrElse String.Compare(Path.GetExtension(sourceWTVFilePath), CaptureAndConvert.Constants.FILE_EXTENSION_WTV, True) = 0 Then
                 Dim audioEncodingType As CaptureAndConvert.AudioEncodingType = CaptureAndConvert.AudioEncodingType.NO_AUDIO
                 If DirectShowUtils.Instance.ContainerHasAudioDataOnly(CaptureAndConvert.ApplicationSource.DEFAULT, sourceWTVFilePath, audioEncodingType) = True Then
-                    Return TranscodeMode.Audio
+                    Return TranscodeMode.TranscodeAudio
                 Else
-                    Return TranscodeMode.Video
+                    Return TranscodeMode.TranscodeVideo
                 End If
             Else
                 ' Any other extension is treated as video.
-                Return TranscodeMode.Video
+                Return TranscodeMode.TranscodeVideo
             End If
         Catch ex As Exception
             ' The exception is logged and swallowed, so the caller gets the zero value.

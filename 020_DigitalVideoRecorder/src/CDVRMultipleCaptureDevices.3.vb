@@ -227,7 +227,7 @@ Partial Public Class CDVRMultipleCaptureDevices
                     For Each device In Me.allDevices
                         ' A tuner counts as Colossus 2 only when its display name equals the
                         ' enum member name exactly.
-                        If device.Key.TunerDisplayName.Equals([Enum].GetName(GetType(CaptureAndConvert.CV_TUNER), CaptureAndConvert.CV_TUNER.Colossus2)) Then
+                        If device.Key.TunerDisplayName.Equals([Enum].GetName(GetType(CaptureAndConvert.CV_TUNER), CaptureAndConvert.CV_TUNER.WINTV_Colossus2)) Then
                             bExistC2Tuner = True
                             Exit For
                         End If

@@ -462,7 +462,7 @@ Partial Public Class CDVRMultipleCaptureDevices
 
     For Each itm As ListViewItem In Me.step3ListView.SelectedItems
       ' Items are matched on their Tag text, ignoring case.
-      Dim matchItm As TunerOptimiseItem = TranscodingList.ToList.Find(Function(item) String.Equals(item.Item.ListViewItem.Tag.ToString(), itm.Tag.ToString(), System.StringComparison.OrdinalIgnoreCase))
+      Dim matchItm As TunerOptimiseItem = TranscodingList.ToList.Find(Function(item) String.Equals(item.ToString(), itm.Tag.ToString(), System.StringComparison.OrdinalIgnoreCase))
 
       If Not IsNothing(matchItm) Then
         matchItm.Aborted = True

@@ -24,7 +24,7 @@ Partial Public Class CDVRMultipleCaptureDevices
             Me.step3ListView.Items.Clear()
             Me.step3ListView.SuspendLayout()
             Dim MetadataFiles() As String = Directory.GetFiles(GetDVRCaptureFolder())
-            For Each MetadataFile As String In SortByCreationTime(Array.FindAll(MetadataFiles, Function(t) t.ToUpper.EndsWith(".QBX")))
+            For Each MetadataFile As String In SortByCreationTime(Array.FindAll(MetadataFiles, Function(t) t.ToUpper.EndsWith(".ADD")))
                 Try
                     If File.Exists(MetadataFile) Then
                         Dim pr As XmlDVROptimise = CalbeVex.CalbeVex.Instance().ReadXmlDVROptimise(New FileInfo(MetadataFile))

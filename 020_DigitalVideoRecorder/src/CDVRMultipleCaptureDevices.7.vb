@@ -19,9 +19,6 @@ Imports ElvaRia.Components.MediaEditor.VideoConversion
 Partial Public Class CDVRMultipleCaptureDevices
     Inherits System.Windows.Forms.Form
 
-    Private Property AbortAllConversion As Boolean
-
-    Private Property ExitDVR As Boolean
 
     Private Sub OptimiseVideo(ByVal optiomiseItem As Object)
         Dim importStatus As Integer

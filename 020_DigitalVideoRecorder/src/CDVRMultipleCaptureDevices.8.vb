@@ -303,12 +303,12 @@ Partial Public Class CDVRMultipleCaptureDevices
         Dim Settings As New DevicesSettingsForm(newDevices)
 
         If Settings.ShowDialog() = Windows.Forms.DialogResult.OK Then
-            ' Snapshot taken before PrepareEnabledDevices rewrites allDevices, so old and new
+            ' Snapshot taken before GetEnabledDevices rewrites allDevices, so old and new
             ' pairs can be compared.
             Dim previousDevices As New List(Of KeyValuePair(Of XmlDVRTunerAction, Boolean))(Me.allDevices.ToList())
 
             'copy over to devices
-            CalbeVex.Instance.PrepareEnabledDevices(Me.allDevices, Me.deviceControls, Me.GetEnabledTuners(), True)
+            Me.GetEnabledDevices(Me.allDevices)
 
             For Each dev As KeyValuePair(Of XmlDVRTunerAction, Boolean) In Me.allDevices
                 ' Logs each new pair's position in the snapshot; -1 means no equal key/enabled

@@ -467,10 +467,10 @@ Partial Public Class CDVRMultipleCaptureDevices
             End If
         Next
 
-        Dim moType As Integer = CLKObjectTypes.avMP4
+        Dim moType As Integer = CLK.ObjectTypeID.Video
 
         If targetObjectType = TunerOptimiseItem.TranscodeMode.TranscodeAudio Then
-            moType = CLKObjectTypes.avMP3
+            moType = CLK.ObjectTypeID.Audio
         End If
 
         Dim clkItem As New CLK With {.Title = item.Title,
@@ -486,7 +486,7 @@ Partial Public Class CDVRMultipleCaptureDevices
                                  .Duration = DurationUtils.ToReadableDuration(CInt(duration))
                                  }
 
-        Dim rootDir = LongPath.Combine(Me.DataPath, "Shared", DVRFolder.Instance.Path)
+        Dim rootDir = LongPath.Combine(Me.DataPath, "Shared", CType(DVRFolder.Instance, IFolder).Path)
         Dim folderName = GetUniqueFolderName(item.Title, rootDir)
 
         Dim targetDir = LongPath.Combine(rootDir, folderName)
@@ -544,7 +544,7 @@ Partial Public Class CDVRMultipleCaptureDevices
 
         ' The XML is written only after every media file has been moved, and BaseUrl is set after
         ' the save.
-        Dim xDoc As XElement = clkItem.Save()
+        Dim xDoc As XDocument = clkItem.Save()
         xDoc.Save(targetFile)
         clkItem.BaseUrl = targetFile
 

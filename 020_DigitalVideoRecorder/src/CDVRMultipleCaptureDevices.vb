@@ -15,8 +15,6 @@ Partial Public Class CDVRMultipleCaptureDevices : Inherits System.Windows.Forms.
     Public Shared Event LowHDSpaceEvent As LowHDSpaceHander
     Public Shared Event DVBTChannelScanInit As System.EventHandler
 
-    Private Property LowHDSpaceLowBound As ULong
-    Private Const LowHDSpaceUpperBound As ULong = 1610612736UL
 
     Private tooltips() As System.Windows.Forms.ToolTip = {Nothing, Nothing, Nothing, Nothing, Nothing, Nothing}
     Private currentTabpageIndex As Short = 0

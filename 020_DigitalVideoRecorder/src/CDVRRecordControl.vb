@@ -862,6 +862,37 @@ Partial Public Class CDVRRecordControl
 
     End Sub
 
+    ''' <summary>
+    ''' Attaches (or detaches) this control's handlers to the events of its tuner's action queue.
+    ''' </summary>
+    Public Sub SetActionQueueEvents(ByVal tunerFriendlyID As Byte, ByVal attach As Boolean)
+        Dim queue As ActionQueue = ActionQueue.Instance(tunerFriendlyID)
+        If attach Then
+            AddHandler queue.AddedCaptureItem, AddressOf OnAddStep2Item
+            AddHandler queue.ScheduleItemInitialized, AddressOf OnScheduleItemInitialized
+            AddHandler queue.ActionItemScanDVBTDone, AddressOf OnActionItemScanDVBTDone
+            AddHandler queue.ActionItemFailed, AddressOf OnActionItemFailed
+            AddHandler queue.UpdateValidSBEProfile, AddressOf OnValidSBEProfileUpdated
+        Else
+            RemoveHandler queue.AddedCaptureItem, AddressOf OnAddStep2Item
+            RemoveHandler queue.ScheduleItemInitialized, AddressOf OnScheduleItemInitialized
+            RemoveHandler queue.ActionItemScanDVBTDone, AddressOf OnActionItemScanDVBTDone
+            RemoveHandler queue.ActionItemFailed, AddressOf OnActionItemFailed
+            RemoveHandler queue.UpdateValidSBEProfile, AddressOf OnValidSBEProfileUpdated
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Attaches (or detaches) OnAddScheduleItem to the schedule dialog's AddTunerAction.
+    ''' </summary>
+    Public Sub SetScheduleItemManagerEvents(ByVal tunerFriendlyID As Byte, ByVal attach As Boolean)
+        If attach Then
+            AddHandler addScheduleItemForManagedCPP.Instance(tunerFriendlyID).AddTunerAction, AddressOf OnAddScheduleItem
+        Else
+            RemoveHandler addScheduleItemForManagedCPP.Instance(tunerFriendlyID).AddTunerAction, AddressOf OnAddScheduleItem
+        End If
+    End Sub
+
     Private Sub OnAddScheduleItem(ByVal sender As Object, ByVal e As EventArgs)
         Dim scheduleItem As TunerScheduleItem = DirectCast(sender, TunerScheduleItem)
         AddScheduleItemToListView(scheduledItemListView, scheduleItem)
@@ -1981,7 +2012,7 @@ Partial Public Class CDVRRecordControl
     End Sub
 
     Public Function IsTunerSupportDVBTTV() As Boolean
-        Return DirectShowUtils.Instance.IsTunerSupportDVBT(ActionQueue.Instance(TunerFriendlyID).GetTunerName())
+        Return DirectShowUtils.Instance.TunerSupportDVBT(ActionQueue.Instance(TunerFriendlyID).GetTunerName())
     End Function
 
     Public Function IsTunerSupportExternalInput() As Boolean

@@ -321,7 +321,7 @@ Public Class CDVRServiceController
 
     Protected Sub UpdateDVRLoadScreenMsg(ByVal msg As String, Optional ByVal onScreen As Integer = 2000, Optional ByVal showWait As Boolean = True)
         ' onScreen is passed through unchanged; every caller in this class uses 2000.
-        loadScreen.UpdateMessage(msg & If(showWait, vbCrLf & vbCrLf & "Please wait...", ""), onScreen:=onScreen)
+        loadScreen.UpdateMessage(msg & If(showWait, vbCrLf & vbCrLf & "Please wait...", ""), displayTimeMilliSeconds:=onScreen)
     End Sub
 
     ''' <summary>

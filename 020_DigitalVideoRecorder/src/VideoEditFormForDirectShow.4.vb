@@ -212,7 +212,7 @@ Partial Public Class VideoEditFormForDirectShow
         Dim finalDirectory = LongPath.Combine( _
             _libraryDataPath, _
             "Shared", _
-            DVRFolder.Instance.Path, _
+            CType(DVRFolder.Instance, IFolder).Path, _
             txtTitle.Text.Trim() _
         )
 
@@ -348,7 +348,7 @@ Partial Public Class VideoEditFormForDirectShow
                              .ChapterNames = chapterNames, _
                              .Description = txtDescription.Text.Trim(), _
                              .Series = txtSeries.Text.Trim(), _
-                             .Rating = DirectCast(DirectCast(Me.cmbRating.SelectedItem, ElvaRia.Rating), ElvaRia.ItemTemplate).ID.ToString(), _
+                             .Rating = DirectCast(Me.cmbRating.SelectedItem, ElvaRia.Rating).ID.ToString(), _
                              .Channel = txtChannel.Text.Trim(), _
                              .BroadcastDate = dataFile, _
                              .Year = txtProductionYear.Text.Trim(), _

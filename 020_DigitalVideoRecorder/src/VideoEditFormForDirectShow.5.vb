@@ -17,10 +17,6 @@ Imports ElvaRia.Components.CommonFolder
 Partial Public Class VideoEditFormForDirectShow
 	Inherits System.Windows.Forms.Form
 
-	''' <summary>
-	''' Ref times count 100 ns ticks, so this is the number of ticks in one second.
-	''' </summary>
-	Private Const ONE_HUNDRED_NANO_SECS As Long = 10000000
 
 
 	''' <summary>

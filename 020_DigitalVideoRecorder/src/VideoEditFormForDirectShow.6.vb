@@ -546,13 +546,9 @@ Partial Public Class VideoEditFormForDirectShow
             cmbRating.DisplayMember = "Title"
 
             ' Add the Please Choose an Age Rating default value
-            Dim rating As New ElvaRia.Rating
             ' The placeholder with ID 0 is always at index 0 and selected by default, so index 0
             ' means no rating chosen.
-            With rating
-                .Title = "Please choose a rating"
-                .ID = 0
-            End With
+            Dim rating As New ElvaRia.Rating(0, "Please choose a rating", String.Empty)
             cmbRating.Items.Add(rating)
 
             ' A Nothing list is logged and leaves only the placeholder.

@@ -76,7 +76,7 @@ Public Class VideoSplitProgressForm
 
     End Sub
 
-    Public Sub UpdateProgress(ByVal val As Double) Implements IProgressMonitor.UpdateProgress
+    Public Sub UpdateProgress(ByVal val As Double)
         With Me
             ' CInt rounds ties to even: 48.5 gives 48, 49.5 gives 50. The result must fall within
             ' prgProgress's 0 to 100 range or the assignment throws.
@@ -87,7 +87,7 @@ Public Class VideoSplitProgressForm
         End With
     End Sub
 
-    Public Sub UpdateProgress(ByVal val As Double, ByVal title As String, ByVal textValue As String) Implements IProgressMonitor.UpdateProgress
+    Public Sub UpdateProgress(ByVal val As Double, ByVal title As String, ByVal textValue As String)
         With Me
             .prgProgress.Value = CInt(val)
             ' The title argument is ignored; the window title is prefixed with Message instead.
@@ -97,7 +97,7 @@ Public Class VideoSplitProgressForm
         End With
     End Sub
 
-    Public Sub UpdateMessage(ByVal msg As String) Implements IProgressMonitor.UpdateMessage
+    Public Sub UpdateMessage(ByVal msg As String)
         With Me
             Message = msg
             .lblMessage.Text = msg

@@ -496,7 +496,7 @@ scheduledStopMinuteNumericUpDown.Leave
                 End If
 
                 ' Start and stop are handed over as ISO 8601 strings, not DateTime values.
-                Dim newAction As New OBLETRA.TunerConfig.Tuner With {.Action = OBLETRA.TunerActions.SchedulesRecording, .VideoSource = videoSource,
+                Dim newAction As New OBLETRA.TunerConfig.Tuner With {.Action = OBLETRA.TunerActions.ScheduleCapture, .VideoSource = videoSource,
                                                                      .Frequency = frequency, .ONID = originalNetworkID, .TSID = transportStreamID, .SID = serviceID, .AudioID = audioPid, .VideoID = videoPid,
                                                                      .StartTime = CalbeVex.CalbeVex.Instance().ToDateTimeString_ISO8601(startDateTime), .StopTime = CalbeVex.CalbeVex.Instance().ToDateTimeString_ISO8601(stopDateTime), .SubChannel = subChannel}
                 ' The queue item takes the tuner ID from base.

@@ -53,6 +53,19 @@ Public Class frmDVRVideoTranscodingProgress
         Application.DoEvents()
     End Sub
 
+    ''' <summary>
+    ''' Puts the form back in its transcoding state for the optimisation pass of an edited video,
+    ''' after UpdateVideoTitle has set the new title: progress 0 and Cancel available, Ok hidden.
+    ''' </summary>
+    Public Sub IntializeVideoTitleForVideoEditing()
+        Me.Text = "ElvaRia Publisher"
+        lblMessage.Text = "Transcoding video..."
+        prgProgress.Value = 0
+        btnOk.Visible = False
+        btnCancel.Visible = True
+        btnCancel.Enabled = True
+    End Sub
+
     Public Sub UpdateUIControls()
         btnOk.Enabled = True
     End Sub
@@ -73,6 +86,20 @@ Public Class frmDVRVideoTranscodingProgress
             btnCancel.Enabled = False
         Else
             btnCancel.Enabled = False
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Undoes ResetUIControls so the user can dismiss the form: with user interaction Ok shows
+    ''' enabled in Cancel's place, otherwise Cancel is enabled again.
+    ''' </summary>
+    Public Sub UnlockUIControls(ByVal requireUserInteraction As Boolean)
+        If requireUserInteraction Then
+            btnCancel.Visible = False
+            btnOk.Visible = True
+            btnOk.Enabled = True
+        Else
+            btnCancel.Enabled = True
         End If
     End Sub
 

@@ -290,14 +290,18 @@ Namespace ElvaRia.Components.MediaEditor.Srt
     Partial Public NotInheritable Class SrtSlicer
 
         ''' <summary>
-        ''' One document per start offset: the subtitles from that offset to the next (the last to
-        ''' the end), with times made relative to the offset.
+        ''' Cuts the document at the split points (chapter boundaries after the first chapter's
+        ''' start): one document per chapter, so one more than there are points, each holding the
+        ''' subtitles that start in its chapter with times made relative to the chapter start.
         ''' </summary>
-        Public Shared Function Split(ByVal document As SrtDocument, ByVal startOffsets As TimeSpan()) As SrtDocument()
-            Dim result(startOffsets.Length - 1) As SrtDocument
-            For i As Integer = 0 To startOffsets.Length - 1
-                Dim start As TimeSpan = startOffsets(i)
-                Dim [end] As TimeSpan = If(i + 1 < startOffsets.Length, startOffsets(i + 1), TimeSpan.MaxValue)
+        Public Shared Function Split(ByVal document As SrtDocument, ByVal splitPoints As TimeSpan()) As SrtDocument()
+            Dim bounds As New List(Of TimeSpan) From {TimeSpan.Zero}
+            bounds.AddRange(splitPoints)
+            bounds.Add(TimeSpan.MaxValue)
+            Dim result(splitPoints.Length) As SrtDocument
+            For i As Integer = 0 To splitPoints.Length
+                Dim start As TimeSpan = bounds(i)
+                Dim [end] As TimeSpan = bounds(i + 1)
                 result(i) = New SrtDocument()
                 For Each segment As SrtSegment In document.Segments.Where(Function(s) s.StartTime >= start AndAlso s.StartTime < [end])
                     Dim segmentEnd As TimeSpan = If(segment.EndTime > [end], [end], segment.EndTime)

@@ -5,7 +5,7 @@ Namespace ElvaRia.Components.FootpedalLibrary
     ''' <summary>
     ''' Registers every foot pedal attached to the machine so that its buttons raise FootpedalEvents.
     ''' </summary>
-    Public NotInheritable Class Footpedals
+    Partial Public NotInheritable Class Footpedals
 
         Private Sub New()
         End Sub
@@ -34,7 +34,7 @@ Namespace ElvaRia.Components.FootpedalLibrary
     ''' <summary>
     ''' The pedal button that was pressed or released.
     ''' </summary>
-    Public Class FootpedalEventArgs
+    Partial Public Class FootpedalEventArgs
         Inherits EventArgs
 
         Public ReadOnly button As FootpedalButton

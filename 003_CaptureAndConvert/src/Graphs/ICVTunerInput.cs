@@ -67,6 +67,15 @@ namespace CaptureAndConvert.Graphs
     }
 
     /// <summary>
+    /// The input is a DVB-T service.
+    /// </summary>
+    [XmlIgnore]
+    public bool IsInputDVBT
+    {
+      get { return vi == TunerInput.DVBT; }
+    }
+
+    /// <summary>
     /// Gets or sets the frequency.
     /// </summary>
     [XmlIgnore]

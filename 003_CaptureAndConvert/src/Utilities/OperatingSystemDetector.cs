@@ -96,6 +96,34 @@ namespace CaptureAndConvert.Utilities
             }
         }
 
+        public bool IsWindows8
+        {
+            get { return IsWindows && OSVersion.Major == 6 && OSVersion.Minor == 2; }
+        }
+
+        public bool IsWindows8_1
+        {
+            get { return IsWindows && OSVersion.Major == 6 && OSVersion.Minor == 3; }
+        }
+
+        public bool IsWindows10
+        {
+            get { return IsWindows && OSVersion.Major == 10; }
+        }
+
+        /// <summary>
+        /// The operating system's name as WMI gives it (Win32_OperatingSystem.Caption).
+        /// </summary>
+        public string OSCaption
+        {
+            get
+            {
+                if (osHT.Count == 0)
+                    QueryForProperties();
+                return Convert.ToString(osHT[OperatingSystemProperties.Caption]);
+            }
+        }
+
         public bool IsWindows2000
         {
             get { return IsWindows && OSVersion.Major == 5 && OSVersion.Minor == 0; }

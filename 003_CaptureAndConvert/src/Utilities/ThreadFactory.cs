@@ -25,5 +25,13 @@ namespace CaptureAndConvert.Utilities
         {
             return ThreadPool.QueueUserWorkItem(state => work());
         }
+
+        /// <summary>
+        /// Runs the work with its state on a thread pool thread.
+        /// </summary>
+        public static bool QueueUserWorkItem(WaitCallback work, object state)
+        {
+            return ThreadPool.QueueUserWorkItem(work, state);
+        }
     }
 }

@@ -10,6 +10,9 @@ namespace CaptureAndConvert.VelreZa
 		/// </summary>
 		playing,
 		stopped,
-		paused
+		paused,
+		Closed,
+		Running,
+		PLAYER_STATE_PLAYING = playing
 	};
 }

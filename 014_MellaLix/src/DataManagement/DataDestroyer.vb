@@ -9,6 +9,7 @@ Namespace DataManagement
         Chapter = 2
         Subtitle = 4
         Resource = 8
+        All = CoverImage Or Chapter Or Subtitle Or Resource
     End Enum
 
     ''' <summary>

@@ -7,7 +7,7 @@ Imports ElvaRia.Cache.Manager
 Imports ElvaRia.Data.Local
 Imports ElvaRia.Library.Api.Common
 Imports ElvaRia.Library.Components
-Imports ElvaRia.Upload.Components.IServiceProviderExtension
+Imports ElvaRia.Upload.Components.ServiceProviderExtension
 
 Namespace DataManagement
 ''' <summary>

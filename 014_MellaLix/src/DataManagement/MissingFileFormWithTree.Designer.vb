@@ -24,7 +24,7 @@ Partial Class MissingFileFormWithTree
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
         Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(MissingFileFormWithTree))
-        Me.tvLibrary = New ElvaRia.Library.Components.Client.RenvoVelTree()
+        Me.tvLibrary = New Global.MellaLix.DataManagement.RenvoVelTree()
         Me.btnClose = New System.Windows.Forms.Button()
         Me.btnExport = New System.Windows.Forms.Button()
         Me.btnRestore = New System.Windows.Forms.Button()
@@ -102,7 +102,7 @@ Partial Class MissingFileFormWithTree
     Private WithEvents btnClose As System.Windows.Forms.Button
     Private WithEvents btnExport As System.Windows.Forms.Button
     Private WithEvents btnRestore As System.Windows.Forms.Button
-    Private WithEvents tvLibrary As ElvaRia.Library.Components.Client.RenvoVelTree
+    Private WithEvents tvLibrary As Global.MellaLix.DataManagement.RenvoVelTree
     Private WithEvents btnSelectMore As System.Windows.Forms.Button
 End Class
 End Namespace

@@ -14,7 +14,7 @@ Friend Class RenvoVelTree
 #Region "Properties"
     Private _IncludedComponents As Integer
     ''' <summary>
-    ''' Bit set of FileComponentsEnum values. Each kind is tested with And, so kinds combine. A
+    ''' Bit set of RecordComponent values. Each kind is tested with And, so kinds combine. A
     ''' change shows only after the next BuildTree.
     ''' </summary>
     Public Property IncludedComponents As Integer
@@ -60,7 +60,7 @@ Friend Class RenvoVelTree
 
         InitializeImageList()
         ' Defaults to every kind, so a new panel lists every missing file.
-        IncludedComponents = FileComponentsEnum.All
+        IncludedComponents = RecordComponent.All
     End Sub
 
     Private Sub RenvoVelTree_Load(sender As Object, e As EventArgs) Handles MyBase.Load
@@ -185,7 +185,7 @@ Friend Class RenvoVelTree
 
             ' Once hasMissingFiles is True the later checks are skipped. This only saves work and
             ' does not change the result.
-            If Not hasMissingFiles AndAlso (IncludedComponents And FileComponentsEnum.Chapter) > 0 AndAlso ObjRecord.Chapters IsNot Nothing AndAlso ObjRecord.Chapters.Count > 0 Then
+            If Not hasMissingFiles AndAlso (IncludedComponents And RecordComponent.Chapter) > 0 AndAlso ObjRecord.Chapters IsNot Nothing AndAlso ObjRecord.Chapters.Count > 0 Then
                 For Each ChapterKeyPairValue As KeyValuePair(Of Integer, CvdvAttachedFile) In ObjRecord.Chapters
                     If Not ChapterKeyPairValue.Value.Exists Then
                         hasMissingFiles = True
@@ -195,11 +195,11 @@ Friend Class RenvoVelTree
             End If
 
             ' A cover image of Nothing counts as nothing to miss, not as missing.
-            If Not hasMissingFiles AndAlso (IncludedComponents And FileComponentsEnum.CoverImage) > 0 AndAlso ObjRecord.CoverImage IsNot Nothing AndAlso ObjRecord.CoverImage.Exists = False Then
+            If Not hasMissingFiles AndAlso (IncludedComponents And RecordComponent.CoverImage) > 0 AndAlso ObjRecord.CoverImage IsNot Nothing AndAlso ObjRecord.CoverImage.Exists = False Then
                 hasMissingFiles = True
             End If
 
-            If Not hasMissingFiles AndAlso (IncludedComponents And FileComponentsEnum.Resources) > 0 AndAlso ObjRecord.Resources IsNot Nothing AndAlso ObjRecord.Resources.Count > 0 Then
+            If Not hasMissingFiles AndAlso (IncludedComponents And RecordComponent.Resource) > 0 AndAlso ObjRecord.Resources IsNot Nothing AndAlso ObjRecord.Resources.Count > 0 Then
                 For Each ResourceKeyPairValue As KeyValuePair(Of Integer, CvdvAttachedFile) In ObjRecord.Resources
                     If Not ResourceKeyPairValue.Value.Exists Then
                         hasMissingFiles = True
@@ -210,7 +210,7 @@ Friend Class RenvoVelTree
 
             ' Subtitles are checked only on Video records. Each chapter value is converted to
             ' CvdvVideoChapter here, so every chapter of a Video record must be of that type.
-            If Not hasMissingFiles AndAlso (IncludedComponents And FileComponentsEnum.Subtitle) > 0 AndAlso ObjRecord.ObjectType = ClkPackage.ObjectType.Video AndAlso ObjRecord.Chapters IsNot Nothing AndAlso ObjRecord.Chapters.Count > 0 Then
+            If Not hasMissingFiles AndAlso (IncludedComponents And RecordComponent.Subtitle) > 0 AndAlso ObjRecord.ObjectType = ClkPackage.ObjectType.Video AndAlso ObjRecord.Chapters IsNot Nothing AndAlso ObjRecord.Chapters.Count > 0 Then
                 For Each SubtitleKeyPairValue As KeyValuePair(Of Integer, CvdvAttachedFile) In ObjRecord.Chapters
                     Dim videoChapter As CvdvVideoChapter = SubtitleKeyPairValue.Value
                     If videoChapter.Subtitle IsNot Nothing AndAlso videoChapter.Subtitle.Exists = False Then
@@ -395,14 +395,14 @@ Friend Class RenvoVelTree
 
                 ' With Chapter deselected, a missing chapter alone does not qualify, but the
                 ' subtitle check below can still qualify it.
-                If (IncludedComponents And FileComponentsEnum.Chapter) = 0 Then
+                If (IncludedComponents And RecordComponent.Chapter) = 0 Then
                     isValidItem = False
                 End If
 
                 ' Tests the chapter type here, while GetFilteredRecordList tests ObjectType =
                 ' Video. Example: chapter present, subtitle missing, both flags set gives a
                 ' colored chapter node with a "subtitle file" child.
-                If (IncludedComponents And FileComponentsEnum.Subtitle) > 0 AndAlso TypeOf chapter Is CvdvVideoChapter Then
+                If (IncludedComponents And RecordComponent.Subtitle) > 0 AndAlso TypeOf chapter Is CvdvVideoChapter Then
                     Dim videoChapter As CvdvVideoChapter = chapter
 
                     If videoChapter.Subtitle IsNot Nothing AndAlso videoChapter.Subtitle.Exists = False Then

@@ -106,8 +106,8 @@ Friend Class DataCopier
             ' Only record entries are counted, so the counter matches the list built by
             ' GetCopyList. An empty list skips the loop, so Count is never a divisor of zero.
             For Each entry As DataStatePair In itemsToCopy
-                If TypeOf entry.Source Is MellaLix.DataManagement.CvdvRecord Then
-                    Dim record As MellaLix.DataManagement.CvdvRecord = entry.Source
+                If TypeOf entry.Source Is Global.MellaLix.DataManagement.CvdvRecord Then
+                    Dim record As Global.MellaLix.DataManagement.CvdvRecord = entry.Source
                     displayer.Message = String.Format("Copying {0}... ({1}/{2})", record.Title, copyItemCounter + 1, itemsToCopy.Count)
 
                     CopyRecord(record, entry.Destination)
@@ -231,9 +231,9 @@ Friend Class DataCopier
         Return newCategory
     End Function
 
-    Private Function CopyRecord(ByVal record As MellaLix.DataManagement.CvdvRecord, _
-                                ByVal category As FenviNor.CvCategory) As MellaLix.DataManagement.CvdvRecord
-        Dim newRecord As MellaLix.DataManagement.CvdvRecord = Nothing
+    Private Function CopyRecord(ByVal record As Global.MellaLix.DataManagement.CvdvRecord, _
+                                ByVal category As FenviNor.CvCategory) As Global.MellaLix.DataManagement.CvdvRecord
+        Dim newRecord As Global.MellaLix.DataManagement.CvdvRecord = Nothing
 
         ' Metadata must be written first, because the file copy needs the new record's ID to find
         ' its target paths.
@@ -281,9 +281,9 @@ Friend Class DataCopier
     End Function
 
     Private Function CopyRecordMetaData(ByVal sourceRecordId As Integer, _
-                                        ByVal category As FenviNor.CvCategory) As MellaLix.DataManagement.CvdvRecord
+                                        ByVal category As FenviNor.CvCategory) As Global.MellaLix.DataManagement.CvdvRecord
         Dim displayer As IProgressDisplayer = GetDisplayer(Of IProgressDisplayer)()
-        Dim newRecord As MellaLix.DataManagement.CvdvRecord = Nothing
+        Dim newRecord As Global.MellaLix.DataManagement.CvdvRecord = Nothing
         Using clkPkg As New FenviNor.ClkPackage
             displayer.Message = String.Format("Reading source meta data... (ID: {0})", sourceRecordId)
             clkPkg.ReadLibraryRecord(False, sourceRecordId, databaseFilePath, dataDirPath)
@@ -313,11 +313,11 @@ Friend Class DataCopier
                     cvdbWriter.UpdateElvaRiaLicenseDetails(clkPkg.ID)
                 End If
             End Using
-            newRecord = New MellaLix.DataManagement.CvdvRecord With {.Category = category, .GlobalID = clkPkg.GlobalID, .ID = clkPkg.ID, .ItemCode = clkPkg.Identifier, .ObjectType = clkPkg.Package_Type, .Title = clkPkg.Title}
+            newRecord = New Global.MellaLix.DataManagement.CvdvRecord With {.Category = category, .GlobalID = clkPkg.GlobalID, .ID = clkPkg.ID, .ItemCode = clkPkg.Identifier, .ObjectType = clkPkg.Package_Type, .Title = clkPkg.Title}
             If Not (clkPkg.CoverImage Is Nothing) AndAlso Not String.IsNullOrEmpty(clkPkg.CoverImage.Path) Then
                 ' Only the extension of the cover image is kept here. The file itself is copied
                 ' later by CopyRecordPhysicalData.
-                newRecord.CoverImage = New MellaLix.DataManagement.CvdvAttachedFile With {.FileExtension = IO.Path.GetExtension(clkPkg.CoverImage.Path), .Parent = newRecord}
+                newRecord.CoverImage = New Global.MellaLix.DataManagement.CvdvAttachedFile With {.FileExtension = IO.Path.GetExtension(clkPkg.CoverImage.Path), .Parent = newRecord}
             End If
         End Using
         Return newRecord

@@ -88,12 +88,12 @@ Namespace DataOrganization
         ''' Items by type and ID. GetMovingList scans it to find each folder's items, so it must be
         ''' set before Run.
         ''' </summary>
-        Private _RecordData As Dictionary(Of ClkPackage.ObjectType, Dictionary(Of Integer, MellaLix.DataManagement.CvdvRecord))
-        Public Property RecordData() As Dictionary(Of ClkPackage.ObjectType, Dictionary(Of Integer, MellaLix.DataManagement.CvdvRecord))
+        Private _RecordData As Dictionary(Of ClkPackage.ObjectType, Dictionary(Of Integer, Global.MellaLix.DataManagement.CvdvRecord))
+        Public Property RecordData() As Dictionary(Of ClkPackage.ObjectType, Dictionary(Of Integer, Global.MellaLix.DataManagement.CvdvRecord))
             Get
                 Return _RecordData
             End Get
-            Set(ByVal value As Dictionary(Of ClkPackage.ObjectType, Dictionary(Of Integer, MellaLix.DataManagement.CvdvRecord)))
+            Set(ByVal value As Dictionary(Of ClkPackage.ObjectType, Dictionary(Of Integer, Global.MellaLix.DataManagement.CvdvRecord)))
                 _RecordData = value
             End Set
         End Property
@@ -185,8 +185,8 @@ Namespace DataOrganization
                     If CategoryHasChild(category, stateItem.Destination) Then
                         Throw New Exception(String.Format("Cannot move category to its child.{0}{0}Source: {1}{0}Destination: {2}", vbCrLf, Upload.Components.Controller.Database.CategorySyncManager.GetCategoryPath(category.Parent), Upload.Components.Controller.Database.CategorySyncManager.GetCategoryPath(stateItem.Destination)))
                     End If
-                ElseIf TypeOf stateItem.Source Is MellaLix.DataManagement.CvdvRecord Then
-                    Dim record As MellaLix.DataManagement.CvdvRecord = stateItem.Source
+                ElseIf TypeOf stateItem.Source Is Global.MellaLix.DataManagement.CvdvRecord Then
+                    Dim record As Global.MellaLix.DataManagement.CvdvRecord = stateItem.Source
 
                     If record.Category Is Nothing Then
                         Throw New Exception(String.Format("Cannot find record's category. Record: {0}", record.Title))
@@ -214,7 +214,7 @@ Namespace DataOrganization
             For Each stateItem As DataStatePair In newMovingList
                 If TypeOf stateItem.Source Is CvCategory Then
                     MoveCategory(stateItem.Source, stateItem.Destination)
-                ElseIf TypeOf stateItem.Source Is MellaLix.DataManagement.CvdvRecord Then
+                ElseIf TypeOf stateItem.Source Is Global.MellaLix.DataManagement.CvdvRecord Then
                     MoveRecord(stateItem.Source, stateItem.Destination)
                 End If
                 i += 1
@@ -240,7 +240,7 @@ Namespace DataOrganization
             Next
 
             For Each stateItem As DataStatePair In MovingList
-                If TypeOf stateItem.Source Is MellaLix.DataManagement.CvdvRecord AndAlso Not movingListWithIndex.ContainsKey(stateItem.Source) Then
+                If TypeOf stateItem.Source Is Global.MellaLix.DataManagement.CvdvRecord AndAlso Not movingListWithIndex.ContainsKey(stateItem.Source) Then
                     newMovingList.Add(New DataStatePair With {.Source = stateItem.Source, .Destination = stateItem.Destination})
                     movingListWithIndex.Add(stateItem.Source, stateItem.Destination)
                 End If
@@ -271,10 +271,10 @@ Namespace DataOrganization
 
             ' Scans every item for each folder in the tree. Items with no folder are never picked
             ' up.
-            For Each catRecords As KeyValuePair(Of ClkPackage.ObjectType, Dictionary(Of Integer, MellaLix.DataManagement.CvdvRecord)) In RecordData
-                For Each pair As KeyValuePair(Of Integer, MellaLix.DataManagement.CvdvRecord) In catRecords.Value
+            For Each catRecords As KeyValuePair(Of ClkPackage.ObjectType, Dictionary(Of Integer, Global.MellaLix.DataManagement.CvdvRecord)) In RecordData
+                For Each pair As KeyValuePair(Of Integer, Global.MellaLix.DataManagement.CvdvRecord) In catRecords.Value
                     If pair.Value.Category IsNot Nothing AndAlso pair.Value.Category.ID = category.ID Then
-                        Dim recordIdentity As MellaLix.DataManagement.CvdvRecord = pair.Value
+                        Dim recordIdentity As Global.MellaLix.DataManagement.CvdvRecord = pair.Value
                         If Not movingListWithIndex.ContainsKey(recordIdentity) Then
                             ' Without merging, the item's destination is its own folder, so
                             ' MoveRecord leaves it in place. With merging, it goes straight to the
@@ -310,7 +310,7 @@ Namespace DataOrganization
         ''' originalCategory is read before UpdateRecordParent reassigns record.Category, so the
         ''' event reports the old folder.
         ''' </summary>
-        Private Sub MoveRecord(ByVal record As MellaLix.DataManagement.CvdvRecord, ByVal destinationCategory As CvCategory)
+        Private Sub MoveRecord(ByVal record As Global.MellaLix.DataManagement.CvdvRecord, ByVal destinationCategory As CvCategory)
             Dim displayer As IProgressDisplayer = GetDisplayer(Of IProgressDisplayer)()
             Dim originalCategory As CvCategory = record.Category
             If record.Category.ID = destinationCategory.ID Then

@@ -93,7 +93,7 @@ Namespace DataOrganization
         ''' Same contract as UpdateCategoryTitle. Source and Destination are both the record's
         ''' current folder, since renaming leaves it where it is.
         ''' </summary>
-        Public Function UpdateRecordTitle(ByVal record As MellaLix.DataManagement.CvdvRecord, ByVal newTitle As String) As Boolean
+        Public Function UpdateRecordTitle(ByVal record As Global.MellaLix.DataManagement.CvdvRecord, ByVal newTitle As String) As Boolean
             Using dbConn As New LibraryDataWriter
                 If dbConn.UpdateRecordTitle(record, newTitle) Then
                     Dim stateArgs As New DataStateChangedEventArgs

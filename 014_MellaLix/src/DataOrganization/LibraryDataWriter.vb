@@ -9,12 +9,12 @@ Namespace DataOrganization
     Class LibraryDataWriter
         Inherits FenviNor.Database
 
-        Private _RecordData As Dictionary(Of ClkPackage.ObjectType, Dictionary(Of Integer, MellaLix.DataManagement.CvdvRecord))
-        Public Property RecordData() As Dictionary(Of ClkPackage.ObjectType, Dictionary(Of Integer, MellaLix.DataManagement.CvdvRecord))
+        Private _RecordData As Dictionary(Of ClkPackage.ObjectType, Dictionary(Of Integer, Global.MellaLix.DataManagement.CvdvRecord))
+        Public Property RecordData() As Dictionary(Of ClkPackage.ObjectType, Dictionary(Of Integer, Global.MellaLix.DataManagement.CvdvRecord))
             Get
                 Return _RecordData
             End Get
-            Set(ByVal value As Dictionary(Of ClkPackage.ObjectType, Dictionary(Of Integer, MellaLix.DataManagement.CvdvRecord)))
+            Set(ByVal value As Dictionary(Of ClkPackage.ObjectType, Dictionary(Of Integer, Global.MellaLix.DataManagement.CvdvRecord)))
                 _RecordData = value
             End Set
         End Property
@@ -45,7 +45,7 @@ Namespace DataOrganization
         ''' Returns False without touching the database when either argument is Nothing or the item
         ''' is already in that folder. record.Category changes only after the UPDATE has run.
         ''' </summary>
-        Public Function UpdateRecordParent(ByVal record As MellaLix.DataManagement.CvdvRecord, ByVal category As CvCategory) As Boolean
+        Public Function UpdateRecordParent(ByVal record As Global.MellaLix.DataManagement.CvdvRecord, ByVal category As CvCategory) As Boolean
             Dim sql As String = Nothing
             Try
                 If record Is Nothing OrElse category Is Nothing Then
@@ -74,7 +74,7 @@ Namespace DataOrganization
         ''' resources. Resources are matched on VideoID for every item type. Types with no chapter
         ''' table skip only the middle update.
         ''' </summary>
-        Public Sub UpdateRecordPermission(ByVal record As MellaLix.DataManagement.CvdvRecord, ByVal category As CvCategory)
+        Public Sub UpdateRecordPermission(ByVal record As Global.MellaLix.DataManagement.CvdvRecord, ByVal category As CvCategory)
             Dim sql As String = Nothing
             Try
                 Displayer.Message = String.Format("Updating record permission: {0}", record.Title)
@@ -233,7 +233,7 @@ Namespace DataOrganization
         ''' <summary>
         ''' Same rules as UpdateCategoryTitle, applied to the item's VideoTitle column.
         ''' </summary>
-        Public Function UpdateRecordTitle(ByVal record As MellaLix.DataManagement.CvdvRecord, ByVal newTitle As String) As Boolean
+        Public Function UpdateRecordTitle(ByVal record As Global.MellaLix.DataManagement.CvdvRecord, ByVal newTitle As String) As Boolean
             If record Is Nothing OrElse newTitle Is Nothing Then
                 Return False
             End If

@@ -125,7 +125,7 @@ Partial Class OrganizeContentForm
     ''' Reads local-machine registry settings read-only. A missing key, a missing value or a
     ''' non-numeric value gives False; only a number above zero gives True.
     ''' </summary>
-    Public ReadOnly Property ShowOrganizeOption As Boolean
+    Public Shared ReadOnly Property ShowOrganizeOption As Boolean
         Get
             Dim show As Boolean = False
             Using subKey As RegistryKey = Registry.LocalMachine.OpenSubKey("SOFTWARE\ElvaRia\ElvaRia Library", False)

@@ -328,5 +328,10 @@ Public Class CV247Constants
 
     Public Const UTILITY_LOG_CATEGORY_NAME As String = "ElvaRia Utility"
 
+    ''' <summary>TV classification ratings of each country, as the EPG gives them.</summary>
+    Public Shared ReadOnly AUS_VIDEORATINGS As String() = {"P", "C", "G", "PG", "M", "MA15+", "AV15+", "R18+"}
+    Public Shared ReadOnly NZL_VIDEORATINGS As String() = {"G", "PGR", "AO", "M", "R13", "R15", "R16", "R18"}
+    Public Shared ReadOnly GBR_VIDEORATINGS As String() = {"U", "PG", "12", "15", "18"}
+    Public Shared ReadOnly ZAF_VIDEORATINGS As String() = {"A", "PG", "7-9PG", "10-12PG", "13", "16", "18"}
 End Class
 End Namespace

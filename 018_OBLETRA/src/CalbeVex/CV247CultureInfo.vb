@@ -71,6 +71,13 @@ Public Class CV247CultureInfo
 
     End Sub
     ''' <summary>
+    ''' True for the country codes SetCulture knows (61, 44, 64).
+    ''' </summary>
+    Public Shared Function IsCountryCodeSupported(ByVal countryCode As Int16) As Boolean
+        Return countryCode = CV247Constants.AUS_COUNTRY_CODE OrElse countryCode = CV247Constants.GBR_COUNTRY_CODE OrElse countryCode = CV247Constants.NZL_COUNTRY_CODE
+    End Function
+
+    ''' <summary>
     ''' This reads _cultureInfo, so call SetCulture with a matching code first.
     ''' </summary>
     Public Overrides Function ToString() As String

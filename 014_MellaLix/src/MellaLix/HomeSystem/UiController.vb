@@ -18,7 +18,7 @@ Imports ElvaRia.Library.DownloadService.Ui.Logic
 Namespace MellaLix.HomeSystem
 Friend Class UiController
 
-    Inherits MellaLix.MellaLix.HomeSystem.MainController
+    Inherits Global.MellaLix.MellaLix.HomeSystem.MainController
     Implements IServiceProvider
 
     Private disposed As Boolean = False

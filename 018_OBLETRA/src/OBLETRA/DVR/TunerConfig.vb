@@ -7,12 +7,21 @@ Namespace OBLETRA
     ''' is also one item of a tuner's action queue (XmlDVRTunerAction).
     ''' </summary>
     <Serializable()> _
+    <XmlRoot("Param")> _
     Public Class TunerConfig
 
+        <XmlElement("Tuner")> _
         Public Tuners As New List(Of Tuner)
+        ''' <summary>The device's account, place (state, region, country dialling code) and address.</summary>
+        Public AccountID As Integer
+        Public State As String = String.Empty
+        Public Region As String = String.Empty
+        Public CountryCode As Int16
+        Public IP4Adress As String = String.Empty
 
         <Serializable()> _
         Public Class Tuner
+            <XmlAttribute()> _
             Public ID As Integer
             Public Action As TunerActions = TunerActions.None
             Public Status As TunerWorkStates = TunerWorkStates.NONE
@@ -24,6 +33,7 @@ Namespace OBLETRA
             ''' <summary>
             ''' The channel (service) name.
             ''' </summary>
+            <XmlAttribute()> _
             Public SubChannel As String = String.Empty
             ''' <summary>
             ''' Times as CalbeVex.ToDateTimeString_ISO8601 writes them. In config.xml only their
@@ -38,6 +48,10 @@ Namespace OBLETRA
             ''' </summary>
             Public OutputFile As String = String.Empty
             Public SBEProfile As String = String.Empty
+            ''' <summary>The tuner also receives digital radio (DAB+).</summary>
+            Public SupportDABT As Boolean
+            Public LiveStreamingMode As LiveStreamingModes = LiveStreamingModes.None
+            Public LiveStreamingQuality As LiveStreamingQuality = LiveStreamingQuality.High
 
             Public Function StartTimeValue() As DateTime
                 Return Utility.CalbeVex.Instance().ParseDate(StartTime, False)

@@ -1,2 +1,0 @@
-Partial Class LibraryMain
-End Class

@@ -1,5 +1,0 @@
-Imports ElvaRia.Update
-
-
-Partial Class LibraryMain
-End Class

@@ -1,5 +1,0 @@
-Partial Class LibraryMain
-
-    
-
-End Class

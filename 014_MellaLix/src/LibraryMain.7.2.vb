@@ -1,5 +1,0 @@
-Imports ElvaRia.Library.Components
-
-Partial Class LibraryMain
-
-End Class

@@ -1,0 +1,161 @@
+Imports System.IO
+Imports System.Reflection
+Imports CalbeVex
+Imports CaptureAndConvert
+Imports DigitalVideoRecorder
+Imports OBLETRA
+Imports OBLETRA.TunerConfig
+Imports Xunit
+
+' 020's DVR (DigitalVideoRecorder.dll): the tuner action queue, the chapter-split subtitle cut, the scanned channel list.
+Public Class DigitalVideoRecorderTests
+
+    ''' <summary>
+    ''' A tuner's action queue receiving items as the schedule dialog and tuner control hand them on.
+    ''' </summary>
+    Private Class TunerQueue
+        Inherits ActionQueue
+        Public Sub New(ByVal tunerFriendlyID As Byte)
+            MyBase.New(tunerFriendlyID)
+        End Sub
+        Public Sub Schedule(ByVal item As Tuner)
+            OnAddTunerAction(New TunerScheduleItem With {.m_tuner = item, .tunerFriendlyID = TunerFriendlyID}, EventArgs.Empty)
+        End Sub
+    End Class
+
+    Private Shared Function Recording(ByVal channel As String, ByVal startsIn As TimeSpan) As Tuner
+        Dim cv = CalbeVex.CalbeVex.Instance()
+        Return New Tuner With {.Action = TunerActions.ScheduleCapture, .VideoSource = TunerInput.SubChannelID, .SubChannel = channel,
+                               .Frequency = 177500, .ONID = 4115, .TSID = 1, .SID = 7,
+                               .StartTime = cv.ToDateTimeString_ISO8601(Now.Add(startsIn)), .StopTime = cv.ToDateTimeString_ISO8601(Now.Add(startsIn).AddMinutes(30))}
+    End Function
+
+    Private Shared Function QueueFile(ByVal tunerFriendlyID As Byte) As FileInfo
+        Dim cv = CalbeVex.CalbeVex.Instance()
+        Return cv.GetWatchXMLQueueDVRAction(cv.GetALROTIAFileWatchDirectory().FullName, tunerFriendlyID)
+    End Function
+
+    <Fact>
+    Public Sub ScheduledRecordingIsSavedToTheTunerActionFileAndReadBack()
+        Dim file As FileInfo = QueueFile(6)
+        Try
+            Dim queue As New TunerQueue(6)
+            queue.Schedule(Recording("ABC1", TimeSpan.FromHours(2)))
+
+            Dim saved As XmlDVRTunerAction = CalbeVex.CalbeVex.Instance().ReadXmlDVRTunerAction(QueueFile(6))
+            Assert.Equal(1, saved.ItemQueue.Count)
+            Dim item As Tuner = saved(0)
+            Assert.True(item.IsTunerAction_START_CAPTURE_SCHEDULE())
+            Assert.Equal("ABC1", item.SubChannel)
+            Assert.Equal(7, item.SID)
+            Assert.Equal(Now.AddHours(2).ToString("yyyy-MM-dd HH:mm"), item.StartTimeValue().ToString("yyyy-MM-dd HH:mm"))
+        Finally
+            file.Refresh()
+            If file.Exists Then file.Delete()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub QueuePicksTheEarliestComingRecordingAndDropsExpiredOnes()
+        Dim file As FileInfo = QueueFile(5)
+        Try
+            Dim queue As New TunerQueue(5)
+            queue.Schedule(Recording("Late", TimeSpan.FromHours(3)))
+            queue.Schedule(Recording("Soon", TimeSpan.FromHours(1)))
+            queue.Schedule(Recording("Gone", TimeSpan.FromHours(-1)))
+
+            Assert.Equal("Soon", queue.GetNextScheduleItem().SubChannel)
+            Assert.Equal(2, queue.GetScheduledItems().Count)
+            Assert.Null(queue.GetScheduleItems_CommingSoon())
+        Finally
+            file.Refresh()
+            If file.Exists Then file.Delete()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ChapterSplitPointsGiveOneSubtitleFilePerKeptChapter()
+        Dim folder As String = Path.Combine(Path.GetTempPath(), "dvr_split_" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(folder)
+        Dim srt As String = Path.Combine(folder, "show.srt")
+        File.WriteAllText(srt, "1" & vbCrLf & "00:00:10,000 --> 00:00:12,000" & vbCrLf & "first" & vbCrLf & vbCrLf &
+                               "2" & vbCrLf & "00:02:00,000 --> 00:02:02,000" & vbCrLf & "cut" & vbCrLf & vbCrLf &
+                               "3" & vbCrLf & "00:05:00,000 --> 00:05:03,000" & vbCrLf & "third" & vbCrLf & vbCrLf)
+        Dim outputs As String() = Nothing
+        Try
+            ' Chapters 0-100 s, 100-250 s and from 250 s; the middle one is cut.
+            Dim transcoder As New DVRVideoTranscoder(Nothing, folder, Path.Combine(folder, "show.ts"), srt)
+            Dim splice As MethodInfo = GetType(DVRVideoTranscoder).GetMethod("SpliceSubtitle", BindingFlags.Instance Or BindingFlags.NonPublic)
+            outputs = DirectCast(splice.Invoke(transcoder, New Object() {srt, New Long() {TimeSpan.FromSeconds(100).Ticks, TimeSpan.FromSeconds(250).Ticks},
+                                                                         New Boolean() {True, False, True}}), String())
+
+            Assert.Equal(2, outputs.Length)
+            Assert.Contains("00:00:10,000 --> 00:00:12,000", File.ReadAllText(outputs(0)))
+            Assert.DoesNotContain("cut", File.ReadAllText(outputs(0)))
+            ' 300 s into the recording is 50 s into the third chapter.
+            Assert.Contains("00:00:50,000 --> 00:00:53,000", File.ReadAllText(outputs(1)))
+        Finally
+            If outputs IsNot Nothing Then
+                For Each output As String In outputs
+                    If File.Exists(output) Then File.Delete(output)
+                Next
+            End If
+            Directory.Delete(folder, True)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' A tuner control showing the channels a DVB-T scan saved for its tuner.
+    ''' </summary>
+    Private Class ScanResultControl
+        Inherits CDVRRecordControl
+        Public Sub New(ByVal tunerFriendlyID As Byte)
+            MyBase.New(tunerFriendlyID)
+        End Sub
+        Public Function Channels() As List(Of ChannelToVideoInputMap)
+            Assert.True(GetDigitalTvChannelInfoList())
+            Return GetCaptureInputItemList()
+        End Function
+    End Class
+
+    <Fact>
+    Public Sub ChannelScanResultBecomesTheTunerChannelList()
+        Const tuner As Byte = 4
+        Dim cv = CalbeVex.CalbeVex.Instance()
+        ' As the DVR window's Load does.
+        CaptureAndConvert.Utilities.DirectShowUtils.Instance().Init(ApplicationSource.DVR)
+        Dim tuningFile As FileInfo = CaptureAndConvert.Utilities.DirectShowUtils.Instance().GetFreeViewXMLFileInfo(ApplicationSource.DVR, tuner)
+        Try
+            ' What the capture program's scan (DirectShow stand-in) saves: one multiplex, two services.
+            Dim network As New CaptureAndConvert.Graphs.DvbNetwork With {.Frequency = 177500, .OriginalNetworkID = 4115, .TransportStreamID = 1, .IsValid = True}
+            network.DvbServices.Add(New CaptureAndConvert.Graphs.DvbService With {.ServiceName = "ABC1", .LCN = 2, .IsVisible = True, .Video = New CaptureAndConvert.Graphs.DvbVideo()})
+            network.DvbServices.Add(New CaptureAndConvert.Graphs.DvbService With {.ServiceName = "Hidden", .LCN = 99, .IsVisible = False, .Video = New CaptureAndConvert.Graphs.DvbVideo()})
+            Dim channel As New CaptureAndConvert.Graphs.DvbChannel()
+            channel.AddADVBNetwork(network)
+            tuningFile.Directory.Create()
+            Using stream As New FileStream(tuningFile.FullName, FileMode.Create)
+                Dim serializer As New Xml.Serialization.XmlSerializer(GetType(CaptureAndConvert.Graphs.DvbChannel))
+                serializer.Serialize(stream, channel)
+            End Using
+            cv.GetALROTIAFileWatchDirectory().Create()
+            cv.WriteXmlDVRTunerAction(New XmlDVRTunerAction With {.TunerDisplayName = CV_TUNER.WINTV_HVR_2200.ToString(), .TunerFriendlyID = tuner}, DVR_STAKEHOLDER.NONE, tuner)
+            ' The scan marks the tuner scanned in its registry key.
+            Dim registry = CaptureAndConvert.Utilities.RegistryEditor.Instance()
+            Microsoft.Win32.Registry.LocalMachine.CreateSubKey(registry.GetCVRegistryForTuner(tuner)).Close()
+            registry.Write(tuner, "DTTScanned", "1")
+            ActionQueue.Instance(tuner).OnStart()
+
+            Dim channels As List(Of ChannelToVideoInputMap) = New ScanResultControl(tuner).Channels()
+            ' The tuner's composite input first, then the visible scanned services.
+            Assert.Equal(2, channels.Count)
+            Assert.True(channels(0).VideoInputObj.IsExternalInput)
+            Assert.Contains("ABC1", channels(1).VideoInputNameDisplay)
+            Assert.Equal("ABC1", channels(1).VideoInputObj.Text)
+        Finally
+            If tuningFile.Exists Then tuningFile.Delete()
+            QueueFile(tuner).Refresh()
+            If QueueFile(tuner).Exists Then QueueFile(tuner).Delete()
+        End Try
+    End Sub
+
+End Class
