@@ -7,7 +7,7 @@ Imports ElvaRia.Upload.Components
 Imports ElvaRia.Upload.Components.Data
 Imports FenviNor
 Imports FenviNor.Log
-Imports FenviNor.Log.LoggerManager(Of GeneralLogger)
+Imports FenviNor.Log.LoggerManager(Of ElvaRia.ChapterConcatenator.GeneralLogger)
 Imports OBLETRA
 Imports CalbeVex
 
@@ -32,7 +32,7 @@ Partial Public Class MainForm
                 Dim itemToMerge As CVVideoBinding = Nothing
                 ' Retrieve the next video whose status is "merge pending" from the queue
 
-                Dim rowAdded As DataGridViewRow = dgvVideos.Rows.Cast(Of DataGridViewRow)().FirstOrDefault(Function(row) IsNothing(row.DataBoundItem))
+                Dim rowAdded As DataGridViewRow = dgvVideos.Rows.Cast(Of DataGridViewRow)().FirstOrDefault(Function(row) TypeOf row.DataBoundItem Is CVVideoBinding AndAlso DirectCast(row.DataBoundItem, CVVideoBinding).Selected AndAlso DirectCast(row.DataBoundItem, CVVideoBinding).MergeStatus = MergeStates.ReadyForMerge)
 
                 Dim i As Integer = -1
 
@@ -148,7 +148,7 @@ Partial Public Class MainForm
                     errorOccurred = False
                     Exit Sub
             End Select
-            If selectedChapterFilePaths Is Nothing AndAlso selectedChapterFilePaths.Count < 2 Then
+            If selectedChapterFilePaths Is Nothing OrElse selectedChapterFilePaths.Count < 2 Then
                 RecordMessage(Nothing, "Warning: Chpater merging operation requires at least two adjacent chapters.", "{55A267F1-652B-448F-BEDD-1EC6FBE799C7}")
                 errorOccurred = False
                 Exit Sub
@@ -231,7 +231,7 @@ Partial Public Class MainForm
                         failedItem.errorIcon = My.Resources.Exclamation
                         Dim iconCell As DataGridViewCell =
                             dgvVideos.Rows.Cast(Of DataGridViewRow)().FirstOrDefault(
-                                Function(row) DirectCast(row.DataBoundItem, CVVideoBinding).ClkPackage.ID = failedItem.ClkPackage.ID).Cells(2)
+                                Function(row) DirectCast(row.DataBoundItem, CVVideoBinding).VideoObj.ID = failedItem.VideoObj.ID).Cells(2)
                         If Not IsNothing(iconCell) Then
                             Utility.CalbeVex.Instance().UpdateDataGridViewCellItem(iconCell,
                                                                                 My.Resources.Exclamation)
@@ -289,7 +289,7 @@ Partial Public Class MainForm
                 End If
 
                 If video.Chapters IsNot Nothing Then
-                    Dim selChp As Chapter = (From cpt As Chapter In video.Chapters
+                    Dim selChp As VideoChapter = (From cpt As VideoChapter In video.Chapters
                                              Where cpt.Checksum = cs).FirstOrDefault
                     If selChp IsNot Nothing Then
                         If selChp.Has1080p AndAlso Not String.IsNullOrEmpty(selChp.Url1080p) Then

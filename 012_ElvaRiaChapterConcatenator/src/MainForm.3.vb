@@ -171,7 +171,7 @@ Partial Public Class MainForm
                                     Me.Value = progress
                                     Threading.Thread.Sleep(150)
                                 Loop
-                            Catch ex As VideoStitcher.OperationFailedException
+                            Catch ex As ElvaRia.Components.MediaEditor.OperationFailedException
                                 UpdateMessage(ex.Message)
                                 Return False
                             End Try
@@ -242,7 +242,7 @@ Partial Public Class MainForm
                     Me.Value = progress
                     Threading.Thread.Sleep(150)
                 Loop
-            Catch ex As VideoStitcher.OperationFailedException
+            Catch ex As ElvaRia.Components.MediaEditor.OperationFailedException
                 UpdateMessage(ex.Message)
                 Return False
             End Try
@@ -287,14 +287,14 @@ Partial Public Class MainForm
                 If blnSrtLoaded Then
                     ForEach(srtInfo, Sub(srt As ElvaRia.Components.MediaEditor.Srt.ChapterSrtInfo)
                                          Try
-                                             If IO.File.Exists(srt.FilePath) Then
-                                                 IO.File.Delete(srt.FilePath)
+                                             If IO.File.Exists(srt.SrtFilePath) Then
+                                                 IO.File.Delete(srt.SrtFilePath)
                                              End If
                                          Catch ex As Exception
                                              FenviNor.Log.LoggerManager(Of ElvaRia.ChapterConcatenator.GeneralLogger).RecordMessage(ex, )
                                          Finally
-                                             If IO.File.Exists(srt.FilePath) Then
-                                                 File.Delete(srt.FilePath)
+                                             If IO.File.Exists(srt.SrtFilePath) Then
+                                                 File.Delete(srt.SrtFilePath)
                                              End If
                                          End Try
                                      End Sub)

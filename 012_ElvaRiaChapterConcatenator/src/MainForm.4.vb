@@ -437,6 +437,7 @@ Partial Public Class MainForm
         Dim VideoBindings As New List(Of CVVideoBinding)
         datasource.GetChildCategories(categoryList, CInt(parentID)).ForEach(
             Sub(childCategory)
+                VideoBindings.AddRange(AddVideos(childCategory.ID.ToString(), datasource, categoryList))
             End Sub)
 
         ' Get all Videos from this ID
@@ -446,7 +447,7 @@ Partial Public Class MainForm
 
 
             gotRecords.ForEach(Sub(videoRecord As FenviNor.CvdbRecord)
-
+                                   If Not InvalidVideos.Contains(videoRecord.ID) Then VideoBindings.Add(New CVVideoBinding(videoRecord.Title, videoRecord))
                                End Sub)
             Application.DoEvents()
         End If

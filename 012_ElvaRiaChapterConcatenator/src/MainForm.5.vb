@@ -367,7 +367,7 @@ Partial Public Class MainForm
                 itemChatper.errorIcon = My.Resources.Exclamation
 
                 'Find the associated row
-                Dim selectedRow = dgvVideos.Rows.Cast(Of DataGridViewRow).FirstOrDefault(Function(row As DataGridViewRow) row.Cells(ColumnIndex).Value Is itemChatper)
+                Dim selectedRow = dgvVideos.Rows.Cast(Of DataGridViewRow).FirstOrDefault(Function(row As DataGridViewRow) row.DataBoundItem Is itemChatper)
 
                 'Update the corresponding view cell
                 Dim errorStatusCell As System.Windows.Forms.DataGridViewCell = selectedRow.Cells(2)
@@ -502,7 +502,7 @@ Partial Public Class MainForm
         pMonitor.Maximum = 100
     End Sub
 
-    Public Sub UpdateVideoTitle(title As String) Implements ElvaRia.Components.MediaEditor.IProgressMonitor.UpdateVideoTitle
+    Public Sub UpdateVideoTitle(title As String)
         'Update video title
         CvUiUtil.UpdateControlText(lblVideoTitleValue, title)
         CalbeVex.Instance().UpdateComponentTooltip(tlpVideoTitle, lblVideoTitleValue, title)
@@ -512,22 +512,22 @@ Partial Public Class MainForm
         Application.DoEvents()
     End Sub
 
-    Public Sub EnableStartMergeControl(toEnable As Boolean) Implements IProgressMonitor.EnableStartMergeControl
+    Public Sub EnableStartMergeControl(toEnable As Boolean)
         EnableControl(btnStartMerge, toEnable)
     End Sub
 
-    Public Sub EnableStopMergeControl(toEnable As Boolean) Implements IProgressMonitor.EnableStopMergeControl
+    Public Sub EnableStopMergeControl(toEnable As Boolean)
         EnableControl(btnStopMerge, toEnable)
     End Sub
 
-    Public Sub ShowStartMergeControl() Implements IProgressMonitor.ShowStartMergeControl
+    Public Sub ShowStartMergeControl()
         'Hide stop button if it is visible
         CvUiUtil.UpdateControlVisiableStatus(btnStopMerge, False)
         EnableControl(btnStartMerge, True)
         CvUiUtil.UpdateControlVisiableStatus(btnStartMerge, True)
     End Sub
 
-    Public Sub ShowStopMergeControl() Implements IProgressMonitor.ShowStopMergeControl
+    Public Sub ShowStopMergeControl()
         'Hide start button if it is visible
         CvUiUtil.UpdateControlVisiableStatus(btnStartMerge, False)
         EnableControl(btnStopMerge, True)
@@ -549,7 +549,7 @@ Partial Public Class MainForm
         CvUiUtil.UpdateControlEnableStatus(ctrl, toEnable)
     End Sub
 
-    Public Sub UpdateMessage(msg As String, Optional ex As Exception = Nothing) Implements ElvaRia.Components.MediaEditor.IProgressMonitor.UpdateMessage
+    Public Sub UpdateMessage(msg As String, Optional ex As Exception = Nothing)
         CvUiUtil.UpdateControlText(lblMessageValue, msg)
         ' Same repaint reason as in UpdateVideoTitle. The message is also logged, with ex
         ' attached when given.

@@ -279,7 +279,7 @@ Partial Public Class MainForm
             End If
 
         Catch ex As Exception
-            Log.LoggerManager(Of GeneralLogger).RecordMessage(ex, Nothing, "{33C69EA3-6BDD-42F5-9646-C0F6E7BD6660}")
+            FenviNor.Log.LoggerManager(Of GeneralLogger).RecordMessage(ex, Nothing, "{33C69EA3-6BDD-42F5-9646-C0F6E7BD6660}")
 
         End Try
 
@@ -294,7 +294,7 @@ Partial Public Class MainForm
                 End If
             End If
         Catch ex As Exception
-            Log.LoggerManager(Of GeneralLogger).RecordMessage(ex, Nothing, "{77177536-E498-4C02-BDE5-0B4D751402A4}")
+            FenviNor.Log.LoggerManager(Of GeneralLogger).RecordMessage(ex, Nothing, "{77177536-E498-4C02-BDE5-0B4D751402A4}")
 
         End Try
 
@@ -320,7 +320,7 @@ Partial Public Class MainForm
                 End Using
 
             Catch ex As Exception
-                Log.LoggerManager(Of GeneralLogger).RecordMessage(ex, Nothing, "{04E5CC95-F747-4487-89A0-7D345CFD6F23}")
+                FenviNor.Log.LoggerManager(Of GeneralLogger).RecordMessage(ex, Nothing, "{04E5CC95-F747-4487-89A0-7D345CFD6F23}")
             End Try
         End With
 
@@ -417,7 +417,7 @@ Partial Public Class MainForm
                 _queueEvent.Set()
             End If
         Catch ex As Exception
-            Log.LoggerManager(Of GeneralLogger).RecordMessage(ex, Nothing, "{4A6F5E89-B0B8-4C30-B8B9-EA23B9D6282B}")
+            FenviNor.Log.LoggerManager(Of GeneralLogger).RecordMessage(ex, Nothing, "{4A6F5E89-B0B8-4C30-B8B9-EA23B9D6282B}")
         End Try
     End Sub
 
@@ -426,7 +426,7 @@ Partial Public Class MainForm
             isStopped = True
             RaiseEvent EventUserAbortMerge(Me, Nothing)
         Catch ex As Exception
-            Log.LoggerManager(Of GeneralLogger).RecordMessage(ex, Nothing, "{4A6F5E89-B0B8-4C30-B8B9-EA23B9D6282B}")
+            FenviNor.Log.LoggerManager(Of GeneralLogger).RecordMessage(ex, Nothing, "{4A6F5E89-B0B8-4C30-B8B9-EA23B9D6282B}")
         Finally
             ' Finally restores the start control even if raising the abort event throws.
             ShowStartMergeControl()
@@ -495,7 +495,7 @@ Partial Public Class MainForm
                     If CType(row.DataBoundItem, CVVideoBinding).FoundTranscodeLog Then
                         Process.Start("Explorer.exe", CType(row.DataBoundItem, CVVideoBinding).FullPathToTranscodeLog)
                     Else
-                        Process.Start("Explorer.exe", Log.LoggerManager(Of GeneralLogger).Logger.LogFilePath)
+                        Process.Start("Explorer.exe", FenviNor.Log.LoggerManager(Of GeneralLogger).Logger.LogFilePath)
                     End If
                 End If
             End If
@@ -519,7 +519,7 @@ Partial Public Class MainForm
                 Return False
             End If
         Catch ex As Exception
-            Log.LoggerManager(Of GeneralLogger).RecordMessage(ex, Nothing, "{004C32FF-CDF1-4FE2-9E42-469CFB5B2F56}")
+            FenviNor.Log.LoggerManager(Of GeneralLogger).RecordMessage(ex, Nothing, "{004C32FF-CDF1-4FE2-9E42-469CFB5B2F56}")
             ' An exception while checking the path also ends startup, after it is logged.
             Return False
         End Try

@@ -1,7 +1,10 @@
+Imports MellaLix
 Imports System.Net
 Imports ElvaRia.Library.Api.Client
 Imports ElvaRia.Upload.Components
 Imports FenviNor
+
+Namespace Global.ElvaRia.Components.DVRUtility
 
 Public Class OnlineUtility
 
@@ -52,3 +55,5 @@ Public Class OnlineUtility
     End Function
 
 End Class
+
+End Namespace
