@@ -26,7 +26,7 @@ Public Class CV247Host : Implements IDisposable
             Return Path.Combine(UNCCV247Directory.FullName, "config.xml")
         End Get
     End Property
-    Public Property LastConfigObj As XmlConfigUtility
+    Public Property LastConfigObj As OBLETRA.TunerConfig
     Public Property SubChannelNameList As New List(Of String) 'M4042 Legacy for prior installations
     Public Property LogWriter As TextWriterTraceListener
     Private Property ValidCaptureDirList As List(Of DirectoryInfo) = New List(Of DirectoryInfo)
@@ -285,7 +285,7 @@ Public Class CV247Host : Implements IDisposable
             LastConfigObj = CalbeVex.Instance.ReadXmlConfigUtility(New IO.FileInfo(UNCPathToCV247ConfigFile))
             Dim validCaptureDir As DirectoryInfo
             For Each t In LastConfigObj.Tuners
-                Dim subChannel = New CaptureAndConvert.SubChannel(t.SubChannel, t.ID, Me, LiveStreamingModes.RecordedVideo)
+                Dim subChannel = New SubChannel(t.SubChannel, t.ID, Me, LiveStreamingModes.RecordedVideo)
                 ' Folders are appended in the order of LastConfigObj.Tuners. That order is what
                 ' ties list index ID-1, mutex index and health index to tuner ID.
                 subChannel.TunerRecordDir(validCaptureDir)
@@ -371,7 +371,7 @@ Public Class CV247Host : Implements IDisposable
             Dim notAccessibleList As New ArrayList(GetValidChannelsNumber())
             ' Each folder adds exactly one health entry. Running the check again appends new
             ' entries rather than replacing the old ones.
-            For Each dir In ValidCaptureDirList
+            For Each dir As DirectoryInfo In ValidCaptureDirList
                 LnLog("Checking " & dir.FullName & "...")
                 Dim isAccess = False
 
@@ -527,7 +527,7 @@ Public Class CV247Host : Implements IDisposable
         If (tunerFriendlyID < 1) OrElse (tunerFriendlyID > Me.GetValidChannelsNumber) Then
             Throw New ApplicationException("Invalid tuner device instance: " & tunerFriendlyID.ToString())
         End If
-        Return (CaptureAndConvert.SubChannel.Create(tunerFriendlyID, Me).TunerRecordDir).FullName
+        Return (SubChannel.Create(tunerFriendlyID, Me).TunerRecordDir).FullName
     End Function
 
     Public Function GetLocal247CaptureXmlFileName(tunerFriendlyID As Byte) As String
@@ -542,7 +542,7 @@ Public Class CV247Host : Implements IDisposable
     End Function
 
     Public Function GetLocal247CaptureFolder() As DirectoryInfo
-        Return New DirectoryInfo(System.AppDomain.CurrentDomain.BaseDirectory & "247\" & Me.HostIP & "\")
+        Return New DirectoryInfo(Path.Combine(System.AppDomain.CurrentDomain.BaseDirectory, "247", Me.HostIP))
     End Function
 
     Public Sub ValidateCaptureXmlFile(tunerInstance As Byte)

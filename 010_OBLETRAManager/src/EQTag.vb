@@ -231,4 +231,8 @@ Public Class EQTag
             "_isFakeVideoFile:".PadRight(headerNameTotalLength) & _isFakeVideoFile
     End Function
 
+    ''' <summary>Find predicate: the channel of this recording (its tuner).</summary>
+    Public Function ShowDropDownMenu(ByVal sc As SubChannel) As Boolean
+        Return sc.TunerFriendlyID = TunerFriendlyID
+    End Function
 End Class

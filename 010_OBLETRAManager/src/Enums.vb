@@ -49,4 +49,5 @@ Public Enum VideoEditingStatus
     Chapterising = 12
     RippingSubtitleError = 13
     ImportingSubtitleError = 14
+    Removed = 15
 End Enum

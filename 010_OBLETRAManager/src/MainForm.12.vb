@@ -55,7 +55,6 @@ Partial Public Class MainForm
 
 #Region "Declarations"
 
-    Private WithEvents CV247HostList As List(Of CV247Host)
 
 #End Region
 

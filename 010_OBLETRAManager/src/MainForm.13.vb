@@ -342,7 +342,7 @@ Partial Class MainForm
 
         ' The library folder and its sibling "<folder>.xml" catalogue file are both created under
         ' this base directory.
-        Dim baseDir = ElvaRia.IO.LongPath.Combine(Envt.DataPath, "Shared", _247Folder.Instance.Path)
+        Dim baseDir = ElvaRia.IO.LongPath.Combine(Envt.DataPath, "Shared", DirectCast(_247Folder.Instance, IFolder).Path)
         Dim folderName As String = CStr(GetUniqueFolderName(newClk.Title, baseDir))
         targetFolder = ElvaRia.IO.LongPath.Combine(baseDir, CStr(folderName))
         ElvaRia.IO.LongPathDirectory.Create(targetFolder)

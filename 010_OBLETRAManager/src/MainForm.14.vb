@@ -192,22 +192,22 @@ Partial Public Class MainForm
 
     Private Sub miExportMPEG4_240_Click(ByVal sender As Object, ByVal e As EventArgs) Handles miExportMPEG4_240.Click
         ' The chosen profile is stored before StartImport is called.
-        RegistryEditor.Instance.WriteMP4ProfileExport(MP4Profiles.MP4LD)
+        RegistryEditor.Instance.WriteMP4ProfileExport(MP4Profiles.CVLow_240p_BL)
         StartImport(TCQTransCodeMode.MPEG4 Or TCQTransCodeMode.SaveFiles)
     End Sub
 
     Private Sub miExportMPEG4_720_Click(ByVal sender As Object, ByVal e As EventArgs) Handles miExportMPEG4_720.Click
-        RegistryEditor.Instance.WriteMP4ProfileExport(MP4Profiles.MP4HD1MBPS)
+        RegistryEditor.Instance.WriteMP4ProfileExport(MP4Profiles.CVHigh_720p_MP)
         StartImport(TCQTransCodeMode.MPEG4 Or TCQTransCodeMode.SaveFiles)
     End Sub
 
     Private Sub miExportMP3_32k_Click(ByVal sender As Object, ByVal e As EventArgs) Handles miExportMP3_32k.Click
-        RegistryEditor.Instance.WriteMP3OutputBitrate(AudioBitrates.ThirtyTwo)
+        RegistryEditor.Instance.WriteMP3OutputBitrate(AudioBitrates._32kbps)
         StartImport(TCQTransCodeMode.SaveFiles Or TCQTransCodeMode.MP3)
     End Sub
 
     Private Sub miExportMP3_128k_Click(ByVal sender As Object, ByVal e As EventArgs) Handles miExportMP3_128k.Click
-        RegistryEditor.Instance.WriteMP3OutputBitrate(AudioBitrates.OneHoundTwentyEight)
+        RegistryEditor.Instance.WriteMP3OutputBitrate(AudioBitrates._128kbps)
         StartImport(TCQTransCodeMode.SaveFiles Or TCQTransCodeMode.MP3)
     End Sub
 #End Region
@@ -269,7 +269,7 @@ Partial Public Class MainForm
     ''' </summary>
     Public Function GetConversionStrategy(ByVal inputFileContainer As VideoContainerType) As TCQTransCodeMode
         Dim result = ConversionStrategy.Ffmpeg
-        If inputFileContainer = VideoContainerType.mp4 AndAlso RegistryEditor.Instance.IsOutputMP4Enabled Then
+        If inputFileContainer = VideoContainerType.MP4Part14 AndAlso RegistryEditor.Instance.IsOutputMP4Enabled Then
             result = ConversionStrategy.H264Encoding
         End If
         Return result

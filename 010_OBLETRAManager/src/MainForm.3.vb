@@ -48,9 +48,6 @@ Partial Public Class MainForm
 
 #End Region
 
-    <DllImport("kernel32.dll", EntryPoint:="GetLocaleInfo", CharSet:=CharSet.Auto), SuppressUnmanagedCodeSecurity, SecurityCritical>
-    Friend Shared Function GetLocaleInfo(ByVal locale As Integer, ByVal [type] As Integer, <Out> ByVal data As StringBuilder, ByVal dataSize As Integer) As Integer
-    End Function
 
     Private Sub DetectEssentialDll()
         Dim missingFiles, wrongVersionFiles As ArrayList

@@ -41,7 +41,7 @@ Partial Public Class MainForm
       For i = 1 To m_obletra.GetValidChannelsNumber()
         ' Channel numbers run from 1, and tuner and name lists are indexed from 0, hence i - 1.
         Dim tunerObj As TunerConfig.Tuner = m_obletra.LastConfigObj.Tuners(i - 1)
-        Dim dvbtService = CalbeVex.Instance().GetDVBServiceByTuningParam(ApplicationSource.Manager, tunerObj.VideoSource, tunerObj.Frequency, tunerObj.ONID, tunerObj.TSID, tunerObj.SID, 0, tunerObj.SubChannel, Nothing, CalbeVex.Instance().GetTunerServiceList(tunerObj.VideoSource, m_obletra.DVBTTuningXmlFile, 0))
+        Dim dvbtService = CalbeVex.Instance().GetDVBServiceByTuningParam(ApplicationSource.CV247Manager, tunerObj.VideoSource, tunerObj.Frequency, tunerObj.ONID, tunerObj.TSID, tunerObj.SID, 0, tunerObj.SubChannel, Nothing, CalbeVex.Instance().GetTunerServiceList(tunerObj.VideoSource, m_obletra.DVBTTuningXmlFile, 0))
         ' An unreachable drive or a missing capture file still adds a sub channel for the tuner.
         ' Its show list holds a single Nothing entry instead of being empty.
         If Not m_obletra.IsHardDriveAccessible(CByte(i)) Then
@@ -165,13 +165,13 @@ Partial Public Class MainForm
               ' ChapterNames, CustomNames and VirtualChapters come from the same chapter
               ' elements in the same order, so index n of each describes the same chapter.
               cqTag.ChapterNames = (From e In svrShow.Elements(XName.Get("chapters", "")).Elements(XName.Get("chapter", ""))
-                        Select e.Chapter).ToArray
+                        Select e.@caption).ToArray
 
               cqTag.CustomNames = (From e In svrShow.Elements(XName.Get("chapters", "")).Elements(XName.Get("chapter", ""))
-                                                Select e.IsCustom).ToArray
+                                                Select Boolean.Parse(e.@customNamed)).ToArray
 
               cqTag.VirtualChapters = (From e In svrShow.Elements(XName.Get("chapters", "")).Elements(XName.Get("chapter", ""))
-                                       Select e.VirtualChapters).ToArray
+                                       Select e.@virtualChapter).ToArray
 
               ' Envt.DefaultTransCodeMode applies when the TransCodeMode element is missing or
               ' empty.
@@ -257,7 +257,7 @@ Partial Public Class MainForm
       End If
       ' If no host matches, Find returns Nothing, and the next dereference is caught and logged
       ' by the outer catch.
-      Dim m_obletra = CV247HostList.Find(Function(value) value.MachineName = sc.Host.MachineName)
+      Dim m_obletra = CV247HostList.Find(Function(value) value.HostIP = sc.Host.HostIP)
       editingQueueTable.TableModel.Rows.Clear()
       sc.CapturedShowList.Clear()
       If Not m_obletra.IsHardDriveAccessible(sc.TunerFriendlyID) Then

@@ -54,13 +54,13 @@ Partial Public Class MainForm
             videoDurationArray.Add("0")
         Next q
 
-        Dim libraryDatabase As Database = Nothing
+        Dim libraryDatabase As ElvaRia.Components.Packages.Database = Nothing
 
         ' The outer Finally closes the database on every exit path, including each early Return
         ' False below.
         Try
 
-            libraryDatabase = New Database(Envt.DatabasePath)
+            libraryDatabase = New ElvaRia.Components.Packages.Database(Envt.DatabasePath)
 
             ' Clear the list of dwReserved_ referenced by this import operation
             ' so that these cv_video_chapter records may be removed in case users

@@ -20,16 +20,15 @@ Partial Public Class MainForm
 
 #Region " Member Variables "
 
-    Public Property LogWriter As TextWriterTraceListener
 
 #End Region
 
 #Region " Private Methods "
 
     Private Function ImportSubtitleIntoLibrary(ByVal tcTag As TCQTag, ByVal fileArray As ArrayList) As Boolean
-        Dim dBase As Database = Nothing
+        Dim dBase As ElvaRia.Components.Packages.Database = Nothing
         Try
-            dBase = New Database(Envt.DatabasePath)
+            dBase = New ElvaRia.Components.Packages.Database(Envt.DatabasePath)
 
             If IsNothing(fileArray) Then
                 Log("pass-in fileArray refers to a NULL object")
@@ -515,7 +514,7 @@ Partial Public Class MainForm
         Try
             ' The closed player is passed as state to a queued work item, so this handler returns
             ' without waiting for the Show Finder to open.
-            ThreadFactory.QueueUserWorkItem(AddressOf OpenShowFinderAfterClosingSSPlayer, sender)
+            ThreadFactory.QueueUserWorkItem(Sub() OpenShowFinderAfterClosingSSPlayer(sender))
         Catch ex As Exception
             LogException(ex)
         End Try

@@ -18,8 +18,6 @@ Partial Public Class MainForm
 	Implements System.IServiceProvider
 
 
-    Private Property CV247HostList As List(Of CV247Host)
-    Public Property LogWriter As System.Diagnostics.TextWriterTraceListener
 
 #Region "Utilities"
 

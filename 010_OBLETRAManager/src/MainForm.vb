@@ -63,6 +63,7 @@ Partial Public Class MainForm
     End Property
     Private _LogWriter As System.Diagnostics.TextWriterTraceListener
 
+    Private _CV247HostList As New List(Of CV247Host)
     Private Property CV247HostList() As List(Of CV247Host)
         Get
             Return _CV247HostList

@@ -71,7 +71,7 @@ Partial Public Class ShowFinder
     Private Sub StartPlayWhileNavigate()
         If onPlayAndSeek Then Exit Sub
         onPlayAndSeek = True
-        ThreadFactory.QueueUserWorkItem(Sub() OnPlayWhileNavigate(), Nothing)
+        ThreadFactory.QueueUserWorkItem(Sub() OnPlayWhileNavigate())
     End Sub
 
 #End Region
@@ -190,7 +190,7 @@ Partial Public Class ShowFinder
 
     Private Sub ComboBoxPlaybackRate_TextUpdate(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmbAudoPlaybackRate.TextUpdate
         Try
-            Dim newRateStr As String = DirectCast(sender, CalbeVex.CV247ComboBox).Text.Trim()
+            Dim newRateStr As String = DirectCast(sender, CV247ComboBox).Text.Trim()
             ChangePlaybackRate(newRateStr)
         Catch ex As Exception
             LogException(ex)

@@ -24,12 +24,12 @@ Partial Class ShowFinder
     Friend WithEvents pnlBackground As OBLETRA.Manager.CV247Panel
     Friend WithEvents pnlPlayer As OBLETRA.Manager.CV247Panel
     Private WithEvents showBarCurrentTimeLabel As System.Windows.Forms.Label
-    Private WithEvents showBarBtn As OBLETRA.Manager.CV247Button
+    Private WithEvents showBarBtn As OBLETRA.CV247Button
     Private WithEvents showBarRightPictureBox As System.Windows.Forms.PictureBox
     Private WithEvents showBarLeftPictureBox As System.Windows.Forms.PictureBox
     Private WithEvents lblSeparator As System.Windows.Forms.Label
-    Private WithEvents btnLeftPosition As OBLETRA.Manager.CV247Button
-    Private WithEvents btnRightPosition As OBLETRA.Manager.CV247Button
+    Private WithEvents btnLeftPosition As OBLETRA.CV247Button
+    Private WithEvents btnRightPosition As OBLETRA.CV247Button
     Private WithEvents lblLeftCon4 As System.Windows.Forms.Label
     Private WithEvents orangebarPictureBox As System.Windows.Forms.PictureBox
     Private WithEvents lblRightCon2 As System.Windows.Forms.Label

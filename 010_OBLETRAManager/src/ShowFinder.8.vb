@@ -32,14 +32,6 @@ Partial Public Class ShowFinder
     'XML file
 
 
-    Const chapter_selection_LEFT As Int32 = 23
-    Const chapter_selection_RIGHT As Int32 = 533
-    Const MINIMUM_BTN_DISTANCE As Int32 = 12
-
-    Private Property editButton As VideoEditButtons
-
-    Protected Property VideoDuration As Long
-
     Public Function LoadMovie(ByVal filename As String, ByVal sourceType As Integer, ByVal datafilePath As String) As Boolean
         Try
             LnLog("LoadMovie...")

@@ -190,6 +190,12 @@ Partial Public Class ShowFinder
     Private _customerName As String
 
     Private mEqTag As EQTag
+    ''' <summary>The recording being edited; the main window saves the show against it.</summary>
+    Friend ReadOnly Property RecordingTag As EQTag
+        Get
+            Return mEqTag
+        End Get
+    End Property
 
 
     Private WithEvents SubtitleEditorProcess As System.Diagnostics.Process

@@ -243,7 +243,7 @@ Public Class SmoothStreamingPlayer
                 ' (period -1). Its callback runs on a thread-pool thread, so the SmoothPlayer_*
                 ' setters marshal through Invoke. The field keeps the timer referenced so it is
                 ' not collected before it fires.
-                sspStartTimer = New Threading.Timer(AddressOf SmoothPlayerInitSmoothPlayer, Nothing, 1000, -1)
+                sspStartTimer = New Threading.Timer(Sub(state) SmoothPlayerInitSmoothPlayer(), Nothing, 1000, -1)
             End If
             timerUpdatePlayerPosition.Enabled = True
         Catch ex As Exception
@@ -543,7 +543,7 @@ Public Class SmoothStreamingPlayer
 
         ' The status text is written from a pool thread; UpdatePlayerStatus skips it until the
         ' label has a handle.
-        ThreadFactory.QueueUserWorkItem(AddressOf UpdatePlayerStatus, msg)
+        ThreadFactory.QueueUserWorkItem(Sub() UpdatePlayerStatus(msg))
     End Sub
 
 #Region "smoothPlayer event"

@@ -151,11 +151,11 @@ Public Class SubChannel
         ' A zero-length file is skipped and the placeholder text is kept.
         If dxml.Exists AndAlso dxml.Length > 0 Then
             Dim xreader As New Xml.XmlTextReader(DiskXMLPath)
-            Dim mySerializer As New Xml.Serialization.XmlSerializer(GetType(XmlHardDriveSpace))
+            Dim mySerializer As New Xml.Serialization.XmlSerializer(GetType(CalbeVex.HardDriveSpace))
 
-            Dim myDSSettings As New XmlHardDriveSpace()
+            Dim myDSSettings As New CalbeVex.HardDriveSpace()
 
-            myDSSettings = DirectCast(mySerializer.Deserialize(xreader), XmlHardDriveSpace)
+            myDSSettings = DirectCast(mySerializer.Deserialize(xreader), CalbeVex.HardDriveSpace)
             If myDSSettings IsNot Nothing Then
                 ' currentDiskSpace is divided by 1024 three times and rounded to 2 places, so
                 ' 5368709120 gives "(5 GB Available)".

@@ -125,20 +125,18 @@ Public Class ctrSearchResult
             End If
 
         Catch ex As Exception
-            ' The width and underline steps are skipped, while Finally still disposes the graphics
-            ' and fonts.
+            ' The width and underline steps are skipped, while Finally still disposes the graphics.
             render = False
             Exit Function
         Finally
             If Not IsNothing(g) Then
                 g.Dispose()
             End If
-            If Not IsNothing(fnt2) Then
-                fnt2.Dispose()
-            End If
-            If Not IsNothing(fnt1) Then
-                fnt1.Dispose()
-            End If
+            ' The highlighted text keeps using the fonts, so they go with the control.
+            AddHandler Me.Disposed, Sub()
+                                        fnt2.Dispose()
+                                        fnt1.Dispose()
+                                    End Sub
         End Try
 
         Me.lblTitle.Width = nCollect

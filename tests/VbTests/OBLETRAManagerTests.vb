@@ -1,0 +1,135 @@
+Imports System.IO
+Imports System.Reflection
+Imports System.Xml.Linq
+Imports OBLETRA.Manager
+Imports XPTable.Models
+Imports Xunit
+
+' 010's 24-7 Manager against a folder standing for a recorder's shares (two recordings, one with
+' subtitles): the start-up chain's listing, a show cut by splice points, the subtitle search and
+' the conversion queue.
+Public Class OBLETRAManagerTests
+    Implements IDisposable
+
+    Private Const Flags As BindingFlags = BindingFlags.Instance Or BindingFlags.Public Or BindingFlags.NonPublic
+    Private ReadOnly folder As String = Path.Combine(Path.GetTempPath(), "obletra_manager_" & Guid.NewGuid().ToString("N"))
+    Private ReadOnly localCopies As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "247", "127.0.0.1")
+    Private ReadOnly previousFolder As String = Environment.CurrentDirectory
+    Private ReadOnly form As MainForm
+    Private ReadOnly host As New CV247Host With {.HostIP = "127.0.0.1"}
+
+    Public Sub New()
+        Directory.CreateDirectory(folder)
+        If Directory.Exists(localCopies) Then Directory.Delete(localCopies, True)
+        Dim news = Path.Combine(folder, "News.ts"), garden = Path.Combine(folder, "Gardening.ts")
+        File.WriteAllBytes(news, New Byte(4095) {})
+        File.WriteAllBytes(garden, New Byte(4095) {})
+        File.WriteAllText(Path.ChangeExtension(news, "srt"), "1" & vbLf & "00:01:10,000 --> 00:01:14,000" & vbLf & "The bushfire season starts early this year." & vbLf)
+        RecorderShare.Share.Create(Path.Combine(folder, "share"), host.HostIP, "ABC TV", {news, garden}, New DateTime(2026, 12, 14, 19, 0, 0))
+        Environment.CurrentDirectory = Path.Combine(folder, "share")
+
+        ' What the Load handler does for a connected device, then a click on its channel.
+        form = New MainForm()
+        Field("_CV247HostList").SetValue(form, New List(Of CV247Host) From {host})
+        Run("SetPathParams", host)
+        host.LoadConfigFile()
+        host.CVCulture = New _247Culture(host.LastConfigObj.CountryCode)
+        host.CVCulture.SetCulture()
+        Field("_culture").SetValue(form, host.CVCulture)
+        host.CheckSharedFoldersAccessible(Nothing)
+        host.SyncCaptureXmlFilesWith247()
+        Run("GetRecordedVideoFiles", host)
+        Run("AddChannelLabels", host)
+        Run("lblChannel_MouseClick", host.SubChannelList(0).ChannelLabel, Nothing)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        form.Dispose()
+        Environment.CurrentDirectory = previousFolder
+        Directory.Delete(folder, True)
+        If Directory.Exists(localCopies) Then Directory.Delete(localCopies, True)
+    End Sub
+
+    Private Shared Function Field(ByVal name As String) As FieldInfo
+        Return GetType(MainForm).GetField(name, Flags)
+    End Function
+
+    Private Function Run(ByVal name As String, ByVal ParamArray args As Object()) As Object
+        Dim method = GetType(MainForm).GetMethods(Flags).First(Function(m) m.Name = name AndAlso m.GetParameters().Length = args.Length AndAlso
+                                                            (args.Length = 0 OrElse args(0) Is Nothing OrElse m.GetParameters()(0).ParameterType.GetElementType() Is args(0).GetType() OrElse m.GetParameters()(0).ParameterType.IsInstanceOfType(args(0))))
+        Return method.Invoke(form, args)
+    End Function
+
+    ''' <summary>A control of the form (WithEvents members are properties).</summary>
+    Private Function Member(ByVal name As String) As Object
+        Return GetType(MainForm).GetProperty(name, Flags).GetValue(form)
+    End Function
+
+    Private Function Table(ByVal name As String) As Table
+        Return CType(Member(name), Table)
+    End Function
+
+    ''' <summary>The Show Finder's OK: chapters between 1 and 2 minutes kept.</summary>
+    Private Function CutShow(ByVal title As String) As Boolean
+        Dim recording = host.SubChannelList(0).CapturedShowList(0)
+        Using finder As New ShowFinder(form, recording, "ABC TV")
+            Return CBool(Run("CopySplicePoints", finder, New List(Of Long) From {600000000L, 1200000000L}, New List(Of Boolean) From {False, True, False},
+                             title, "2026", "PG", "Evening news", "ABC TV", 0L, "Local", {"", "News", ""}, {False, True, False}, {"", "", ""}))
+        End Using
+    End Function
+
+    <Fact>
+    Public Sub RecordingsOfTheShareAreListed()
+        Assert.Equal("ABC TV", host.SubChannelList(0).SubChannelName)
+        Dim rows = Table("editingQueueTable").TableModel.Rows
+        Assert.Equal(2, rows.Count)
+        Assert.EndsWith("News.ts", CType(rows(0).Tag, EQTag).FileName)
+        Assert.Equal("Monday", rows(0).Cells(0).Text)
+    End Sub
+
+    <Fact>
+    Public Sub ShowIsCutByItsSplicePoints()
+        Assert.True(CutShow("Evening News"))
+        Dim row = Table("transcodeQueueForAShowTable").TableModel.Rows(0)
+        Dim show = CType(row.Tag, TCQTag)
+        Assert.Equal("Evening News", show.VideoTitle)
+        Assert.Equal({600000000L, 1200000000L}, show.SplicePointList.ToArray())
+        Assert.Equal({False, True, False}, show.DesiredChapterList.ToArray())
+        Assert.Equal("Not Imported", row.Cells(3).Text)
+        ' A new show takes the next local (negative) id in the recorder's list.
+        Assert.Equal("-1", show.ID)
+    End Sub
+
+    <Fact>
+    Public Sub SubtitleSearchFindsThePhrase()
+        CType(Member("txtSearch2"), TextBox).Text = "bushfire"
+        Dim results As New List(Of Control)
+        Assert.True(CBool(Run("StartSearch", "", host, host.SubChannelList(0).CapturedShowList, results)))
+        Dim hit = Assert.IsType(Of ctrSearchResult)(Assert.Single(results))
+        Assert.Equal("News", hit.Title)
+        Assert.Contains("bushfire season", hit.SearchContext)
+    End Sub
+
+    <Fact>
+    Public Sub ConversionQueueKeepsOrderAndCancels()
+        CutShow("First")
+        CutShow("Second")
+        Dim rows = Table("transcodeQueueForAShowTable").TableModel.Rows
+        Dim first = rows.Cast(Of Row)().First(Function(r) CType(r.Tag, TCQTag).VideoTitle = "First")
+        Dim second = rows.Cast(Of Row)().First(Function(r) CType(r.Tag, TCQTag).VideoTitle = "Second")
+        Run("UpdateTranscodeRowStatusToQueued", second)
+        Run("UpdateTranscodeRowStatusToQueued", first)
+        Run("RebuildTranscodeQueueForShowsTable")
+        Dim queued = Table("transcodeQueueForShowsTable").TableModel.Rows
+        Assert.Equal({"Second", "First"}, queued.Cast(Of Row)().Select(Function(r) r.Cells(1).Text).ToArray())
+        Assert.Equal("Cancel", queued(0).Cells(5).Text)
+
+        Run("CancelQueuedVideoTranscodingForAShow", CType(second.Tag, TCQTag))
+        Assert.Equal({"First"}, queued.Cast(Of Row)().Select(Function(r) r.Cells(1).Text).ToArray())
+        Assert.Single(CType(Field("convertQueueList").GetValue(form), ArrayList))
+        Assert.Equal("Not Imported", second.Cells(3).Text)
+        Dim saved = XElement.Load(host.GetLocal247CaptureXmlFileName(1)).Descendants("Edit").First(Function(e) e.@Title = "Second")
+        Assert.Equal("0", saved.<EditStatus>.Value)
+    End Sub
+
+End Class
