@@ -21,6 +21,8 @@ Public Class OBLETRAManagerTests
     Public Sub New()
         Directory.CreateDirectory(folder)
         If Directory.Exists(localCopies) Then Directory.Delete(localCopies, True)
+        ' With MONO_IOMAP the share's \\host paths are one folder at the file system's root: start it afresh.
+        If Directory.Exists("\\" & host.HostIP) Then Directory.Delete("\\" & host.HostIP, True)
         Dim news = Path.Combine(folder, "News.ts"), garden = Path.Combine(folder, "Gardening.ts")
         File.WriteAllBytes(news, New Byte(4095) {})
         File.WriteAllBytes(garden, New Byte(4095) {})
