@@ -105,9 +105,9 @@ Public Class FenviNorTests
 
     <Fact>
     Public Sub LoggedMessageLandsInTheLogFile()
-        Log.LoggerManager(Of CvLogger).RecordMessage(New IOException("disk gone"), "copy failed", "{TEST-TRACE}")
-        Dim logPath As String = Log.LoggerManager(Of CvLogger).Logger.LogFilePath
-        Log.LoggerManager(Of CvLogger).CloseLogger()
+        FenviNor.Log.LoggerManager(Of CvLogger).RecordMessage(New IOException("disk gone"), "copy failed", "{TEST-TRACE}")
+        Dim logPath As String = FenviNor.Log.LoggerManager(Of CvLogger).Logger.LogFilePath
+        FenviNor.Log.LoggerManager(Of CvLogger).CloseLogger()
         Dim text As String = File.ReadAllText(logPath)
         Assert.Contains("copy failed", text)
         Assert.Contains("Trace Code: {TEST-TRACE}", text)
@@ -125,6 +125,34 @@ Public Class FenviNorTests
         CvTempFileController.DeleteDirectory(dirPath, True, TimeSpan.FromDays(1))
         Assert.False(File.Exists(oldFile))
         Assert.True(File.Exists(newFile))
+    End Sub
+
+    <Fact>
+    Public Sub ProxyCredentialIsStoredEncryptedAndReadBackWithItsDomain()
+        Dim names As String() = {"ProxyUser", "ProxyPass"}
+        Dim libraryKey As Func(Of Microsoft.Win32.RegistryKey) = Function() Microsoft.Win32.Registry.LocalMachine.CreateSubKey(CvRegConstants.LIBRARY_KEY_NAME)
+        Dim saved As Object()
+        Using key = libraryKey()
+            saved = names.Select(Function(n) key.GetValue(n)).ToArray()
+        End Using
+        Try
+            Using controller As New Security.CvCredentialController()
+                controller.SetLibraryPlainCredential("OFFICE\kim", "s3cret")
+                Using key = libraryKey()
+                    Assert.NotEqual(Text.Encoding.ASCII.GetBytes("s3cret"), DirectCast(key.GetValue("ProxyPass"), Byte()))
+                End Using
+                Dim credential As Net.NetworkCredential = controller.GetLibraryPlainCredential()
+                Assert.Equal("OFFICE", credential.Domain)
+                Assert.Equal("kim", credential.UserName)
+                Assert.Equal("s3cret", credential.Password)
+            End Using
+        Finally
+            Using key = libraryKey()
+                For i As Integer = 0 To names.Length - 1
+                    If saved(i) Is Nothing Then key.DeleteValue(names(i), False) Else key.SetValue(names(i), saved(i))
+                Next
+            End Using
+        End Try
     End Sub
 
 End Class
