@@ -47,7 +47,7 @@ Partial Public Class MainForm
     End Function
 
     ''' <summary>
-    ''' Returns chapter numbers for a video and audio numbers for an audio object. Any other type
+    ''' Returns chapter IDs for a video and audio numbers for an audio object. Any other type
     ''' gives an empty list.
     ''' </summary>
     Private Function GetSelectedChapterIds(clkPkg As FenviNor.ClkPackage) As List(Of Integer)
@@ -56,7 +56,7 @@ Partial Public Class MainForm
         If DirectCast(clkPkg, FenviNor.CvdbRecord).Package_Type = FenviNor.ClkPackage.ObjectType.Video Then
             clkPkg.Chapters.ForEach(
                 Sub(chapter)
-                    selectedChapterIds.Add(DirectCast(chapter, FenviNor.ClkPackage.AttachedFile).Number)
+                    selectedChapterIds.Add(DirectCast(chapter, FenviNor.ClkPackage.AttachedFile).ID)
                 End Sub
             )
         ElseIf DirectCast(clkPkg, FenviNor.CvdbRecord).Package_Type = FenviNor.ClkPackage.ObjectType.AudioObject Then

@@ -71,17 +71,17 @@ Namespace ElvaRia.VideoStitcher
         End Function
 
         Public Sub ConvertMp4ToTs(ByVal inputFile As String, ByVal outputFile As String)
-            Start(String.Format("-y -i ""{0}"" -c copy -bsf:v h264_mp4toannexb -f mpegts ""{1}""", inputFile, outputFile))
+            Start(String.Format("-y -i ""{0}"" -c copy -bsf:v h264_mp4toannexb -f mpegts ""{1}""", Path.GetFullPath(inputFile), Path.GetFullPath(outputFile)))
         End Sub
 
-        ''' <summary>Joins the files in order; transport streams by the concat protocol, others by the concat demuxer.</summary>
+        ''' <summary>Joins the files in order; transport streams by the concat protocol, others by the concat demuxer. FFmpeg gets full paths (Mono's IO mapping applied).</summary>
         Public Sub Stitch(ByVal inputFiles As List(Of String), ByVal outputFile As String, Optional ByVal transportStreams As Boolean = False)
             If transportStreams Then
-                Start(String.Format("-y -i ""concat:{0}"" -c copy -bsf:a aac_adtstoasc ""{1}""", String.Join("|", inputFiles), outputFile))
+                Start(String.Format("-y -i ""concat:{0}"" -c copy -bsf:a aac_adtstoasc ""{1}""", String.Join("|", inputFiles.Select(AddressOf Path.GetFullPath)), Path.GetFullPath(outputFile)))
             Else
                 Dim list = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName() & ".txt")
                 File.WriteAllLines(list, inputFiles.Select(Function(f) "file '" & Path.GetFullPath(f).Replace("'", "'\''") & "'"))
-                Start(String.Format("-y -f concat -safe 0 -i ""{0}"" -c copy ""{1}""", list, outputFile))
+                Start(String.Format("-y -f concat -safe 0 -i ""{0}"" -c copy ""{1}""", list, Path.GetFullPath(outputFile)))
             End If
         End Sub
 
