@@ -178,6 +178,10 @@ Partial Public Class LibraryMain
         If Not Integer.TryParse(txtSelectedRecordId.Text.Trim(), recordId) Then Return
         Dim files = AskForFiles("Add Audio Chapters", AUDIO_FILE_FILTER)
         If files Is Nothing OrElse files.Count = 0 Then Return
+        AddFilesToAudioChapters(recordId, files)
+    End Sub
+
+    Private Sub AddFilesToAudioChapters(ByVal recordId As Integer, ByVal files As List(Of String))
         Try
             Cursor = Cursors.WaitCursor
             Dim names = files.Select(Function(f) Path.GetFileNameWithoutExtension(f)).ToList()
@@ -186,6 +190,14 @@ Partial Public Class LibraryMain
         Finally
             Cursor = Cursors.Default
         End Try
+    End Sub
+
+    ''' <summary>Audio files dropped on the audio chapter list (its DragOver accepts them) become chapters of the record.</summary>
+    Private Sub audioChaptersListView_DragDrop(ByVal sender As Object, ByVal e As DragEventArgs) Handles audioChaptersListView.DragDrop
+        Dim recordId As Integer
+        If TypeOf _browsingObject Is CLK OrElse Not e.Data.GetDataPresent(DataFormats.FileDrop) Then Return
+        If Not Integer.TryParse(txtSelectedRecordId.Text.Trim(), recordId) Then Return
+        AddFilesToAudioChapters(recordId, New List(Of String)(CType(e.Data.GetData(DataFormats.FileDrop), String())))
     End Sub
 
     Private Sub ImageAddFile()

@@ -67,6 +67,8 @@ Partial Public Class LibraryMain
         Try
 
             RootForm = Me
+            ' RefreshTreeView below fills the shared folders through Dispatch, which needs it.
+            UiInvokeExtension.BaseForm = Me
 
             Const url As String = "https://videos.example/720/CV_SAMPLE.mp4?Expires=0&Signature=SIGNATURE_PLACEHOLDER&Key-Pair-Id=KEY_PAIR_ID_PLACEHOLDER"
             Dim info As ElvaRia.Upload.Components.VideoUtility.VideoDownloadFileInfo
@@ -1051,8 +1053,6 @@ Partial Public Class LibraryMain
 
 
             CopyLicenceFromExecutablePath()
-            ' BaseForm is set before the licence validation and remote service start below.
-            UiInvokeExtension.BaseForm = Me
             ProductLicenceManager.StartValidateLicences()
             RemoteService.Instance.SharedDirPath = System.IO.Path.Combine(DataPath, "Shared")
             RemoteService.Instance.InitializeService()

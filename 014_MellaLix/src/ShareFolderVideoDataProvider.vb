@@ -74,6 +74,8 @@ Public Class ShareFolderVideoDataProvider
         Me.hdlCtrlTmpFile = New FenviNor.CvTempFileController(tmpBasePath)
 
         Dim clkDirPath As String = Path.GetDirectoryName(clk.BaseUrl)
+        ' PlayVideo reuses this provider while its Tag is the CLK being played.
+        Me._tag = clk
 
         For Each chapter As CLKChapter In clk.Chapters
 

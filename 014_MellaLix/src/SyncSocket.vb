@@ -470,7 +470,8 @@ Public Class SyncSocket
 
             Dim bytes As Integer = client.Receive(data)
             data = Decrypt(data, bytes)
-            dataServer = System.Text.Encoding.ASCII.GetString(data, 0, bytes)
+            ' The server answers its flag as "True"/"False"; the caller tests for "1".
+            dataServer = If(CBool(System.Text.Encoding.ASCII.GetString(data, 0, bytes)), "1", "0")
         Catch ex As Exception
             LoggerManager(Of GeneralLogger).RecordMessage(ex, Nothing, "{C025D5C2-A6F3-4DCC-B8F2-5AD92207864F}")
         Finally
@@ -555,7 +556,8 @@ Public Class SyncSocket
                     LoggerManager(Of GeneralLogger).RecordMessage(Nothing, "This current ElvaRia Publisher instance is connected to an older version of library server service that does not support this feature. The local cache is enabled by default.", "{30FCFAAE-E2F3-4D6E-A96A-0728BA35778A}")
                 End If
             Else
-                dataServer = CInt(data)
+                ' The server answers its flag as "True"/"False".
+                dataServer = If(CBool(data), 1, 0)
                 'sync server is 3.2, we are good
             End If
 

@@ -1,21 +1,44 @@
 Imports System.IO
-Imports System.Text
+Imports System.Reflection
+Imports ElvaRia.Components.CommonFolder
+Imports FenviNor
+Imports MellaLix
 Imports Xunit
 
 Public Class MellaLixTests
 
-    ''' <summary>A package: the record XML, one chapter file, then the footer "&gt;type|position|name|length|...".</summary>
-    Private Shared Function WritePackage(ByVal directoryPath As String) As String
-        Dim path As String = IO.Path.Combine(directoryPath, "sample.clk")
-        Dim xml As Byte() = Encoding.UTF8.GetBytes("<ElvaRiaVideo><VideoDetails><VideoTitle>Cells</VideoTitle></VideoDetails></ElvaRiaVideo>")
-        Dim chapter As Byte() = Enumerable.Range(0, 200000).Select(Function(i) CByte(i Mod 251)).ToArray()
-        Using stream As FileStream = File.Create(path)
-            stream.Write(xml, 0, xml.Length)
-            stream.Write(chapter, 0, chapter.Length)
-            Dim footer As Byte() = Encoding.UTF8.GetBytes(String.Format(">x|0|record.xml|{0}|v|{0}|3.mp4|{1}.", xml.Length, chapter.Length))
-            stream.Write(footer, 0, footer.Length)
+    ''' <summary>Calls a member the program reaches from its own handlers (Friend/Private method, field or property).</summary>
+    Private Shared Function Member(ByVal target As Object, ByVal name As String, ByVal ParamArray args() As Object) As Object
+        Return target.GetType().InvokeMember(name, BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Instance Or BindingFlags.InvokeMethod Or
+                                             BindingFlags.GetField Or BindingFlags.GetProperty, Nothing, target, args)
+    End Function
+
+    ''' <summary>The main window; the program makes one per process (it registers its services under a fixed key).</summary>
+    Private Shared ReadOnly MainWindow As New Lazy(Of LibraryMain)(Function() New LibraryMain())
+
+    Private Shared Function NewDir() As String
+        Return Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "MellaLixTests", Guid.NewGuid().ToString("N"))).FullName
+    End Function
+
+    Private Shared Function Pattern() As Byte()
+        Return Enumerable.Range(0, 200000).Select(Function(i) CByte(i Mod 251)).ToArray()
+    End Function
+
+    ''' <summary>A record ("Cells", one chapter stored encrypted) written to a package as Extract does (033's ClkPackage.WriteClk).</summary>
+    Private Shared Function ExportPackage(ByVal dir As String) As String
+        Dim chapterPath As String = Path.Combine(dir, "3.mp4")
+        File.WriteAllBytes(chapterPath, Pattern())
+        Using crypto As New CvCrypto()
+            crypto.EncryptFile(chapterPath)
         End Using
-        Return path
+        Dim record As New ClkPackage() With {.Title = "Cells", .ID = 3, .LocationReference = 1, .BinaryPath = dir}
+        record.Chapters.Add(New ClkPackage.Chapter() With {.Title = "Intro", .Path = chapterPath, .Time = 12})
+        record.WriteClk(Path.Combine(dir, "cells.clk"))
+        Return Path.Combine(dir, "cells.clk")
+    End Function
+
+    Private Shared Function NewImporter() As Object
+        Return Activator.CreateInstance(GetType(LibraryMain).Assembly.GetType("MellaLix.CVPackageImporterAsync"), New Object() {Nothing})
     End Function
 
     Private Class Displayer
@@ -24,23 +47,24 @@ Public Class MellaLixTests
     End Class
 
     <Fact>
-    Public Sub PackageImport_ReadsRecordXmlAndExtractsChapter()
-        Dim dir As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"))).FullName
+    Public Sub PackageExport_IsReadBackByTheImport()
+        Dim dir As String = NewDir()
         Try
-            Dim package As New MellaLix.CVPackageFile(Nothing)
-            package.LoadFile(WritePackage(dir))
+            Dim clkPath As String = ExportPackage(dir)
+            Assert.True(CBool(Member(NewImporter(), "ValidateElvaRiaPackage", clkPath)))
 
-            Using reader As New StreamReader(package.GetXMLFile())
-                Assert.Contains("<VideoTitle>Cells</VideoTitle>", reader.ReadToEnd())
-            End Using
-            Dim info = package.FindFile("3.MP4")
-            Assert.Equal(200000L, info.Length)
+            ' The importer's reads: the record XML into a DataSet, then each chapter row's file.
+            Dim package As New CVPackageFile(Nothing)
+            package.LoadFile(clkPath)
+            Dim record As New DataSet()
+            record.ReadXml(New StreamReader(package.GetXMLFile()))
+            Assert.Equal("Cells", record.Tables("VideoDetails").Rows(0)("VideoTitle"))
+            Dim chapter As DataRow = record.Tables("VideoChapters").Rows(0)
+            Assert.Equal("Intro", chapter("ChapterTitle"))
 
-            Dim target As String = Path.Combine(dir, "3.mp4")
             Dim displayer As New Displayer()
-            package.CopyWithDisplayer("3.mp4", target, displayer, "Chapter 1")
-            Assert.Equal(Enumerable.Range(0, 200000).Select(Function(i) CByte(i Mod 251)).ToArray(), File.ReadAllBytes(target))
-            Assert.Equal(1.0, displayer.Progress)
+            package.CopyWithDisplayer(CStr(chapter("ChapterFile")), Path.Combine(dir, "out.mp4"), displayer, "Chapter 1")
+            Assert.Equal(Pattern(), File.ReadAllBytes(Path.Combine(dir, "out.mp4")))
             Assert.Equal("Saving Chapter 1... 100%", displayer.Message)
         Finally
             Directory.Delete(dir, True)
@@ -48,11 +72,14 @@ Public Class MellaLixTests
     End Sub
 
     <Fact>
-    Public Sub PackageImport_MissingFileIsReported()
-        Dim dir As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"))).FullName
+    Public Sub PackageImport_RefusesNonPackageAndReportsMissingFile()
+        Dim dir As String = NewDir()
         Try
-            Dim package As New MellaLix.CVPackageFile(Nothing)
-            package.LoadFile(WritePackage(dir))
+            File.WriteAllText(Path.Combine(dir, "notes.clk"), "not a package")
+            Assert.False(CBool(Member(NewImporter(), "ValidateElvaRiaPackage", Path.Combine(dir, "notes.clk"))))
+
+            Dim package As New CVPackageFile(Nothing)
+            package.LoadFile(ExportPackage(dir))
             Assert.Null(package.FindFile("4.mp4"))
             Assert.Throws(Of FileNotFoundException)(Sub() package.CopyWithDisplayer("4.mp4", Path.Combine(dir, "4.mp4"), Nothing, Nothing))
         Finally
@@ -60,15 +87,139 @@ Public Class MellaLixTests
         End Try
     End Sub
 
-    <Fact>
-    Public Sub CommandLine_ServiceCredentialSwitchWithoutFileFails()
-        ' Driver.Main: -servicename without -servicecredential returns 1 before any window or single-instance check.
-        Dim exe As String = GetType(MellaLix.Driver).Assembly.Location
-        Dim info As New ProcessStartInfo("mono", String.Format("""{0}"" -servicename:ElvaRiaTest", exe)) With {.UseShellExecute = False, .CreateNoWindow = True}
+    <Theory>
+    <InlineData("-servicename:ElvaRiaTest", 1)>
+    <InlineData("-createShare:ElvaRiaTest", 0)>
+    Public Sub CommandLine_SwitchWithoutItsValueReturnsItsCodeAndOpensNoWindow(ByVal switch As String, ByVal exitCode As Integer)
+        ' -servicename without -servicecredential fails; -createShare without -sharePath creates nothing.
+        Dim info As New ProcessStartInfo("mono", String.Format("""{0}"" {1}", GetType(Driver).Assembly.Location, switch)) With {.UseShellExecute = False, .CreateNoWindow = True}
         Using process As Process = Process.Start(info)
             Assert.True(process.WaitForExit(60000))
-            Assert.Equal(1, process.ExitCode)
+            Assert.Equal(exitCode, process.ExitCode)
         End Using
+    End Sub
+
+    <Fact>
+    Public Sub WorkingFolder_PackagesShowInTreeAndSearchFindsAndSelectsThem()
+        Dim dir As String = NewDir()
+        Dim workspace As String = Directory.CreateDirectory(Path.Combine(dir, "Shared", "Workspace")).FullName
+        Dim titles = {"Big Cat Safari", "Dogs", "Big dog"}
+        Dim descriptions = {"", "a big cat show", "one cat"}
+        For i As Integer = 0 To 2
+            Dim item As New CLK With {.Title = titles(i), .Description = descriptions(i)}
+            item.Save().Save(Path.Combine(workspace, i & ".clk"))
+        Next
+        LibraryMain.DataPath = dir
+        Dim uiInvoker = GetType(LibraryMain).Assembly.GetType("MellaLix.UiInvokeExtension").GetProperty("BaseForm", BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Static)
+        Try
+            Dim main As LibraryMain = MainWindow.Value
+            Using search As New SearchForm(main, main)
+                Dim windowHandle As IntPtr = main.Handle ' created, as once the window shows
+                uiInvoker.SetValue(Nothing, main) ' as LibraryMain_Load does
+                main.RefreshTreeView(New ElvaRia.Data.Local.DirectLibraryDataSource())
+                ' A package saved into the folder later arrives through RemoteService.Added (joined in Load).
+                Call New CLK With {.Title = "Owls"}.Save().Save(Path.Combine(workspace, "owls.clk"))
+                Member(main, "RemoteServiceAdded", RemoteService.Instance, New CLKAddedEventArgs(WorkspaceFolder.Instance.Id, "owls.clk"))
+                Assert.Equal({"Big Cat Safari", "Big dog", "Dogs", "Owls"}, main.GetWorkingItems().Single(Function(f) f.Key Is WorkspaceFolder.Instance).Value.Select(Function(c) c.Title))
+
+                search.Show()
+                Member(search, "LoadWorkingItems")
+                Member(search, "RetrieveWorkingItems", "Big Cat", New List(Of SearchSQLConverter.CvSearchCriteria) From {SearchSQLConverter.CvSearchCriteria.Title, SearchSQLConverter.CvSearchCriteria.Description})
+                Dim results = CType(Member(search, "searchListView"), ListView)
+                Assert.Equal({"Big Cat Safari|Workspace", "Dogs|Workspace"}, results.Items.Cast(Of ListViewItem).Select(Function(r) r.SubItems(1).Text & "|" & r.SubItems(2).Text))
+
+                results.Items(1).Selected = True
+                Assert.Equal("Dogs", CType(Member(search, "videoTitleTextBox"), TextBox).Text)
+
+                CType(Member(search, "btnClear"), Button).PerformClick()
+                Assert.Empty(results.Items)
+            End Using
+        Finally
+            uiInvoker.SetValue(Nothing, Nothing)
+            LibraryMain.DataPath = Nothing
+            Directory.Delete(dir, True)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub SearchPhrase_SplitsIntoLowercaseWordsAndQuotedPhrasesOnce()
+        Using search As New SearchForm(Nothing, Nothing)
+            Assert.Equal({"big cat", "dog", "red"}, CType(Member(search, "GetSearchKeywordList", "Red ""Big Cat"" dog red"), List(Of String)))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub SearchCriteria_BecomeLikeGroupsJoinedToTheChosenTable()
+        Dim converter As New SearchSQLConverter
+        Dim fields As New ArrayList From {SearchSQLConverter.CvSearchCriteria.ChapterTitle, SearchSQLConverter.CvSearchCriteria.Title}
+        Assert.Equal("SELECT DISTINCT(CV_Videos.ID) as ABC, CV_Videos.*, CV_Categories.CategoryTitle FROM CV_Videos, CV_AudioChapters, CV_Categories " &
+                     "WHERE CV_Videos.ID = CV_AudioChapters.AudioID AND CV_Videos.CategoryID = CV_Categories.ID " &
+                     "AND ((CV_AudioChapters.ChapterTitle LIKE '%owl%' AND CV_AudioChapters.ChapterTitle LIKE '%s%' )  OR (CV_Videos.VideoTitle LIKE '%owl%' AND CV_Videos.VideoTitle LIKE '%s%' ))",
+                     converter.GenerateSqlStatement("owl's", fields, SearchSQLConverter.CvTables.AudioChapters))
+        ' A field the table does not hold gives no statement.
+        Assert.Equal("", converter.GenerateSqlStatement("owl", New ArrayList From {SearchSQLConverter.CvSearchCriteria.ResourceTitle}, SearchSQLConverter.CvTables.Videos))
+    End Sub
+
+    <Fact>
+    Public Sub RemoteManager_GetsTheLibraryPathsFromTheLibraryServer()
+        ' 023 runs as the service with its own registry and answers on NIC #0, port 9053 (fixed on both sides).
+        Dim dir As String = NewDir()
+        Dim keyDir As String = Directory.CreateDirectory(Path.Combine(dir, "LocalMachine", "software", "elvaria", "elvaria library")).FullName
+        File.WriteAllText(Path.Combine(keyDir, "values.xml"), "<values><value name=""allowRemoteAdmin"" type=""string"">1</value>" &
+            "<value name=""remoteDataPath"" type=""string"">\\library\ElvaRiaData$</value><value name=""remoteDatabasePath"" type=""string"">\\library\ElvaRia$\CVDB.mdb</value></values>")
+        Dim lockFile As String = Path.Combine(dir, "BrireRen.lock")
+        Dim start As New ProcessStartInfo("mono-service", String.Format("-d:""{0}"" -l:""{1}"" BrireRen.exe", Path.GetDirectoryName(GetType(BrireRen.SyncServer).Assembly.Location), lockFile)) With {.UseShellExecute = False}
+        start.EnvironmentVariables("MONO_REGISTRY_PATH") = dir
+        LibraryMain.serverIP = BrireRen.SyncServer.GetInterNetworkAddressList()(0).ToString()
+        Using service As Process = Process.Start(start)
+            Try
+                Dim socket As New MellaLix.SyncSocket()
+                Dim dataPath As String = ""
+                For attempt As Integer = 1 To 80
+                    dataPath = socket.StartConnection19()
+                    If dataPath <> "" Then Exit For
+                    Threading.Thread.Sleep(250)
+                Next
+                Assert.Equal("\\library\ElvaRiaData$", dataPath)
+                Assert.Equal("\\library\ElvaRia$\CVDB.mdb", socket.StartConnection18())
+                ' The local cache flag (on when the server's registry has none) reads as 1.
+                Assert.Equal(1, socket.StartConnection42())
+            Finally
+                If File.Exists(lockFile) Then Process.GetProcessById(CInt(File.ReadAllText(lockFile).Trim())).Kill()
+                If Not service.HasExited Then service.Kill()
+                LibraryMain.serverIP = Nothing
+                Threading.Thread.Sleep(500)
+                Directory.Delete(dir, True)
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ChapterFilesForWorkingItem_MixedOrOtherTypeThanItsChaptersAreRefused()
+        Dim main As LibraryMain = MainWindow.Value
+        Dim item As New CLK With {.BaseUrl = Path.Combine(Path.GetTempPath(), "item.clk")}
+        item.Chapters.Add(New CLKChapter With {.Path = "1.avi"})
+        Dim validate = Function(files As String) CType(Member(main, "ValidateVideoChapterCLK", files.Split(","c).ToList(), item, Nothing), VideoStatusCode)
+
+        Assert.Equal(VideoStatusCode.NotMatchedWithExistingNonMP4Chapters, validate("2.mp4"))
+        Assert.Equal(VideoStatusCode.MixedFileTypeForImportingFiles, validate("2.AVI,3.mp4"))
+        item.Chapters.Add(New CLKChapter With {.Path = "2.mp4"})
+        Assert.Equal(VideoStatusCode.MixedFileTypeForExistingChapters, validate("3.avi"))
+    End Sub
+
+    <Fact>
+    Public Sub Licence_KeyFailingItsChecksumIsRefused()
+        Dim check As New LicenseKeyCheck()
+        Assert.False(check.isValid("12345678901234560000", "Hill School"))
+        Assert.False(check.validateLicenseKeyandSchoolName("12345678901234560000", "Hill School"))
+    End Sub
+
+    <Fact>
+    Public Sub VideoLicence_RecordWithoutLocationMarkNeedsItsKey()
+        Dim main As LibraryMain = MainWindow.Value
+        Assert.True(CBool(Member(main, "ValidateVideo", 8379L * 5, "", "", 5)))
+        Assert.False(CBool(Member(main, "ValidateVideo", 12345L, "60", "", 3)))
+        Assert.False(CBool(Member(main, "ValidateVideo", 12345L, "1", "12345678901234567890", 3)))
     End Sub
 
 End Class
