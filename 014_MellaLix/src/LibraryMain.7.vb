@@ -342,6 +342,7 @@ Partial Public Class LibraryMain
         libraryDataSource.DatabaseFilePath = libraryServerDatabasePath
         libraryDataSource.LocalCacheDirPath = libraryServerCacheDirPath
         services.AddService(GetType(DirectLibraryDataSource), libraryDataSource)
+        services.AddService(GetType(ILibraryContentDeleter), New LibraryContentDeleter(libraryDataSource, Function() AllowBinaryDataRemoval))
 
         Dim onlineApiClient = OnlineApiServiceClientFactory.CreateServiceClient(services)
         services.AddService(GetType(IOnlineApiClient), onlineApiClient)

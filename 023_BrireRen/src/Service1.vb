@@ -905,6 +905,10 @@ Public Class Service1
 
             End If
 
+            Using cvnet As New CvNetEx
+                LibraryComponentServiceProvider.AddService(GetType(ILibraryContentDeleter), New LibraryContentDeleter(New DirectLibraryDataSource() With {.DatabaseFilePath = cvnet.GetLibraryServerDatabasePath(), .BinaryDirPath = cvnet.GetLibraryServerDataPath()}, Function() CVOptionReader.LibraryAllowBinaryDataRemoval() > 0))
+            End Using
+
             Dim scheduler As ILibraryScheduler = serviceProvider.GetService(Of ILibraryScheduler)()
             ' Both callbacks first run 30 s after startup. The stop callback then repeats every 10
             ' minutes.

@@ -13,7 +13,7 @@ Namespace ElvaRia.Data.Local
     End Interface
 
     ''' <summary>
-    ''' Removes the binary files (chapters, resources) of synchronised records from the library
+    ''' Removes the binary files (video chapters) of synchronised records from the library
     ''' while their records stay, when the library allows it (RemoveBinaryData).
     ''' </summary>
     Public Interface ILibraryContentDeleter
@@ -322,6 +322,13 @@ Namespace ElvaRia.Data.Local
 
         Public Sub UpdateResourceTitle(ByVal resourceId As Integer, ByVal title As String)
             UpdateValue(RawData.CV_Resources, resourceId, "ResourceTitle", title)
+        End Sub
+
+        ''' <summary>Sets or clears status bits of a record's HomeStatus.</summary>
+        Public Sub UpdateRecordHomeStatus(ByVal recordId As Integer, ByVal status As Integer, ByVal value As Boolean)
+            Dim row = CType(FindRow(RawData.CV_Videos, recordId), ElvaRiaVideo.CV_VideosRow)
+            Dim current As Integer = If(row Is Nothing OrElse row.IsNull("HomeStatus"), 0, row.HomeStatus)
+            UpdateValue(RawData.CV_Videos, recordId, "HomeStatus", If(value, current Or status, current And Not status))
         End Sub
 
         Public Sub UpdateVideoChapterSubtitle(ByVal chapterId As Integer, ByVal subtitleAvailable As Boolean)

@@ -187,14 +187,3 @@ Namespace ElvaRia.Library.DownloadService.Ui.Classic
     End Class
 
 End Namespace
-
-Namespace ElvaRia.Library.Components.Client
-
-    ''' <summary>The basic services of the library client: the record manager of the records pushed from ElvaRia Online.</summary>
-    Public NotInheritable Class ClientServiceProvider
-        Public Shared Function CreateBasicService(ByVal parentProvider As IServiceProvider) As IServiceProvider
-            Return UiServiceProvider.CreateServices(parentProvider)
-        End Function
-    End Class
-
-End Namespace
