@@ -69,6 +69,13 @@ Namespace ElvaRia.Components.CommonFolder
             Directory.CreateDirectory(destDirPath)
 
             If displayer IsNot Nothing Then displayer.Message = "Copying " & context.Package.Title & " to the library share."
+            ' A package read without its content has no files to write: its videos, subtitles,
+            ' images and resources are extracted from the package file first.
+            Dim pkg As ClkPackage = context.Package
+            Dim attached = pkg.Chapters.Cast(Of ClkPackage.AttachedFile)().Concat(pkg.Chapters.Select(Function(c) c.SubtitleFile)).Concat(pkg.Images).Concat(pkg.Resources).Concat({pkg.CoverImage})
+            For Each item In attached.Where(Function(f) f IsNot Nothing AndAlso f.Location > -1 AndAlso String.IsNullOrEmpty(f.Path)).ToList()
+                item.Extract()
+            Next
             context.Package.WriteClk(Path.Combine(destDirPath, context.BaseName & ".clk"))
             If displayer IsNot Nothing Then displayer.Progress = 1
 

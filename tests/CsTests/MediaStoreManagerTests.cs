@@ -6,9 +6,14 @@ using System.Net.Sockets;
 using System.Reflection;
 using System.Text;
 using System.Threading;
+using ElvaRia.Components.CommonFolder;
+using ElvaRia.Components.CommonFolder.Controllers;
 using ElvaRia.Components.Configuration;
 using ElvaRia.MediaStore.Components.DownloadManager;
 using ElvaRia.MediaStore.Manager;
+using ElvaRia.MediaStore.Manager.StoreService;
+using ElvaRia.MediaStoreServer;
+using FenviNor;
 using Xunit;
 
 namespace CsTests
@@ -24,10 +29,7 @@ namespace CsTests
 
         public MediaStoreManagerTests()
         {
-            TcpListener free = new TcpListener(IPAddress.Loopback, 0);
-            free.Start();
-            prefix = "http://127.0.0.1:" + ((IPEndPoint)free.LocalEndpoint).Port + "/";
-            free.Stop();
+            prefix = FreePrefix();
             store.Prefixes.Add(prefix);
             store.Start();
             new Thread(Serve) { IsBackground = true }.Start();
@@ -60,6 +62,15 @@ namespace CsTests
         public void Dispose()
         {
             store.Close();
+        }
+
+        private static string FreePrefix()
+        {
+            TcpListener free = new TcpListener(IPAddress.Loopback, 0);
+            free.Start();
+            string freePrefix = "http://127.0.0.1:" + ((IPEndPoint)free.LocalEndpoint).Port + "/";
+            free.Stop();
+            return freePrefix;
         }
 
         // Starts the download and waits for its end: complete, or failed with the reason.
@@ -132,6 +143,76 @@ namespace CsTests
             {
                 CConfig.MediaStore.ServiceUrl = serviceUrl;
             }
+        }
+    
+        [Fact]
+        public void PaidPurchaseReachesTheShareWithItsChaptersAndResources()
+        {
+            string dir = Path.Combine(Path.GetTempPath(), "MediaStoreManagerTests", Guid.NewGuid().ToString("N"));
+            Directory.CreateDirectory(dir);
+            string chapterPath = Path.Combine(dir, "1.mp4");
+            File.WriteAllBytes(chapterPath, Video);
+            using (CvCrypto crypto = new CvCrypto())
+            {
+                crypto.EncryptFile(chapterPath);
+            }
+            File.WriteAllText(Path.Combine(dir, "notes.txt"), "river notes");
+            string served = Path.Combine(dir, "rivers.clk");
+            using (ClkPackage package = new ClkPackage { Title = "Rivers", ID = 7, LocationReference = 1, BinaryPath = dir })
+            {
+                package.Chapters.Add(new ClkPackage.Chapter { Title = "Intro", Path = chapterPath, Time = 12 });
+                package.Resources.Add(new ClkPackage.Resource { Title = "Notes", Path = Path.Combine(dir, "notes.txt") });
+                package.WriteClk(served);
+            }
+            string storePrefix = FreePrefix();
+            string serviceUrl = CConfig.MediaStore.ServiceUrl;
+            string assetGuid;
+            DownloadItemStateChangedEventArgs end = null;
+            try
+            {
+                using (MediaStoreServer server = new MediaStoreServer(storePrefix))
+                {
+                    User user = server.AddAccount("ann", "secret");
+                    DetailedAsset asset = server.AddPackage(served, 4.95);
+                    assetGuid = asset.AssetGuid;
+                    server.MarkPaid(user.CustomerGuid, assetGuid);
+                    server.Start();
+                    CConfig.MediaStore.ServiceUrl = storePrefix + "MediaStoreService.asmx";
+                    ManagerPersistentData.SetBinaryDataPath(dir);
+                    MediaStoreAssetManager assetManager = new MediaStoreAssetManager(Path.Combine(dir, MediaStoreFolder.Instance.Path));
+                    BasicServiceProvider.BasicService.RemoveService(typeof(IMediaStoreAssetManager));
+                    BasicServiceProvider.BasicService.RemoveService(typeof(IMediaStoreSharedManager));
+                    BasicServiceProvider.BasicService.AddService(typeof(IMediaStoreAssetManager), assetManager);
+                    BasicServiceProvider.BasicService.AddService(typeof(IMediaStoreSharedManager), assetManager);
+
+                    ManualResetEvent ended = new ManualResetEvent(false);
+                    DownloadManager manager = new DownloadManager(storePrefix + "download/asset");
+                    manager.ItemStateChanged += (sender, e) =>
+                    {
+                        if (e.State == DownloadItemState.ImportComplete || e.State == DownloadItemState.Failed)
+                        {
+                            end = e;
+                            ended.Set();
+                        }
+                    };
+                    manager.AddDownload(storePrefix + "download/request?aid=" + assetGuid + "&pid=" + asset.PriceGuid + "&tle=Rivers&ord=PO1", user.UserGuid);
+                    Assert.True(ended.WaitOne(30000));
+                }
+            }
+            finally
+            {
+                CConfig.MediaStore.ServiceUrl = serviceUrl;
+            }
+            Assert.Null(end.Error);
+            Assert.Equal(DownloadItemState.ImportComplete, end.State);
+
+            string baseName = ShareDataImporter.GetFileName(assetGuid);
+            ClkPackage copy = new ClkPackage();
+            copy.ReadClk(Path.Combine(dir, MediaStoreFolder.Instance.Path, baseName, baseName + ".clk"), Path.Combine(dir, "read"));
+            Assert.Equal("Intro", Assert.Single(copy.Chapters).Title);
+            Assert.Equal(Video, File.ReadAllBytes(copy.Chapters[0].Path));
+            Assert.Equal("Notes", Assert.Single(copy.Resources).Title);
+            Assert.Equal("river notes", File.ReadAllText(copy.Resources[0].Path));
         }
     }
 }
