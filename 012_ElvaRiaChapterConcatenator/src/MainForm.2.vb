@@ -36,7 +36,7 @@ Partial Public Class MainForm
 
                 Dim i As Integer = -1
 
-                If Not IsNothing(rowAdded) Then
+                If Not IsNothing(rowAdded) AndAlso Not isStopped Then
                     itemToMerge = rowAdded.DataBoundItem
                     i += 1
                     If Not IsNothing(itemToMerge) Then

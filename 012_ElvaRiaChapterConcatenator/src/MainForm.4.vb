@@ -385,9 +385,8 @@ Partial Public Class MainForm
                 ds.SortVideoChapterOrder(CInt(recordId))
             End If
 
-            ' The merged video is always taken from the first grid row, not looked up by recordId.
-            ' An empty grid throws here and the error is only logged.
-            Dim currentVideoRecordInGrid As CVVideoBinding = DirectCast(dgvVideos.Rows(0).DataBoundItem, CVVideoBinding)
+            ' The merged video's row is the one holding the source video (oldVideoClkPkg).
+            Dim currentVideoRecordInGrid As CVVideoBinding = DirectCast(dgvVideos.Rows.Cast(Of DataGridViewRow)().First(Function(row) DirectCast(row.DataBoundItem, CVVideoBinding).VideoObj.ID = oldVideoClkPkg.ID).DataBoundItem, CVVideoBinding)
             currentVideoRecordInGrid.MergeStatus = MergeStates.MergeSuccess
 
             clkPkg.ReadLibraryRecord(CInt(recordId), ds)

@@ -110,15 +110,52 @@ Public Class ChapterConcatenatorTests
 
                             Assert.False(DirectCast(Run(form, "ExecuteVideoMergingProcess", New CVVideoBinding(pkg.Title, pkg), pkg, Run(form, "LoadSelectedChapters", fileNames), ids), Boolean))
 
-                            Dim log As String
-                            Using reader As New StreamReader(New FileStream(FenviNor.Log.LoggerManager(Of GeneralLogger).Logger.LogFilePath, FileMode.Open, FileAccess.Read, FileShare.ReadWrite))
-                                log = reader.ReadToEnd()
-                            End Using
+                            Dim log As String = ReadLog()
                             Assert.Contains("The affected chapter file: " & dataPath & "Files\41.mp4" & vbCrLf & "Trace Code: {B8DE6BCA-626B-497C-BAC9-1F17A372704E}", log)
                             Assert.Contains("Chapter files cannot be loaded successfully.", log)
                         End Using
                     End Sub)
         Directory.Delete(dataPath, True)
+    End Sub
+
+    Private Shared Function ReadLog() As String
+        Using reader As New StreamReader(New FileStream(FenviNor.Log.LoggerManager(Of GeneralLogger).Logger.LogFilePath, FileMode.Open, FileAccess.Read, FileShare.ReadWrite))
+            Return reader.ReadToEnd()
+        End Using
+    End Function
+
+    Private Shared Sub Pump(ByVal seconds As Integer, ByVal done As Func(Of Boolean))
+        Dim deadline = Now.AddSeconds(seconds)
+        While Not done() AndAlso Now < deadline
+            Application.DoEvents()
+            Thread.Sleep(20)
+        End While
+    End Sub
+
+    Private Shared Function Field(ByVal name As String) As FieldInfo
+        Return GetType(MainForm).GetField(name, BindingFlags.Instance Or BindingFlags.NonPublic)
+    End Function
+
+    <Fact>
+    Public Sub AfterStopTheQueueStartsNoMergeUntilStart()
+        OnGuiThread(Sub()
+                        Using form As New MainForm()
+                            Dim title = "Stopped " & Guid.NewGuid().ToString("N")
+                            Dim queued As New CVVideoBinding(title, New ClkPackage With {.ID = 904})
+                            Field("VideoBindingList").SetValue(form, New List(Of CVVideoBinding) From {queued})
+                            Run(form, "UpdateDataGridViewVideos")
+                            Run(form, "btnStopMerge_Click", form, EventArgs.Empty)
+                            DirectCast(Field("_controlThread").GetValue(form), Thread).Start()
+                            Pump(3, Function() False)
+
+                            Assert.DoesNotContain("VideoTitle: " & title, ReadLog())
+
+                            Field("isWarningDisplayedToUsers").SetValue(form, True)
+                            Run(form, "btnStartMerge_Click", form, EventArgs.Empty)
+                            Pump(20, Function() queued.NumbreOfFailures > 0)
+                            Assert.Equal(MergeStates.MergeFailure, queued.MergeStatus)
+                        End Using
+                    End Sub)
     End Sub
 
     <Fact>
