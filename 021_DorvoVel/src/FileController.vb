@@ -708,7 +708,7 @@ Friend Class FileController
                         If Not strLine Is Nothing Then
                             strLine = strLine.Trim
                             If strLine.Length = 0 Then
-                                ' A cue is committed only on a blank line that follows both
+                                ' A cue is committed on a blank line that follows both
                                 ' its index line and its time line. Blank lines anywhere else
                                 ' are skipped, so extra blank lines between cues do no harm.
                                 If blTitleLineFound And blTimeLineFound And Not blContentLineFound Then
@@ -765,6 +765,8 @@ Friend Class FileController
                         CvLog.RecordMessage(ex, "Error occurred while parsing the srt file.", "{316C3FDF-8E13-4eec-BA06-B5544D98A678}")
                     End Try
                 End While
+                ' The cue still being read at the end of the file is added too: often no blank line follows it.
+                If blTitleLineFound And blTimeLineFound Then dsSrcSubData.CvSubtitleItem.AddCvSubtitleItemRow(rwSubItem)
                 dsSrcSubData.AcceptChanges()
             Catch ex As System.Threading.ThreadAbortException
                 Throw ex

@@ -59,6 +59,22 @@ Public Class DorvoVelTests
     End Sub
 
     <Fact>
+    Public Sub LastCueWithoutABlankLineAfterItIsLoadedAndSavedBack()
+        Dim srcPath As String = Path.Combine(NewDir(), "in.srt")
+        File.WriteAllText(srcPath, "1" & vbCrLf & "00:00:01,000 --> 00:00:02,000" & vbCrLf & "One" & vbCrLf & vbCrLf &
+                                   "2" & vbCrLf & "00:00:03,000 --> 00:00:04,000" & vbCrLf & "Two" & vbCrLf & vbCrLf &
+                                   "3" & vbCrLf & "00:00:05,000 --> 00:00:06,000" & vbCrLf & "Three")
+        Using ctrl As New FileController()
+            ctrl.SubtitleData = New CvSubtitleSet()
+            ctrl.SourceSubtitleFilePath = srcPath
+            ctrl.LoadCurrentSubtitleData()
+            Assert.Equal(3, ctrl.SubtitleData.CvSubtitleItem.Count)
+            ctrl.SaveCurrentSubtitleData(srcPath)
+        End Using
+        Assert.Equal({"3", "00:00:05,000 --> 00:00:06,000", "Three", ""}, File.ReadAllLines(srcPath).Skip(8))
+    End Sub
+
+    <Fact>
     Public Sub AutoSaveWritesTheAutoSaveFileAndDisposeRemovesIt()
         Dim dirPath As String = NewDir()
         Dim oldDir As String = Environment.CurrentDirectory
