@@ -392,6 +392,18 @@ Public Class ConsoleUtil
   End Sub
 
   Public Shared Sub ProcessConsoleNicDetailsRequest()
+    Dim nicIndex As Integer = CInt(RegistryUtil.GetRegistryValue("NIC", "0"))
+    Dim addresses As List(Of System.Net.IPAddress) = SyncServer.GetInterNetworkAddressList()
+    Console.WriteLine("")
+    Console.WriteLine("")
+    Console.WriteLine("*************************************************************************")
+    Console.WriteLine("** Network Interfaces (NIC #" & nicIndex & " is bound)")
+    For i As Integer = 0 To addresses.Count - 1
+      Console.WriteLine("** NIC #" & i & " - " & addresses(i).ToString())
+    Next
+    Console.WriteLine("*************************************************************************")
+    Console.WriteLine("")
+    Console.WriteLine("")
   End Sub
 
   ''' <summary>

@@ -112,7 +112,8 @@ Public Class ElvaRiaDataExporterService
         Catch ex As Exception
             ServerLog.Log(String.Format("Error occurred while testing the database connetion: {0}", ex.ToString))
         Finally
-            _oleDbConnect.Close()
+            ' GetConnection gives Nothing while the database file is missing.
+            If _oleDbConnect IsNot Nothing Then _oleDbConnect.Close()
             _oleDbConnect = Nothing
             _databaseConnection = Nothing
         End Try

@@ -349,6 +349,9 @@ Public Class Service1
         ' Initiate the InitializeBackupProcess for incremental backup
         ctrlBackup.InitializeBackupProcess()
 
+        ' Start the XML data feeder (FeedXML, FeedXMLPath)
+        InitDataExporter()
+
 #Region "Initialize LibraryDataSource here"
         Console.WriteLine("Initializing library data...")
         Try
@@ -1301,6 +1304,8 @@ Public Class Service1
 
             DataExporterThread = ThreadFactory.CreateThread(start)
             DataExporterThread.Name = "Server Data Exporter"
+            ' A background thread: while it waits for the database it does not keep a stopped service running.
+            DataExporterThread.IsBackground = True
             DataExporterThread.Start()
         Catch ex As Exception
             ServerLog.Log("The XML Data feeder was unable to initialize. Please review your file permissions.")

@@ -85,28 +85,24 @@ Public Class BrireRenTests
         End Using
     End Function
 
-    <Fact>
-    Public Sub Service_UnderMonoService_StartsListeningOnlyAfterDelay()
-        ' Its own registry (MONO_REGISTRY_PATH) with no database: the service starts without one.
+    Private Shared ReadOnly ExeDir As String = IO.Path.GetDirectoryName(New Uri(GetType(SyncServer).Assembly.CodeBase).LocalPath)
+
+    ''' <summary>
+    ''' Runs BrireRen.exe under mono-service with its own registry (MONO_REGISTRY_PATH) and no database: the
+    ''' service starts without one. Hands its folder to body while it runs, then stops it.
+    ''' </summary>
+    Private Shared Sub UnderMonoService(ByVal arguments As String, ByVal body As Action(Of String))
         Dim dir As String = IO.Path.Combine(IO.Path.GetTempPath(), "BrireRenTests_" & Guid.NewGuid().ToString("N"))
         Dim keyDir As String = IO.Path.Combine(dir, "LocalMachine", "software", "elvaria", "elvaria library")
         IO.Directory.CreateDirectory(keyDir)
         IO.File.WriteAllText(IO.Path.Combine(keyDir, "values.xml"), String.Format("<values><value name=""remoteDataPath"" type=""string"">{0}/</value>" &
             "<value name=""remoteDatabasePath"" type=""string"">{0}/CVDB.mdb</value></values>", dir))
-        Dim exeDir As String = IO.Path.GetDirectoryName(New Uri(GetType(SyncServer).Assembly.CodeBase).LocalPath)
         Dim lockFile As String = IO.Path.Combine(dir, "BrireRen.lock")
-        Dim start As New ProcessStartInfo("mono-service", String.Format("-d:""{0}"" -l:""{1}"" BrireRen.exe -delay 3", exeDir, lockFile)) With {.UseShellExecute = False}
+        Dim start As New ProcessStartInfo("mono-service", String.Format("-d:""{0}"" -l:""{1}"" BrireRen.exe{2}", ExeDir, lockFile, arguments)) With {.UseShellExecute = False}
         start.EnvironmentVariables("MONO_REGISTRY_PATH") = dir
         Using service As Process = Process.Start(start)
             Try
-                Thread.Sleep(1500)
-                Assert.False(IsListening())
-                Dim waited As Integer = 0
-                While Not IsListening() AndAlso waited < 20000
-                    Thread.Sleep(250)
-                    waited += 250
-                End While
-                Assert.True(IsListening())
+                body(dir)
             Finally
                 If IO.File.Exists(lockFile) Then Process.GetProcessById(CInt(IO.File.ReadAllText(lockFile).Trim())).Kill()
                 If Not service.HasExited Then service.Kill()
@@ -116,6 +112,55 @@ Public Class BrireRenTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub Service_UnderMonoService_StartsListeningOnlyAfterDelay()
+        UnderMonoService(" -delay 3", Sub(dir)
+                                          Thread.Sleep(1500)
+                                          Assert.False(IsListening())
+                                          Dim waited As Integer = 0
+                                          While Not IsListening() AndAlso waited < 20000
+                                              Thread.Sleep(250)
+                                              waited += 250
+                                          End While
+                                          Assert.True(IsListening())
+                                      End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub Service_StartsTheXmlDataFeederWhichWaitsForTheDatabase()
+        UnderMonoService("", Sub(dir)
+                                 Dim marker As String = "Data Feeder Service has retrieved the ElvaRia Publisher Database at " & dir & "/CVDB.mdb"
+                                 Dim waitsForDatabase As Boolean = False
+                                 For waited As Integer = 0 To 80
+                                     For Each file In IO.Directory.CreateDirectory(IO.Path.Combine(ExeDir, "Logs", "ElvaRia Publisher Service")).GetFiles("elvariapublisher_*.log")
+                                         Using reader As New IO.StreamReader(New IO.FileStream(file.FullName, IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.ReadWrite))
+                                             Dim log As String = reader.ReadToEnd()
+                                             waitsForDatabase = waitsForDatabase OrElse (log.Contains(marker) AndAlso log.IndexOf("Data Feeder Service is unable to establish a connection", log.IndexOf(marker)) > 0)
+                                         End Using
+                                     Next
+                                     If waitsForDatabase Then Exit For
+                                     Thread.Sleep(250)
+                                 Next
+                                 Assert.True(waitsForDatabase)
+                             End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ShowNic_PrintsTheAddressesTheServerCanListenOn()
+        Dim output As New IO.StringWriter()
+        Dim standard As IO.TextWriter = Console.Out
+        Console.SetOut(output)
+        Try
+            ConsoleUtil.ProcessConsoleCommand("Show Nic")
+        Finally
+            Console.SetOut(standard)
+        End Try
+        Dim addresses = SyncServer.GetInterNetworkAddressList()
+        Assert.NotEmpty(addresses)
+        For i As Integer = 0 To addresses.Count - 1
+            Assert.Contains(String.Format("** NIC #{0} - {1}", i, addresses(i)), output.ToString())
+        Next
+    End Sub
     <Fact>
     Public Sub Search_OverCachedLibraryData_MatchesEveryKeywordInTitleWhateverItsCase()
         Dim datasource As New LibraryDataSource()
