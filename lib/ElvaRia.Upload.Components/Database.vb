@@ -381,12 +381,13 @@ Namespace ElvaRia.Upload.Components.Controller.Database
         End Function
 
         ''' <summary>
-        ''' Sends the record to the Home service and returns its GUID there.
+        ''' Sends the record to the Home service and returns its GUID there; Guid.Empty when the
+        ''' service refuses it, which is then not recorded as synced.
         ''' </summary>
         Public Function SyncRecord(ByVal package As ClkPackage, ByVal force As Boolean) As Guid
             Dim videoGuid = GetVideoGuid(package.ID)
             If Not force AndAlso IsRecordSync(package.ID, package.MetaValue) Then Return videoGuid
-            HomeAdmin.SyncRecord(HomeUser.UserName, HomeUser.Password, videoGuid.ToString(), package.Title, CategorySyncManager.GetCategoryPath(package.Category), package.MetaValue)
+            If Not HomeAdmin.SyncRecord(HomeUser.UserName, HomeUser.Password, videoGuid.ToString(), package.Title, CategorySyncManager.GetCategoryPath(package.Category), package.MetaValue) Then Return Guid.Empty
             records.SetValue(package.ID.ToString(), Security.GetHash(package.MetaValue))
             Return videoGuid
         End Function

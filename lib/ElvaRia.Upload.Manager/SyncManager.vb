@@ -101,7 +101,7 @@ Namespace ElvaRia.Upload.Manager
                 Try
                     Using package As New ClkPackage
                         package.ReadLibraryRecord(CInt(item.Tag), dataSource)
-                        syncManager.SyncRecord(package, True)
+                        If syncManager.SyncRecord(package, True) = Guid.Empty Then failed += 1
                     End Using
                 Catch ex As Exception
                     failed += 1

@@ -1,7 +1,9 @@
 ' Stands in for the maker's servers the online upload service (026) talks to: the "Home" SOAP web
 ' service (HomeService.asmx), the blob storage it hands upload addresses for, and the subtitle REST
 ' API (api/). A small working replacement on loopback: it keeps what is uploaded under its store
-' folder and answers the service's questions and lists from what it holds.
+' folder and answers the service's questions and lists from what it holds. Only the accounts the
+' run adds (AddAccount / --account user:password) are customers; a call with another user name or
+' password is refused: the answer is empty (no customer info; False).
 Imports System.IO
 Imports System.Net
 Imports System.Security.Cryptography
@@ -23,6 +25,9 @@ Namespace ElvaRia.HomeServer
         Private ReadOnly listener As New HttpListener()
         Private ReadOnly _prefix As String
         Private ReadOnly blocks As New Dictionary(Of String, Dictionary(Of String, Byte()))
+        Private ReadOnly accounts As New Dictionary(Of String, String)
+        ' The calls that carry no password.
+        Private Shared ReadOnly OpenMethods As String() = {"GetVideoLinkForLibrary", "GetEmbeddedVideoLinkForLibrary", "FullReSync_GetServerCurrentTime"}
 
         ''' <summary>Address the server answers at, ending with "/".</summary>
         Public ReadOnly Property Prefix As String
@@ -39,6 +44,12 @@ Namespace ElvaRia.HomeServer
             _prefix = If(prefix.EndsWith("/"), prefix, prefix & "/")
             Me.StoreDirPath = storeDirPath
             listener.Prefixes.Add(_prefix)
+        End Sub
+
+        Public Sub AddAccount(ByVal userName As String, ByVal password As String)
+            SyncLock accounts
+                accounts(userName) = password
+            End SyncLock
         End Sub
 
         Public Sub Start()
@@ -227,7 +238,13 @@ Namespace ElvaRia.HomeServer
             Dim args = request.Elements().ToDictionary(Function(e) e.Name.LocalName, Function(e) e)
             Dim arg = Function(name As String) If(args.ContainsKey(name), args(name).Value, String.Empty)
             Dim result As Object
-            Select Case request.Name.LocalName
+            Dim password As String = Nothing, refused As Boolean
+            SyncLock accounts
+                refused = Not OpenMethods.Contains(request.Name.LocalName) AndAlso Not (accounts.TryGetValue(arg("userName"), password) AndAlso password = arg("password"))
+            End SyncLock
+            Select Case If(refused, "Refused", request.Name.LocalName)
+                Case "Refused"
+                    result = Nothing
                 Case "GetCustomerInfo"
                     result = GetCustomerInfo(arg("userName"), ns)
                 Case "IsDataAvailableInAzure"
@@ -306,12 +323,11 @@ Namespace ElvaRia.HomeServer
         End Function
 
         ''' <summary>
-        ''' Any account with a user name is a customer; its GUID and CRM ID follow from the name, so
+        ''' A signed-in account is a customer; its GUID and CRM ID follow from the name, so
         ''' they stay the same across runs. The CRM ID is the number in an admin account's name
         ''' ("adm1042" is customer 1042), as the service reads it too.
         ''' </summary>
         Private Shared Function GetCustomerInfo(ByVal userName As String, ByVal ns As XNamespace) As IEnumerable(Of XElement)
-            If String.IsNullOrEmpty(userName) Then Return Nothing
             Dim hash As Byte()
             Using md5 = System.Security.Cryptography.MD5.Create()
                 hash = md5.ComputeHash(Encoding.UTF8.GetBytes(userName.ToUpperInvariant()))
@@ -365,11 +381,14 @@ Namespace ElvaRia.HomeServer
     End Class
 
     Public Module Program
-        ''' <summary>ElvaRiaHomeServer.exe [prefix] [store folder]; stops on Enter or end of input.</summary>
+        ''' <summary>ElvaRiaHomeServer.exe [prefix] [store folder] [--account user:password ...]; stops on Enter or end of input.</summary>
         Public Sub Main(ByVal args As String())
             Dim prefix = If(args.Length > 0, args(0), "http://127.0.0.1:8626/ElvaRiaHome/")
             Dim store = If(args.Length > 1, args(1), Path.Combine(Environment.CurrentDirectory, "HomeServerStore"))
             Using server As New HomeServer(prefix, store)
+                For i = 2 To args.Length - 2 Step 2
+                    If args(i) = "--account" Then server.AddAccount(args(i + 1).Split(":"c)(0), args(i + 1).Substring(args(i + 1).IndexOf(":"c) + 1))
+                Next
                 server.Start()
                 Console.WriteLine("Home server replacement listening on {0}, store {1}", prefix, server.StoreDirPath)
                 If Console.In.ReadLine() Is Nothing Then Threading.Thread.Sleep(Threading.Timeout.Infinite)

@@ -25,6 +25,7 @@ Public Class ElvaRiaUploadServiceLoopsTests
         Dim port = CType(probe.LocalEndpoint, IPEndPoint).Port
         probe.Stop()
         Dim server As New HomeServer(String.Format("http://127.0.0.1:{0}/ElvaRiaHome/", port), Path.Combine(Path.GetTempPath(), "HomeServerTest_" & Guid.NewGuid().ToString("N")))
+        server.AddAccount("adm1042", "secret")
         server.Start()
         Return server
     End Function
@@ -125,6 +126,19 @@ Public Class ElvaRiaUploadServiceLoopsTests
             Assert.Equal(srt, File.ReadAllText(Path.Combine(server.StoreDirPath, "subtitles", "1042", videoGuid.ToUpperInvariant(), "1.srt")))
             ' What was sent is kept in the sync store: nothing is pending any more.
             Assert.Equal(0, jobs.UploadSubtitles(server.StoreDirPath, 1042, videoGuid, srtPath))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub RecordSyncTheServerRefusesIsNotRecordedAsSynced()
+        Using server = StartServer()
+            Dim services = LoopServices(server)
+            services.GetService(Of CvHomeUser)().Password = "wrong"
+            Dim syncManager As New RecordSyncManager(services)
+            Using package As New FenviNor.ClkPackage With {.ID = 73, .Title = Guid.NewGuid().ToString()}
+                Assert.Equal(Guid.Empty, syncManager.SyncRecord(package, False))
+                Assert.False(syncManager.IsRecordSync(73, package.MetaValue))
+            End Using
         End Using
     End Sub
 
