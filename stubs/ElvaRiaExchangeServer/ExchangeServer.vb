@@ -57,7 +57,12 @@ Public Class ExchangeServer
                 Handle(context)
             Catch ex As Exception
                 Log.WriteLine("error: " & ex.Message)
-                context.Response.StatusCode = 500
+                ' Once the reply has begun (e.g. the client went away while it was written), the
+                ' status can no longer be set; the listener goes on with the next request.
+                Try
+                    context.Response.StatusCode = 500
+                Catch
+                End Try
             End Try
             context.Response.Close()
         End While
