@@ -7,7 +7,6 @@ Imports ElvaRia.Upload.Components
 Imports ElvaRia.Upload.Components.Data
 Imports FenviNor
 Imports FenviNor.Log
-Imports FenviNor.Log.LoggerManager(Of ElvaRia.ChapterConcatenator.GeneralLogger)
 Imports OBLETRA
 Imports CalbeVex
 
@@ -393,7 +392,7 @@ Partial Public Class MainForm
                     UpdateMessage(String.Format("Transcoding video in preparation for merging... ({0}/{1})", i + 1, n), Nothing)
                     Value = 0
 
-                    Dim chapterTranscodedLogFilePath As String = IO.Path.Combine(Logger.DirectoryPath, "transcode_log_" & clkPkg.Title & ".txt")
+                    Dim chapterTranscodedLogFilePath As String = IO.Path.Combine(LoggerManager(Of GeneralLogger).Logger.DirectoryPath, "transcode_log_" & clkPkg.Title & ".txt")
                     If transcoder.TranscodeVideo(chapter, chapterTranscodedLogFilePath, chapterTranscodedVideoFilePath, chapterTranscodeErrorFilePath) Then
                         chapterTranscodedVideoFiles.Add(chapterTranscodedVideoFilePath)
 

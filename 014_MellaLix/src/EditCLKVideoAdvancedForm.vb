@@ -1,4 +1,3 @@
-Imports System
 Imports System.ComponentModel
 Imports System.IO
 
@@ -50,7 +49,7 @@ Friend Class EditCLKVideoAdvancedForm
     ''' Group box title, replaced by SetEditFormAttributes.
     ''' </summary>
     Private strGrbTitle As String = "Video Details"
-    Private cntExePath As String = IO.Path.GetDirectoryName(LibraryMain.LibraryDatabasePath) & "\"
+    Private cntExePath As String = System.IO.Path.GetDirectoryName(LibraryMain.LibraryDatabasePath) & "\"
 
 #End Region
 

@@ -2,7 +2,6 @@ Option Strict On
 Option Explicit On
 Option Infer Off
 
-Imports System
 Imports System.IO
 Imports ElvaRia.Upload.Components
 Imports ElvaRia.Upload.Components.Extensions
@@ -43,7 +42,7 @@ Partial Friend Class EditVideoAdvancedForm
     Private category As CvCategory
     Private intObjectType As Integer = 1
     Private strGrbTitle As String = "Video Details"
-    Private cntExePath As String = IO.Path.GetDirectoryName(LibraryMain.LibraryDatabasePath) & "\"
+    Private cntExePath As String = System.IO.Path.GetDirectoryName(LibraryMain.LibraryDatabasePath) & "\"
 
     Private clkPkg As FenviNor.ClkPackage
     Private ctrlTmpFile As FenviNor.CvTempFileController
@@ -1319,7 +1318,7 @@ Partial Friend Class EditVideoAdvancedForm
             ' Image.FromFile keeps its file open until the Image is disposed. The picture is
             ' therefore loaded from a fresh temp copy, and the package's own path is never held
             ' open. Each call makes a new copy.
-            IO.File.Copy(clkPkg.CoverImage.Path, tmpFile)
+            System.IO.File.Copy(clkPkg.CoverImage.Path, tmpFile)
 
             'read image file...
             Return Image.FromFile(tmpFile)
@@ -1350,7 +1349,7 @@ Partial Friend Class EditVideoAdvancedForm
         Dim newTmpFile As String = ctrlTmpFile.GetTempFile(System.IO.Path.GetExtension(newImageFilePath), True)
         ' The copy is made before the package check below, and CoverImage.Path then points at it.
         ' The copy was made through ctrlTmpFile. Extension and Size are not changed here.
-        IO.File.Copy(newImageFilePath, newTmpFile)
+        System.IO.File.Copy(newImageFilePath, newTmpFile)
 
         If (Me.clkPkg Is Nothing) Then
             Return False

@@ -1,4 +1,3 @@
-Imports System
 Imports ElvaRia.PlayerComponent
 Imports ElvaRia.Data.Local
 Imports ElvaRia.Library.Components.DVRPackage
@@ -202,7 +201,7 @@ Partial Public Class LibraryMain
     Private Sub cvManualMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cvManualMenuItem.Click
         ' Opening the PDF relies on the application associated with .pdf files.
         Try
-            Diagnostics.Process.Start(Application.StartupPath & "\ElvaRiaUserManual.pdf")
+            System.Diagnostics.Process.Start(Application.StartupPath & "\ElvaRiaUserManual.pdf")
         Catch ex As Exception
             ' After a failure, this check tells the two causes apart: the file is present but
             ' nothing could open it, or the file is missing.

@@ -1,4 +1,3 @@
-Imports System
 Imports ElvaRia.Actions
 Imports ElvaRia.Components.CommonFolder
 Imports System.Net.Mail
@@ -438,13 +437,13 @@ Partial Public Class LibraryMain
                     If Not isFistTime Then
                         ' The folder of the first selected file is remembered even if that file is
                         ' then rejected.
-                        SaveInitialImportDirecotry(IO.Path.GetDirectoryName(upgradeFile))
+                        SaveInitialImportDirecotry(System.IO.Path.GetDirectoryName(upgradeFile))
                         isFistTime = True
                     End If
 
                     ' The comparison ignores case. A non-.clk file gets a message and the loop
                     ' goes on with the next file.
-                    If (IO.Path.GetExtension(upgradeFile).ToLower = ".clk") Then
+                    If (System.IO.Path.GetExtension(upgradeFile).ToLower = ".clk") Then
                         If packageImporterAsync Is Nothing Then
                             Cursor = Cursors.AppStarting
                             packageImporterAsync = New CVPackageImporterAsync(Me)
@@ -503,7 +502,7 @@ Partial Public Class LibraryMain
     Private Function GetInitialImportDirectory() As String
         Dim initialDir As String = My.Settings.LastImportDirPath
         Try
-            If String.IsNullOrEmpty(initialDir) OrElse Not IO.Directory.Exists(initialDir) Then
+            If String.IsNullOrEmpty(initialDir) OrElse Not System.IO.Directory.Exists(initialDir) Then
                 initialDir = GetInitialDirectory()
             End If
         Catch ex As Exception

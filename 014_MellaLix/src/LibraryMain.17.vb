@@ -1,4 +1,3 @@
-Imports System
 Imports System.Data.OleDb
 Imports ElvaRia
 
@@ -46,7 +45,7 @@ Partial Public Class LibraryMain
                     ' without a message.
                     If System.IO.File.Exists(DataPath + "Files\" & dr("ID") & dr("FileExtension")) Then
                         ' File.Delete refuses read-only files, so the attributes are reset first.
-                        System.IO.File.SetAttributes(DataPath + "Files\" & dr("ID") & dr("FileExtension"), IO.FileAttributes.Normal)
+                        System.IO.File.SetAttributes(DataPath + "Files\" & dr("ID") & dr("FileExtension"), System.IO.FileAttributes.Normal)
                         System.IO.File.Delete(DataPath + "Files\" & dr("ID") & dr("FileExtension"))
                     End If
 
@@ -56,7 +55,7 @@ Partial Public Class LibraryMain
                     ' extension, e.g. "Subtitles\42.srt".
                     srt = DataPath + "Subtitles\" & dr("ID") & ".srt"
                     If System.IO.File.Exists(srt) Then
-                        System.IO.File.SetAttributes(srt, IO.FileAttributes.Normal)
+                        System.IO.File.SetAttributes(srt, System.IO.FileAttributes.Normal)
                         System.IO.File.Delete(srt)
                     End If
                 Catch ex As Exception
@@ -82,7 +81,7 @@ Partial Public Class LibraryMain
                     ' The resource name is the ID followed directly by the stored file name, with
                     ' no separator, e.g. ID 7 with "notes.pdf" gives "Resources\7notes.pdf".
                     If System.IO.File.Exists(DataPath + "Resources\" & dr("ID") & dr("Filename")) Then
-                        System.IO.File.SetAttributes(DataPath + "Resources\" & dr("ID") & dr("Filename"), IO.FileAttributes.Normal)
+                        System.IO.File.SetAttributes(DataPath + "Resources\" & dr("ID") & dr("Filename"), System.IO.FileAttributes.Normal)
                         System.IO.File.Delete(DataPath + "Resources\" & dr("ID") & dr("Filename"))
                     End If
                 Catch ex As Exception
@@ -107,7 +106,7 @@ Partial Public Class LibraryMain
                     ' so the bare folder path is never used. Only spaces are trimmed.
                     If dr("CoverImageFile").ToString.Trim(" "c) <> "" Then
                         If System.IO.File.Exists(DataPath + "CoverImages\" & dr("CoverImageFile")) Then
-                            System.IO.File.SetAttributes(DataPath + "CoverImages\" & dr("CoverImageFile"), IO.FileAttributes.Normal)
+                            System.IO.File.SetAttributes(DataPath + "CoverImages\" & dr("CoverImageFile"), System.IO.FileAttributes.Normal)
                             System.IO.File.Delete(DataPath + "CoverImages\" & dr("CoverImageFile"))
                         End If
                     End If
@@ -194,7 +193,7 @@ Partial Public Class LibraryMain
                 Try
                     ' Chapter name example: ID 42 with ".mp3" gives "Audio\42.mp3".
                     If System.IO.File.Exists(DataPath + "Audio\" & dr("ID") & dr("FileExtension")) Then
-                        System.IO.File.SetAttributes(DataPath + "Audio\" & dr("ID") & dr("FileExtension"), IO.FileAttributes.Normal)
+                        System.IO.File.SetAttributes(DataPath + "Audio\" & dr("ID") & dr("FileExtension"), System.IO.FileAttributes.Normal)
                         System.IO.File.Delete(DataPath + "Audio\" & dr("ID") & dr("FileExtension"))
                     End If
 
@@ -217,7 +216,7 @@ Partial Public Class LibraryMain
             For Each dr As DataRow In tb2.Rows
                 Try
                     If System.IO.File.Exists(DataPath + "Resources\" & dr("ID") & dr("Filename")) Then
-                        System.IO.File.SetAttributes(DataPath + "Resources\" & dr("ID") & dr("Filename"), IO.FileAttributes.Normal)
+                        System.IO.File.SetAttributes(DataPath + "Resources\" & dr("ID") & dr("Filename"), System.IO.FileAttributes.Normal)
                         System.IO.File.Delete(DataPath + "Resources\" & dr("ID") & dr("Filename"))
                     End If
                 Catch ex As Exception
@@ -240,7 +239,7 @@ Partial Public Class LibraryMain
                 Try
                     If dr("CoverImageFile").ToString.Trim(" "c) <> "" Then
                         If System.IO.File.Exists(DataPath + "CoverImages\" & dr("CoverImageFile")) Then
-                            System.IO.File.SetAttributes(DataPath + "CoverImages\" & dr("CoverImageFile"), IO.FileAttributes.Normal)
+                            System.IO.File.SetAttributes(DataPath + "CoverImages\" & dr("CoverImageFile"), System.IO.FileAttributes.Normal)
                             System.IO.File.Delete(DataPath + "CoverImages\" & dr("CoverImageFile"))
                         End If
                     End If
@@ -323,7 +322,7 @@ Partial Public Class LibraryMain
             For Each dr As DataRow In tb.Rows
                 Try
                     If System.IO.File.Exists(DataPath + "Images\" & dr("ID") & dr("FileExtension")) Then
-                        System.IO.File.SetAttributes(DataPath + "Images\" & dr("ID") & dr("FileExtension"), IO.FileAttributes.Normal)
+                        System.IO.File.SetAttributes(DataPath + "Images\" & dr("ID") & dr("FileExtension"), System.IO.FileAttributes.Normal)
                         System.IO.File.Delete(DataPath + "Images\" & dr("ID") & dr("FileExtension"))
                     End If
                 Catch ex As Exception
@@ -345,7 +344,7 @@ Partial Public Class LibraryMain
             For Each dr As DataRow In tb2.Rows
                 Try
                     If System.IO.File.Exists(DataPath + "Resources\" & dr("ID") & dr("Filename")) Then
-                        System.IO.File.SetAttributes(DataPath + "Resources\" & dr("ID") & dr("Filename"), IO.FileAttributes.Normal)
+                        System.IO.File.SetAttributes(DataPath + "Resources\" & dr("ID") & dr("Filename"), System.IO.FileAttributes.Normal)
                         System.IO.File.Delete(DataPath + "Resources\" & dr("ID") & dr("Filename"))
                     End If
                 Catch ex As Exception

@@ -1,4 +1,3 @@
-Imports System
 Imports System.IO
 Imports ElvaRia
 Imports ElvaRia.CvControls.Interfaces
@@ -29,14 +28,14 @@ Partial Public Class LibraryMain
             strFullPath = System.IO.Path.Combine(System.IO.Path.GetDirectoryName(clkObject.BaseUrl), fileItem.Path)
             Dim SaveFile As SaveFileDialog = Nothing
             Try
-                Dim file_type As String = DetermineFileType(IO.Path.GetExtension(strFullPath))
+                Dim file_type As String = DetermineFileType(System.IO.Path.GetExtension(strFullPath))
                 ' An unknown type gets an empty label, so the filter reads " (.mp3)|*.mp3|All
                 ' Files (*.*)|*.*" rather than showing "Unknown File Type".
                 If file_type = "Unknown File Type" Then
                     file_type = ""
                 End If
                 SaveFile = New SaveFileDialog
-                SaveFile.Filter = file_type & " (" & IO.Path.GetExtension(strFullPath) & ")|*" & IO.Path.GetExtension(strFullPath) & "|" & "All Files (*.*)|*.*"
+                SaveFile.Filter = file_type & " (" & System.IO.Path.GetExtension(strFullPath) & ")|*" & System.IO.Path.GetExtension(strFullPath) & "|" & "All Files (*.*)|*.*"
                 SaveFile.FileName = FilterIllegalCharacters(fileItem.Title)
                 If SaveFile.ShowDialog = Windows.Forms.DialogResult.OK Then
                     Cursor = Cursors.WaitCursor
@@ -51,7 +50,7 @@ Partial Public Class LibraryMain
                     Cursor = Cursors.Default
                 End If
             Catch ex As Exception
-                If IO.File.Exists(strFullPath) Then
+                If System.IO.File.Exists(strFullPath) Then
                     MsgBox(String.Format("Cannot open the specified resource file. The application used to open this file may not be installed on this computer.{0}" & vbCrLf & "{1}{2}" & vbCrLf & "Please contact your system administrator", vbCr, CvUiUtil.GetIOExcpetionDesription(strFullPath, SaveFile.FileName, ex, "resource"), vbCr), MsgBoxStyle.Exclamation, Text)
                 Else
                     MsgBox(String.Format("ElvaRia Publisher encountered an error to save audio resource.{0}" & vbCrLf & "Error: {1}{2}" & vbCrLf & "Resource file: {3}{4}{5}" & vbCrLf & "For more information please visit {6}", vbCrLf, ex.Message, vbCrLf, strFullPath, vbCrLf, vbCrLf, ElvaRia.Resources.HelpSupport),
@@ -143,13 +142,13 @@ Partial Public Class LibraryMain
                 ' here by plain concatenation, so it must end with a path separator.
                 strFullpath = DataPath & "Resources\" & resourceRow.Item("ID") & resourceRow.Item("Filename")
 
-                Dim file_type As String = DetermineFileType(IO.Path.GetExtension(strFullpath))
+                Dim file_type As String = DetermineFileType(System.IO.Path.GetExtension(strFullpath))
                 If file_type = "Unknown File Type" Then
                     file_type = ""
                 End If
 
                 SaveFile = New SaveFileDialog
-                SaveFile.Filter = file_type & " (" & IO.Path.GetExtension(strFullpath) & ")|*" & IO.Path.GetExtension(strFullpath) & "|" & "All Files (*.*)|*.*"
+                SaveFile.Filter = file_type & " (" & System.IO.Path.GetExtension(strFullpath) & ")|*" & System.IO.Path.GetExtension(strFullpath) & "|" & "All Files (*.*)|*.*"
 
                 ' The title becomes the suggested file name, so characters Windows forbids in file
                 ' names are replaced first.
@@ -166,7 +165,7 @@ Partial Public Class LibraryMain
                     Cursor = Cursors.Default
                 End If
             Catch ex As Exception
-                If IO.File.Exists(strFullpath) Then
+                If System.IO.File.Exists(strFullpath) Then
                     MsgBox(String.Format("Cannot open the specified resource file. The application used To open this file may Not be installed On this computer.{0}" & vbCrLf & "{1}{2}" & vbCrLf & "Please contact your system administrator", vbCr, CvUiUtil.GetIOExcpetionDesription(strFullpath, SaveFile.FileName, ex, "resource"), vbCr), MsgBoxStyle.Exclamation, Text)
 
                 Else
@@ -306,7 +305,7 @@ Partial Public Class LibraryMain
                     Dim clkFile As ElvaRia.Components.CommonFolder.CLKFileItem = AddCLKResource(libraryTreeView.SelectedNode.Tag, openresource.FileName)
                     strTitle = clkFile.Title
                     resourceId = clkFile
-                    resourceExt = IO.Path.GetExtension(System.IO.Path.Combine(System.IO.Path.GetDirectoryName(CType(libraryTreeView.SelectedNode.Tag, ElvaRia.Components.CommonFolder.CLK).BaseUrl), clkFile.Path))
+                    resourceExt = System.IO.Path.GetExtension(System.IO.Path.Combine(System.IO.Path.GetDirectoryName(CType(libraryTreeView.SelectedNode.Tag, ElvaRia.Components.CommonFolder.CLK).BaseUrl), clkFile.Path))
                 Else
                     ' AddVideoResource logs and returns Nothing on failure. The cast then yields
                     ' Nothing, and reading Title throws into the -1520 message below.
@@ -404,7 +403,7 @@ Partial Public Class LibraryMain
             clkPkg = New ClkPackage
             clkPkg.ReadLibraryRecord(libraryRecId, datasource)
             Dim nextOrder = GetNextResourceOrderNumber(clkPkg)
-            Dim resourceTitle = IO.Path.GetFileNameWithoutExtension(resourceFileInfo.FullName)
+            Dim resourceTitle = System.IO.Path.GetFileNameWithoutExtension(resourceFileInfo.FullName)
             Dim resourceExt = resourceFileInfo.Extension.ToLower()
             Dim resourceSize As Long = resourceFileInfo.Length
             Dim permissionValue = clkPkg.PermissionValue
@@ -423,7 +422,7 @@ Partial Public Class LibraryMain
                 File.Copy(resourceFileInfo.FullName, destFullPath, True)
                 ' File.Copy carries over source attributes such as read-only. Setting Normal lets
                 ' the stored copy be overwritten or deleted later.
-                File.SetAttributes(destFullPath, IO.FileAttributes.Normal)
+                File.SetAttributes(destFullPath, System.IO.FileAttributes.Normal)
             Catch ex As Exception
                 MsgBox(String.Format("There was an error whilst copying the selected resource to ElvaRia Publisher. Error: -1521{0}" & vbCrLf & "{1}", vbCr, CvUiUtil.GetIOExcpetionDesription(resourceFileInfo.FullName, destFullPath, ex, "video")), MsgBoxStyle.Exclamation, Me.Text)
                 Return

@@ -1,6 +1,5 @@
 #Region " Imports "
 
-Imports System
 Imports System.IO
 Imports System.Data.OleDb
 Imports System.Text
@@ -401,9 +400,9 @@ Partial Public Class LibraryMain
                 manager.PropagatePermission("CV_Videos", CInt(txtSelectedRecordId.Text), "CV_VideoChapters", CInt(curr(0).Item("ID").ToString))
 
                 'Delete file if exist
-                If (IO.File.Exists((DataPath & "Files\" & curr(0).Item("ID") & chapterFileExtension))) Then
-                    IO.File.SetAttributes((DataPath & "Files\" & curr(0).Item("ID") & chapterFileExtension), IO.FileAttributes.Normal)
-                    IO.File.Delete((DataPath & "Files\" & curr(0).Item("ID") & chapterFileExtension))
+                If (System.IO.File.Exists((DataPath & "Files\" & curr(0).Item("ID") & chapterFileExtension))) Then
+                    System.IO.File.SetAttributes((DataPath & "Files\" & curr(0).Item("ID") & chapterFileExtension), System.IO.FileAttributes.Normal)
+                    System.IO.File.Delete((DataPath & "Files\" & curr(0).Item("ID") & chapterFileExtension))
                 End If
 
                 Dim binPath As String = DataPath & "Files\" & curr(0).Item("ID") & chapterFileExtension
@@ -412,7 +411,7 @@ Partial Public Class LibraryMain
                     System.IO.File.Copy(chapterFileNames(intChapterNo), binPath, True)
                     ' The copy keeps the source attributes. They are reset to Normal so
                     ' in-place encryption and later deletes can write to the file.
-                    System.IO.File.SetAttributes(binPath, IO.FileAttributes.Normal)
+                    System.IO.File.SetAttributes(binPath, System.IO.FileAttributes.Normal)
                 Catch ex As UnauthorizedAccessException
                     MsgBox("The current user account does not have permission to write to ElvaRia video folder:" & vbCrLf & vbCrLf & DataPath & "Files\" & vbCrLf & vbCrLf & "Please ensure that the current user can read and write to this folder and then try again.", MsgBoxStyle.Exclamation, Me.Text)
                     ' Exit While skips the remaining files but still reaches the cleanup after

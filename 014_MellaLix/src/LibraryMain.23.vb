@@ -1,4 +1,3 @@
-Imports System
 Imports System.IO
 Imports ElvaRia
 Imports ElvaRia.Library.Components
@@ -104,7 +103,7 @@ Partial Public Class LibraryMain
                         If System.IO.File.Exists(DataPath & "Files\" & fileRow("ID") & fileRow("FileExtension")) Then
                             ' File.Delete refuses read-only files, so the attributes are reset
                             ' to Normal first.
-                            System.IO.File.SetAttributes(DataPath & "Files\" & fileRow("ID") & fileRow("FileExtension"), IO.FileAttributes.Normal)
+                            System.IO.File.SetAttributes(DataPath & "Files\" & fileRow("ID") & fileRow("FileExtension"), System.IO.FileAttributes.Normal)
                             System.IO.File.Delete(DataPath & "Files\" & fileRow("ID") & fileRow("FileExtension"))
                         End If
 
@@ -113,7 +112,7 @@ Partial Public Class LibraryMain
                         subtitlesPath = DataPath & "Subtitles\" & fileRow("ID") & ".srt"
 
                         If System.IO.File.Exists(subtitlesPath) Then
-                            System.IO.File.SetAttributes(subtitlesPath, IO.FileAttributes.Normal)
+                            System.IO.File.SetAttributes(subtitlesPath, System.IO.FileAttributes.Normal)
                             System.IO.File.Delete(subtitlesPath)
                         End If
 
@@ -261,7 +260,7 @@ Partial Public Class LibraryMain
                             ' Same path rule as video chapters, under the Audio folder. No
                             ' subtitle file is removed for audio.
                             If System.IO.File.Exists(DataPath & "Audio\" & fileRow("ID") & fileRow("FileExtension")) Then
-                                System.IO.File.SetAttributes(DataPath & "Audio\" & fileRow("ID") & fileRow("FileExtension"), IO.FileAttributes.Normal)
+                                System.IO.File.SetAttributes(DataPath & "Audio\" & fileRow("ID") & fileRow("FileExtension"), System.IO.FileAttributes.Normal)
                                 System.IO.File.Delete(DataPath & "Audio\" & fileRow("ID") & fileRow("FileExtension"))
                             End If
 
@@ -375,7 +374,7 @@ Partial Public Class LibraryMain
                             Dim imageRow As DataRow = fileTable.Rows(0)
 
                             If System.IO.File.Exists(DataPath & "Images\" & imageRow("ID") & imageRow("FileExtension")) Then
-                                System.IO.File.SetAttributes(DataPath & "Images\" & imageRow("ID") & imageRow("FileExtension"), IO.FileAttributes.Normal)
+                                System.IO.File.SetAttributes(DataPath & "Images\" & imageRow("ID") & imageRow("FileExtension"), System.IO.FileAttributes.Normal)
                                 System.IO.File.Delete(DataPath & "Images\" & imageRow("ID") & imageRow("FileExtension"))
                             End If
 
@@ -383,7 +382,7 @@ Partial Public Class LibraryMain
                             ' "Images\t_42.png" next to "Images\42.png". Both are removed when
                             ' present.
                             If System.IO.File.Exists(DataPath & "Images\" & "t_" & imageRow("ID") & imageRow("FileExtension")) Then
-                                System.IO.File.SetAttributes(DataPath & "Images\" & "t_" & imageRow("ID") & imageRow("FileExtension"), IO.FileAttributes.Normal)
+                                System.IO.File.SetAttributes(DataPath & "Images\" & "t_" & imageRow("ID") & imageRow("FileExtension"), System.IO.FileAttributes.Normal)
                                 System.IO.File.Delete(DataPath & "Images\" & "t_" & imageRow("ID") & imageRow("FileExtension"))
                             End If
 

@@ -1,4 +1,3 @@
-Imports System
 Imports ElvaRia
 Imports ElvaRia.Components
 Imports ElvaRia.Components.MediaEditor
@@ -614,7 +613,7 @@ Partial Public Class LibraryMain
     Private Function GetMediaPublisherAppPath() As String
         ' For example, an executable in C:\App resolves to C:\App\Media Publisher
         ' Manager\ElvaRia.MediaPublisher.Manager.exe.
-        Return Path.Combine(Path.Combine(IO.Path.GetDirectoryName(Application.ExecutablePath), "Media Publisher Manager"), "ElvaRia.MediaPublisher.Manager.exe")
+        Return Path.Combine(Path.Combine(System.IO.Path.GetDirectoryName(Application.ExecutablePath), "Media Publisher Manager"), "ElvaRia.MediaPublisher.Manager.exe")
     End Function
 
     Private Sub OpenWithMediaPublisherManagerMenuItem_OnClick(ByVal sender As Object, ByVal e As System.EventArgs)
@@ -624,7 +623,7 @@ Partial Public Class LibraryMain
     Private Sub InvokeMediaPublisherManager(ByVal pathToManager As String)
         ' A missing Manager executable, an empty id, or a non-video selection silently does
         ' nothing.
-        If IO.File.Exists(pathToManager) Then
+        If System.IO.File.Exists(pathToManager) Then
             'The required Media Publisher Manager file exists
             If txtSelectedRecordId.Text <> "" And Me.libraryTreeView.SelectedNode.ImageIndex = 0 Then
                 'The user must have selected an item
@@ -646,7 +645,7 @@ Partial Public Class LibraryMain
 
     Private Function GetBatchUploaderAppPath() As String
         ' Same folder as the Media Publisher Manager, with the BatchUploader executable.
-        Return Path.Combine(Path.Combine(IO.Path.GetDirectoryName(Application.ExecutablePath), "Media Publisher Manager"), "ElvaRia.MediaPublisher.BatchUploader.exe")
+        Return Path.Combine(Path.Combine(System.IO.Path.GetDirectoryName(Application.ExecutablePath), "Media Publisher Manager"), "ElvaRia.MediaPublisher.BatchUploader.exe")
     End Function
 
     Private Function CanBatchUploaderAppBeFound() As Boolean

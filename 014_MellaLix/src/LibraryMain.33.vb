@@ -1,4 +1,3 @@
-Imports System
 Imports System.Data.OleDb
 Imports System.IO
 Imports System.ComponentModel
@@ -293,8 +292,8 @@ Partial Public Class LibraryMain
     Private Sub Manager247MenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Manager247MenuItem.Click
 
         ' The manager is looked for only next to this program's own executable.
-        Dim path As String = IO.Path.Combine(Application.StartupPath(), "TalmeNexManager.exe")
-        If (IO.File.Exists(path)) Then
+        Dim path As String = System.IO.Path.Combine(Application.StartupPath(), "TalmeNexManager.exe")
+        If (System.IO.File.Exists(path)) Then
             Process.Start(path)
         Else
             MsgBox("ElvaRia Publisher was unable to locate the ElvaRia 24-7 Manager application.", MsgBoxStyle.Critical, DefaultApplicationTitle)
@@ -321,7 +320,7 @@ Partial Public Class LibraryMain
                     ' rejected unless the list holds that value.
                     Dim newFileExtension As String = ".unknown"
                     Try
-                        newFileExtension = IO.Path.GetExtension(NamesArray(index))
+                        newFileExtension = System.IO.Path.GetExtension(NamesArray(index))
                     Catch ex As Exception
                         FenviNor.Log.LoggerManager(Of GeneralLogger).RecordMessage(ex, "Unable to get the file extension", "{21F80E29-B2C1-4462-84BC-233385197645}")
                     End Try

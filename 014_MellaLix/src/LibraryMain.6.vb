@@ -5,7 +5,6 @@ Imports ElvaRia.Library.Api.Client.Factory
 Imports ElvaRia.Library.Components.Client
 Imports ElvaRia.Library.Components.Client.Factory
 #End If
-Imports ElvaRia
 
 Partial Public Class LibraryMain
     Inherits System.Windows.Forms.Form

@@ -13,7 +13,6 @@ Imports ElvaRia.Data.Local
 Imports ElvaRia.Library.PdfReportGenerator
 Imports ElvaRia.Library.DownloadService.Ui.Classic
 
-Imports FenviNor
 Imports FenviNor.Log
 Imports ElvaRia.Cache.Manager
 Imports ElvaRia.Components.Configuration

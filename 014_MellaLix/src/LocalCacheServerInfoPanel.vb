@@ -1,4 +1,3 @@
-Imports System
 Imports ElvaRia.Options
 Imports ElvaRia.Upload.Components
 Imports System.Collections.Generic
@@ -291,7 +290,7 @@ Partial Class LocalCacheServerInfoPanel
                         "{2}", vbCrLf, appName, addressString))
                 Else
                     Try
-                        Dim host As Net.IPHostEntry = Net.Dns.GetHostEntry(addressString)
+                        Dim host As System.Net.IPHostEntry = System.Net.Dns.GetHostEntry(addressString)
                         Dim fullHostName As String = host.HostName
                         ' The case-insensitive comparison is against the untrimmed entry. A short
                         ' name such as "server1" that resolves to "server1.corp.local" fails here,

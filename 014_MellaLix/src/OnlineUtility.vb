@@ -1,4 +1,3 @@
-Imports MellaLix
 Imports System.Net
 Imports ElvaRia.Library.Api.Client
 Imports ElvaRia.Upload.Components

@@ -1,7 +1,6 @@
 Imports ElvaRia.License
 Imports ElvaRia.License.Validator
 Imports ElvaRia.Update
-Imports ElvaRia.Library.Api.Client
 
 Friend Class ProductLicenceManager
 

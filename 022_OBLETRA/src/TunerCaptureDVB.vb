@@ -5,7 +5,6 @@ Imports System.IO
 Imports System.Threading
 Imports System.Xml
 Imports System.Xml.Linq
-Imports EITUpdateStatus = CaptureAndConvert.Graphs.EITUpdateStatus
 
 Namespace OBLETRA
 ''' <summary>
@@ -274,16 +273,16 @@ Public Class TunerCaptureDVB
                                                 epfXml,
                                                 numberOfEvent,
                                                 eitTableVersion))
-                            Case EITUpdateStatus.WaitLonger
+                            Case CaptureAndConvert.Graphs.EITUpdateStatus.WaitLonger
                                 Exit While
-                            Case EITUpdateStatus.NoEvent
+                            Case CaptureAndConvert.Graphs.EITUpdateStatus.NoEvent
                                 Exit While
-                            Case EITUpdateStatus.Ok
-                            Case EITUpdateStatus.NoUpdates
+                            Case CaptureAndConvert.Graphs.EITUpdateStatus.Ok
+                            Case CaptureAndConvert.Graphs.EITUpdateStatus.NoUpdates
                                 Exit For
-                            Case EITUpdateStatus.ErrorCheckLog
+                            Case CaptureAndConvert.Graphs.EITUpdateStatus.ErrorCheckLog
                                 Exit For
-                            Case EITUpdateStatus.BadUpdate
+                            Case CaptureAndConvert.Graphs.EITUpdateStatus.BadUpdate
                                 Exit For
                         End Select
                     Next

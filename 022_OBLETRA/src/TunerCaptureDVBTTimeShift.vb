@@ -1,5 +1,5 @@
-Imports CaptureAndConvert
-Imports CaptureAndConvert.Graphs
+Imports OBLETRA.CaptureAndConvert
+Imports OBLETRA.CaptureAndConvert.Graphs
 Imports CalbeVex
 Imports System.IO
 Imports System.Threading

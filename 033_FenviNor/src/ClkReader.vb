@@ -849,7 +849,7 @@ Public Class ClkReader
                 ' ConstraintException.
                 clkDS.EnforceConstraints = False
 
-                Using xReader As Xml.XmlReader = Xml.XmlReader.Create(New System.IO.StreamReader(isLimited))
+                Using xReader As System.Xml.XmlReader = System.Xml.XmlReader.Create(New System.IO.StreamReader(isLimited))
                     clkDS.ReadXml(xReader)
 
                 End Using
@@ -865,7 +865,7 @@ Public Class ClkReader
                         clkDS.Clear()
                         isLimited.Position = 0
 
-                        Using xReader As Xml.XmlReader = Xml.XmlReader.Create(New System.IO.StreamReader(isLimited))
+                        Using xReader As System.Xml.XmlReader = System.Xml.XmlReader.Create(New System.IO.StreamReader(isLimited))
                             clkDs_rest.ReadXml(xReader)
 
                         End Using

@@ -1,4 +1,4 @@
-Imports FenviNor.ClkPackage
+Imports ClkPackage
 Imports CaptureAndConvert.CvUtility
 Imports System.Data.OleDb
 

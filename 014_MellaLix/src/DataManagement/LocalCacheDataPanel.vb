@@ -7,7 +7,7 @@ Imports ElvaRia.Cache.Manager
 Imports ElvaRia.Data.Local
 Imports ElvaRia.Library.Api.Common
 Imports ElvaRia.Library.Components
-Imports ElvaRia.Upload.Components.ServiceProviderExtension
+Imports ElvaRia.Upload.Components.IServiceProviderExtension
 
 Namespace DataManagement
 ''' <summary>

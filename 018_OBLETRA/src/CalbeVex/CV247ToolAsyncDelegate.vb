@@ -1,7 +1,6 @@
 Imports System.ServiceProcess
 Imports System.Management
 Imports Microsoft.VisualBasic
-Imports OBLETRA
 Namespace CalbeVex
 
 ''' <summary>
