@@ -10,7 +10,7 @@ Imports FenviNor
 ''' <summary>
 ''' Builds Jet OLE DB connections to the Access library file and runs SQL against them.
 ''' </summary>
-Class Database
+Public Class Database
 
 #Region "Class Variables"
 

@@ -33,12 +33,6 @@ Public Class MainForm
 
     Private WithEvents signOutBrowser As System.Windows.Forms.WebBrowser = Nothing
 
-    Public Shared ReadOnly Property LibraryDatabasePath() As String
-        Get
-            Return _dbPath
-        End Get
-    End Property
-
     Public ReadOnly Property MasterExchangeCategories() As IEnumerable(Of NewHomeCategory)
         Get
             ' The lock only covers returning the reference. Callers get the live list, which a
@@ -174,7 +168,7 @@ Public Class MainForm
             Return
         End If
 
-        Dim objDatabase As New Database
+        Dim objDatabase As New Database(_dbPath)
         Dim connection As OleDbConnection = objDatabase.GetConnection()
 
 
@@ -388,7 +382,7 @@ Public Class MainForm
         If localServerTreeView.SelectedNode.Tag = "0" Then Exit Sub
 
         Dim dbConnection As OleDbConnection
-        Dim objDatabase As New Database
+        Dim objDatabase As New Database(_dbPath)
         dbConnection = objDatabase.GetConnection()
 
         If dbConnection IsNot Nothing Then
@@ -553,7 +547,7 @@ Public Class MainForm
         Dim videoDuration As ULong = 0
 
         Try
-            Dim objDatabase As New Database
+            Dim objDatabase As New Database(_dbPath)
             dbConnection = objDatabase.GetConnection()
 
             If dbConnection Is Nothing Then
