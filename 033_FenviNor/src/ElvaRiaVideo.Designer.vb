@@ -11,7 +11,8 @@ Option Explicit On
 <Global.System.Serializable(),  _
  Global.System.ComponentModel.DesignerCategoryAttribute("code"),  _
  Global.System.ComponentModel.ToolboxItem(true),  _
- Global.System.Xml.Serialization.XmlRootAttribute("ElvaRiaVideo")>  _
+ Global.System.Xml.Serialization.XmlRootAttribute("ElvaRiaVideo"),  _
+ Global.System.Diagnostics.DebuggerStepThrough()>  _
 Partial Public Class ElvaRiaVideo
     Inherits Global.System.Data.DataSet
 
@@ -85,12 +86,108 @@ Partial Public Class ElvaRiaVideo
         MyBase.New
         Me.BeginInit
         Me.InitClass
+        Dim schemaChangedHandler As Global.System.ComponentModel.CollectionChangeEventHandler = AddressOf Me.SchemaChanged
+        AddHandler Me.Tables.CollectionChanged, schemaChangedHandler
+        AddHandler Me.Relations.CollectionChanged, schemaChangedHandler
         Me.EndInit
     End Sub
 
     Protected Sub New(ByVal info As Global.System.Runtime.Serialization.SerializationInfo, ByVal context As Global.System.Runtime.Serialization.StreamingContext)
+        ' false: the base builds no plain tables of its own, so the typed ones below are the only ones.
         MyBase.New(info, context, false)
-        Me.InitVars(false)
+        If (Not (info.GetValue("XmlSchema", GetType(String))) Is Nothing) Then
+            Dim ds As Global.System.Data.DataSet = New Global.System.Data.DataSet
+            ds.ReadXmlSchema(New Global.System.Xml.XmlTextReader(New Global.System.IO.StringReader(CType(info.GetValue("XmlSchema", GetType(String)),String))))
+            If (Not (ds.Tables("CV_Videos")) Is Nothing) Then
+                Me.Tables.Add(New CV_VideosDataTable(ds.Tables("CV_Videos")))
+            End If
+            If (Not (ds.Tables("CV_VideoChapters")) Is Nothing) Then
+                Me.Tables.Add(New CV_VideoChaptersDataTable(ds.Tables("CV_VideoChapters")))
+            End If
+            If (Not (ds.Tables("CV_Resources")) Is Nothing) Then
+                Me.Tables.Add(New CV_ResourcesDataTable(ds.Tables("CV_Resources")))
+            End If
+            If (Not (ds.Tables("VideoDetails")) Is Nothing) Then
+                Me.Tables.Add(New VideoDetailsDataTable(ds.Tables("VideoDetails")))
+            End If
+            If (Not (ds.Tables("VideoChapters")) Is Nothing) Then
+                Me.Tables.Add(New VideoChaptersDataTable(ds.Tables("VideoChapters")))
+            End If
+            If (Not (ds.Tables("Resources")) Is Nothing) Then
+                Me.Tables.Add(New ResourcesDataTable(ds.Tables("Resources")))
+            End If
+            If (Not (ds.Tables("CV_AccessRatings")) Is Nothing) Then
+                Me.Tables.Add(New CV_AccessRatingsDataTable(ds.Tables("CV_AccessRatings")))
+            End If
+            If (Not (ds.Tables("VideoChapterSubtitles")) Is Nothing) Then
+                Me.Tables.Add(New VideoChapterSubtitlesDataTable(ds.Tables("VideoChapterSubtitles")))
+            End If
+            If (Not (ds.Tables("CV_ImageFiles")) Is Nothing) Then
+                Me.Tables.Add(New CV_ImageFilesDataTable(ds.Tables("CV_ImageFiles")))
+            End If
+            If (Not (ds.Tables("CV_AudioChapters")) Is Nothing) Then
+                Me.Tables.Add(New CV_AudioChaptersDataTable(ds.Tables("CV_AudioChapters")))
+            End If
+            If (Not (ds.Tables("CV_Categories")) Is Nothing) Then
+                Me.Tables.Add(New CV_CategoriesDataTable(ds.Tables("CV_Categories")))
+            End If
+            If (Not (ds.Tables("CV_Series")) Is Nothing) Then
+                Me.Tables.Add(New CV_SeriesDataTable(ds.Tables("CV_Series")))
+            End If
+            If (Not (ds.Tables("CV_Tags")) Is Nothing) Then
+                Me.Tables.Add(New CV_TagsDataTable(ds.Tables("CV_Tags")))
+            End If
+            If (Not (ds.Tables("Drive")) Is Nothing) Then
+                Me.Tables.Add(New DriveDataTable(ds.Tables("Drive")))
+            End If
+            If (Not (ds.Tables("Tags")) Is Nothing) Then
+                Me.Tables.Add(New TagsDataTable(ds.Tables("Tags")))
+            End If
+            If (Not (ds.Tables("CV_TagMaps")) Is Nothing) Then
+                Me.Tables.Add(New CV_TagMapsDataTable(ds.Tables("CV_TagMaps")))
+            End If
+            If (Not (ds.Tables("CV_LearningObjectFiles")) Is Nothing) Then
+                Me.Tables.Add(New CV_LearningObjectFilesDataTable(ds.Tables("CV_LearningObjectFiles")))
+            End If
+            If (Not (ds.Tables("CV_PodcastEpisodes")) Is Nothing) Then
+                Me.Tables.Add(New CV_PodcastEpisodesDataTable(ds.Tables("CV_PodcastEpisodes")))
+            End If
+            If (Not (ds.Tables("CV_Lessons")) Is Nothing) Then
+                Me.Tables.Add(New CV_LessonsDataTable(ds.Tables("CV_Lessons")))
+            End If
+            If (Not (ds.Tables("CV_LessonCategories")) Is Nothing) Then
+                Me.Tables.Add(New CV_LessonCategoriesDataTable(ds.Tables("CV_LessonCategories")))
+            End If
+            If (Not (ds.Tables("CV_LessonContent")) Is Nothing) Then
+                Me.Tables.Add(New CV_LessonContentDataTable(ds.Tables("CV_LessonContent")))
+            End If
+            If (Not (ds.Tables("CV_RemoteResources")) Is Nothing) Then
+                Me.Tables.Add(New CV_RemoteResourcesDataTable(ds.Tables("CV_RemoteResources")))
+            End If
+            If (Not (ds.Tables("ImageFiles")) Is Nothing) Then
+                Me.Tables.Add(New ImageFilesDataTable(ds.Tables("ImageFiles")))
+            End If
+            If (Not (ds.Tables("HomeCache")) Is Nothing) Then
+                Me.Tables.Add(New HomeCacheDataTable(ds.Tables("HomeCache")))
+            End If
+            If (Not (ds.Tables("LocalCache")) Is Nothing) Then
+                Me.Tables.Add(New LocalCacheDataTable(ds.Tables("LocalCache")))
+            End If
+            Me.DataSetName = ds.DataSetName
+            Me.Prefix = ds.Prefix
+            Me.Namespace = ds.Namespace
+            Me.Locale = ds.Locale
+            Me.CaseSensitive = ds.CaseSensitive
+            Me.EnforceConstraints = ds.EnforceConstraints
+            Me.Merge(ds, false, Global.System.Data.MissingSchemaAction.Add)
+            Me.InitVars
+        Else
+            Me.InitClass
+        End If
+        Me.GetSerializationData(info, context)
+        Dim schemaChangedHandler As Global.System.ComponentModel.CollectionChangeEventHandler = AddressOf Me.SchemaChanged
+        AddHandler Me.Tables.CollectionChanged, schemaChangedHandler
+        AddHandler Me.Relations.CollectionChanged, schemaChangedHandler
     End Sub
 
     <Global.System.ComponentModel.Browsable(false),  _
@@ -299,156 +396,260 @@ Partial Public Class ElvaRiaVideo
         Return cln
     End Function
 
+    Protected Overrides Function ShouldSerializeTables() As Boolean
+        Return false
+    End Function
+
+    Protected Overrides Function ShouldSerializeRelations() As Boolean
+        Return false
+    End Function
+
+    Protected Overrides Sub ReadXmlSerializable(ByVal reader As Global.System.Xml.XmlReader)
+        Me.Reset
+        Dim ds As Global.System.Data.DataSet = New Global.System.Data.DataSet
+        ds.ReadXml(reader)
+        If (Not (ds.Tables("CV_Videos")) Is Nothing) Then
+            Me.Tables.Add(New CV_VideosDataTable(ds.Tables("CV_Videos")))
+        End If
+        If (Not (ds.Tables("CV_VideoChapters")) Is Nothing) Then
+            Me.Tables.Add(New CV_VideoChaptersDataTable(ds.Tables("CV_VideoChapters")))
+        End If
+        If (Not (ds.Tables("CV_Resources")) Is Nothing) Then
+            Me.Tables.Add(New CV_ResourcesDataTable(ds.Tables("CV_Resources")))
+        End If
+        If (Not (ds.Tables("VideoDetails")) Is Nothing) Then
+            Me.Tables.Add(New VideoDetailsDataTable(ds.Tables("VideoDetails")))
+        End If
+        If (Not (ds.Tables("VideoChapters")) Is Nothing) Then
+            Me.Tables.Add(New VideoChaptersDataTable(ds.Tables("VideoChapters")))
+        End If
+        If (Not (ds.Tables("Resources")) Is Nothing) Then
+            Me.Tables.Add(New ResourcesDataTable(ds.Tables("Resources")))
+        End If
+        If (Not (ds.Tables("CV_AccessRatings")) Is Nothing) Then
+            Me.Tables.Add(New CV_AccessRatingsDataTable(ds.Tables("CV_AccessRatings")))
+        End If
+        If (Not (ds.Tables("VideoChapterSubtitles")) Is Nothing) Then
+            Me.Tables.Add(New VideoChapterSubtitlesDataTable(ds.Tables("VideoChapterSubtitles")))
+        End If
+        If (Not (ds.Tables("CV_ImageFiles")) Is Nothing) Then
+            Me.Tables.Add(New CV_ImageFilesDataTable(ds.Tables("CV_ImageFiles")))
+        End If
+        If (Not (ds.Tables("CV_AudioChapters")) Is Nothing) Then
+            Me.Tables.Add(New CV_AudioChaptersDataTable(ds.Tables("CV_AudioChapters")))
+        End If
+        If (Not (ds.Tables("CV_Categories")) Is Nothing) Then
+            Me.Tables.Add(New CV_CategoriesDataTable(ds.Tables("CV_Categories")))
+        End If
+        If (Not (ds.Tables("CV_Series")) Is Nothing) Then
+            Me.Tables.Add(New CV_SeriesDataTable(ds.Tables("CV_Series")))
+        End If
+        If (Not (ds.Tables("CV_Tags")) Is Nothing) Then
+            Me.Tables.Add(New CV_TagsDataTable(ds.Tables("CV_Tags")))
+        End If
+        If (Not (ds.Tables("Drive")) Is Nothing) Then
+            Me.Tables.Add(New DriveDataTable(ds.Tables("Drive")))
+        End If
+        If (Not (ds.Tables("Tags")) Is Nothing) Then
+            Me.Tables.Add(New TagsDataTable(ds.Tables("Tags")))
+        End If
+        If (Not (ds.Tables("CV_TagMaps")) Is Nothing) Then
+            Me.Tables.Add(New CV_TagMapsDataTable(ds.Tables("CV_TagMaps")))
+        End If
+        If (Not (ds.Tables("CV_LearningObjectFiles")) Is Nothing) Then
+            Me.Tables.Add(New CV_LearningObjectFilesDataTable(ds.Tables("CV_LearningObjectFiles")))
+        End If
+        If (Not (ds.Tables("CV_PodcastEpisodes")) Is Nothing) Then
+            Me.Tables.Add(New CV_PodcastEpisodesDataTable(ds.Tables("CV_PodcastEpisodes")))
+        End If
+        If (Not (ds.Tables("CV_Lessons")) Is Nothing) Then
+            Me.Tables.Add(New CV_LessonsDataTable(ds.Tables("CV_Lessons")))
+        End If
+        If (Not (ds.Tables("CV_LessonCategories")) Is Nothing) Then
+            Me.Tables.Add(New CV_LessonCategoriesDataTable(ds.Tables("CV_LessonCategories")))
+        End If
+        If (Not (ds.Tables("CV_LessonContent")) Is Nothing) Then
+            Me.Tables.Add(New CV_LessonContentDataTable(ds.Tables("CV_LessonContent")))
+        End If
+        If (Not (ds.Tables("CV_RemoteResources")) Is Nothing) Then
+            Me.Tables.Add(New CV_RemoteResourcesDataTable(ds.Tables("CV_RemoteResources")))
+        End If
+        If (Not (ds.Tables("ImageFiles")) Is Nothing) Then
+            Me.Tables.Add(New ImageFilesDataTable(ds.Tables("ImageFiles")))
+        End If
+        If (Not (ds.Tables("HomeCache")) Is Nothing) Then
+            Me.Tables.Add(New HomeCacheDataTable(ds.Tables("HomeCache")))
+        End If
+        If (Not (ds.Tables("LocalCache")) Is Nothing) Then
+            Me.Tables.Add(New LocalCacheDataTable(ds.Tables("LocalCache")))
+        End If
+        Me.DataSetName = ds.DataSetName
+        Me.Prefix = ds.Prefix
+        Me.Namespace = ds.Namespace
+        Me.Locale = ds.Locale
+        Me.CaseSensitive = ds.CaseSensitive
+        Me.EnforceConstraints = ds.EnforceConstraints
+        Me.Merge(ds, false, Global.System.Data.MissingSchemaAction.Add)
+        Me.InitVars
+    End Sub
+
+    Protected Overrides Function GetSchemaSerializable() As Global.System.Xml.Schema.XmlSchema
+        Dim stream As Global.System.IO.MemoryStream = New Global.System.IO.MemoryStream
+        Me.WriteXmlSchema(New Global.System.Xml.XmlTextWriter(stream, Nothing))
+        stream.Position = 0
+        Return Global.System.Xml.Schema.XmlSchema.Read(New Global.System.Xml.XmlTextReader(stream), Nothing)
+    End Function
+
     Friend Overloads Sub InitVars()
         Me.InitVars(true)
     End Sub
 
     Friend Overloads Sub InitVars(ByVal initTable As Boolean)
-        Me.tableCV_Categories = CType(MyBase.Tables("CV_Categories"),CV_CategoriesDataTable)
+        Me.tableCV_Categories = CType(Me.Tables("CV_Categories"),CV_CategoriesDataTable)
         If (initTable = true) Then
             If (Not (Me.tableCV_Categories) Is Nothing) Then
                 Me.tableCV_Categories.InitVars
             End If
         End If
-        Me.tableCV_Series = CType(MyBase.Tables("CV_Series"),CV_SeriesDataTable)
+        Me.tableCV_Series = CType(Me.Tables("CV_Series"),CV_SeriesDataTable)
         If (initTable = true) Then
             If (Not (Me.tableCV_Series) Is Nothing) Then
                 Me.tableCV_Series.InitVars
             End If
         End If
-        Me.tableCV_Videos = CType(MyBase.Tables("CV_Videos"),CV_VideosDataTable)
+        Me.tableCV_Videos = CType(Me.Tables("CV_Videos"),CV_VideosDataTable)
         If (initTable = true) Then
             If (Not (Me.tableCV_Videos) Is Nothing) Then
                 Me.tableCV_Videos.InitVars
             End If
         End If
-        Me.tableCV_VideoChapters = CType(MyBase.Tables("CV_VideoChapters"),CV_VideoChaptersDataTable)
+        Me.tableCV_VideoChapters = CType(Me.Tables("CV_VideoChapters"),CV_VideoChaptersDataTable)
         If (initTable = true) Then
             If (Not (Me.tableCV_VideoChapters) Is Nothing) Then
                 Me.tableCV_VideoChapters.InitVars
             End If
         End If
-        Me.tableCV_AudioChapters = CType(MyBase.Tables("CV_AudioChapters"),CV_AudioChaptersDataTable)
+        Me.tableCV_AudioChapters = CType(Me.Tables("CV_AudioChapters"),CV_AudioChaptersDataTable)
         If (initTable = true) Then
             If (Not (Me.tableCV_AudioChapters) Is Nothing) Then
                 Me.tableCV_AudioChapters.InitVars
             End If
         End If
-        Me.tableCV_ImageFiles = CType(MyBase.Tables("CV_ImageFiles"),CV_ImageFilesDataTable)
+        Me.tableCV_ImageFiles = CType(Me.Tables("CV_ImageFiles"),CV_ImageFilesDataTable)
         If (initTable = true) Then
             If (Not (Me.tableCV_ImageFiles) Is Nothing) Then
                 Me.tableCV_ImageFiles.InitVars
             End If
         End If
-        Me.tableCV_LearningObjectFiles = CType(MyBase.Tables("CV_LearningObjectFiles"),CV_LearningObjectFilesDataTable)
+        Me.tableCV_LearningObjectFiles = CType(Me.Tables("CV_LearningObjectFiles"),CV_LearningObjectFilesDataTable)
         If (initTable = true) Then
             If (Not (Me.tableCV_LearningObjectFiles) Is Nothing) Then
                 Me.tableCV_LearningObjectFiles.InitVars
             End If
         End If
-        Me.tableCV_PodcastEpisodes = CType(MyBase.Tables("CV_PodcastEpisodes"),CV_PodcastEpisodesDataTable)
+        Me.tableCV_PodcastEpisodes = CType(Me.Tables("CV_PodcastEpisodes"),CV_PodcastEpisodesDataTable)
         If (initTable = true) Then
             If (Not (Me.tableCV_PodcastEpisodes) Is Nothing) Then
                 Me.tableCV_PodcastEpisodes.InitVars
             End If
         End If
-        Me.tableCV_Resources = CType(MyBase.Tables("CV_Resources"),CV_ResourcesDataTable)
+        Me.tableCV_Resources = CType(Me.Tables("CV_Resources"),CV_ResourcesDataTable)
         If (initTable = true) Then
             If (Not (Me.tableCV_Resources) Is Nothing) Then
                 Me.tableCV_Resources.InitVars
             End If
         End If
-        Me.tableCV_Tags = CType(MyBase.Tables("CV_Tags"),CV_TagsDataTable)
+        Me.tableCV_Tags = CType(Me.Tables("CV_Tags"),CV_TagsDataTable)
         If (initTable = true) Then
             If (Not (Me.tableCV_Tags) Is Nothing) Then
                 Me.tableCV_Tags.InitVars
             End If
         End If
-        Me.tableCV_TagMaps = CType(MyBase.Tables("CV_TagMaps"),CV_TagMapsDataTable)
+        Me.tableCV_TagMaps = CType(Me.Tables("CV_TagMaps"),CV_TagMapsDataTable)
         If (initTable = true) Then
             If (Not (Me.tableCV_TagMaps) Is Nothing) Then
                 Me.tableCV_TagMaps.InitVars
             End If
         End If
-        Me.tableCV_AccessRatings = CType(MyBase.Tables("CV_AccessRatings"),CV_AccessRatingsDataTable)
+        Me.tableCV_AccessRatings = CType(Me.Tables("CV_AccessRatings"),CV_AccessRatingsDataTable)
         If (initTable = true) Then
             If (Not (Me.tableCV_AccessRatings) Is Nothing) Then
                 Me.tableCV_AccessRatings.InitVars
             End If
         End If
-        Me.tableCV_Lessons = CType(MyBase.Tables("CV_Lessons"),CV_LessonsDataTable)
+        Me.tableCV_Lessons = CType(Me.Tables("CV_Lessons"),CV_LessonsDataTable)
         If (initTable = true) Then
             If (Not (Me.tableCV_Lessons) Is Nothing) Then
                 Me.tableCV_Lessons.InitVars
             End If
         End If
-        Me.tableCV_LessonCategories = CType(MyBase.Tables("CV_LessonCategories"),CV_LessonCategoriesDataTable)
+        Me.tableCV_LessonCategories = CType(Me.Tables("CV_LessonCategories"),CV_LessonCategoriesDataTable)
         If (initTable = true) Then
             If (Not (Me.tableCV_LessonCategories) Is Nothing) Then
                 Me.tableCV_LessonCategories.InitVars
             End If
         End If
-        Me.tableCV_LessonContent = CType(MyBase.Tables("CV_LessonContent"),CV_LessonContentDataTable)
+        Me.tableCV_LessonContent = CType(Me.Tables("CV_LessonContent"),CV_LessonContentDataTable)
         If (initTable = true) Then
             If (Not (Me.tableCV_LessonContent) Is Nothing) Then
                 Me.tableCV_LessonContent.InitVars
             End If
         End If
-        Me.tableCV_RemoteResources = CType(MyBase.Tables("CV_RemoteResources"),CV_RemoteResourcesDataTable)
+        Me.tableCV_RemoteResources = CType(Me.Tables("CV_RemoteResources"),CV_RemoteResourcesDataTable)
         If (initTable = true) Then
             If (Not (Me.tableCV_RemoteResources) Is Nothing) Then
                 Me.tableCV_RemoteResources.InitVars
             End If
         End If
-        Me.tableVideoDetails = CType(MyBase.Tables("VideoDetails"),VideoDetailsDataTable)
+        Me.tableVideoDetails = CType(Me.Tables("VideoDetails"),VideoDetailsDataTable)
         If (initTable = true) Then
             If (Not (Me.tableVideoDetails) Is Nothing) Then
                 Me.tableVideoDetails.InitVars
             End If
         End If
-        Me.tableVideoChapters = CType(MyBase.Tables("VideoChapters"),VideoChaptersDataTable)
+        Me.tableVideoChapters = CType(Me.Tables("VideoChapters"),VideoChaptersDataTable)
         If (initTable = true) Then
             If (Not (Me.tableVideoChapters) Is Nothing) Then
                 Me.tableVideoChapters.InitVars
             End If
         End If
-        Me.tableVideoChapterSubtitles = CType(MyBase.Tables("VideoChapterSubtitles"),VideoChapterSubtitlesDataTable)
+        Me.tableVideoChapterSubtitles = CType(Me.Tables("VideoChapterSubtitles"),VideoChapterSubtitlesDataTable)
         If (initTable = true) Then
             If (Not (Me.tableVideoChapterSubtitles) Is Nothing) Then
                 Me.tableVideoChapterSubtitles.InitVars
             End If
         End If
-        Me.tableResources = CType(MyBase.Tables("Resources"),ResourcesDataTable)
+        Me.tableResources = CType(Me.Tables("Resources"),ResourcesDataTable)
         If (initTable = true) Then
             If (Not (Me.tableResources) Is Nothing) Then
                 Me.tableResources.InitVars
             End If
         End If
-        Me.tableImageFiles = CType(MyBase.Tables("ImageFiles"),ImageFilesDataTable)
+        Me.tableImageFiles = CType(Me.Tables("ImageFiles"),ImageFilesDataTable)
         If (initTable = true) Then
             If (Not (Me.tableImageFiles) Is Nothing) Then
                 Me.tableImageFiles.InitVars
             End If
         End If
-        Me.tableTags = CType(MyBase.Tables("Tags"),TagsDataTable)
+        Me.tableTags = CType(Me.Tables("Tags"),TagsDataTable)
         If (initTable = true) Then
             If (Not (Me.tableTags) Is Nothing) Then
                 Me.tableTags.InitVars
             End If
         End If
-        Me.tableDrive = CType(MyBase.Tables("Drive"),DriveDataTable)
+        Me.tableDrive = CType(Me.Tables("Drive"),DriveDataTable)
         If (initTable = true) Then
             If (Not (Me.tableDrive) Is Nothing) Then
                 Me.tableDrive.InitVars
             End If
         End If
-        Me.tableHomeCache = CType(MyBase.Tables("HomeCache"),HomeCacheDataTable)
+        Me.tableHomeCache = CType(Me.Tables("HomeCache"),HomeCacheDataTable)
         If (initTable = true) Then
             If (Not (Me.tableHomeCache) Is Nothing) Then
                 Me.tableHomeCache.InitVars
             End If
         End If
-        Me.tableLocalCache = CType(MyBase.Tables("LocalCache"),LocalCacheDataTable)
+        Me.tableLocalCache = CType(Me.Tables("LocalCache"),LocalCacheDataTable)
         If (initTable = true) Then
             If (Not (Me.tableLocalCache) Is Nothing) Then
                 Me.tableLocalCache.InitVars
@@ -533,6 +734,12 @@ Partial Public Class ElvaRiaVideo
         Me.Relations.Add(Me.relationCV_VideosCV_TagMaps)
         Me.relationCV_TagsCV_TagMaps = New Global.System.Data.DataRelation("CV_TagsCV_TagMaps", New Global.System.Data.DataColumn() {Me.tableCV_Tags.IDColumn}, New Global.System.Data.DataColumn() {Me.tableCV_TagMaps.TagIDColumn}, false)
         Me.Relations.Add(Me.relationCV_TagsCV_TagMaps)
+    End Sub
+
+    Private Sub SchemaChanged(ByVal sender As Object, ByVal e As Global.System.ComponentModel.CollectionChangeEventArgs)
+        If (e.Action = Global.System.ComponentModel.CollectionChangeAction.Remove) Then
+            Me.InitVars
+        End If
     End Sub
 
     Public Delegate Sub CV_CategoriesRowChangeEventHandler(ByVal sender As Object, ByVal e As CV_CategoriesRowChangeEvent)
@@ -1617,6 +1824,8 @@ Partial Public Class ElvaRiaVideo
             Me.columnID.AutoIncrementStep = -1
             Me.columnID.AllowDBNull = false
             Me.columnID.Unique = true
+            Me.columnExists.DefaultValue = CType(0,Integer)
+            Me.columnSeriesID.DefaultValue = CType(0,Integer)
         End Sub
 
         Public Function NewCV_VideosRow() As CV_VideosRow
@@ -1659,6 +1868,7 @@ Partial Public Class ElvaRiaVideo
     '''<summary>
     '''Represents strongly named DataRow class.
     '''</summary>
+    <Global.System.Diagnostics.DebuggerStepThrough()>  _
     Partial Public Class CV_VideosRow
         Inherits Global.System.Data.DataRow
 
@@ -1669,7 +1879,7 @@ Partial Public Class ElvaRiaVideo
             Me.tableCV_Videos = CType(Me.Table,CV_VideosDataTable)
         End Sub
 
-        Public Property ID() As Integer
+        Public Property ID As Integer
             Get
                 Return CType(Me(Me.tableCV_Videos.IDColumn),Integer)
             End Get
@@ -1678,7 +1888,7 @@ Partial Public Class ElvaRiaVideo
             End Set
         End Property
 
-        Public Property CategoryID() As Integer
+        Public Property CategoryID As Integer
             Get
                 If Me.IsCategoryIDNull Then
                     Return -1
@@ -1691,7 +1901,7 @@ Partial Public Class ElvaRiaVideo
             End Set
         End Property
 
-        Public Property VideoTitle() As String
+        Public Property VideoTitle As String
             Get
                 If Me.IsVideoTitleNull Then
                     Return ""
@@ -1704,7 +1914,7 @@ Partial Public Class ElvaRiaVideo
             End Set
         End Property
 
-        Public Property CoverImageFile() As String
+        Public Property CoverImageFile As String
             Get
                 If Me.IsCoverImageFileNull Then
                     Return ""
@@ -1717,12 +1927,12 @@ Partial Public Class ElvaRiaVideo
             End Set
         End Property
 
-        Public Property Duration() As String
+        Public Property Duration As String
             Get
                 Try 
                     Return CType(Me(Me.tableCV_Videos.DurationColumn),String)
                 Catch e As Global.System.InvalidCastException
-                    Throw New Global.System.Data.StrongTypingException("The value for column 'Duration' in table 'CV_Videos' is DBNull.", e)
+                    Throw New Global.System.Data.StrongTypingException("Cannot get value because it is DBNull.", e)
                 End Try
             End Get
             Set
@@ -1730,7 +1940,7 @@ Partial Public Class ElvaRiaVideo
             End Set
         End Property
 
-        Public Property ProdYear() As String
+        Public Property ProdYear As String
             Get
                 If Me.IsProdYearNull Then
                     Return ""
@@ -1743,7 +1953,7 @@ Partial Public Class ElvaRiaVideo
             End Set
         End Property
 
-        Public Property Producer() As String
+        Public Property Producer As String
             Get
                 If Me.IsProducerNull Then
                     Return ""
@@ -1756,7 +1966,7 @@ Partial Public Class ElvaRiaVideo
             End Set
         End Property
 
-        Public Property ItemCode() As String
+        Public Property ItemCode As String
             Get
                 If Me.IsItemCodeNull Then
                     Return ""
@@ -1769,7 +1979,7 @@ Partial Public Class ElvaRiaVideo
             End Set
         End Property
 
-        Public Property Distributor() As String
+        Public Property Distributor As String
             Get
                 If Me.IsDistributorNull Then
                     Return ""
@@ -1782,7 +1992,7 @@ Partial Public Class ElvaRiaVideo
             End Set
         End Property
 
-        Public Property Description() As String
+        Public Property Description As String
             Get
                 If Me.IsDescriptionNull Then
                     Return ""
@@ -1795,7 +2005,7 @@ Partial Public Class ElvaRiaVideo
             End Set
         End Property
 
-        Public Property Exists() As Integer
+        Public Property Exists As Integer
             Get
                 If Me.IsExistsNull Then
                     Return 0
@@ -1808,7 +2018,7 @@ Partial Public Class ElvaRiaVideo
             End Set
         End Property
 
-        Public Property GradeLevel() As String
+        Public Property GradeLevel As String
             Get
                 If Me.IsGradeLevelNull Then
                     Return ""
@@ -1821,7 +2031,7 @@ Partial Public Class ElvaRiaVideo
             End Set
         End Property
 
-        Public Property LocationRef() As Long
+        Public Property LocationRef As Long
             Get
                 If Me.IsLocationRefNull Then
                     Return -1
@@ -1834,7 +2044,7 @@ Partial Public Class ElvaRiaVideo
             End Set
         End Property
 
-        Public Property LicenseKey() As String
+        Public Property LicenseKey As String
             Get
                 If Me.IsLicenseKeyNull Then
                     Return ""
@@ -1847,7 +2057,7 @@ Partial Public Class ElvaRiaVideo
             End Set
         End Property
 
-        Public Property _Protected() As Integer
+        Public Property _Protected As Integer
             Get
                 If Me.Is_ProtectedNull Then
                     Return -1
@@ -1860,7 +2070,7 @@ Partial Public Class ElvaRiaVideo
             End Set
         End Property
 
-        Public Property ProtectedKey() As String
+        Public Property ProtectedKey As String
             Get
                 If Me.IsProtectedKeyNull Then
                     Return ""
@@ -1873,7 +2083,7 @@ Partial Public Class ElvaRiaVideo
             End Set
         End Property
 
-        Public Property Attributes() As Integer
+        Public Property Attributes As Integer
             Get
                 If Me.IsAttributesNull Then
                     Return 0
@@ -1886,7 +2096,7 @@ Partial Public Class ElvaRiaVideo
             End Set
         End Property
 
-        Public Property ObjectTypeID() As Integer
+        Public Property ObjectTypeID As Integer
             Get
                 If Me.IsObjectTypeIDNull Then
                     Return -1
@@ -1899,7 +2109,7 @@ Partial Public Class ElvaRiaVideo
             End Set
         End Property
 
-        Public Property Publisher() As String
+        Public Property Publisher As String
             Get
                 If Me.IsPublisherNull Then
                     Return ""
@@ -1912,7 +2122,7 @@ Partial Public Class ElvaRiaVideo
             End Set
         End Property
 
-        Public Property Source() As String
+        Public Property Source As String
             Get
                 If Me.IsSourceNull Then
                     Return ""
@@ -1925,7 +2135,7 @@ Partial Public Class ElvaRiaVideo
             End Set
         End Property
 
-        Public Property IntendedAudienceValue() As Integer
+        Public Property IntendedAudienceValue As Integer
             Get
                 If Me.IsIntendedAudienceValueNull Then
                     Return 0
@@ -1938,7 +2148,7 @@ Partial Public Class ElvaRiaVideo
             End Set
         End Property
 
-        Public Property AudienceRatingID() As Integer
+        Public Property AudienceRatingID As Integer
             Get
                 If Me.IsAudienceRatingIDNull Then
                     Return 0
@@ -1951,7 +2161,7 @@ Partial Public Class ElvaRiaVideo
             End Set
         End Property
 
-        Public Property PermissionValue() As Integer
+        Public Property PermissionValue As Integer
             Get
                 If Me.IsPermissionValueNull Then
                     Return 0
@@ -1964,7 +2174,7 @@ Partial Public Class ElvaRiaVideo
             End Set
         End Property
 
-        Public Property SourceURL() As String
+        Public Property SourceURL As String
             Get
                 If Me.IsSourceURLNull Then
                     Return ""
@@ -1977,7 +2187,7 @@ Partial Public Class ElvaRiaVideo
             End Set
         End Property
 
-        Public Property CopyrightNotice() As String
+        Public Property CopyrightNotice As String
             Get
                 If Me.IsCopyrightNoticeNull Then
                     Return ""
@@ -1990,7 +2200,7 @@ Partial Public Class ElvaRiaVideo
             End Set
         End Property
 
-        Public Property GlobalID() As Integer
+        Public Property GlobalID As Integer
             Get
                 If Me.IsGlobalIDNull Then
                     Return -1
@@ -2003,7 +2213,7 @@ Partial Public Class ElvaRiaVideo
             End Set
         End Property
 
-        Public Property Exportable() As Integer
+        Public Property Exportable As Integer
             Get
                 If Me.IsExportableNull Then
                     Return 1
@@ -2016,7 +2226,7 @@ Partial Public Class ElvaRiaVideo
             End Set
         End Property
 
-        Public Property HomeURL() As String
+        Public Property HomeURL As String
             Get
                 If Me.IsHomeURLNull Then
                     Return ""
@@ -2029,7 +2239,7 @@ Partial Public Class ElvaRiaVideo
             End Set
         End Property
 
-        Public Property HomeEmbeddedLink() As String
+        Public Property HomeEmbeddedLink As String
             Get
                 If Me.IsHomeEmbeddedLinkNull Then
                     Return ""
@@ -2042,7 +2252,7 @@ Partial Public Class ElvaRiaVideo
             End Set
         End Property
 
-        Public Property HomeID() As Integer
+        Public Property HomeID As Integer
             Get
                 If Me.IsHomeIDNull Then
                     Return 0
@@ -2055,7 +2265,7 @@ Partial Public Class ElvaRiaVideo
             End Set
         End Property
 
-        Public Property HomeStatus() As Integer
+        Public Property HomeStatus As Integer
             Get
                 If Me.IsHomeStatusNull Then
                     Return 0
@@ -2068,12 +2278,12 @@ Partial Public Class ElvaRiaVideo
             End Set
         End Property
 
-        Public Property BroadcastDateTime() As Date
+        Public Property BroadcastDateTime As Date
             Get
                 Try 
                     Return CType(Me(Me.tableCV_Videos.BroadcastDateTimeColumn),Date)
                 Catch e As Global.System.InvalidCastException
-                    Throw New Global.System.Data.StrongTypingException("The value for column 'BroadcastDateTime' in table 'CV_Videos' is DBNull.", e)
+                    Throw New Global.System.Data.StrongTypingException("Cannot get value because it is DBNull.", e)
                 End Try
             End Get
             Set
@@ -2081,7 +2291,7 @@ Partial Public Class ElvaRiaVideo
             End Set
         End Property
 
-        Public Property SeriesID() As Integer
+        Public Property SeriesID As Integer
             Get
                 If Me.IsSeriesIDNull Then
                     Return 0
@@ -2094,7 +2304,7 @@ Partial Public Class ElvaRiaVideo
             End Set
         End Property
 
-        Public Property CV_CategoriesRow() As CV_CategoriesRow
+        Public Property CV_CategoriesRow As CV_CategoriesRow
             Get
                 Return CType(Me.GetParentRow(Me.Table.ParentRelations("CV_CategoriesCV_Videos")),CV_CategoriesRow)
             End Get
@@ -2103,7 +2313,7 @@ Partial Public Class ElvaRiaVideo
             End Set
         End Property
 
-        Public Property CV_SeriesRow() As CV_SeriesRow
+        Public Property CV_SeriesRow As CV_SeriesRow
             Get
                 Return CType(Me.GetParentRow(Me.Table.ParentRelations("CV_SeriesCV_Videos")),CV_SeriesRow)
             End Get
@@ -5628,6 +5838,7 @@ Partial Public Class ElvaRiaVideo
             End Set
         End Property
 
+        <Global.System.Diagnostics.DebuggerNonUserCodeAttribute()>  _
         Public Property CV_VideosRow() As CV_VideosRow
             Get
                 Return CType(Me.GetParentRow(Me.Table.ParentRelations("CV_VideosCV_TagMaps")),CV_VideosRow)
@@ -5637,6 +5848,7 @@ Partial Public Class ElvaRiaVideo
             End Set
         End Property
 
+        <Global.System.Diagnostics.DebuggerNonUserCodeAttribute()>  _
         Public Property CV_TagsRow() As CV_TagsRow
             Get
                 Return CType(Me.GetParentRow(Me.Table.ParentRelations("CV_TagsCV_TagMaps")),CV_TagsRow)
@@ -5646,18 +5858,22 @@ Partial Public Class ElvaRiaVideo
             End Set
         End Property
 
+        <Global.System.Diagnostics.DebuggerNonUserCodeAttribute()>  _
         Public Function IsTagIDNull() As Boolean
             Return Me.IsNull(Me.tableCV_TagMaps.TagIDColumn)
         End Function
 
+        <Global.System.Diagnostics.DebuggerNonUserCodeAttribute()>  _
         Public Sub SetTagIDNull()
             Me(Me.tableCV_TagMaps.TagIDColumn) = Global.System.Convert.DBNull
         End Sub
 
+        <Global.System.Diagnostics.DebuggerNonUserCodeAttribute()>  _
         Public Function IsVideoIDNull() As Boolean
             Return Me.IsNull(Me.tableCV_TagMaps.VideoIDColumn)
         End Function
 
+        <Global.System.Diagnostics.DebuggerNonUserCodeAttribute()>  _
         Public Sub SetVideoIDNull()
             Me(Me.tableCV_TagMaps.VideoIDColumn) = Global.System.Convert.DBNull
         End Sub
@@ -5667,6 +5883,7 @@ Partial Public Class ElvaRiaVideo
     '''<summary>
     '''Row event argument class
     '''</summary>
+    <Global.System.Diagnostics.DebuggerStepThrough()>  _
     Public Class CV_TagMapsRowChangeEvent
         Inherits Global.System.EventArgs
 
@@ -5674,18 +5891,21 @@ Partial Public Class ElvaRiaVideo
 
         Private eventAction As Global.System.Data.DataRowAction
 
+        <Global.System.Diagnostics.DebuggerNonUserCodeAttribute()>  _
         Public Sub New(ByVal row As CV_TagMapsRow, ByVal action As Global.System.Data.DataRowAction)
             MyBase.New
             Me.eventRow = row
             Me.eventAction = action
         End Sub
 
+        <Global.System.Diagnostics.DebuggerNonUserCodeAttribute()>  _
         Public ReadOnly Property Row() As CV_TagMapsRow
             Get
                 Return Me.eventRow
             End Get
         End Property
 
+        <Global.System.Diagnostics.DebuggerNonUserCodeAttribute()>  _
         Public ReadOnly Property Action() As Global.System.Data.DataRowAction
             Get
                 Return Me.eventAction
