@@ -502,7 +502,7 @@ Partial Public Class MainForm
         pMonitor.Maximum = 100
     End Sub
 
-    Public Sub UpdateVideoTitle(title As String)
+    Public Sub UpdateVideoTitle(title As String) Implements ElvaRia.Components.MediaEditor.IProgressMonitor.UpdateVideoTitle
         'Update video title
         CvUiUtil.UpdateControlText(lblVideoTitleValue, title)
         CalbeVex.Instance().UpdateComponentTooltip(tlpVideoTitle, lblVideoTitleValue, title)
@@ -512,22 +512,22 @@ Partial Public Class MainForm
         Application.DoEvents()
     End Sub
 
-    Public Sub EnableStartMergeControl(toEnable As Boolean)
+    Public Sub EnableStartMergeControl(toEnable As Boolean) Implements IProgressMonitor.EnableStartMergeControl
         EnableControl(btnStartMerge, toEnable)
     End Sub
 
-    Public Sub EnableStopMergeControl(toEnable As Boolean)
+    Public Sub EnableStopMergeControl(toEnable As Boolean) Implements IProgressMonitor.EnableStopMergeControl
         EnableControl(btnStopMerge, toEnable)
     End Sub
 
-    Public Sub ShowStartMergeControl()
+    Public Sub ShowStartMergeControl() Implements IProgressMonitor.ShowStartMergeControl
         'Hide stop button if it is visible
         CvUiUtil.UpdateControlVisiableStatus(btnStopMerge, False)
         EnableControl(btnStartMerge, True)
         CvUiUtil.UpdateControlVisiableStatus(btnStartMerge, True)
     End Sub
 
-    Public Sub ShowStopMergeControl()
+    Public Sub ShowStopMergeControl() Implements IProgressMonitor.ShowStopMergeControl
         'Hide start button if it is visible
         CvUiUtil.UpdateControlVisiableStatus(btnStartMerge, False)
         EnableControl(btnStopMerge, True)
@@ -549,7 +549,7 @@ Partial Public Class MainForm
         CvUiUtil.UpdateControlEnableStatus(ctrl, toEnable)
     End Sub
 
-    Public Sub UpdateMessage(msg As String, Optional ex As Exception = Nothing)
+    Public Sub UpdateMessage(msg As String, Optional ex As Exception = Nothing) Implements ElvaRia.Components.MediaEditor.IProgressMonitor.UpdateMessage
         CvUiUtil.UpdateControlText(lblMessageValue, msg)
         ' Same repaint reason as in UpdateVideoTitle. The message is also logged, with ex
         ' attached when given.

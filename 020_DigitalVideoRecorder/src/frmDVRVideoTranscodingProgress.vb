@@ -47,7 +47,7 @@ Public Class frmDVRVideoTranscodingProgress
         Application.DoEvents()
     End Sub
 
-    Public Sub UpdateVideoTitle(ByVal title As String)
+    Public Sub UpdateVideoTitle(ByVal title As String) Implements IProgressMonitor.UpdateVideoTitle
         lblVideoTitle.Text = title
         tlpVideoTitle.SetToolTip(lblVideoTitle, title)
         Application.DoEvents()
@@ -141,6 +141,19 @@ Public Class frmDVRVideoTranscodingProgress
             Return conversionProgress
         End Get
     End Property
+
+    ' The merge buttons belong to the chapter merge: this form has none.
+    Private Sub IProgressMonitor_UpdateMessage(ByVal msg As String, Optional ByVal ex As Exception = Nothing) Implements IProgressMonitor.UpdateMessage
+        UpdateMessage(msg)
+    End Sub
+    Private Sub IProgressMonitor_EnableStartMergeControl(ByVal toEnable As Boolean) Implements IProgressMonitor.EnableStartMergeControl
+    End Sub
+    Private Sub IProgressMonitor_EnableStopMergeControl(ByVal toEnable As Boolean) Implements IProgressMonitor.EnableStopMergeControl
+    End Sub
+    Private Sub IProgressMonitor_ShowStartMergeControl() Implements IProgressMonitor.ShowStartMergeControl
+    End Sub
+    Private Sub IProgressMonitor_ShowStopMergeControl() Implements IProgressMonitor.ShowStopMergeControl
+    End Sub
 #End Region
 
     Private Sub frmDVRVideoTranscodingProgress_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Activated

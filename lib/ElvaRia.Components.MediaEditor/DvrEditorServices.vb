@@ -75,6 +75,20 @@ Namespace ElvaRia.Components.MediaEditor
                 OnBar(Sub() _bar.Value = Math.Max(_bar.Minimum, Math.Min(_bar.Maximum, value)))
             End Set
         End Property
+
+        ' Messages, the video title and the merge buttons belong to the chapter merge: this monitor shows progress only.
+        Private Sub IProgressMonitor_UpdateMessage(ByVal msg As String, Optional ByVal ex As Exception = Nothing) Implements IProgressMonitor.UpdateMessage
+        End Sub
+        Private Sub IProgressMonitor_UpdateVideoTitle(ByVal title As String) Implements IProgressMonitor.UpdateVideoTitle
+        End Sub
+        Private Sub IProgressMonitor_EnableStartMergeControl(ByVal toEnable As Boolean) Implements IProgressMonitor.EnableStartMergeControl
+        End Sub
+        Private Sub IProgressMonitor_EnableStopMergeControl(ByVal toEnable As Boolean) Implements IProgressMonitor.EnableStopMergeControl
+        End Sub
+        Private Sub IProgressMonitor_ShowStartMergeControl() Implements IProgressMonitor.ShowStartMergeControl
+        End Sub
+        Private Sub IProgressMonitor_ShowStopMergeControl() Implements IProgressMonitor.ShowStopMergeControl
+        End Sub
     End Class
 
     ''' <summary>
@@ -105,6 +119,25 @@ Namespace ElvaRia.Components.MediaEditor
                 Next
             End Set
         End Property
+
+        Private Sub IProgressMonitor_UpdateMessage(ByVal msg As String, Optional ByVal ex As Exception = Nothing) Implements IProgressMonitor.UpdateMessage
+            _monitors.ForEach(Sub(m) m.UpdateMessage(msg, ex))
+        End Sub
+        Private Sub IProgressMonitor_UpdateVideoTitle(ByVal title As String) Implements IProgressMonitor.UpdateVideoTitle
+            _monitors.ForEach(Sub(m) m.UpdateVideoTitle(title))
+        End Sub
+        Private Sub IProgressMonitor_EnableStartMergeControl(ByVal toEnable As Boolean) Implements IProgressMonitor.EnableStartMergeControl
+            _monitors.ForEach(Sub(m) m.EnableStartMergeControl(toEnable))
+        End Sub
+        Private Sub IProgressMonitor_EnableStopMergeControl(ByVal toEnable As Boolean) Implements IProgressMonitor.EnableStopMergeControl
+            _monitors.ForEach(Sub(m) m.EnableStopMergeControl(toEnable))
+        End Sub
+        Private Sub IProgressMonitor_ShowStartMergeControl() Implements IProgressMonitor.ShowStartMergeControl
+            _monitors.ForEach(Sub(m) m.ShowStartMergeControl())
+        End Sub
+        Private Sub IProgressMonitor_ShowStopMergeControl() Implements IProgressMonitor.ShowStopMergeControl
+            _monitors.ForEach(Sub(m) m.ShowStopMergeControl())
+        End Sub
     End Class
 
     ''' <summary>
@@ -141,6 +174,20 @@ Namespace ElvaRia.Components.MediaEditor
                 RaiseEvent Changed(Me, EventArgs.Empty)
             End Set
         End Property
+
+        ' Messages, the video title and the merge buttons belong to the chapter merge: this monitor shows progress only.
+        Private Sub IProgressMonitor_UpdateMessage(ByVal msg As String, Optional ByVal ex As Exception = Nothing) Implements IProgressMonitor.UpdateMessage
+        End Sub
+        Private Sub IProgressMonitor_UpdateVideoTitle(ByVal title As String) Implements IProgressMonitor.UpdateVideoTitle
+        End Sub
+        Private Sub IProgressMonitor_EnableStartMergeControl(ByVal toEnable As Boolean) Implements IProgressMonitor.EnableStartMergeControl
+        End Sub
+        Private Sub IProgressMonitor_EnableStopMergeControl(ByVal toEnable As Boolean) Implements IProgressMonitor.EnableStopMergeControl
+        End Sub
+        Private Sub IProgressMonitor_ShowStartMergeControl() Implements IProgressMonitor.ShowStartMergeControl
+        End Sub
+        Private Sub IProgressMonitor_ShowStopMergeControl() Implements IProgressMonitor.ShowStopMergeControl
+        End Sub
     End Class
 
     ''' <summary>

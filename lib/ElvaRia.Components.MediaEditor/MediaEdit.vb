@@ -511,6 +511,25 @@ Namespace ElvaRia.Components.MediaEditor
                 End Set
             End Property
 
+            Private Sub IProgressMonitor_UpdateMessage(ByVal msg As String, Optional ByVal ex As Exception = Nothing) Implements IProgressMonitor.UpdateMessage
+                _owner._target.UpdateMessage(msg, ex)
+            End Sub
+            Private Sub IProgressMonitor_UpdateVideoTitle(ByVal title As String) Implements IProgressMonitor.UpdateVideoTitle
+                _owner._target.UpdateVideoTitle(title)
+            End Sub
+            Private Sub IProgressMonitor_EnableStartMergeControl(ByVal toEnable As Boolean) Implements IProgressMonitor.EnableStartMergeControl
+                _owner._target.EnableStartMergeControl(toEnable)
+            End Sub
+            Private Sub IProgressMonitor_EnableStopMergeControl(ByVal toEnable As Boolean) Implements IProgressMonitor.EnableStopMergeControl
+                _owner._target.EnableStopMergeControl(toEnable)
+            End Sub
+            Private Sub IProgressMonitor_ShowStartMergeControl() Implements IProgressMonitor.ShowStartMergeControl
+                _owner._target.ShowStartMergeControl()
+            End Sub
+            Private Sub IProgressMonitor_ShowStopMergeControl() Implements IProgressMonitor.ShowStopMergeControl
+                _owner._target.ShowStopMergeControl()
+            End Sub
+
             Public ReadOnly Property Fraction As Double
                 Get
                     If Maximum <= Minimum Then Return 0

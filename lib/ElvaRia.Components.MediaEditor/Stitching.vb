@@ -46,7 +46,8 @@ Namespace ElvaRia.Components.MediaEditor
     ''' <summary>
     ''' Turns a chapter in a format the stitcher can't join into an MP4 (H.264/AAC) with FFmpeg
     ''' (ffmpeg.exe beside the program, else on the PATH), reporting progress to the owner's
-    ''' IProgressMonitor and writing FFmpeg's output to a log file.
+    ''' IProgressMonitor (the value, and the message when it fails) and writing FFmpeg's output to a
+    ''' log file.
     ''' </summary>
     Public Class VideoTranscoder
         Private ReadOnly _monitor As IProgressMonitor
@@ -89,6 +90,7 @@ Namespace ElvaRia.Components.MediaEditor
                     End If
                     If p.ExitCode <> 0 Then
                         errorMessage = String.Format("Failed to transcode the video {0}.", Path.GetFileName(inputFile))
+                        If _monitor IsNot Nothing Then _monitor.UpdateMessage(errorMessage)
                         Return False
                     End If
                 End Using
@@ -96,6 +98,7 @@ Namespace ElvaRia.Components.MediaEditor
                 Return True
             Catch ex As Exception
                 errorMessage = ex.Message
+                If _monitor IsNot Nothing Then _monitor.UpdateMessage(errorMessage, ex)
                 Return False
             End Try
         End Function

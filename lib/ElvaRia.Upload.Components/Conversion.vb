@@ -197,6 +197,20 @@ Namespace ElvaRia.Upload.Components.Conversion
                     If owner.Stopping Then converter.Stop()
                 End Set
             End Property
+
+            ' Messages, the video title and the merge buttons belong to the chapter merge: this monitor shows progress only.
+            Private Sub IProgressMonitor_UpdateMessage(ByVal msg As String, Optional ByVal ex As Exception = Nothing) Implements IProgressMonitor.UpdateMessage
+            End Sub
+            Private Sub IProgressMonitor_UpdateVideoTitle(ByVal title As String) Implements IProgressMonitor.UpdateVideoTitle
+            End Sub
+            Private Sub IProgressMonitor_EnableStartMergeControl(ByVal toEnable As Boolean) Implements IProgressMonitor.EnableStartMergeControl
+            End Sub
+            Private Sub IProgressMonitor_EnableStopMergeControl(ByVal toEnable As Boolean) Implements IProgressMonitor.EnableStopMergeControl
+            End Sub
+            Private Sub IProgressMonitor_ShowStartMergeControl() Implements IProgressMonitor.ShowStartMergeControl
+            End Sub
+            Private Sub IProgressMonitor_ShowStopMergeControl() Implements IProgressMonitor.ShowStopMergeControl
+            End Sub
         End Class
 
         Protected Overrides Sub Dispose(ByVal disposing As Boolean)

@@ -149,4 +149,18 @@ Public Class ChapterConcatenatorTests
                     End Sub)
     End Sub
 
+    <Fact>
+    Public Sub AFailedTranscodeShowsItsMessageOnTheFormThroughTheProgressMonitor()
+        Dim notAVideo = Path.GetTempFileName()
+        OnGuiThread(Sub()
+                        Using form As New MainForm()
+                            Dim output As String = Nothing, errorMessage As String = Nothing
+                            Assert.False(New ElvaRia.Components.MediaEditor.VideoTranscoder(form).TranscodeVideo(notAVideo, Nothing, output, errorMessage))
+                            Dim label = DirectCast(GetType(MainForm).GetProperty("lblMessageValue", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(form), Windows.Forms.Label)
+                            Assert.Equal(String.Format("Failed to transcode the video {0}.", Path.GetFileName(notAVideo)), label.Text)
+                        End Using
+                    End Sub)
+        File.Delete(notAVideo)
+    End Sub
+
 End Class

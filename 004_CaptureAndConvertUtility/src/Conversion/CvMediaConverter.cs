@@ -82,6 +82,14 @@ namespace CaptureAndConvertUtility.Conversion
             get { return _maximum; }
             set { _maximum = value; }
         }
+
+        // Messages, the video title and the merge buttons belong to the chapter merge: this worker reports progress only.
+        void IProgressMonitor.UpdateMessage(string msg, Exception ex) { }
+        void IProgressMonitor.UpdateVideoTitle(string title) { }
+        void IProgressMonitor.EnableStartMergeControl(bool toEnable) { }
+        void IProgressMonitor.EnableStopMergeControl(bool toEnable) { }
+        void IProgressMonitor.ShowStartMergeControl() { }
+        void IProgressMonitor.ShowStopMergeControl() { }
         #endregion
 
         public string ProfileFilePath
