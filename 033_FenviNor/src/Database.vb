@@ -38,15 +38,19 @@ Public Class Database
     End Sub
 
     ''' <summary>
-    ''' Loads the rows of sql into table tableName of ds, returns the number of rows added.
+    ''' Loads the rows of sql into table tableName of ds, returns the number of rows added. values
+    ''' fill the ? placeholders of sql in order.
     ''' </summary>
-    Public Function Fill(ByRef ds As DataSet, ByVal tableName As String, ByVal sql As String) As Integer
+    Public Function Fill(ByRef ds As DataSet, ByVal tableName As String, ByVal sql As String, ByVal ParamArray values() As Object) As Integer
         If Me.isDisposed Then
             Throw New ObjectDisposedException(Me.GetType().Name)
         End If
         Try
             OpenConnection()
             Using adp As New OleDbDataAdapter(sql, hdlDataConn)
+                For Each value In values
+                    adp.SelectCommand.Parameters.AddWithValue("?", value)
+                Next
                 Return adp.Fill(ds, tableName)
             End Using
         Finally

@@ -82,7 +82,7 @@ Namespace ElvaRia.Data.Local
 
         ''' <summary>The record's own row and its main items (chapters, audio, images, episodes, files).</summary>
         Public Sub LoadRecordBriefContent(ByVal recordId As Integer, ByVal objectType As ClkPackage.ObjectType)
-            Reload(RawData.CV_Videos, Function(row) CInt(row("ID")) = recordId, String.Format("SELECT * FROM CV_Videos WHERE ID={0};", recordId))
+            Reload(RawData.CV_Videos, Function(row) CInt(row("ID")) = recordId, "SELECT * FROM CV_Videos WHERE ID=?;", recordId)
             Select Case objectType
                 Case ClkPackage.ObjectType.Video
                     LoadVideoChapter(recordId)
@@ -93,7 +93,7 @@ Namespace ElvaRia.Data.Local
                 Case ClkPackage.ObjectType.PodcastEpisodes
                     LoadPodcastEpisode(recordId)
                 Case ClkPackage.ObjectType.LearningObject
-                    Reload(RawData.CV_LearningObjectFiles, Function(row) CInt(row("LearningObjectID")) = recordId, String.Format("SELECT * FROM CV_LearningObjectFiles WHERE LearningObjectID={0};", recordId))
+                    Reload(RawData.CV_LearningObjectFiles, Function(row) CInt(row("LearningObjectID")) = recordId, "SELECT * FROM CV_LearningObjectFiles WHERE LearningObjectID=?;", recordId)
             End Select
         End Sub
 
@@ -101,7 +101,7 @@ Namespace ElvaRia.Data.Local
         Public Sub LoadRecordContent(ByVal recordId As Integer, ByVal objectType As ClkPackage.ObjectType)
             LoadRecordBriefContent(recordId, objectType)
             LoadResource(recordId)
-            Reload(RawData.CV_TagMaps, Function(row) CInt(row("VideoID")) = recordId, String.Format("SELECT * FROM CV_TagMaps WHERE VideoID={0};", recordId))
+            Reload(RawData.CV_TagMaps, Function(row) CInt(row("VideoID")) = recordId, "SELECT * FROM CV_TagMaps WHERE VideoID=?;", recordId)
             Reload(RawData.CV_Tags, Function(row) True, "SELECT * FROM CV_Tags;")
         End Sub
 
@@ -115,34 +115,34 @@ Namespace ElvaRia.Data.Local
         End Sub
 
         Public Sub LoadVideoChapter(ByVal recordId As Integer)
-            Reload(RawData.CV_VideoChapters, Function(row) CInt(row("VideoID")) = recordId, String.Format("SELECT * FROM CV_VideoChapters WHERE VideoID={0};", recordId))
+            Reload(RawData.CV_VideoChapters, Function(row) CInt(row("VideoID")) = recordId, "SELECT * FROM CV_VideoChapters WHERE VideoID=?;", recordId)
         End Sub
 
         Public Sub LoadAudioChapter(ByVal recordId As Integer)
-            Reload(RawData.CV_AudioChapters, Function(row) CInt(row("AudioID")) = recordId, String.Format("SELECT * FROM CV_AudioChapters WHERE AudioID={0};", recordId))
+            Reload(RawData.CV_AudioChapters, Function(row) CInt(row("AudioID")) = recordId, "SELECT * FROM CV_AudioChapters WHERE AudioID=?;", recordId)
         End Sub
 
         Public Sub LoadImageFile(ByVal recordId As Integer)
-            Reload(RawData.CV_ImageFiles, Function(row) CInt(row("ImageID")) = recordId, String.Format("SELECT * FROM CV_ImageFiles WHERE ImageID={0};", recordId))
+            Reload(RawData.CV_ImageFiles, Function(row) CInt(row("ImageID")) = recordId, "SELECT * FROM CV_ImageFiles WHERE ImageID=?;", recordId)
         End Sub
 
         Public Sub LoadPodcastEpisode(ByVal channelId As Integer)
-            Reload(RawData.CV_PodcastEpisodes, Function(row) CInt(row("VideoID")) = channelId, String.Format("SELECT * FROM CV_PodcastEpisodes WHERE VideoID={0};", channelId))
+            Reload(RawData.CV_PodcastEpisodes, Function(row) CInt(row("VideoID")) = channelId, "SELECT * FROM CV_PodcastEpisodes WHERE VideoID=?;", channelId)
         End Sub
 
         Public Sub LoadResource(ByVal recordId As Integer)
-            Reload(RawData.CV_Resources, Function(row) CInt(row("VideoID")) = recordId, String.Format("SELECT * FROM CV_Resources WHERE VideoID={0};", recordId))
+            Reload(RawData.CV_Resources, Function(row) CInt(row("VideoID")) = recordId, "SELECT * FROM CV_Resources WHERE VideoID=?;", recordId)
         End Sub
 
         Public Sub LoadResourceItem(ByVal resourceId As Integer)
-            Reload(RawData.CV_Resources, Function(row) CInt(row("ID")) = resourceId, String.Format("SELECT * FROM CV_Resources WHERE ID={0};", resourceId))
+            Reload(RawData.CV_Resources, Function(row) CInt(row("ID")) = resourceId, "SELECT * FROM CV_Resources WHERE ID=?;", resourceId)
         End Sub
 
         ''' <summary>Drops the rows that match from the table and reads them again from the database.</summary>
-        Private Sub Reload(ByVal table As DataTable, ByVal match As Func(Of DataRow, Boolean), ByVal sql As String)
+        Private Sub Reload(ByVal table As DataTable, ByVal match As Func(Of DataRow, Boolean), ByVal sql As String, ByVal ParamArray values() As Object)
             Dim fresh As New DataSet()
             Using conn As New Database(DatabaseFilePath)
-                conn.Fill(fresh, table.TableName, sql)
+                conn.Fill(fresh, table.TableName, sql, values)
             End Using
             For Each row As DataRow In table.Rows.Cast(Of DataRow)().Where(Function(r) r.RowState <> DataRowState.Deleted AndAlso match(r)).ToList()
                 table.Rows.Remove(row)
@@ -156,10 +156,11 @@ Namespace ElvaRia.Data.Local
         Private Sub ReloadColumn(ByVal recordId As Integer, ByVal columnName As String)
             Dim row As DataRow = FindRow(RawData.CV_Videos, recordId)
             If row Is Nothing Then Return
+            Dim fresh As New DataSet()
             Using conn As New Database(DatabaseFilePath)
-                Dim value As Object = conn.ExecuteScalar(String.Format("SELECT [{0}] FROM CV_Videos WHERE ID={1};", columnName, recordId))
-                row(columnName) = If(value, DBNull.Value)
+                conn.Fill(fresh, "CV_Videos", String.Format("SELECT [{0}] FROM CV_Videos WHERE ID=?;", columnName), recordId)
             End Using
+            row(columnName) = If(fresh.Tables(0).Rows.Count = 0, DBNull.Value, fresh.Tables(0).Rows(0)(0))
             row.AcceptChanges()
         End Sub
 

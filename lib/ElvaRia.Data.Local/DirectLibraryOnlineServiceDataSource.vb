@@ -39,7 +39,7 @@ Namespace ElvaRia.Data.Local
             RawData.CV_Videos.Clear()
             RawData.CV_Categories.Clear()
             Db.Fill(RawData, RawData.CV_Categories.TableName, "SELECT * FROM CV_Categories ORDER BY ID")
-            Db.Fill(RawData, RawData.CV_Videos.TableName, String.Format("SELECT * FROM CV_Videos WHERE ObjectTypeID = {0}{1} ORDER BY ID", CInt(objectType), If(activeOnly, " AND (Exists IS NULL OR Exists <> 0)", String.Empty)))
+            Db.Fill(RawData, RawData.CV_Videos.TableName, String.Format("SELECT * FROM CV_Videos WHERE ObjectTypeID = ?{0} ORDER BY ID", If(activeOnly, " AND (Exists IS NULL OR Exists <> 0)", String.Empty)), CInt(objectType))
         End Sub
 
         ''' <summary>
@@ -60,22 +60,22 @@ Namespace ElvaRia.Data.Local
             LoadVideoChapters(recordId)
             LoadAudioChapters(recordId)
             RemoveRows(RawData.CV_Resources, "VideoID", recordId)
-            Db.Fill(RawData, RawData.CV_Resources.TableName, "SELECT * FROM CV_Resources WHERE VideoID = " & recordId)
+            Db.Fill(RawData, RawData.CV_Resources.TableName, "SELECT * FROM CV_Resources WHERE VideoID = ?", recordId)
         End Sub
 
         Public Sub LoadVideoChapters(ByVal recordId As Integer)
             RemoveRows(RawData.CV_VideoChapters, "VideoID", recordId)
-            Db.Fill(RawData, RawData.CV_VideoChapters.TableName, "SELECT * FROM CV_VideoChapters WHERE VideoID = " & recordId & " ORDER BY ChapterNumber")
+            Db.Fill(RawData, RawData.CV_VideoChapters.TableName, "SELECT * FROM CV_VideoChapters WHERE VideoID = ? ORDER BY ChapterNumber", recordId)
         End Sub
 
         Public Sub LoadAudioChapters(ByVal recordId As Integer)
             RemoveRows(RawData.CV_AudioChapters, "VideoID", recordId)
-            Db.Fill(RawData, RawData.CV_AudioChapters.TableName, "SELECT * FROM CV_AudioChapters WHERE VideoID = " & recordId & " ORDER BY ChapterNumber")
+            Db.Fill(RawData, RawData.CV_AudioChapters.TableName, "SELECT * FROM CV_AudioChapters WHERE VideoID = ? ORDER BY ChapterNumber", recordId)
         End Sub
 
         Public Sub LoadVideoChapter(ByVal chapterId As Integer)
             RemoveRows(RawData.CV_VideoChapters, "ID", chapterId)
-            Db.Fill(RawData, RawData.CV_VideoChapters.TableName, "SELECT * FROM CV_VideoChapters WHERE ID = " & chapterId)
+            Db.Fill(RawData, RawData.CV_VideoChapters.TableName, "SELECT * FROM CV_VideoChapters WHERE ID = ?", chapterId)
         End Sub
 
         Public Sub LoadResources()
@@ -88,7 +88,7 @@ Namespace ElvaRia.Data.Local
         ''' </summary>
         Public Function TryRefreshRecord(ByVal recordId As Integer) As Boolean
             RemoveRows(RawData.CV_Videos, "ID", recordId)
-            Return Db.Fill(RawData, RawData.CV_Videos.TableName, "SELECT * FROM CV_Videos WHERE ID = " & recordId) > 0
+            Return Db.Fill(RawData, RawData.CV_Videos.TableName, "SELECT * FROM CV_Videos WHERE ID = ?", recordId) > 0
         End Function
 
         Private Shared Sub RemoveRows(ByVal table As DataTable, ByVal column As String, ByVal value As Integer)
