@@ -142,8 +142,9 @@ Namespace ElvaRia.Components.MediaEditor.VideoConversion
     End Class
 
     ''' <summary>
-    ''' Converts each source file with the conversion graph CaptureAndConvert builds for it,
-    ''' reporting the graph's progress to the IProgressMonitor service.
+    ''' Converts each source file with the conversion graph CaptureAndConvert builds for it (with
+    ''' FFmpeg where it builds none for an MP4 or MP3 output), reporting the progress to the
+    ''' IProgressMonitor service.
     ''' </summary>
     Friend Class GraphVideoConverter
         Implements IVideoConverter
@@ -152,6 +153,7 @@ Namespace ElvaRia.Components.MediaEditor.VideoConversion
         Private ReadOnly outputType As VideoContainerType
         Private ReadOnly outputs As New List(Of String)
         Private currentGraph As ConvertGraph
+        Private ffmpegProcess As Process
         Private stopping As Boolean
 
         Public Event FatalError As EventHandler Implements IVideoConverter.FatalError
@@ -199,6 +201,14 @@ Namespace ElvaRia.Components.MediaEditor.VideoConversion
             Dim failure As Exception = Nothing
             Dim graph = GraphCreator.CreateConvertGraph(ctx.ApplicationSource, outputType, If(ctx.SplitPoints, New Long() {}), ctx.UseFrame,
                                                         If(ctx.EnabledSegments, New Boolean() {True}), source, ctx.TargetDirectory)
+            If graph Is Nothing Then
+                ' CaptureAndConvert has no graph for this source and output (a TS recording to MP4 or MP3).
+                If ctx.UseFrame OrElse (outputType <> VideoContainerType.MP4Part14 AndAlso outputType <> VideoContainerType.MP3) Then
+                    Throw New OperationFailedException(String.Format("There is no conversion of {0} to {1}.", Path.GetFileName(source), outputType))
+                End If
+                EncodeWithFFMpeg(ctx, source, index, count, monitor)
+                Return
+            End If
             currentGraph = graph
             Try
                 If Not String.IsNullOrEmpty(ctx.IndexPath) Then graph.IndexPath = ctx.IndexPath
@@ -227,6 +237,62 @@ Namespace ElvaRia.Components.MediaEditor.VideoConversion
             End Try
         End Sub
 
+        ''' <summary>
+        ''' Encodes each enabled segment (split points in 100 ns units) of the source with FFmpeg
+        ''' (ffmpeg.exe beside the program, else on the PATH) into H.264/AAC MP4 or MP3, one output a
+        ''' segment named as the graphs name theirs: target folder, base name, segment number, GUID.
+        ''' </summary>
+        Private Sub EncodeWithFFMpeg(ByVal ctx As ConversionContext, ByVal source As String, ByVal index As Integer, ByVal count As Integer, ByVal monitor As IProgressMonitor)
+            Dim local = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "ffmpeg.exe")
+            Dim ffmpeg = If(File.Exists(local), local, If(Environment.OSVersion.Platform = PlatformID.Win32NT, "ffmpeg.exe", "ffmpeg"))
+            Dim codecs = If(outputType = VideoContainerType.MP3, "-vn -c:a libmp3lame", "-c:v libx264 -pix_fmt yuv420p -c:a aac")
+            Dim splits = If(ctx.SplitPoints, New Long() {}).OrderBy(Function(p) p).ToArray()
+            Dim enabled = If(ctx.EnabledSegments, New Boolean() {True})
+            Dim inv = Globalization.CultureInfo.InvariantCulture
+            Dim segments = Enumerable.Range(0, splits.Length + 1).Where(Function(i) i < enabled.Length AndAlso enabled(i)).ToArray()
+            For k = 0 To segments.Length - 1
+                Dim i = segments(k)
+                If stopping Then Return
+                Dim start = If(i = 0, 0L, splits(i - 1))
+                Dim length = If(i < splits.Length, (splits(i) - start) / 10000000.0, 0.0)
+                Dim target = Path.Combine(ctx.TargetDirectory, Path.GetFileNameWithoutExtension(source)) & "-" & (i + 1) & "-" & Guid.NewGuid().ToString() &
+                             If(outputType = VideoContainerType.MP3, ".mp3", ".mp4")
+                Dim args = String.Format(inv, "-hide_banner -y -ss {0} -i ""{1}"" {2}{3} ""{4}""", start / 10000000.0, Escape(source),
+                                         If(length > 0, String.Format(inv, "-t {0} ", length), ""), codecs, Escape(target))
+                Dim errors As New Text.StringBuilder()
+                Try
+                    ffmpegProcess = Process.Start(New ProcessStartInfo(ffmpeg, args) With {.UseShellExecute = False, .RedirectStandardError = True, .CreateNoWindow = True})
+                Catch ex As Exception
+                    Throw New OperationFailedException("FFmpeg could not be started: " & ex.Message, ex)
+                End Try
+                Using ffmpegProcess
+                    Dim line = ffmpegProcess.StandardError.ReadLine()
+                    While line IsNot Nothing
+                        Dim m = Text.RegularExpressions.Regex.Match(line, "time=(\d+:\d+:\d+\.\d+)")
+                        If Not m.Success Then
+                            errors.AppendLine(line)
+                        ElseIf length > 0 Then
+                            ReportProgress(monitor, (index + (k + Math.Min(1.0, TimeSpan.Parse(m.Groups(1).Value).TotalSeconds / length)) / segments.Length) / count)
+                        End If
+                        line = ffmpegProcess.StandardError.ReadLine()
+                    End While
+                    ffmpegProcess.WaitForExit()
+                    If stopping Then Return
+                    If ffmpegProcess.ExitCode <> 0 Then
+                        Throw New OperationFailedException(String.Format("FFmpeg could not convert {0}:", Path.GetFileName(source)) & Environment.NewLine & errors.ToString())
+                    End If
+                End Using
+                outputs.Add(target)
+            Next
+            ReportProgress(monitor, (index + 1.0) / count)
+        End Sub
+
+        ''' <summary>The full name for FFmpeg's command line; Mono's argument parser takes "\\" as one backslash, so backslashes are doubled there.</summary>
+        Private Shared Function Escape(ByVal name As String) As String
+            name = Path.Combine(Environment.CurrentDirectory, name)
+            Return If(Environment.OSVersion.Platform = PlatformID.Win32NT, name, name.Replace("\", "\\"))
+        End Function
+
         Private Shared Sub ReportProgress(ByVal monitor As IProgressMonitor, ByVal fraction As Double)
             If monitor Is Nothing Then Return
             monitor.Value = monitor.Minimum + CInt(Math.Min(1.0, Math.Max(0.0, fraction)) * (monitor.Maximum - monitor.Minimum))
@@ -236,6 +302,10 @@ Namespace ElvaRia.Components.MediaEditor.VideoConversion
             stopping = True
             Dim graph = currentGraph
             If graph IsNot Nothing Then graph.Stop()
+            Try
+                If ffmpegProcess IsNot Nothing AndAlso Not ffmpegProcess.HasExited Then ffmpegProcess.Kill()
+            Catch ex As InvalidOperationException
+            End Try
         End Sub
 
         Public Sub Dispose() Implements IDisposable.Dispose
