@@ -168,6 +168,13 @@ Partial Public Class MainForm
         label.BackColor = Color.FromArgb(255, 228, 196)
         lastSubChannel = If(selectedSubChannel Is Nothing, Nothing, selectedSubChannel.SubChannelName)
         selectedSubChannel = sc
+        ' The channel's name, live preview icon and its recorder's free disk space head the recordings, which replace any search results.
+        pbLiveStream.Visible = sc.IsLiveStreamingEnabled()
+        lblSelectedChannel.Text = sc.SubChannelName
+        lblDiskSpace.Text = sc.GetDiskSpaceOnChannel()
+        channelLabel_Resize(lblSelectedChannel, EventArgs.Empty)
+        pnlSearchResults.Hide()
+        pnlSearchResults.SendToBack()
         transcodeQueueForAShowTable.TableModel.Rows.Clear()
         GetRecordedVideoFiles(sc)
     End Sub
@@ -232,8 +239,9 @@ Partial Public Class MainForm
 
 #Region "Shows of a recording and the conversion queue"
 
-    ''' <summary>Cells: submit icon, title, customer, status, progress, action, and an error icon for a failed show.</summary>
+    ''' <summary>Cells: submit icon, title, customer, status, progress, action, and an error icon for a failed show. A removed show gets no row.</summary>
     Private Sub AddRowToTranscodeQueueForAShowTable(ByVal tag As TCQTag)
+        If tag.VideoEditStatus = VideoEditingStatus.Removed Then Return
         Dim row As New Row()
         row.Tag = tag
         row.Cells.Add(New Cell(""))

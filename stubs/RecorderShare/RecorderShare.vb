@@ -1,8 +1,8 @@
 ' Stand-in for a 24-7 recorder PC as the 24-7 Manager reaches it over SMB: the TalmeNex share
 ' (config.xml, the channel tuning file, the subtitle search index in IndexCache) and the tuner's
-' capture share (24_7_Capture.xml and the recordings). It writes them under a folder of this
-' machine at the names the Manager's UNC paths get there (under Mono a "\\host\..." path is a
-' relative name), as the recorder would have written them.
+' capture share (24_7_Capture.xml, DiskSpace.xml and the recordings). It writes them under a
+' folder of this machine at the names the Manager's UNC paths get there (under Mono a
+' "\\host\..." path is a relative name), as the recorder would have written them.
 Imports System.IO
 Imports System.Text
 Imports System.Xml.Linq
@@ -94,6 +94,10 @@ Namespace RecorderShare
                 Next
                 index.Close()
                 programs.Save(Path.Combine(captureFolder, CalbeVex.CV247Constants.RECORDED_VIDEO_XML_FILE))
+                ' The recorder's note of its capture drive's free space (bytes), measured on this machine's drive.
+                Dim drive As New DriveInfo(captureFolder)
+                OBLETRA.Utility.CalbeVex.Instance().WriteXmlObject(New FileInfo(Path.Combine(captureFolder, "DiskSpace.xml")),
+                    New CalbeVex.HardDriveSpace(CAPTURE_FOLDER.Substring(0, 3), drive.TotalSize, drive.AvailableFreeSpace), GetType(CalbeVex.HardDriveSpace))
             Finally
                 Environment.CurrentDirectory = previous
             End Try

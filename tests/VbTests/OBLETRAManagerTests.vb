@@ -6,8 +6,8 @@ Imports XPTable.Models
 Imports Xunit
 
 ' 010's 24-7 Manager against a folder standing for a recorder's shares (two recordings, one with
-' subtitles): the start-up chain's listing, a show cut by splice points, the subtitle search and
-' the conversion queue.
+' subtitles): the start-up chain's listing, a show cut by splice points, the subtitle search,
+' the conversion queue, a show's export to MP4, Remove Show and the channel pick.
 Public Class OBLETRAManagerTests
     Implements IDisposable
 
@@ -80,6 +80,16 @@ Public Class OBLETRAManagerTests
         End Using
     End Function
 
+    ''' <summary>FFmpeg's or FFprobe's standard output for the arguments.</summary>
+    Private Shared Function Tool(ByVal name As String, ByVal arguments As String) As String
+        Using p = Process.Start(New ProcessStartInfo(name, arguments) With {.UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True})
+            p.StandardError.ReadToEndAsync()
+            Dim output = p.StandardOutput.ReadToEnd()
+            p.WaitForExit()
+            Return output
+        End Using
+    End Function
+
     <Fact>
     Public Sub RecordingsOfTheShareAreListed()
         Assert.Equal("ABC TV", host.SubChannelList(0).SubChannelName)
@@ -132,6 +142,51 @@ Public Class OBLETRAManagerTests
         Assert.Equal("Not Imported", second.Cells(3).Text)
         Dim saved = XElement.Load(host.GetLocal247CaptureXmlFileName(1)).Descendants("Edit").First(Function(e) e.@Title = "Second")
         Assert.Equal("0", saved.<EditStatus>.Value)
+    End Sub
+
+    <Fact>
+    Public Sub ShowOfATsRecordingIsExportedToMp4()
+        ' The recording as the recorder writes it, an MPEG-2 transport stream; the show is its 60-120 s chapter.
+        Dim recording = host.SubChannelList(0).CapturedShowList(0)
+        Dim ts = Path.Combine(folder, "recording.ts")
+        Tool("ffmpeg", "-v error -f lavfi -i testsrc=size=160x120:rate=25 -f lavfi -i sine -t 64 -c:v mpeg2video -c:a mp2 """ & ts & """")
+        File.Copy(ts, recording.FileName, True)
+        CutShow("Evening News")
+        Dim row = Table("transcodeQueueForAShowTable").TableModel.Rows(0)
+        Dim show = CType(row.Tag, TCQTag)
+        show.TransCodeMode = TCQTransCodeMode.MPEG4 Or TCQTransCodeMode.SaveFiles
+        show.TargetDirectory = folder
+        show.OutputFileNamePrefix = "Evening News"
+        show.OutputFileExtension = ".mp4"
+        Run("TranscodeVideo", row)
+        Dim mp4 = Path.Combine(folder, "Evening News.mp4")
+        Assert.True(File.Exists(mp4), show.ErrorMsg)
+        Assert.Equal("h264,aac", String.Join(",", Tool("ffprobe", "-v error -show_entries stream=codec_name -of csv=p=0 """ & mp4 & """").Split({vbLf}, StringSplitOptions.RemoveEmptyEntries)))
+        Assert.InRange(Double.Parse(Tool("ffprobe", "-v error -show_entries format=duration -of csv=p=0 """ & mp4 & """"), Globalization.CultureInfo.InvariantCulture), 3.5, 4.5)
+    End Sub
+
+    <Fact>
+    Public Sub RemovedShowStaysOutAfterRefresh()
+        CutShow("Evening News")
+        Dim shows = Table("transcodeQueueForAShowTable")
+        shows.FocusedCell = New CellPos(0, 1)
+        Run("RemoveShowToolStripMenuItem_Click", Nothing, EventArgs.Empty)
+        Table("editingQueueTable").FocusedCell = New CellPos(0, 0)
+        Run("tcqRefreshLabel_Click", Nothing, EventArgs.Empty)
+        Assert.Equal(0, shows.TableModel.Rows.Count)
+    End Sub
+
+    <Fact>
+    Public Sub ChannelClickAfterASearchShowsItsRecordings()
+        CType(Member("txtSearch2"), TextBox).Text = "bushfire"
+        Run("SearchSubtitle", "", Nothing)
+        Dim results = CType(Member("pnlSearchResults"), Panel)
+        Run("lblChannel_MouseClick", host.SubChannelList(0).ChannelLabel, Nothing)
+        ' The results panel is hidden behind the recordings (the form is not shown, so its Visible reads False anyway).
+        Assert.Equal(results.Parent.Controls.Count - 1, results.Parent.Controls.GetChildIndex(results))
+        Assert.Equal("ABC TV", CType(Member("lblSelectedChannel"), Label).Text)
+        Assert.Matches("^\([\d.,]+ GB Available\)$", CType(Member("lblDiskSpace"), Label).Text)
+        Assert.Equal(2, Table("editingQueueTable").TableModel.Rows.Count)
     End Sub
 
 End Class
