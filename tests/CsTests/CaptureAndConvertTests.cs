@@ -53,8 +53,9 @@ namespace CsTests
         [Fact]
         public void RegistryValueIsReadBackPerTuner()
         {
-            // 64-bit Windows always has the 32-bit view's WOW6432Node key; Mono's registry starts empty.
-            Microsoft.Win32.Registry.LocalMachine.CreateSubKey(Constants.REG_SUBKEY_ElvaRia).Close();
+            // As on a fresh registry, the ElvaRia key is missing until the first write creates it.
+            if (Environment.OSVersion.Platform != PlatformID.Win32NT)
+                Microsoft.Win32.Registry.LocalMachine.DeleteSubKeyTree(Constants.REG_SUBKEY_ElvaRia, false);
             DirectShowUtils.Instance().Init(ApplicationSource.CVService);
             RegistryEditor.Instance().Write((byte)3, "TestValue", "42");
             Assert.Equal("42", RegistryEditor.Instance().Read((byte)3, "TestValue"));
@@ -117,6 +118,15 @@ namespace CsTests
             for (int i = 0; i < 50 && graph.State != GraphState.Stopped; i++)
                 Thread.Sleep(20);
             Assert.Equal(GraphState.Stopped, graph.State);
+        }
+
+        [Fact]
+        public void RecorderSourceTakesTheRecorderTunerSearch()
+        {
+            // The capture program's source; with no tuner installed the search finds nothing.
+            CaptureDeviceFinder finder = new CaptureDeviceFinder();
+            finder.FindATuner(ApplicationSource.Recorder, 61, 1, 0, CV_TUNER.WINTV_HVR_2200);
+            Assert.Empty(finder.Devices);
         }
 
         [Fact]

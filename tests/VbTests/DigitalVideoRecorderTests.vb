@@ -74,6 +74,17 @@ Public Class DigitalVideoRecorderTests
     End Sub
 
     <Fact>
+    Public Sub LivePreviewGraphIsBuiltForTheRecorder()
+        ' As the tuner control renders its preview (CDVRRecordControl), on the DirectShow stand-in.
+        Dim preview As Graphs.CaptureGraph = GraphCreator.CreateSBESourceGraph(ApplicationSource.DVR, IntPtr.Zero, 1, TunerInput.SubChannelID)
+        preview.CaptureFilename = Path.Combine(Path.GetTempPath(), "T1_preview.sbe")
+        preview.Build()
+        preview.Start()
+        Assert.Equal(Graphs.GraphState.Running, preview.State)
+        preview.Stop()
+    End Sub
+
+    <Fact>
     Public Sub ChapterSplitPointsGiveOneSubtitleFilePerKeptChapter()
         Dim folder As String = Path.Combine(Path.GetTempPath(), "dvr_split_" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(folder)

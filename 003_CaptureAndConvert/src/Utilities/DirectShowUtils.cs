@@ -73,7 +73,6 @@ namespace CaptureAndConvert.Utilities
                 case ApplicationSource.CVCaptureOnly:
                 case ApplicationSource.CVCaptureAndConvert:
                 case ApplicationSource.CVCaptureAndCloudConvert:
-                case ApplicationSource.DVR:
                 case ApplicationSource.DvrCaptureAndEdit:
                 case ApplicationSource.DVRService:
                     return Constants.REG_SUBKEY_CV_DVR;

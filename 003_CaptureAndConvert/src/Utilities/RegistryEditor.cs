@@ -197,7 +197,7 @@ namespace CaptureAndConvert.Utilities
                         {
                             DirectShowUtils.HandleRecorderException(unchecked((int)(0x80004005)), string.Format("Could not open subkey: HKEY_LOCAL_MACHINE\\SOFTWARE!"));
                         }
-                        elvaRiaRegKey.CreateSubKey("ElvaRia");
+                        elvaRiaRegKey.CreateSubKey(Constants.REG_SUBKEY_ElvaRia.Substring("SOFTWARE".Length + 1));
                         // The handle to SOFTWARE is dropped here and the freshly created ElvaRia
                         // key is opened. The next step must run against ElvaRia, not against
                         // SOFTWARE.
