@@ -152,8 +152,8 @@ Public Class TunerCaptureDVB
             "ONID:" + ONID.ToString() + vbCrLf + _
             "TSID: " + TSID.ToString() + vbCrLf + _
             "SID: " + SID.ToString() + vbCrLf + _
-            "CaptureEPG:" + CaptureEPG + vbCrLf + _
-            "ShowSharingEnabled:" + ShowSharingEnabled + vbCrLf + _
+            "CaptureEPG:" & CaptureEPG & vbCrLf + _
+            "ShowSharingEnabled:" & ShowSharingEnabled & vbCrLf + _
             "IgnoreEPGScanError: " + IgnoreEPGScanError.ToString() + vbCrLf + _
             "NumberOfAttemptedRecordingErrors: " + NumberOfAttemptedRecordingErrors.ToString())
         ' Runs after the values are logged, so the log shows them even if building the schedule

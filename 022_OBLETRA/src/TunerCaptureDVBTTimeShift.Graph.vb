@@ -15,8 +15,7 @@ Namespace OBLETRA
 
                 Dim captureDevice As CaptureDevice = GetTunerDevice()
                 If IsNothing(captureDevice) Then
-                    Log("CaptureDevice has a null reference. return.")
-                    Return
+                    Throw New Exception("CaptureDevice has a null reference: tuner T" & TunerFriendlyID.ToString() & " (" & TunerName.ToString() & ") was not found.")
                 End If
 
                 If Not IsNothing(Me._hdSpaceDetector) Then

@@ -8,7 +8,7 @@ Imports AppModule.NamedPipes
 ''' The recording engine of the DVR record service. It polls the tuners' action queues
 ''' (T&lt;n&gt;_action.xml in the file watch folder) and runs each scheduled recording whose time
 ''' has come through the capture program (CV247CaptureCMD.exe), one process per recording: the
-''' program builds the tuner graph and reports "OBLETRA::IPCCreated" on the client pipe, the
+''' program builds the tuner graph and reports it running on the client pipe, the
 ''' engine then sends it the start command on the server pipe and, at the stop time, the stop
 ''' command, after which the program writes the outcome to the queue and exits.
 ''' </summary>
@@ -206,7 +206,7 @@ Public Class ServicesManager
   ''' </summary>
   Private Sub OnCaptureMessage(ByVal rec As Recording, ByVal msg As String)
     Log("Recording T" & rec.TunerFriendlyID.ToString() & " message: " & msg)
-    If msg = "OBLETRA::IPCCreated" Then
+    If msg = CalbeVex.Instance().GetIPCMessage(TunerWorkStates.Running) Then
       SendMessage(rec, String.Join("#", "ALROTIA::StartScheduleCapture", TunerActions.ScheduleCapture.ToString(),
                                    rec.Item.StartTimeValue().Ticks.ToString(), rec.Item.StopTimeValue().Ticks.ToString(), rec.CaptureFile))
     End If

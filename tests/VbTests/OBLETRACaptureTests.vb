@@ -43,6 +43,25 @@ Public Class OBLETRACaptureTests
     End Sub
 
     <Fact>
+    Public Sub RecordingSettingsAreLoggedAtInit()
+        Dim folder As String = Path.Combine(Path.GetTempPath(), "obletra_dvb_" & Guid.NewGuid().ToString("N"))
+        Dim capture As New TunerCaptureDVBT With {.TunerFriendlyID = 5, .CaptureEPG = True, .ShowSharingEnabled = True,
+                                                  .CaptureFileInfo = New FileInfo(Path.Combine(folder, "t5.ts")),
+                                                  .ServerPipeName = "obletra_test_" & Guid.NewGuid().ToString("N").Substring(0, 8),
+                                                  .LogFileName = Path.Combine(folder, "t5.log")}
+        capture.ClientPipeName = capture.ServerPipeName
+        Try
+            ' Without a 24-7 config the tuner schedule is missing, so Init ends after the settings are logged.
+            Record.Exception(Sub() capture.Init())
+        Finally
+            capture.ExitProcess()
+        End Try
+        Dim text As String = File.ReadAllText(capture.LogFileName)
+        Assert.Contains("CaptureEPG:True", text)
+        Assert.Contains("ShowSharingEnabled:True", text)
+    End Sub
+
+    <Fact>
     Public Sub DiskFullGraphEventStopsTheJob()
         Dim capture As New WatchedCapture()
         capture.GraphEvent(810, 0)
@@ -74,12 +93,37 @@ Public Class OBLETRACaptureTests
     End Sub
 
     <Fact>
+    Public Sub ServiceStartsTheRecordingOnceTheCaptureProgramRuns()
+        Dim received As New System.Collections.Concurrent.BlockingCollection(Of String)
+        Dim captureProgram As New AppModule.NamedPipes.CVPipeManager("obletra_test_" & Guid.NewGuid().ToString("N").Substring(0, 8))
+        AddHandler captureProgram.IPCMsgReceivedEvent, Sub(m) received.Add(m)
+        captureProgram.Initialize()
+        Dim recordingType As Type = GetType(ServicesManager).GetNestedType("Recording", Reflection.BindingFlags.NonPublic)
+        Dim rec As Object = Activator.CreateInstance(recordingType)
+        recordingType.GetField("ServerPipeName").SetValue(rec, captureProgram.PipeName)
+        recordingType.GetField("CaptureFile").SetValue(rec, "t7.wtv")
+        recordingType.GetField("Item").SetValue(rec, New TunerConfig.Tuner With {.StartTime = "2026-01-05T20:00:00", .StopTime = "2026-01-05T21:00:00"})
+        Dim onCaptureMessage As Reflection.MethodInfo = GetType(ServicesManager).GetMethod("OnCaptureMessage", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+        Dim msg As String = Nothing
+        Try
+            ' The pipe is up before the graph is built: nothing to start yet.
+            onCaptureMessage.Invoke(ServicesManager.Default, New Object() {rec, "OBLETRA::IPCCreated"})
+            Assert.False(received.TryTake(msg, 1000))
+            onCaptureMessage.Invoke(ServicesManager.Default, New Object() {rec, "OBLETRA::TunerWorkState#Running"})
+            Assert.True(received.TryTake(msg, 5000))
+            Assert.StartsWith("ALROTIA::StartScheduleCapture#ScheduleCapture#", msg)
+        Finally
+            captureProgram.Dispose()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub ServiceRunsAScheduledRecordingThroughTheCaptureProgram()
         Dim folder As String = Path.Combine(Path.GetTempPath(), "obletra_rec_" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(folder)
         Dim utility As OBLETRA.Utility.CalbeVex = CalbeVex.CalbeVex.Instance()
         Dim queueFile As FileInfo = utility.GetWatchXMLQueueDVRAction(utility.GetALROTIAFileWatchDirectory().FullName, 6)
-        Dim queue As New XmlDVRTunerAction With {.TunerDisplayName = "Other"}
+        Dim queue As New XmlDVRTunerAction With {.TunerDisplayName = "WINTV_HVR_2200"}
         queue.ItemQueue.Add(New TunerConfig.Tuner With {.ID = 1, .Action = TunerActions.ScheduleCapture, .VideoSource = TunerInput.DVBT,
                                                         .Frequency = 177500, .ONID = 4115, .TSID = 1, .SID = 7, .SubChannel = "News",
                                                         .StartTime = utility.ToDateTimeString_ISO8601(DateTime.Now.AddSeconds(2)),
@@ -91,6 +135,9 @@ Public Class OBLETRACaptureTests
         Dim manager As ServicesManager = ServicesManager.Default
         manager.CaptureDirectory = folder
         manager.PollInterval = 500
+        ' The capture program's disk check writes a probe into its tuner drive folder (I:\TalmeNexT6\ beside it),
+        ' which MONO_IOMAP reads as I:/TalmeNexT6.
+        Directory.CreateDirectory(Path.Combine(Path.GetDirectoryName(manager.CaptureProgram), "I:", "TalmeNexT6"))
         manager.Initialize()
         manager.OnStart()
         Try
@@ -100,12 +147,14 @@ Public Class OBLETRACaptureTests
                 Thread.Sleep(500)
             End While
             Dim text As String = File.ReadAllText(logFile)
+            ' No tuner is installed here: the capture program reports the error and ends without being told to record.
             Assert.Contains("Recording T6: capture program started", text)
-            Assert.Contains("sent: ALROTIA::StartScheduleCapture", text)
-            Assert.Contains("Recording T6 finished: capture program exit code 0", text)
+            Assert.Contains("Recording T6 message: OBLETRA::TunerWorkState#Error", text)
+            Assert.DoesNotContain("StartScheduleCapture", text)
+            Assert.Contains("Recording T6 finished: capture program exit code 255", text)
             ' The capture program wrote its own log and the outcome into the tuner's queue.
-            Assert.NotEmpty(Directory.GetFiles(folder, "T6_*_capture.log"))
-            Assert.Equal(TunerWorkStates.IsRecordingStopped, utility.ReadXmlDVRTunerAction(queueFile).ItemQueue(0).Status)
+            Assert.Contains("tuner T6 (WINTV_HVR_2200) was not found", File.ReadAllText(Directory.GetFiles(folder, "T6_*_capture.log").Single()))
+            Assert.Equal(TunerWorkStates.Error, utility.ReadXmlDVRTunerAction(queueFile).ItemQueue(0).Status)
         Finally
             manager.OnEnd()
             manager.Uninitialize()

@@ -326,7 +326,7 @@ namespace CaptureAndConvert.Graphs
     /// </returns>
     public override string ToString()
     {
-      // defaultAuthority and pDVBNetwork must be non-null here, or ToString throws.
+      // pDVBNetwork must be non-null here, or ToString throws.
       string[] stringArray = new[] {
         string.Format("{0}{1}{2}{3}", "Service PID:".PadRight(25), "0x" + serviceId.ToString("X"), "(", serviceId.ToString()) + ")",
         string.Format("{0}{1}{2}{3}", "PMT PID:".PadRight(25), "0x" + pmtPid.ToString("X"), "(", pmtPid.ToString()) + ")",
@@ -343,7 +343,7 @@ namespace CaptureAndConvert.Graphs
         string.Format("{0}{1}", "Running status:".PadRight(25), Enum.GetName(typeof(ServiceRunningStatus), runningStatus)),
         string.Format("{0}{1}", "Scrambled:".PadRight(25), scrambled.ToString()),
         string.Format("{0}{1}", "IsVisible:".PadRight(25), isVisible.ToString()),
-        string.Format("{0}{1}", "Default Authority:".PadRight(25), defaultAuthority.ToString()),
+        string.Format("{0}{1}", "Default Authority:".PadRight(25), defaultAuthority),
         string.Format("{0}{1}", "LCN:".PadRight(25), lcn.ToString()),
         string.Format("{0}{1}", "Is DVBS:".PadRight(25), pDVBNetwork.IsDVBS.ToString())
       };

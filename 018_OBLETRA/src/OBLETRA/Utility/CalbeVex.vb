@@ -627,7 +627,7 @@ Namespace OBLETRA.Utility
         End Function
 
         Public Function Get247CaptureDriveRootPathBytunerFriendlyID(ByVal tunerFriendlyID As Integer) As String
-            Return Path.GetPathRoot(GetTunerRecordDir(tunerFriendlyID, False))
+            Return Path.GetPathRoot(Path.GetFullPath(GetTunerRecordDir(tunerFriendlyID, False)))
         End Function
 
         ''' <summary>
