@@ -93,6 +93,16 @@ namespace CsTests
         }
 
         [Fact]
+        public void RendererAndCodecChecksAnswerThroughDirectShow()
+        {
+            // The actions load CaptureAndConvert.dll from the install folder (here: beside the tests) and call its checks.
+            Session session = NewSession();
+            session["CustomActionData"] = AppDomain.CurrentDomain.BaseDirectory.TrimEnd(Path.DirectorySeparatorChar) + Path.DirectorySeparatorChar;
+            Assert.Equal(ActionResult.Success, CustomActions.IsVMR9Supported(session));
+            Assert.Equal(ActionResult.Success, CustomActions.CaptureAndConvertInitialize(session));
+        }
+
+        [Fact]
         public void ActivationIsRefusedByTheLicenceServer()
         {
             Session session = NewSession();
