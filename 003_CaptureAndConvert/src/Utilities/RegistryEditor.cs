@@ -1392,6 +1392,7 @@ namespace CaptureAndConvert.Utilities
                 case ApplicationSource.CV247Manager:
                 case ApplicationSource.CVLive:
                 case ApplicationSource.DVR:
+                case ApplicationSource.OBLETRA:
                     // Every supported application uses the same tuner subkey form. For example,
                     // tuner 5 gives the application key plus "\T5". Any other source is passed to
                     // HandleRecorderException.
