@@ -314,8 +314,7 @@ Public Class TunerCaptureDVB
                                                                                          0, _
                                                                                          Me.TunerName)
             If IsNothing(_cd) Then
-                Log("CaptureDevice has a null reference. return.")
-                Exit Sub
+                Throw New Exception("CaptureDevice has a null reference: tuner T" & TunerFriendlyID.ToString() & " (" & TunerName.ToString() & ") was not found.")
             End If
 
             If Not IsNothing(Me._hdSpaceDetector) Then

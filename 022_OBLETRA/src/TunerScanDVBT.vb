@@ -88,10 +88,9 @@ Public Class TunerScanDVBT
             LnLog("StartAndCreateDShowGraph...")
 
             Dim captureDevice As CaptureDevice = GetTunerDevice()
-            ' With no device found, this returns without reporting Running or Error.
+            ' With no device found, the failure is reported (Error) like any other.
             If IsNothing(captureDevice) Then
-                Log("CaptureDevice has a null reference. return.")
-                Return
+                Throw New Exception("CaptureDevice has a null reference: tuner T" & TunerFriendlyID.ToString() & " (" & TunerName.ToString() & ") was not found.")
             End If
 
             ' Either DVB-T or DAB support is enough to scan.

@@ -95,7 +95,7 @@ Public Class OBLETRACaptureTests
     <Fact>
     Public Sub ServiceStartsTheRecordingOnceTheCaptureProgramRuns()
         Dim received As New System.Collections.Concurrent.BlockingCollection(Of String)
-        Dim captureProgram As New AppModule.NamedPipes.CVPipeManager("obletra_test_" & Guid.NewGuid().ToString("N").Substring(0, 8))
+        Dim captureProgram As New OBLETRA.CVPipeManager("obletra_test_" & Guid.NewGuid().ToString("N").Substring(0, 8))
         AddHandler captureProgram.IPCMsgReceivedEvent, Sub(m) received.Add(m)
         captureProgram.Initialize()
         Dim recordingType As Type = GetType(ServicesManager).GetNestedType("Recording", Reflection.BindingFlags.NonPublic)
