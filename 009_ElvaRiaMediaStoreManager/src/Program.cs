@@ -34,12 +34,13 @@ namespace ElvaRia.MediaStore.Manager
             ManagerPersistentData.SetBinaryDataPath(cvNetEx);
             ManagerPersistentData.SetLocalCacheDataPath(cvNetEx);
 
-            MediaStoreAssetManager assetManager = new MediaStoreAssetManager(Path.Combine(ManagerPersistentData.BinaryDataPath, MediaStoreFolder.Instance.Path));
+            MediaStoreAssetManager assetManager = new MediaStoreAssetManager(Path.Combine(ManagerPersistentData.BinaryDataPath, "Shared", MediaStoreFolder.Instance.Path));
             BasicServiceProvider.BasicService.AddService(typeof(IMediaStoreAssetManager), assetManager);
             BasicServiceProvider.BasicService.AddService(typeof(IMediaStoreSharedManager), assetManager);
 
             User user = frmMediaStoreManager.SignIn();
-            if (user.Mode == UserRole.Invalid)
+            // A refused sign-in leaves Expired or DeletedAccount, a cancel before any leaves Invalid.
+            if (user.Mode != UserRole.Active)
             {
                 return;
             }

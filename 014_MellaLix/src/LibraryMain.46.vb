@@ -95,7 +95,8 @@ Partial Public Class LibraryMain
 
     ''' <summary>
     ''' Fills the shared root (the first node below the library root) with one node per enabled
-    ''' shared folder and, below each, its packages: every .clk under DataPath\Shared\folder path.
+    ''' shared folder and, below each, its packages: every catalogue "&lt;name&gt;.xml" under
+    ''' DataPath\Shared\folder path that has the folder "&lt;name&gt;" of its files beside it.
     ''' </summary>
     Private Sub LoadShareFolderItems(ByVal globalRootNode As TreeNode)
         Dim sharedRootNode As TreeNode = globalRootNode.Nodes.Cast(Of TreeNode)().FirstOrDefault(Function(n) n.Tag Is RootFolder.Instance)
@@ -107,7 +108,7 @@ Partial Public Class LibraryMain
             Try
                 Dim folderPath As String = Path.Combine(DataPath, "Shared", folder.Path)
                 If Directory.Exists(folderPath) Then
-                    For Each clkFilePath In Directory.GetFiles(folderPath, "*.clk", SearchOption.AllDirectories)
+                    For Each clkFilePath In Directory.GetFiles(folderPath, "*.xml", SearchOption.AllDirectories).Where(Function(f) Directory.Exists(Path.Combine(Path.GetDirectoryName(f), Path.GetFileNameWithoutExtension(f))))
                         Try
                             Dim package As CLK = CLK.LoadXml(clkFilePath)
                             package.BaseUrl = clkFilePath

@@ -14,7 +14,7 @@ Namespace ElvaRia.Components.CommonFolder
 
     ''' <summary>
     ''' The Media Store's folder in the library share, where downloaded videos are kept. Path is
-    ''' the folder's name below the library's binary data directory.
+    ''' the folder's name below the share's "Shared" directory.
     ''' </summary>
     Partial Public NotInheritable Class MediaStoreFolder
         Public Shared ReadOnly Instance As New MediaStoreFolder()
@@ -60,23 +60,55 @@ Namespace ElvaRia.Components.CommonFolder
         End Function
 
         ''' <summary>
-        ''' Writes the package to BinaryDirPath\ShareFolderName\BaseName\BaseName.clk and returns
-        ''' that folder.
+        ''' Puts the package into the share's folder ShareFolderName (below BinaryDirPath\Shared) as
+        ''' the other writers put theirs: in the item's folder BaseName, the catalogue BaseName.xml
+        ''' (CLK.Save) beside the folder BaseName of its chapter files (encrypted, as the share keeps
+        ''' them), subtitles, cover image and resources. Returns the item's folder.
         ''' </summary>
         Public Function CopyPackageToShare(context As ImportContext) As String
             Dim displayer = CType(services.GetService(GetType(IDisplayer)), IDisplayer)
-            Dim destDirPath = Path.Combine(context.BinaryDirPath, context.ShareFolderName, context.BaseName)
-            Directory.CreateDirectory(destDirPath)
+            Dim destDirPath = Path.Combine(context.BinaryDirPath, "Shared", context.ShareFolderName, context.BaseName)
+            Dim filesDirPath = Path.Combine(destDirPath, context.BaseName)
+            Directory.CreateDirectory(filesDirPath)
 
             If displayer IsNot Nothing Then displayer.Message = "Copying " & context.Package.Title & " to the library share."
             ' A package read without its content has no files to write: its videos, subtitles,
             ' images and resources are extracted from the package file first.
             Dim pkg As ClkPackage = context.Package
-            Dim attached = pkg.Chapters.Cast(Of ClkPackage.AttachedFile)().Concat(pkg.Chapters.Select(Function(c) c.SubtitleFile)).Concat(pkg.Images).Concat(pkg.Resources).Concat({pkg.CoverImage})
+            Dim attached = pkg.Chapters.Cast(Of ClkPackage.AttachedFile)().Concat(pkg.Audios).Concat(pkg.Chapters.Select(Function(c) c.SubtitleFile)).Concat(pkg.Images).Concat(pkg.Resources).Concat({pkg.CoverImage})
             For Each item In attached.Where(Function(f) f IsNot Nothing AndAlso f.Location > -1 AndAlso String.IsNullOrEmpty(f.Path)).ToList()
                 item.Extract()
             Next
-            context.Package.WriteClk(Path.Combine(destDirPath, context.BaseName & ".clk"))
+
+            Dim sharedItem As New CLK With {.Title = pkg.Title, .Description = pkg.Description, .Duration = pkg.Duration, .Year = pkg.Year, .Producer = pkg.Producer,
+                .Publisher = pkg.Publisher, .Distributor = pkg.Distributor, .Source = pkg.Source, .ItemCode = pkg.Identifier, .Audience = pkg.IntendedAudienceValue,
+                .Rating = pkg.AudienceRatingID, .Attributes = pkg.Attributes, .ProtectedValue = pkg.ProtectedValue, .ProtectedKey = pkg.ProtectedKey,
+                .IsExportable = If(pkg.IsExportable, 1, 0), .LocalRefFactor = context.LocalRefFactor,
+                .ObjectTypeValue = If(pkg.Package_Type = ClkPackage.ObjectType.Audio, CLK.ObjectTypeID.Audio, CLK.ObjectTypeID.Video)}
+            ' Files are named as the writers name them: chapters 1.ext, 2.ext, ... (a subtitle takes
+            ' its chapter's name), resources by their checksum. Paths are relative to destDirPath.
+            Dim copy = Function(source As String, name As String) As String
+                           File.Copy(source, Path.Combine(filesDirPath, name), True)
+                           Return context.BaseName & "\" & name
+                       End Function
+            Using calculator As New CvCalculator(), crypto As New CvCrypto()
+                Dim number As Integer = 0
+                For Each chapter As Object In pkg.Chapters.Cast(Of Object)().Concat(pkg.Audios)
+                    number += 1
+                    Dim source As String = chapter.Path
+                    sharedItem.Chapters.Add(New CLKChapter With {.Title = chapter.Title, .Path = copy(source, number & Path.GetExtension(source)), .Checksum = calculator.MD5CalcFile(source), .Duration = Math.Max(0, CInt(chapter.Time))})
+                    crypto.EncryptFile(Path.Combine(filesDirPath, number & Path.GetExtension(source)))
+                    If TypeOf chapter Is ClkPackage.Chapter AndAlso chapter.SubtitleFile IsNot Nothing AndAlso File.Exists(chapter.SubtitleFile.Path) Then copy(chapter.SubtitleFile.Path, number & Path.GetExtension(chapter.SubtitleFile.Path))
+                Next
+                If pkg.CoverImage IsNot Nothing AndAlso File.Exists(pkg.CoverImage.Path) Then sharedItem.CoverImage = copy(pkg.CoverImage.Path, "cover" & Path.GetExtension(pkg.CoverImage.Path))
+                For Each resource In pkg.Resources
+                    Dim checksum = calculator.MD5CalcFile(resource.Path)
+                    sharedItem.Resources.Add(New CLKFileItem With {.Title = resource.Title, .Path = copy(resource.Path, checksum & Path.GetExtension(resource.Path)), .Checksum = checksum})
+                Next
+            End Using
+            ' The catalogue comes last, once its files are all there.
+            sharedItem.BaseUrl = Path.Combine(destDirPath, context.BaseName & ".xml")
+            sharedItem.Save().Save(sharedItem.BaseUrl)
             If displayer IsNot Nothing Then displayer.Progress = 1
 
             Return destDirPath

@@ -178,9 +178,10 @@ Namespace ElvaRia.Components.CommonFolder
     End Class
 
     ''' <summary>
-    ''' Tells the library window when a package (.clk) appears in one of the shared folders below
-    ''' SharedDirPath (the share's "Shared" directory); Added carries the folder's number and the
-    ''' file's path relative to that folder.
+    ''' Tells the library window when a package appears in one of the shared folders below
+    ''' SharedDirPath (the share's "Shared" directory): its catalogue "&lt;name&gt;.xml" (CLK.Save) beside
+    ''' the folder "&lt;name&gt;" of its files, as the writers save them. Added carries the folder's
+    ''' number and the catalogue's path relative to that folder.
     ''' </summary>
     Public NotInheritable Class RemoteService
         Public Shared ReadOnly Instance As New RemoteService()
@@ -198,7 +199,7 @@ Namespace ElvaRia.Components.CommonFolder
         Public Sub InitializeService()
             UninitalizeSerivce()
             If String.IsNullOrEmpty(SharedDirPath) OrElse Not Directory.Exists(SharedDirPath) Then Return
-            watcher = New FileSystemWatcher(SharedDirPath, "*.clk") With {.IncludeSubdirectories = True}
+            watcher = New FileSystemWatcher(SharedDirPath, "*.xml") With {.IncludeSubdirectories = True}
             AddHandler watcher.Created, AddressOf OnCreated
             watcher.EnableRaisingEvents = True
         End Sub
@@ -211,6 +212,7 @@ Namespace ElvaRia.Components.CommonFolder
         End Sub
 
         Private Sub OnCreated(ByVal sender As Object, ByVal e As FileSystemEventArgs)
+            If Not Directory.Exists(System.IO.Path.Combine(System.IO.Path.GetDirectoryName(e.FullPath), System.IO.Path.GetFileNameWithoutExtension(e.FullPath))) Then Return
             Dim relative As String = e.FullPath.Substring(SharedDirPath.TrimEnd(System.IO.Path.DirectorySeparatorChar).Length).TrimStart(System.IO.Path.DirectorySeparatorChar)
             For Each folder In folders.OrderByDescending(Function(f) DirectCast(f, IFolder).Path.Length)
                 Dim folderPath As String = DirectCast(folder, IFolder).Path

@@ -179,7 +179,7 @@ namespace CsTests
                     server.Start();
                     CConfig.MediaStore.ServiceUrl = storePrefix + "MediaStoreService.asmx";
                     ManagerPersistentData.SetBinaryDataPath(dir);
-                    MediaStoreAssetManager assetManager = new MediaStoreAssetManager(Path.Combine(dir, MediaStoreFolder.Instance.Path));
+                    MediaStoreAssetManager assetManager = new MediaStoreAssetManager(Path.Combine(dir, "Shared", MediaStoreFolder.Instance.Path));
                     BasicServiceProvider.BasicService.RemoveService(typeof(IMediaStoreAssetManager));
                     BasicServiceProvider.BasicService.RemoveService(typeof(IMediaStoreSharedManager));
                     BasicServiceProvider.BasicService.AddService(typeof(IMediaStoreAssetManager), assetManager);
@@ -206,13 +206,21 @@ namespace CsTests
             Assert.Null(end.Error);
             Assert.Equal(DownloadItemState.ImportComplete, end.State);
 
+            // The catalogue 014 lists, beside the folder of its files, in the item's folder named for the asset
+            // (where 014's import looks for the asset ID): Shared\MediaStore\<asset>\<asset>.xml.
             string baseName = ShareDataImporter.GetFileName(assetGuid);
-            ClkPackage copy = new ClkPackage();
-            copy.ReadClk(Path.Combine(dir, MediaStoreFolder.Instance.Path, baseName, baseName + ".clk"), Path.Combine(dir, "read"));
-            Assert.Equal("Intro", Assert.Single(copy.Chapters).Title);
-            Assert.Equal(Video, File.ReadAllBytes(copy.Chapters[0].Path));
-            Assert.Equal("Notes", Assert.Single(copy.Resources).Title);
-            Assert.Equal("river notes", File.ReadAllText(copy.Resources[0].Path));
+            string itemDir = Path.Combine(dir, "Shared", MediaStoreFolder.Instance.Path, baseName);
+            CLK item = CLK.LoadXml(Path.Combine(itemDir, baseName + ".xml"));
+            Func<string, string> file = relative => Path.Combine(itemDir, relative.Replace('\\', Path.DirectorySeparatorChar));
+            Assert.Equal("Rivers", item.Title);
+            Assert.Equal("Intro", Assert.Single(item.Chapters).Title);
+            using (CvCrypto crypto = new CvCrypto())
+            {
+                crypto.DecryptFile(file(item.Chapters[0].Path)); // stored encrypted, as the share keeps chapters
+            }
+            Assert.Equal(Video, File.ReadAllBytes(file(item.Chapters[0].Path)));
+            Assert.Equal("Notes", Assert.Single(item.Resources).Title);
+            Assert.Equal("river notes", File.ReadAllText(file(item.Resources[0].Path)));
         }
     }
 }

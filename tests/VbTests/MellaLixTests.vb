@@ -105,22 +105,34 @@ Public Class MellaLixTests
         Dim workspace As String = Directory.CreateDirectory(Path.Combine(dir, "Shared", "Workspace")).FullName
         Dim titles = {"Big Cat Safari", "Dogs", "Big dog"}
         Dim descriptions = {"", "a big cat show", "one cat"}
+        ' Saved as 010 and 020 save theirs: the catalogue "<name>.xml" beside the folder "<name>" of its files.
         For i As Integer = 0 To 2
             Dim item As New CLK With {.Title = titles(i), .Description = descriptions(i)}
-            item.Save().Save(Path.Combine(workspace, i & ".clk"))
+            Directory.CreateDirectory(Path.Combine(workspace, CStr(i)))
+            item.Save().Save(Path.Combine(workspace, i & ".xml"))
         Next
+        File.WriteAllText(Path.Combine(workspace, "Shared.xml"), "<Shared/>") ' no folder beside it: no package
         LibraryMain.DataPath = dir
         Dim uiInvoker = GetType(LibraryMain).Assembly.GetType("MellaLix.UiInvokeExtension").GetProperty("BaseForm", BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Static)
+        Dim main As LibraryMain = MainWindow.Value
+        Dim added As EventHandler(Of CLKAddedEventArgs) = Sub(sender, e) Member(main, "RemoteServiceAdded", sender, e)
         Try
-            Dim main As LibraryMain = MainWindow.Value
             Using search As New SearchForm(main, main)
                 Dim windowHandle As IntPtr = main.Handle ' created, as once the window shows
                 uiInvoker.SetValue(Nothing, main) ' as LibraryMain_Load does
                 main.RefreshTreeView(New ElvaRia.Data.Local.DirectLibraryDataSource())
-                ' A package saved into the folder later arrives through RemoteService.Added (joined in Load).
-                Call New CLK With {.Title = "Owls"}.Save().Save(Path.Combine(workspace, "owls.clk"))
-                Member(main, "RemoteServiceAdded", RemoteService.Instance, New CLKAddedEventArgs(WorkspaceFolder.Instance.Id, "owls.clk"))
-                Assert.Equal({"Big Cat Safari", "Big dog", "Dogs", "Owls"}, main.GetWorkingItems().Single(Function(f) f.Key Is WorkspaceFolder.Instance).Value.Select(Function(c) c.Title))
+                ' A package saved into the folder later arrives through the watcher (RemoteService.Added, joined in Load).
+                RemoteService.Instance.SharedDirPath = Path.Combine(dir, "Shared")
+                RemoteService.Instance.InitializeService()
+                AddHandler RemoteService.Instance.Added, added
+                Directory.CreateDirectory(Path.Combine(workspace, "owls"))
+                Call New CLK With {.Title = "Owls"}.Save().Save(Path.Combine(workspace, "owls.xml"))
+                Dim workspaceTitles = Function() main.GetWorkingItems().Single(Function(f) f.Key Is WorkspaceFolder.Instance).Value.Select(Function(c) c.Title).ToArray()
+                For attempt As Integer = 1 To 100
+                    If workspaceTitles().Length = 4 Then Exit For
+                    Threading.Thread.Sleep(100)
+                Next
+                Assert.Equal({"Big Cat Safari", "Big dog", "Dogs", "Owls"}, workspaceTitles())
 
                 search.Show()
                 Member(search, "LoadWorkingItems")
@@ -135,6 +147,8 @@ Public Class MellaLixTests
                 Assert.Empty(results.Items)
             End Using
         Finally
+            RemoveHandler RemoteService.Instance.Added, added
+            RemoteService.Instance.UninitalizeSerivce()
             uiInvoker.SetValue(Nothing, Nothing)
             LibraryMain.DataPath = Nothing
             Directory.Delete(dir, True)
