@@ -213,6 +213,15 @@ Namespace ElvaRia.Components.CommonFolder
 
         Private Sub OnCreated(ByVal sender As Object, ByVal e As FileSystemEventArgs)
             If Not Directory.Exists(System.IO.Path.Combine(System.IO.Path.GetDirectoryName(e.FullPath), System.IO.Path.GetFileNameWithoutExtension(e.FullPath))) Then Return
+            ' The writer is still saving the catalogue it just created: wait until it reads whole.
+            For attempt As Integer = 1 To 50
+                Try
+                    System.Xml.Linq.XDocument.Load(e.FullPath)
+                    Exit For
+                Catch ex As Exception When TypeOf ex Is System.Xml.XmlException OrElse TypeOf ex Is IOException
+                    Threading.Thread.Sleep(100)
+                End Try
+            Next
             Dim relative As String = e.FullPath.Substring(SharedDirPath.TrimEnd(System.IO.Path.DirectorySeparatorChar).Length).TrimStart(System.IO.Path.DirectorySeparatorChar)
             For Each folder In folders.OrderByDescending(Function(f) DirectCast(f, IFolder).Path.Length)
                 Dim folderPath As String = DirectCast(folder, IFolder).Path
