@@ -305,10 +305,14 @@ Partial Public Class LibraryMain
         Return result
     End Function
 
-    ''' <summary>Adds a package node (tag = the CLK) under its shared folder's node.</summary>
-    Private Sub AddCLK(ByVal folder As IFolder, ByVal clk As CLK)
+    ''' <summary>
+    ''' Adds a package node (tag = the CLK) under its shared folder's node. 020's DVR calls it (late bound) for the package
+    ''' it saved, which the watcher reports too: a package already shown from the same file is not added again.
+    ''' </summary>
+    Public Sub AddCLK(ByVal folder As IFolder, ByVal clk As CLK)
         Dim folderNode = FlattenNodes(libraryTreeView.Nodes).FirstOrDefault(Function(n) n.Tag Is folder)
         If folderNode Is Nothing OrElse clk Is Nothing Then Return
+        If folderNode.Nodes.Cast(Of TreeNode)().Any(Function(n) TypeOf n.Tag Is CLK AndAlso String.Equals(CType(n.Tag, CLK).BaseUrl, clk.BaseUrl, StringComparison.OrdinalIgnoreCase)) Then Return
         Dim imageIndex As Integer = If(clk.ObjectTypeValue = CLK.ObjectTypeID.Audio, ElvaRia.CvImageList.ImageIndexes.Audio, ElvaRia.CvImageList.ImageIndexes.Video)
         folderNode.Nodes.Add(New TreeNode(clk.Title) With {.Tag = clk, .ImageIndex = imageIndex, .SelectedImageIndex = imageIndex})
     End Sub

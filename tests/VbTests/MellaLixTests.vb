@@ -156,6 +156,43 @@ Public Class MellaLixTests
     End Sub
 
     <Fact>
+    Public Sub DvrTranscode_SavedPackageShowsOnceInTheDvrFolder()
+        ' 020's last step saves the package into Shared\DVR and hands it to the library window (late bound AddCLK), while
+        ' the library's watcher reports the same catalogue.
+        Dim dir As String = NewDir()
+        Dim part As String = Path.Combine(NewDir(), "part1.mp4")
+        Using ffmpeg = Process.Start(New ProcessStartInfo("ffmpeg", "-v error -f lavfi -i testsrc=size=160x120:rate=25 -t 2 -c:v libx264 """ & part & """") With {.UseShellExecute = False})
+            ffmpeg.WaitForExit()
+        End Using
+        Directory.CreateDirectory(Path.Combine(dir, "Shared", "DVR"))
+        LibraryMain.DataPath = dir
+        Dim main As LibraryMain = MainWindow.Value
+        Dim added As EventHandler(Of CLKAddedEventArgs) = Sub(sender, e) Member(main, "RemoteServiceAdded", sender, e)
+        Dim uiInvoker = GetType(LibraryMain).Assembly.GetType("MellaLix.UiInvokeExtension").GetProperty("BaseForm", BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Static)
+        Try
+            Dim windowHandle As IntPtr = main.Handle
+            uiInvoker.SetValue(Nothing, main) ' as LibraryMain_Load does
+            main.RefreshTreeView(New ElvaRia.Data.Local.DirectLibraryDataSource())
+            RemoteService.Instance.SharedDirPath = Path.Combine(dir, "Shared")
+            RemoteService.Instance.InitializeService()
+            AddHandler RemoteService.Instance.Added, added
+            Dim dvr As Object = New DigitalVideoRecorder.CDVRMultipleCaptureDevices(main, 0, dir, Path.Combine(dir, "CVDB.mdb"), True, "127.0.0.1")
+            Dim show As New CalbeVex.XmlDVROptimise.QItem With {.Title = "Nature Watch", .BroadcastDate = "2026-12-14T19:00:00"}
+            Member(dvr, "MoveToSharedFolder", {part}, {"Part one"}, Nothing, CalbeVex.TunerOptimiseItem.TranscodeMode.TranscodeVideo, show)
+            Threading.Thread.Sleep(1500) ' the watcher's report
+            Dim dvrItems = main.GetWorkingItems().Single(Function(f) f.Key Is DVRFolder.Instance).Value
+            Assert.Equal({"Nature Watch"}, dvrItems.Select(Function(c) c.Title))
+            Assert.Equal("Part one", CLK.LoadXml(dvrItems(0).BaseUrl).Chapters.Single().Title)
+        Finally
+            RemoveHandler RemoteService.Instance.Added, added
+            RemoteService.Instance.UninitalizeSerivce()
+            uiInvoker.SetValue(Nothing, Nothing)
+            LibraryMain.DataPath = Nothing
+            Directory.Delete(dir, True)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub SearchPhrase_SplitsIntoLowercaseWordsAndQuotedPhrasesOnce()
         Using search As New SearchForm(Nothing, Nothing)
             Assert.Equal({"big cat", "dog", "red"}, CType(Member(search, "GetSearchKeywordList", "Red ""Big Cat"" dog red"), List(Of String)))
