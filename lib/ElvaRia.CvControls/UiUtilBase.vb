@@ -58,8 +58,8 @@ Namespace ElvaRia.CvControls
         ''' </summary>
         Public Shared Sub UpdateControlContent(ByVal target As Control, ByVal e As UiEventArgs)
             If target Is Nothing OrElse target.IsDisposed OrElse e Is Nothing Then Return
-            If target.InvokeRequired Then
-                target.Invoke(New UpdateControlContentDelegate(AddressOf UpdateControlContent), target, e)
+            If Marshaller(target).InvokeRequired Then
+                Marshaller(target).Invoke(New UpdateControlContentDelegate(AddressOf UpdateControlContent), target, e)
                 Return
             End If
             If Not String.IsNullOrEmpty(e.PropertyName) Then
@@ -77,8 +77,8 @@ Namespace ElvaRia.CvControls
         Public Shared Function GetControlProperty(Of T)(ByVal target As Control, ByVal propertyName As String) As T
             If target Is Nothing OrElse target.IsDisposed Then Return Nothing
             Dim value As Object
-            If target.InvokeRequired Then
-                value = target.Invoke(New GetControlPropertyDelegate(AddressOf ReadProperty), target, propertyName)
+            If Marshaller(target).InvokeRequired Then
+                value = Marshaller(target).Invoke(New GetControlPropertyDelegate(AddressOf ReadProperty), target, propertyName)
             Else
                 value = ReadProperty(target, propertyName)
             End If
@@ -103,6 +103,18 @@ Namespace ElvaRia.CvControls
             UpdateControlContent(target, New UiEventArgs(Nothing, e.ActionName, Nothing, e.RefreshControl))
         End Sub
 
+        ''' <summary>
+        ''' The control whose thread the work runs on: the target when it has a window, else the nearest
+        ''' parent that has one (Mono answers InvokeRequired False for a control with no window yet).
+        ''' </summary>
+        Private Shared Function Marshaller(ByVal target As Control) As Control
+            Dim windowed = target
+            While windowed IsNot Nothing AndAlso Not windowed.IsHandleCreated
+                windowed = windowed.Parent
+            End While
+            Return If(windowed, target)
+        End Function
+
         Private Shared Function ReadProperty(ByVal target As Control, ByVal propertyName As String) As Object
             Return target.GetType().InvokeMember(propertyName, BindingFlags.GetProperty Or BindingFlags.Public Or BindingFlags.Instance, Nothing, target, New Object() {})
         End Function
@@ -113,8 +125,8 @@ Namespace ElvaRia.CvControls
         ''' </summary>
         Public Shared Function ShowMessageBox(ByVal e As UiMsgBoxEventArgs) As DialogResult
             Dim owner = TryCast(e.OwnerForm, Control)
-            If owner IsNot Nothing AndAlso Not owner.IsDisposed AndAlso owner.InvokeRequired Then
-                Return CType(owner.Invoke(New ShowMessageBoxDelegate(AddressOf ShowMessageBox), e), DialogResult)
+            If owner IsNot Nothing AndAlso Not owner.IsDisposed AndAlso Marshaller(owner).InvokeRequired Then
+                Return CType(Marshaller(owner).Invoke(New ShowMessageBoxDelegate(AddressOf ShowMessageBox), e), DialogResult)
             End If
             If owner IsNot Nothing AndAlso owner.IsDisposed Then
                 e.Result = MessageBox.Show(e.Text, e.Caption, e.Buttons, e.Icon, e.DefaultButton)

@@ -158,6 +158,36 @@ Public Class ChapterConcatenatorTests
                     End Sub)
     End Sub
 
+    ''' <summary>The main window without its Load, whose start-up stops at Jet here (the test starts the control thread as Load does).</summary>
+    Private Class ShownMainForm
+        Inherits MainForm
+        Protected Overrides Sub OnLoad(ByVal e As EventArgs)
+        End Sub
+    End Class
+
+    <Fact>
+    Public Sub OnTheShownWindowEachQueuedVideoRunsInTurnAfterStopThenStart()
+        ' The Stop button has no window until it is first shown; a merge's pool thread must not make it.
+        OnGuiThread(Sub()
+                        Using form As New ShownMainForm()
+                            Dim queued = Enumerable.Range(905, 3).Select(Function(id) New CVVideoBinding("Queued " & id, New ClkPackage With {.ID = id})).ToList()
+                            Field("VideoBindingList").SetValue(form, queued)
+                            Run(form, "UpdateDataGridViewVideos")
+                            form.Show()
+                            Run(form, "btnStopMerge_Click", form, EventArgs.Empty)
+                            DirectCast(Field("_controlThread").GetValue(form), Thread).Start()
+                            Pump(2, Function() False)
+                            Field("isWarningDisplayedToUsers").SetValue(form, True)
+                            Run(form, "btnStartMerge_Click", form, EventArgs.Empty)
+                            Dim startButton = DirectCast(GetType(MainForm).GetProperty("btnStartMerge", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(form), Control)
+                            Pump(20, Function() startButton.Visible AndAlso queued.All(Function(video) video.NumbreOfFailures > 0))
+
+                            Assert.All(queued, Sub(video) Assert.Equal(MergeStates.MergeFailure, video.MergeStatus))
+                            Assert.True(startButton.Visible)
+                        End Using
+                    End Sub)
+    End Sub
+
     <Fact>
     Public Sub TheQueuePicksTheNextSelectedVideoThatIsReadyForMerge()
         OnGuiThread(Sub()
