@@ -81,16 +81,25 @@ Namespace ElvaRia.Upload.Manager
             recordListView.Items.Clear()
             statusLabel.LinkArea = New LinkArea(0, 0)
             Dim dataSource = GetHostService(Of DirectLibraryDataSource)()
+            Dim syncManager = GetHostService(Of RecordSyncManager)()
             If dataSource Is Nothing Then
                 statusLabel.Text = "The library data is not available."
                 Return
             End If
             For Each row In dataSource.RawData.CV_Videos.Where(Function(r) r.RowState <> DataRowState.Deleted)
-                Dim synced As Boolean = Not row.IsNull("HomeURL") AndAlso row.HomeURL <> String.Empty
+                Dim synced As Boolean = syncManager IsNot Nothing AndAlso IsRecordSync(syncManager, dataSource, row.ID)
                 recordListView.Items.Add(New ListViewItem(New String() {row.ID.ToString(), If(row.IsNull("VideoTitle"), String.Empty, row.VideoTitle), If(synced, "Synchronised", "Not synchronised")}) With {.Tag = row.ID})
             Next
             statusLabel.Text = String.Format("{0} records.", recordListView.Items.Count)
         End Sub
+
+        ''' <summary>What the sync manager keeps: the record was sent and has not changed since.</summary>
+        Private Shared Function IsRecordSync(ByVal syncManager As RecordSyncManager, ByVal dataSource As DirectLibraryDataSource, ByVal recordId As Integer) As Boolean
+            Using package As New ClkPackage
+                package.ReadLibraryRecord(recordId, dataSource)
+                Return syncManager.IsRecordSync(recordId, package.MetaValue)
+            End Using
+        End Function
 
         Private Sub SyncButton_Click(ByVal sender As Object, ByVal e As EventArgs)
             Dim syncManager = GetHostService(Of RecordSyncManager)()

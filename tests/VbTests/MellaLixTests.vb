@@ -215,6 +215,49 @@ Public Class MellaLixTests
     End Sub
 
     <Fact>
+    Public Sub SyncManager_ShowsTheRecordTheHomeServiceAcceptedAsSynchronisedAndTheRefusedOneNot()
+        Dim main As LibraryMain = MainWindow.Value
+        Dim probe As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        probe.Start()
+        Dim server As New ElvaRia.HomeServer.HomeServer(String.Format("http://127.0.0.1:{0}/ElvaRiaHome/", CType(probe.LocalEndpoint, Net.IPEndPoint).Port), NewDir())
+        probe.Stop()
+        server.AddAccount("adm1042", "secret")
+        server.Start()
+        CType(main.GetService(GetType(ElvaRia.Upload.Components.Net.CvHomeAdmin)), ElvaRia.Upload.Components.Net.CvHomeAdmin).Url = server.Prefix & "HomeService.asmx"
+        Dim user = CType(main.GetService(GetType(ElvaRia.Upload.Components.CvHomeUser)), ElvaRia.Upload.Components.CvHomeUser)
+        user.UserName = "adm1042"
+        Dim videos = CType(main.GetService(GetType(ElvaRia.Data.Local.DirectLibraryDataSource)), ElvaRia.Data.Local.DirectLibraryDataSource).RawData.CV_Videos
+        Dim rows As New List(Of ElvaRiaVideo.CV_VideosRow)
+        For Each title In {"Accepted " & Guid.NewGuid().ToString("N"), "Refused " & Guid.NewGuid().ToString("N")}
+            Dim row = videos.NewCV_VideosRow()
+            For Each column As DataColumn In videos.Columns
+                If column.DataType Is GetType(String) Then row(column) = String.Empty Else If column.DataType.IsValueType Then row(column) = Activator.CreateInstance(column.DataType)
+            Next
+            row.ID = 350000 + rows.Count : row.VideoTitle = title : row.ObjectTypeID = ClkPackage.ObjectType.Video
+            videos.AddCV_VideosRow(row)
+            rows.Add(row)
+        Next
+        Member(main, "homeMenuItem_Click", main, EventArgs.Empty)
+        Dim form = main.OwnedForms.OfType(Of ElvaRia.Upload.Manager.SyncManagerForm)().Single()
+        Try
+            Dim list = CType(Member(form, "recordListView"), ListView)
+            For Each password In {"secret", "changed"}
+                user.Password = password
+                list.Items.Cast(Of ListViewItem)().ToList().ForEach(Sub(item) item.Selected = CInt(item.Tag) = rows(If(password = "secret", 0, 1)).ID)
+                Member(form, "SyncButton_Click", form, EventArgs.Empty)
+            Next
+
+            Dim states = list.Items.Cast(Of ListViewItem)().ToDictionary(Function(item) CInt(item.Tag), Function(item) item.SubItems(2).Text)
+            Assert.Equal("Synchronised", states(rows(0).ID))
+            Assert.Equal("Not synchronised", states(rows(1).ID))
+        Finally
+            form.Close()
+            rows.ForEach(AddressOf videos.RemoveCV_VideosRow)
+            server.Dispose()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub VideoLicence_RecordWithoutLocationMarkNeedsItsKey()
         Dim main As LibraryMain = MainWindow.Value
         Assert.True(CBool(Member(main, "ValidateVideo", 8379L * 5, "", "", 5)))
