@@ -93,12 +93,17 @@ Namespace ElvaRia.Upload.Manager
             statusLabel.Text = String.Format("{0} records.", recordListView.Items.Count)
         End Sub
 
-        ''' <summary>What the sync manager keeps: the record was sent and has not changed since.</summary>
+        ''' <summary>What the sync manager keeps: the record was sent and has not changed since (False for a record that can't be read).</summary>
         Private Shared Function IsRecordSync(ByVal syncManager As RecordSyncManager, ByVal dataSource As DirectLibraryDataSource, ByVal recordId As Integer) As Boolean
-            Using package As New ClkPackage
-                package.ReadLibraryRecord(recordId, dataSource)
-                Return syncManager.IsRecordSync(recordId, package.MetaValue)
-            End Using
+            Try
+                Using package As New ClkPackage
+                    package.ReadLibraryRecord(recordId, dataSource)
+                    Return syncManager.IsRecordSync(recordId, package.MetaValue)
+                End Using
+            Catch ex As Exception
+                ManagerLog.RecordMessage(ex, String.Format("Reading record {0} failed.", recordId), "{1743001F-3931-4F2A-B8FE-316EB1E4002D}")
+                Return False
+            End Try
         End Function
 
         Private Sub SyncButton_Click(ByVal sender As Object, ByVal e As EventArgs)
