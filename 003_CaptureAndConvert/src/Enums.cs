@@ -52,7 +52,7 @@ namespace CaptureAndConvert
         Uploader = 22,
         Recorder = OBLETRA,
         ExternalSource = OBLETRA,
-        CaptureEncoder = 25,
+        CaptureEncoder = OBLETRA,
         SubtitleCreator = 26,
         IntegratedUnlicensed = 27,
         StandaloneUnlicensed = 28,

@@ -451,7 +451,7 @@ Partial Public Class MainForm
                     If (convertQueueList.Count > 0 And IsNothing(transcodeForAShowThread)) Then
                         LnLog("24-7 Manager started up and detected that there are " & convertQueueList.Count & " queued videos. Start a new conversion thread.")
                         StartANewVideoTranscode()
-                    ElseIf (convertQueueList.Count > 0 And (transcodeForAShowThread.ThreadState = System.Threading.ThreadState.Aborted Or transcodeForAShowThread.ThreadState = System.Threading.ThreadState.Stopped)) Then
+                    ElseIf (convertQueueList.Count > 0 And (transcodeForAShowThread.ThreadState And (System.Threading.ThreadState.Aborted Or System.Threading.ThreadState.Stopped)) <> 0) Then
                         LnLog("24-7 Manager detected that there are " & convertQueueList.Count & " videos in the queue. Start a new conversion thread.")
                         StartANewVideoTranscode()
                     End If

@@ -245,7 +245,7 @@ Namespace ElvaRia.Components.MediaEditor.VideoConversion
         Private Sub EncodeWithFFMpeg(ByVal ctx As ConversionContext, ByVal source As String, ByVal index As Integer, ByVal count As Integer, ByVal monitor As IProgressMonitor)
             Dim local = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "ffmpeg.exe")
             Dim ffmpeg = If(File.Exists(local), local, If(Environment.OSVersion.Platform = PlatformID.Win32NT, "ffmpeg.exe", "ffmpeg"))
-            Dim codecs = If(outputType = VideoContainerType.MP3, "-vn -c:a libmp3lame", "-c:v libx264 -pix_fmt yuv420p -c:a aac")
+            Dim codecs = If(outputType = VideoContainerType.MP3, "-vn -c:a libmp3lame -b:a " & CInt(CaptureAndConvert.Utilities.RegistryEditor.Instance().ReadAudioOutputBitrate()) & "k", "-c:v libx264 -pix_fmt yuv420p -c:a aac")
             Dim splits = If(ctx.SplitPoints, New Long() {}).OrderBy(Function(p) p).ToArray()
             Dim enabled = If(ctx.EnabledSegments, New Boolean() {True})
             Dim inv = Globalization.CultureInfo.InvariantCulture
@@ -265,7 +265,7 @@ Namespace ElvaRia.Components.MediaEditor.VideoConversion
                 Catch ex As Exception
                     Throw New OperationFailedException("FFmpeg could not be started: " & ex.Message, ex)
                 End Try
-                Using ffmpegProcess
+                Try
                     Dim line = ffmpegProcess.StandardError.ReadLine()
                     While line IsNot Nothing
                         Dim m = Text.RegularExpressions.Regex.Match(line, "time=(\d+:\d+:\d+\.\d+)")
@@ -281,7 +281,11 @@ Namespace ElvaRia.Components.MediaEditor.VideoConversion
                     If ffmpegProcess.ExitCode <> 0 Then
                         Throw New OperationFailedException(String.Format("FFmpeg could not convert {0}:", Path.GetFileName(source)) & Environment.NewLine & errors.ToString())
                     End If
-                End Using
+                Finally
+                    ' An abort of the converting thread (the Manager's Cancel or close) unwinds through here: Stop ends the ffmpeg still running.
+                    If Not ffmpegProcess.HasExited Then [Stop]()
+                    ffmpegProcess.Dispose()
+                End Try
                 outputs.Add(target)
             Next
             ReportProgress(monitor, (index + 1.0) / count)

@@ -130,6 +130,15 @@ namespace CsTests
         }
 
         [Fact]
+        public void LiveStreamingIsOffForATunerWithNoStoredMode()
+        {
+            // The recorder's tuner 9 has settings, but no live streaming mode was ever stored.
+            DirectShowUtils.Instance().Init(ApplicationSource.Recorder);
+            RegistryEditor.Instance().Write((byte)9, "TestValue", "42");
+            Assert.False(RegistryEditor.Instance().IsLiveStreamingEnabled((byte)9));
+        }
+
+        [Fact]
         public void TunerSearchRefusesWithoutDirectShowRuntime()
         {
             CaptureDeviceFinder finder = new CaptureDeviceFinder();

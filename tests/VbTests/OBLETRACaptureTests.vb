@@ -72,6 +72,34 @@ Public Class OBLETRACaptureTests
     End Sub
 
     <Fact>
+    Public Sub DiskWatchCountsTheRecordersTuners()
+        Dim folder As String = Path.Combine(Path.GetTempPath(), "obletra_disk_" & Guid.NewGuid().ToString("N"))
+        Dim capture As New WatchedCapture With {.TunerFriendlyID = 4, .CaptureFileInfo = New FileInfo(Path.Combine(folder, "t4.mpg")),
+                                                .ServerPipeName = "obletra_test_" & Guid.NewGuid().ToString("N").Substring(0, 8),
+                                                .LogFileName = Path.Combine(folder, "t4.log")}
+        capture.ClientPipeName = capture.ServerPipeName
+        ' The DirectShow runtime files the tuner search checks for, as on a recorder PC.
+        Directory.CreateDirectory(folder)
+        For Each name As String In {"quartz.dll", "qcap.dll", "psisrndr.ax", "mpeg2data.ax"}
+            File.WriteAllBytes(Path.Combine(folder, name), New Byte() {})
+        Next
+        Dim stock As String = Utilities.DirectShowUtils.stockDirectShowPath
+        Utilities.DirectShowUtils.stockDirectShowPath = folder & Path.DirectorySeparatorChar
+        capture.Init()
+        Dim detector As New HardDriveSpaceDetector(capture)
+        Try
+            detector.Start()
+        Finally
+            detector.Dispose()
+            capture.ExitProcess()
+            Utilities.DirectShowUtils.stockDirectShowPath = stock
+        End Try
+        Dim text As String = File.ReadAllText(capture.LogFileName)
+        Assert.DoesNotContain("FindTVTuners failed", text)
+        Assert.Contains("number of working tuners: 0", text)
+    End Sub
+
+    <Fact>
     Public Sub PipeCommandReachesTheCaptureProgram()
         Dim folder As String = Path.Combine(Path.GetTempPath(), "obletra_pipe_" & Guid.NewGuid().ToString("N"))
         Dim capture As New WatchedCapture With {.TunerFriendlyID = 3, .CaptureFileInfo = New FileInfo(Path.Combine(folder, "t3.mpg")),

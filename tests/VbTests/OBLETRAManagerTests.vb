@@ -90,6 +90,35 @@ Public Class OBLETRAManagerTests
         End Using
     End Function
 
+    ''' <summary>
+    ''' The show of a recording as the recorder writes it (an MPEG-2 transport stream of the size and
+    ''' length) cut to its 60-120 s chapter, to be exported in the mode to the test's folder.
+    ''' </summary>
+    Private Function ShowToExport(ByVal size As String, ByVal seconds As Integer, ByVal mode As TCQTransCodeMode, ByVal extension As String) As Row
+        Dim ts = Path.Combine(folder, "recording.ts")
+        Tool("ffmpeg", "-v error -f lavfi -i testsrc=size=" & size & ":rate=25 -f lavfi -i sine -t " & seconds & " -c:v mpeg2video -c:a mp2 """ & ts & """")
+        File.Copy(ts, host.SubChannelList(0).CapturedShowList(0).FileName, True)
+        CutShow("Evening News")
+        Dim row = Table("transcodeQueueForAShowTable").TableModel.Rows(0)
+        Dim show = CType(row.Tag, TCQTag)
+        show.TransCodeMode = mode Or TCQTransCodeMode.SaveFiles
+        show.TargetDirectory = folder
+        show.OutputFileNamePrefix = "Evening News"
+        show.OutputFileExtension = extension
+        Return row
+    End Function
+
+    ''' <summary>Whether an ffmpeg works on a file of the test's folder.</summary>
+    Private Function FFmpegRuns() As Boolean
+        For Each p In Process.GetProcessesByName("ffmpeg")
+            Try
+                If File.ReadAllText("/proc/" & p.Id & "/cmdline").Contains(folder) Then Return True
+            Catch ex As IOException
+            End Try
+        Next
+        Return False
+    End Function
+
     <Fact>
     Public Sub RecordingsOfTheShareAreListed()
         Assert.Equal("ABC TV", host.SubChannelList(0).SubChannelName)
@@ -146,23 +175,40 @@ Public Class OBLETRAManagerTests
 
     <Fact>
     Public Sub ShowOfATsRecordingIsExportedToMp4()
-        ' The recording as the recorder writes it, an MPEG-2 transport stream; the show is its 60-120 s chapter.
-        Dim recording = host.SubChannelList(0).CapturedShowList(0)
-        Dim ts = Path.Combine(folder, "recording.ts")
-        Tool("ffmpeg", "-v error -f lavfi -i testsrc=size=160x120:rate=25 -f lavfi -i sine -t 64 -c:v mpeg2video -c:a mp2 """ & ts & """")
-        File.Copy(ts, recording.FileName, True)
-        CutShow("Evening News")
-        Dim row = Table("transcodeQueueForAShowTable").TableModel.Rows(0)
-        Dim show = CType(row.Tag, TCQTag)
-        show.TransCodeMode = TCQTransCodeMode.MPEG4 Or TCQTransCodeMode.SaveFiles
-        show.TargetDirectory = folder
-        show.OutputFileNamePrefix = "Evening News"
-        show.OutputFileExtension = ".mp4"
+        Dim row = ShowToExport("160x120", 64, TCQTransCodeMode.MPEG4, ".mp4")
         Run("TranscodeVideo", row)
         Dim mp4 = Path.Combine(folder, "Evening News.mp4")
-        Assert.True(File.Exists(mp4), show.ErrorMsg)
+        Assert.True(File.Exists(mp4), CType(row.Tag, TCQTag).ErrorMsg)
         Assert.Equal("h264,aac", String.Join(",", Tool("ffprobe", "-v error -show_entries stream=codec_name -of csv=p=0 """ & mp4 & """").Split({vbLf}, StringSplitOptions.RemoveEmptyEntries)))
         Assert.InRange(Double.Parse(Tool("ffprobe", "-v error -show_entries format=duration -of csv=p=0 """ & mp4 & """"), Globalization.CultureInfo.InvariantCulture), 3.5, 4.5)
+    End Sub
+
+    <Fact>
+    Public Sub ShowIsExportedToMp3AtTheStoredBitrate()
+        CaptureAndConvert.Utilities.RegistryEditor.Instance().WriteMP3OutputBitrate(CaptureAndConvert.AudioBitrates._32kbps)
+        Dim row = ShowToExport("160x120", 64, TCQTransCodeMode.MP3, ".mp3")
+        Run("TranscodeVideo", row)
+        Dim mp3 = Path.Combine(folder, "Evening News.mp3")
+        Assert.True(File.Exists(mp3), CType(row.Tag, TCQTag).ErrorMsg)
+        Assert.Equal("mp3,32000", Tool("ffprobe", "-v error -show_entries stream=codec_name,bit_rate -of csv=p=0 """ & mp3 & """").Trim())
+    End Sub
+
+    <Fact>
+    Public Sub CancelledExportLeavesNoFFmpegRunning()
+        ' A minute of 720p to H.264: ffmpeg works for seconds.
+        Dim row = ShowToExport("1280x720", 130, TCQTransCodeMode.MPEG4, ".mp4")
+        Dim export As New Threading.Thread(Sub() Run("TranscodeVideo", row))
+        Field("transcodeForAShowThread").SetValue(form, export)
+        export.Start()
+        Dim deadline = DateTime.Now.AddSeconds(30)
+        While Not FFmpegRuns() AndAlso DateTime.Now < deadline
+            Threading.Thread.Sleep(100)
+        End While
+        Assert.True(FFmpegRuns())
+        Run("CancelVideoTranscodingForAShow", CType(row.Tag, TCQTag), True, True)
+        Assert.True(export.Join(5000))
+        Threading.Thread.Sleep(500)
+        Assert.False(FFmpegRuns())
     End Sub
 
     <Fact>

@@ -40,7 +40,7 @@ namespace CaptureAndConvert.Utilities
         }
 
         /// <summary>
-        /// The tuner's live streaming mode; audio and video when none is stored.
+        /// The tuner's live streaming mode; None when none is stored.
         /// </summary>
         public LiveStreamingModes ReadLiveStreamingMode(byte tunerFriendlyID)
         {
@@ -50,7 +50,7 @@ namespace CaptureAndConvert.Utilities
             {
                 return (LiveStreamingModes)mode;
             }
-            return LiveStreamingModes.AudioVideo;
+            return LiveStreamingModes.None;
         }
     }
 }
