@@ -193,6 +193,21 @@ Public Class MellaLixTests
     End Sub
 
     <Fact>
+    Public Sub DvrComponentsCheck_EnablesThe247ManagerAndRecorderItemsTheLibraryKeyAsksFor()
+        Dim key = Microsoft.Win32.Registry.LocalMachine.CreateSubKey("Software\ElvaRia\ElvaRia Library")
+        Dim main As LibraryMain = MainWindow.Value
+        Try
+            key.SetValue("AlwaysShow247MenuItem", 1)
+            Member(main, "CheckDvrComponents")
+            Assert.True(CType(Member(main, "Manager247MenuItem"), MenuItem).Enabled)
+            Assert.False(CType(Member(main, "cdvrMenuItem"), MenuItem).Enabled)
+        Finally
+            key.DeleteValue("AlwaysShow247MenuItem", False)
+            key.Close()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub SearchPhrase_SplitsIntoLowercaseWordsAndQuotedPhrasesOnce()
         Using search As New SearchForm(Nothing, Nothing)
             Assert.Equal({"big cat", "dog", "red"}, CType(Member(search, "GetSearchKeywordList", "Red ""Big Cat"" dog red"), List(Of String)))

@@ -188,11 +188,14 @@ namespace CaptureAndConvert.Utilities
         }
 
         /// <summary>
-        /// Reads every OperatingSystemProperties value of the Win32_OperatingSystem WMI class.
+        /// Reads every OperatingSystemProperties value of the Win32_OperatingSystem WMI class; off Windows there is none
+        /// (the version checks answer from Environment.OSVersion).
         /// </summary>
         public override void QueryForProperties()
         {
             osHT = new Hashtable();
+            if (!IsWindows)
+                return;
             using (System.Management.ManagementObjectSearcher searcher = new System.Management.ManagementObjectSearcher("SELECT * FROM Win32_OperatingSystem"))
             {
                 foreach (System.Management.ManagementBaseObject mo in searcher.Get())
