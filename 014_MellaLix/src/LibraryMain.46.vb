@@ -108,7 +108,7 @@ Partial Public Class LibraryMain
             Try
                 Dim folderPath As String = Path.Combine(DataPath, "Shared", folder.Path)
                 If Directory.Exists(folderPath) Then
-                    For Each clkFilePath In Directory.GetFiles(folderPath, "*.xml", SearchOption.AllDirectories).Where(Function(f) Directory.Exists(Path.Combine(Path.GetDirectoryName(f), Path.GetFileNameWithoutExtension(f))))
+                    For Each clkFilePath In Directory.GetFiles(folderPath, "*.xml", SearchOption.AllDirectories).Where(AddressOf RemoteService.IsCatalogue)
                         Try
                             Dim package As CLK = CLK.LoadXml(clkFilePath)
                             package.BaseUrl = clkFilePath

@@ -196,6 +196,11 @@ Namespace ElvaRia.Components.CommonFolder
 
         Public Property SharedDirPath As String
 
+        ''' <summary>True for a package's catalogue: an XML file with the folder of its files beside it, of the same name.</summary>
+        Public Shared Function IsCatalogue(ByVal xmlPath As String) As Boolean
+            Return Directory.Exists(System.IO.Path.Combine(System.IO.Path.GetDirectoryName(xmlPath), System.IO.Path.GetFileNameWithoutExtension(xmlPath)))
+        End Function
+
         Public Sub InitializeService()
             UninitalizeSerivce()
             If String.IsNullOrEmpty(SharedDirPath) OrElse Not Directory.Exists(SharedDirPath) Then Return
@@ -212,7 +217,7 @@ Namespace ElvaRia.Components.CommonFolder
         End Sub
 
         Private Sub OnCreated(ByVal sender As Object, ByVal e As FileSystemEventArgs)
-            If Not Directory.Exists(System.IO.Path.Combine(System.IO.Path.GetDirectoryName(e.FullPath), System.IO.Path.GetFileNameWithoutExtension(e.FullPath))) Then Return
+            If Not IsCatalogue(e.FullPath) Then Return
             ' The writer is still saving the catalogue it just created: wait until it reads whole.
             For attempt As Integer = 1 To 50
                 Try

@@ -112,19 +112,9 @@ Public Class MellaLixTests
             item.Save().Save(Path.Combine(workspace, i & ".xml"))
         Next
         File.WriteAllText(Path.Combine(workspace, "Shared.xml"), "<Shared/>") ' no folder beside it: no package
-        LibraryMain.DataPath = dir
-        Dim uiInvoker = GetType(LibraryMain).Assembly.GetType("MellaLix.UiInvokeExtension").GetProperty("BaseForm", BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Static)
-        Dim main As LibraryMain = MainWindow.Value
-        Dim added As EventHandler(Of CLKAddedEventArgs) = Sub(sender, e) Member(main, "RemoteServiceAdded", sender, e)
-        Try
+        WithSharedFoldersWatched(dir, Sub(main)
             Using search As New SearchForm(main, main)
-                Dim windowHandle As IntPtr = main.Handle ' created, as once the window shows
-                uiInvoker.SetValue(Nothing, main) ' as LibraryMain_Load does
-                main.RefreshTreeView(New ElvaRia.Data.Local.DirectLibraryDataSource())
-                ' A package saved into the folder later arrives through the watcher (RemoteService.Added, joined in Load).
-                RemoteService.Instance.SharedDirPath = Path.Combine(dir, "Shared")
-                RemoteService.Instance.InitializeService()
-                AddHandler RemoteService.Instance.Added, added
+                ' A package saved into the folder later arrives through the watcher.
                 Directory.CreateDirectory(Path.Combine(workspace, "owls"))
                 Call New CLK With {.Title = "Owls"}.Save().Save(Path.Combine(workspace, "owls.xml"))
                 Dim workspaceTitles = Function() main.GetWorkingItems().Single(Function(f) f.Key Is WorkspaceFolder.Instance).Value.Select(Function(c) c.Title).ToArray()
@@ -146,6 +136,26 @@ Public Class MellaLixTests
                 CType(Member(search, "btnClear"), Button).PerformClick()
                 Assert.Empty(results.Items)
             End Using
+        End Sub)
+    End Sub
+
+    ''' <summary>
+    ''' Runs body with the main window on the data folder dir, its shared folders loaded and their watcher
+    ''' (RemoteService.Added) joined as LibraryMain_Load does; then undoes it all and deletes dir.
+    ''' </summary>
+    Private Shared Sub WithSharedFoldersWatched(ByVal dir As String, ByVal body As Action(Of LibraryMain))
+        LibraryMain.DataPath = dir
+        Dim uiInvoker = GetType(LibraryMain).Assembly.GetType("MellaLix.UiInvokeExtension").GetProperty("BaseForm", BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Static)
+        Dim main As LibraryMain = MainWindow.Value
+        Dim added As EventHandler(Of CLKAddedEventArgs) = Sub(sender, e) Member(main, "RemoteServiceAdded", sender, e)
+        Try
+            Dim windowHandle As IntPtr = main.Handle ' created, as once the window shows
+            uiInvoker.SetValue(Nothing, main)
+            main.RefreshTreeView(New ElvaRia.Data.Local.DirectLibraryDataSource())
+            RemoteService.Instance.SharedDirPath = Path.Combine(dir, "Shared")
+            RemoteService.Instance.InitializeService()
+            AddHandler RemoteService.Instance.Added, added
+            body(main)
         Finally
             RemoveHandler RemoteService.Instance.Added, added
             RemoteService.Instance.UninitalizeSerivce()
@@ -165,17 +175,7 @@ Public Class MellaLixTests
             ffmpeg.WaitForExit()
         End Using
         Directory.CreateDirectory(Path.Combine(dir, "Shared", "DVR"))
-        LibraryMain.DataPath = dir
-        Dim main As LibraryMain = MainWindow.Value
-        Dim added As EventHandler(Of CLKAddedEventArgs) = Sub(sender, e) Member(main, "RemoteServiceAdded", sender, e)
-        Dim uiInvoker = GetType(LibraryMain).Assembly.GetType("MellaLix.UiInvokeExtension").GetProperty("BaseForm", BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Static)
-        Try
-            Dim windowHandle As IntPtr = main.Handle
-            uiInvoker.SetValue(Nothing, main) ' as LibraryMain_Load does
-            main.RefreshTreeView(New ElvaRia.Data.Local.DirectLibraryDataSource())
-            RemoteService.Instance.SharedDirPath = Path.Combine(dir, "Shared")
-            RemoteService.Instance.InitializeService()
-            AddHandler RemoteService.Instance.Added, added
+        WithSharedFoldersWatched(dir, Sub(main)
             Dim dvr As Object = New DigitalVideoRecorder.CDVRMultipleCaptureDevices(main, 0, dir, Path.Combine(dir, "CVDB.mdb"), True, "127.0.0.1")
             Dim show As New CalbeVex.XmlDVROptimise.QItem With {.Title = "Nature Watch", .BroadcastDate = "2026-12-14T19:00:00"}
             Member(dvr, "MoveToSharedFolder", {part}, {"Part one"}, Nothing, CalbeVex.TunerOptimiseItem.TranscodeMode.TranscodeVideo, show)
@@ -183,13 +183,7 @@ Public Class MellaLixTests
             Dim dvrItems = main.GetWorkingItems().Single(Function(f) f.Key Is DVRFolder.Instance).Value
             Assert.Equal({"Nature Watch"}, dvrItems.Select(Function(c) c.Title))
             Assert.Equal("Part one", CLK.LoadXml(dvrItems(0).BaseUrl).Chapters.Single().Title)
-        Finally
-            RemoveHandler RemoteService.Instance.Added, added
-            RemoteService.Instance.UninitalizeSerivce()
-            uiInvoker.SetValue(Nothing, Nothing)
-            LibraryMain.DataPath = Nothing
-            Directory.Delete(dir, True)
-        End Try
+        End Sub)
     End Sub
 
     <Fact>
