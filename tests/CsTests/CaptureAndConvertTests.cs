@@ -130,12 +130,15 @@ namespace CsTests
         }
 
         [Fact]
-        public void LiveStreamingIsOffForATunerWithNoStoredMode()
+        public void LiveStreamingIsOnOnlyForATunerWithAStoredMode()
         {
             // The recorder's tuner 9 has settings, but no live streaming mode was ever stored.
             DirectShowUtils.Instance().Init(ApplicationSource.Recorder);
             RegistryEditor.Instance().Write((byte)9, "TestValue", "42");
             Assert.False(RegistryEditor.Instance().IsLiveStreamingEnabled((byte)9));
+            // Tuner 1 streams audio and video: the recorder as a whole (its disk watch) streams.
+            RegistryEditor.Instance().Write((byte)1, Constants.REG_LIVE_STREAMING_MODE, ((int)LiveStreamingModes.AudioVideo).ToString());
+            Assert.True(RegistryEditor.Instance().IsLiveStreamingEnabled());
         }
 
         [Fact]

@@ -164,7 +164,7 @@ namespace CaptureAndConvert.Utilities
         public bool TunerSupportCVLive(CV_TUNER tuner) { return Array.IndexOf(liveTuners, tuner) >= 0; }
         public bool IsOldBGT3600Tuner() { return RegistryEditor.Instance().ReadCVLibraryRegistry("OldBGT3600") == "1"; }
         public bool IsValidTunerFriendlyID(int tunerFriendlyID) { return tunerFriendlyID >= 0 && tunerFriendlyID < 16; }
-        public int GegNumberOfTuners() { return RegistryEditor.Instance().ReadTunerList(Constants.REG_TUNER_REG_PREFIX).Count; }
+        public int GegNumberOfTuners() { return RegistryEditor.Instance().ReadTunerList(string.Empty).FindAll(name => System.Text.RegularExpressions.Regex.IsMatch(name, @"^T[0-9]+$", System.Text.RegularExpressions.RegexOptions.IgnoreCase)).Count; }
         public string GetTunerInputNameComposite() { return TunerInput.Composite.ToString(); }
         #endregion
 
