@@ -1067,7 +1067,7 @@ namespace C1.C1Pdf
             br.ReadInt32();
             br.ReadInt32();
 
-            return GetDefPen( penColor, ToPdfLength(pw), penStyle);
+            return GetDefPen( penColor, ToPdfLength(pw), penStyle & 0xF);
         }
 
         Pen GetDefPen(int ic, float w, int len)
