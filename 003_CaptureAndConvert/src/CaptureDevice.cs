@@ -160,8 +160,8 @@ namespace CaptureAndConvert
                 supportAnalogueTV = DirectShowUtils.Instance().TunerSupportAnalogueTV(
                 name);
             }
-            // These checks also read the culture settings. The DVB-T2 check can change that shared
-            // setting, so the order of construction affects later devices.
+            // These checks also read the culture settings. The DVB-T2 check never turns that shared
+            // setting off, so the order of construction does not affect later devices.
             DoesTunerSupportDVBT();
             DoesTunerSupportDVBS();
             DoesTunerSupportDVBT2();
@@ -361,9 +361,9 @@ namespace CaptureAndConvert
             }
 
             supportDVBT2 = Convert.ToBoolean(DirectShowUtils.Instance().TunerSupportDVBT2(name));
-            // Writes the tuner's result back to the shared culture setting. Once one tuner reports
-            // false, checks on later devices stop at the guard above and report false.
-            DirectShowUtils.Instance().CVCultureInfo.SupportDVBT2 = supportDVBT2;
+            // Merges the tuner's result into the shared culture setting. A tuner that reports
+            // false leaves the setting on, so later devices are still queried.
+            DirectShowUtils.Instance().CVCultureInfo.SupportDVBT2 |= supportDVBT2;
         }
 
         private void DoesTunerSupportDABTOnly()
