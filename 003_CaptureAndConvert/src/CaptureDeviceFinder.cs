@@ -458,11 +458,11 @@ namespace CaptureAndConvert
         {
             Hashtable statusHashTable;
             IEnumerator myEnumerator = deviceConnectedStatusList.GetEnumerator();
-            // This returns the first table holding a "1" value, or null if no table holds one.
+            // This returns the first table holding a "0" value, or null if no table holds one.
             while (myEnumerator.MoveNext())
             {
                 statusHashTable = myEnumerator.Current as Hashtable;
-                if (statusHashTable != null && statusHashTable.ContainsValue("1"))
+                if (statusHashTable != null && statusHashTable.ContainsValue("0"))
                 {
                     return statusHashTable;
                 }
