@@ -39,8 +39,8 @@ namespace CaptureAndConvert
     public const int GBR_DVBT_FREQ_OFFSET                   = 167;
     public static String NZL_COUNTRY_NAME                   = "New Zealand";
     public static String NZL_CULTURE                        = "en-NZ";
-    public static String NZL_COUNTRY_NAME_ALPHA_3           = "NZ ";
-    public static String NZL_COUNTRY_NAME_ALPHA_2           = "NZD";
+    public static String NZL_COUNTRY_NAME_ALPHA_3           = "NZL";
+    public static String NZL_COUNTRY_NAME_ALPHA_2           = "NZ";
     public const short NZL_COUNTRY_CODE                     = 64;
     //This number needs to be updated when new countries are added to speed up tuning search algorithm.
     public const short NZL_DVBT_FREQ_TABLE_SIZE             = 36;
@@ -1173,7 +1173,7 @@ namespace CaptureAndConvert
 
     #region DVBT2 Supporting countries
 
-    public const short MAL_COUNTRY_CODE = 40;
+    public const short MAL_COUNTRY_CODE = 60;
     public static String MAL_COUNTRY_NAME = "Malaysia";
     public const short SGL_COUNTRY_CODE = 65;
     public static String SGL_COUNTRY_NAME = "Singapore";
