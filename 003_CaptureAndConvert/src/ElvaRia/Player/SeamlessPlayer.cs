@@ -411,6 +411,10 @@ namespace ElvaRia.Player
 
 							active = false;
 						}
+						else if (clipToUnload.Equals(currentClip))
+						{
+							SetNextClip();
+						}
 
 						clipToUnload.Dispose();
 
