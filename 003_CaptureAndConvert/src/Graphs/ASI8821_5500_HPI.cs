@@ -149,10 +149,10 @@ namespace CaptureAndConvert.Graphs
             AutoResetEvent pScanNextTvChannelEvent = new AutoResetEvent(false);
             // Resets the service counter that the progress events report.
             this.numScannedChannel = 0;
-            // A new scan thread is started only if there is none or the current one is not
-            // running, so a second call during a running scan starts nothing.
+            // A new scan thread is started only if there is none or the current one is no
+            // longer alive, so a second call during a running scan starts nothing.
             if ((null == this.tvScanningThread) ||
-               (ThreadState.Running != this.tvScanningThread.ThreadState))
+               (!this.tvScanningThread.IsAlive))
             {
                 this.tvScanningThread =
                     ThreadFactory.CreateThread(new ParameterizedThreadStart(this.OnScanAllAudioServices));
