@@ -237,9 +237,11 @@ namespace CaptureAndConvert.Graphs
 				if( abortException.GetType() != typeof(ThreadAbortException) )
 					OnFailure(new Exception("Could not abort analog tv scanning thread", abortException) );
 			}
-
-			// The original scan failure is always reported, even when the abort itself failed.
-			OnFailure(ex);
+			finally
+			{
+				// The original scan failure is always reported, even when the abort itself failed.
+				OnFailure(ex);
+			}
 		}
 		#endregion
 		#region TV Audio functions
