@@ -813,9 +813,8 @@ namespace CaptureAndConvert.Graphs
       LnLog("StartInternal...");
       this.StartGraph();
       Thread thread = this.runThread;
-      // A thread that exists but is not in the Running state, for example a sleeping or waiting
-      // one, is replaced with a new thread.
-      if (thread == null || thread.ThreadState != System.Threading.ThreadState.Running)
+      // A new thread is created only when there is none or the previous one has ended.
+      if (thread == null || !thread.IsAlive)
       {
         Log("runThread is null.");
         this.runThread = ThreadFactory.CreateThread(new ParameterizedThreadStart(Run));
