@@ -99,9 +99,9 @@ namespace CaptureAndConvert.Graphs
 		public override bool Equals(object obj)
 		{
 			DABService service = obj as DABService;
-			// Throws when this service's mux is null and the other's is not. Names are compared
+			// A mux that is not set only matches another mux that is not set. Names are compared
 			// without regard to case.
-			if ( service != null && service.pDABMux.Equals(pDABMux) && service.serviceId == serviceId 
+			if ( service != null && object.Equals(service.pDABMux, pDABMux) && service.serviceId == serviceId 
 				&& string.Compare(service.serviceName, serviceName, true) == 0)
 			{
 				return true;
