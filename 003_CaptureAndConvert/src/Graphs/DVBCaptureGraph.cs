@@ -136,7 +136,7 @@ namespace CaptureAndConvert.Graphs
 
             // A new scan thread is started only when none is running. A repeated call while
             // scanning only resets the counter and the callbacks.
-            if (tvScanningThread == null || tvScanningThread.ThreadState != System.Threading.ThreadState.Running)
+            if (tvScanningThread == null || !tvScanningThread.IsAlive)
             {
                 tvScanningThread = ThreadFactory.CreateThread(new ParameterizedThreadStart(this.OnScanAllTVChannels));
                 tvScanningThread.Name = "DVB Channel Scan Thread";
@@ -305,27 +305,25 @@ namespace CaptureAndConvert.Graphs
                 if (isEPGStartTimeValid == true)
                 {
                     LnLog("Searching for the first EPG...");
-                    DateTime now = DateTime.Now;
                     // RecordingTimePoint and the time limits below are static values read by the
                     // EPG predicates. Each one must be set immediately before the FindAll that
                     // depends on it. Reordering these lines changes which events are selected.
-                    EPG.RecordingTimePoint = now.Ticks;
-                    // This finds events running at the current moment, not at epgStartTime. The
-                    // start limit therefore snaps back to the start of the programme currently on
-                    // air.
+                    EPG.RecordingTimePoint = epgStartTime.Ticks;
+                    // This finds events running at epgStartTime. The start limit therefore snaps
+                    // back to the start of the programme on air at that time.
                     foundEPGListAfterStart = pDvbSIParser.EPGWrapper.EPGList.FindAll(EPG.IsRecordingTimeInTheMiddleOfEPGShow);
                     foundEPGListAfterStart.Sort();
                     if (foundEPGListAfterStart.Count == 0)
                     {
                         Log("Could not find the first EPG!");
-                        // When no event is on air now, the requested start time itself is used as
-                        // the lower bound.
+                        // When no event is on air at the start time, the requested start time
+                        // itself is used as the lower bound.
                         EPG.EPGStartTimeLimit = epgStartTime.Ticks;
                     }
                     else
                     {
                         // The list is sorted, so the last match is the latest-sorted event
-                        // covering the current moment, and it becomes the start limit.
+                        // covering the start time, and it becomes the start limit.
                         firstEPG = foundEPGListAfterStart[foundEPGListAfterStart.Count - 1];
                         Log(string.Format("First EPG: {0}", firstEPG.ToString()));
                         EPG.EPGStartTimeLimit = firstEPG.StartTimeStampLocal;
@@ -336,9 +334,10 @@ namespace CaptureAndConvert.Graphs
 
                 if (isEPGStopTimeValid == true)
                 {
-                    // Stop filtering only runs on the result of start filtering. With an invalid
-                    // start time the list stays null and the method returns false, even when the
-                    // stop time is valid.
+                    // Stop filtering runs on the result of start filtering. With an invalid
+                    // start time it runs on the full list.
+                    if (tmpEPGList == null)
+                        tmpEPGList = new List<EPG>(pDvbSIParser.EPGWrapper.EPGList);
                     if (tmpEPGList != null)
                     {
                         LnLog("Searching for the last EPG...");
@@ -352,7 +351,7 @@ namespace CaptureAndConvert.Graphs
                         }
                         else
                         {
-                            // Matches are taken from the start-filtered list. The first sorted
+                            // Matches are taken from the list filtered so far. The first sorted
                             // event covering the stop time becomes the stop limit, so the
                             // programme running at the stop time is kept whole.
                             lastEPG = foundEPGListBeforeStop[0];
@@ -930,6 +929,8 @@ namespace CaptureAndConvert.Graphs
                                     {
                                         Log(string.Format("Removed a cached EPG:\r\n{0}", epgEventCache.EPGList[indexLater].ToString()));
                                         epgEventCache.EPGList.RemoveAt(indexLater);
+                                        isLaterEPGTimeConsecutive = indexLater < epgEventCache.EPGList.Count &&
+                                            epgEventCache.EPGList[indexLater].IsConsecutive(cachedEvent);
                                     }
                                 }
                                 catch (Exception ex)
