@@ -235,9 +235,8 @@ namespace CaptureAndConvert.Graphs
 
             List<Transponder> transponderList = new List<Transponder>();
             List<int> frequencyList = dsUtil.CVCultureInfo.DVBTFreqencyList;
-            // The loop stops at Count - 1, so the last entry of DVBTFreqencyList is never turned
-            // into a transponder.
-            for (int i = 0; i < frequencyList.Count - 1; i++)
+            // Every entry of DVBTFreqencyList is turned into a transponder.
+            for (int i = 0; i < frequencyList.Count; i++)
             {
                 Transponder transponder = new Transponder();
                 transponder.Frequency = frequencyList[i];
