@@ -112,9 +112,13 @@ namespace CaptureAndConvert.Graphs
     /// </param>
     public override bool Equals(object obj)
     {
-      // A null or non-DvbAudio argument leaves dvbAudio null and the next line throws; a null
-      // language on this side also throws.
+      // A null or non-DvbAudio argument leaves dvbAudio null and is never equal; a null
+      // language on the argument's side throws.
       DvbAudio dvbAudio = obj as DvbAudio;
+      if (dvbAudio == null)
+      {
+        return false;
+      }
 
       // PID, language and encoding must all match; language comparison is ordinal and
       // case-sensitive.
