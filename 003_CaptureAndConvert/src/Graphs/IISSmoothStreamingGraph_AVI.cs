@@ -10,7 +10,7 @@ namespace CaptureAndConvert.Graphs
     {
         /// <summary>
         /// Native mux handles used for the video and audio outputs; On_EC_COMPLETE finalises them
-        /// and Dispose only clears the references.
+        /// and Dispose ends any that are still open before clearing the references.
         /// </summary>
         private unsafe IISSmoothStreamingMux* sampleGrabberCBVideoStream = null;
         private unsafe IISSmoothStreamingMux* sampleGrabberCBAudioStream = null;
@@ -152,11 +152,17 @@ namespace CaptureAndConvert.Graphs
             // passed to EndSmoothStreamingMux consistently.
             IISSmoothStreamingMux* _sampleGrabberCBVideoStream = this.sampleGrabberCBVideoStream;
             if (_sampleGrabberCBVideoStream != null)
+            {
                 NativeMethods.EndSmoothStreamingMux(_sampleGrabberCBVideoStream);
+                this.sampleGrabberCBVideoStream = null;
+            }
 
             IISSmoothStreamingMux* _sampleGrabberCBAudioStream = this.sampleGrabberCBAudioStream;
             if (_sampleGrabberCBAudioStream != null)
+            {
                 NativeMethods.EndSmoothStreamingMux(_sampleGrabberCBAudioStream);
+                this.sampleGrabberCBAudioStream = null;
+            }
 
             this.LogLn("ON_EC_COMPLETE done.");
         }
@@ -192,15 +198,17 @@ namespace CaptureAndConvert.Graphs
                         Thread.Sleep(500);
                     }
 
-                    // Only the pointers are cleared here; the native objects are not released by
-                    // this method.
+                    // Any mux not already ended by On_EC_COMPLETE is ended here before its
+                    // pointer is cleared.
                     if (this.sampleGrabberCBVideoStream != null)
                     {
+                        NativeMethods.EndSmoothStreamingMux(this.sampleGrabberCBVideoStream);
                         this.sampleGrabberCBVideoStream = null;
                     }
 
                     if (this.sampleGrabberCBAudioStream != null)
                     {
+                        NativeMethods.EndSmoothStreamingMux(this.sampleGrabberCBAudioStream);
                         this.sampleGrabberCBAudioStream = null;
                     }
                 }
