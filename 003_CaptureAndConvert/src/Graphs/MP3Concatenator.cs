@@ -210,11 +210,16 @@ namespace CaptureAndConvert.Graphs
 
                 proc.Start();
 
-                // Waiting in one-second steps until the process exits; ffmpeg's exit code is not
-                // checked, so RunEnd(true) runs even if it failed.
+                // Waiting in one-second steps until the process exits; a non-zero ffmpeg exit
+                // code is reported as a failure.
                 while (!proc.HasExited)
                 {
                     proc.WaitForExit(1000);
+                }
+
+                if (proc.ExitCode != 0)
+                {
+                    throw new InvalidOperationException(String.Format("ffmpeg exited with code {0}", proc.ExitCode));
                 }
 
                 RunEnd(true);
