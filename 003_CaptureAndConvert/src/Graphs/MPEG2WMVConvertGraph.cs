@@ -118,7 +118,7 @@ namespace CaptureAndConvert.Graphs
 			switch (streamContent)
 			{
 				case StreamContent.Audio:
-					return 0;
+					return 1;
 				case StreamContent.Video:
 					return 1;
 				case StreamContent.AudioVideo:
