@@ -28,6 +28,8 @@ namespace DirectShowLib
         public static readonly Guid AMKSVideo = new Guid("6994AD05-93EF-11D0-A3CC-00A0C9223196");
         public static readonly Guid AMKSAudio = new Guid("6994AD04-93EF-11D0-A3CC-00A0C9223196");
         public static readonly Guid AMKSVBI = new Guid("07DAD660-22F1-11D1-A9F4-00C04FBBDE8F");
+        public static readonly Guid AMKSTVTuner = new Guid("A799A800-A46D-11D0-A18C-00A02401DCD4");
+        public static readonly Guid AMKSMultiplexer = new Guid("7A5DE1D3-01A1-452C-B481-4FA2B96271E8");
         public static readonly Guid AM_KSCATEGORY_CROSSBAR = new Guid("A799A801-A46D-11D0-A18C-00A02401DCD4");
         public static readonly Guid CLSID_VideoInputDeviceCategory = new Guid("860BB310-5D01-11d0-BD3B-00A0C911CE86");
         public static readonly Guid BDASourceFiltersCategory = new Guid("71985F48-1CA1-11D3-9CC8-00C04F7971E0");

@@ -100,8 +100,8 @@ namespace CaptureAndConvert.Graphs
     public static Guid[] NeededFilterCategories =
     {
       FilterCategory.AMKSAudio,
-      FilterCategory.AMKSAudio,
-      FilterCategory.AMKSVBI,
+      FilterCategory.AMKSTVTuner,
+      FilterCategory.AMKSMultiplexer,
     };
 
     /// <summary>
