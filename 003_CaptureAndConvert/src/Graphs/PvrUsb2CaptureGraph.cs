@@ -66,7 +66,7 @@ namespace CaptureAndConvert.Graphs
     public static Guid[] NeededFilterCategories =
     {
       FilterCategory.AMKSAudio,
-      FilterCategory.AMKSAudio,
+      FilterCategory.AMKSTVTuner,
     };
 
     /// <summary>
