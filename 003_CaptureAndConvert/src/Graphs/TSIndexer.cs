@@ -149,9 +149,9 @@ namespace CaptureAndConvert.Graphs
          Log(String.Format("ts{0} file is found!!!", targetFileExtension));
 
          System.IO.FileInfo indexFileInfo = new FileInfo(fileName);
-         // Length throws FileNotFoundException if the wait ended through exitIndex before the file
-         // appeared.
-         long currentIndexFileLength = indexFileInfo.Length;
+         // Length is read only if the file exists, since the wait may end through exitIndex before
+         // the file appeared.
+         long currentIndexFileLength = indexFileInfo.Exists ? indexFileInfo.Length : 0;
          Log(String.Format("Initial size: {0}", currentIndexFileLength.ToString()));
          if (indexFileInfo.Exists)
          {
