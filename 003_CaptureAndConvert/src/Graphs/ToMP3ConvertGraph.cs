@@ -173,7 +173,8 @@ namespace CaptureAndConvert.Graphs
                             // single pass
                             Transcode(lastSplit, currSplit, prevIndex, 1.0f);
 
-                            // A stop request leaves the loop early and skips RunEnd.
+                            // A stop request leaves the loop early; RunEnd then reports the
+                            // abort as a failure.
                             if (isStopping)
                             {
                                 graphState = GraphState.Aborting;
@@ -186,14 +187,14 @@ namespace CaptureAndConvert.Graphs
                     ++splitIndex;
                     lastSplit = currSplit;
 
-                    // This needs a non-null splitPoints array, even when it is empty.
-                    if (splitIndex >= splitPoints.Length)
+                    // A null splitPoints array is treated like an empty one.
+                    if (splitPoints == null || splitIndex >= splitPoints.Length)
                         currSplit = durationMediaTime;
                     else
                         currSplit = splitPoints[splitIndex];
                 } while (splitIndex < createChapters.Length);
 
-                // Reached only after every segment has been processed without a stop request.
+                // Reached after every segment has been processed or a stop has ended the loop.
                 RunEnd(true);
             }
             catch (Exception e)
