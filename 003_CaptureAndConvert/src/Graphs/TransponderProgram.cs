@@ -85,12 +85,12 @@ namespace CaptureAndConvert.Graphs
         }
 
         /// <summary>
-        /// List.Sort uses the default comparer, which throws InvalidOperationException when there
-        /// are at least two items, since Transponder does not implement IComparable.
+        /// Sorts the transponders by ascending Frequency, since Transponder does not implement
+        /// IComparable.
         /// </summary>
         public void Sort()
         {
-            transponderListInternal.Sort();
+            transponderListInternal.Sort((a, b) => a.Frequency.CompareTo(b.Frequency));
         }
 
         public virtual void Add(Transponder item)
