@@ -137,13 +137,14 @@ namespace CaptureAndConvert.Graphs
       public string SourceFilename
       {
          get { return sourceFilename; }
-         // This only checks that the file exists and never stores the value.
+         // This checks that the file exists and then stores the value.
          set
          {
             if (!File.Exists(value))
             {
                throw new FileNotFoundException(value);
             }
+            this.sourceFilename = value;
          }
       }
       public string TargetPath
@@ -378,12 +379,15 @@ namespace CaptureAndConvert.Graphs
             }
          }
 
-         // isOneChapterSplicing is never set to true here, so with one or zero enabled chapters it
-         // keeps whatever value it had before.
+         // With zero enabled chapters isOneChapterSplicing keeps whatever value it had before.
          count = numberOfTargetChapters;
          if(count > 1)
          {
             isOneChapterSplicing = false;
+         }
+         else if (count == 1)
+         {
+            isOneChapterSplicing = true;
          }
 
          if (isOneChapterSplicing)
