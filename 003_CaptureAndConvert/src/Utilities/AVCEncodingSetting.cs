@@ -706,7 +706,7 @@ namespace CaptureAndConvert.Utilities
 		#region Mojo
 		public void hex() {
 			GC.SuppressFinalize(this);
-			this.Finalize();
+			this.Dispose(false);
 			return;
 		}
 		#endregion
