@@ -690,14 +690,18 @@ namespace CaptureAndConvert.Utilities
         }
 
         /// <summary>
-        /// Unlike the processor version, there is no null check. A missing property makes s.Equals
-        /// throw, and the caller catches that exception and stops the whole check.
+        /// As in the processor version, a missing current value or an unknown element name counts
+        /// as changed.
         /// </summary>
         private bool IsValueChanged(XmlNode pXmlNode)
         {
             if (pXmlNode.Name.Equals(Enum.GetName(typeof(VideoAdapterProperties), VideoAdapterProperties.AdapterRAM)))
             {
                 string s = videoControlHT[VideoAdapterProperties.AdapterRAM] as string;
+                if (s == null)
+                {
+                    return true;
+                }
                 if (s.Equals(pXmlNode.InnerText))
                 {
                     return false;
@@ -711,6 +715,10 @@ namespace CaptureAndConvert.Utilities
             else if (pXmlNode.Name.Equals(Enum.GetName(typeof(VideoAdapterProperties), VideoAdapterProperties.Name)))
             {
                 string s = videoControlHT[VideoAdapterProperties.Name] as string;
+                if (s == null)
+                {
+                    return true;
+                }
                 if (s.Equals(pXmlNode.InnerText))
                 {
                     return false;
@@ -724,6 +732,10 @@ namespace CaptureAndConvert.Utilities
             else if (pXmlNode.Name.Equals(Enum.GetName(typeof(VideoAdapterProperties), VideoAdapterProperties.CurrentBitsPerPixel)))
             {
                 string s = this.GetVideoControllerProperty(VideoAdapterProperties.CurrentBitsPerPixel);
+                if (s == null)
+                {
+                    return true;
+                }
                 if (s.Equals(pXmlNode.InnerText))
                 {
                     return false;
@@ -737,6 +749,10 @@ namespace CaptureAndConvert.Utilities
             else if (pXmlNode.Name.Equals(Enum.GetName(typeof(VideoAdapterProperties), VideoAdapterProperties.InfFilename)))
             {
                 string s = this.GetVideoControllerProperty(VideoAdapterProperties.InfFilename);
+                if (s == null)
+                {
+                    return true;
+                }
                 if (s.Equals(pXmlNode.InnerText))
                 {
                     return false;
@@ -750,6 +766,10 @@ namespace CaptureAndConvert.Utilities
             else if (pXmlNode.Name.Equals(Enum.GetName(typeof(VideoAdapterProperties), VideoAdapterProperties.InfSection)))
             {
                 string s = this.GetVideoControllerProperty(VideoAdapterProperties.InfSection);
+                if (s == null)
+                {
+                    return true;
+                }
                 if (s.Equals(pXmlNode.InnerText))
                 {
                     return false;
@@ -763,6 +783,10 @@ namespace CaptureAndConvert.Utilities
             else if (pXmlNode.Name.Equals(Enum.GetName(typeof(VideoAdapterProperties), VideoAdapterProperties.InstalledDisplayDrivers)))
             {
                 string s = this.GetVideoControllerProperty(VideoAdapterProperties.InstalledDisplayDrivers);
+                if (s == null)
+                {
+                    return true;
+                }
                 if (s.Equals(pXmlNode.InnerText))
                 {
                     return false;
@@ -776,6 +800,10 @@ namespace CaptureAndConvert.Utilities
             else if (pXmlNode.Name.Equals(Enum.GetName(typeof(VideoAdapterProperties), VideoAdapterProperties.VideoArchitecture)))
             {
                 string s = this.GetVideoControllerProperty(VideoAdapterProperties.VideoArchitecture);
+                if (s == null)
+                {
+                    return true;
+                }
                 if (s.Equals(pXmlNode.InnerText))
                 {
                     return false;
@@ -789,6 +817,10 @@ namespace CaptureAndConvert.Utilities
             else if (pXmlNode.Name.Equals(Enum.GetName(typeof(VideoAdapterProperties), VideoAdapterProperties.VideoMemoryType)))
             {
                 string s = this.GetVideoControllerProperty(VideoAdapterProperties.VideoMemoryType);
+                if (s == null)
+                {
+                    return true;
+                }
                 if (s.Equals(pXmlNode.InnerText))
                 {
                     return false;
@@ -802,6 +834,10 @@ namespace CaptureAndConvert.Utilities
             else if (pXmlNode.Name.Equals(Enum.GetName(typeof(VideoAdapterProperties), VideoAdapterProperties.VideoMode)))
             {
                 string s = this.GetVideoControllerProperty(VideoAdapterProperties.VideoMode);
+                if (s == null)
+                {
+                    return true;
+                }
                 if (s.Equals(pXmlNode.InnerText))
                 {
                     return false;
@@ -815,6 +851,10 @@ namespace CaptureAndConvert.Utilities
             else if (pXmlNode.Name.Equals(Enum.GetName(typeof(VideoAdapterProperties), VideoAdapterProperties.VideoProcessor)))
             {
                 string s = this.GetVideoControllerProperty(VideoAdapterProperties.VideoProcessor);
+                if (s == null)
+                {
+                    return true;
+                }
                 if (s.Equals(pXmlNode.InnerText))
                 {
                     return false;
