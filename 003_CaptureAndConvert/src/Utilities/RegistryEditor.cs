@@ -120,7 +120,7 @@ namespace CaptureAndConvert.Utilities
             {
 
                 string hklmKey = this.GetCVRegistryForTuner(tunerFriendlyID);
-                tunerSubKey = Registry.LocalMachine.OpenSubKey(hklmKey, true);
+                tunerSubKey = Registry.LocalMachine.OpenSubKey(hklmKey, writable);
                 if (tunerSubKey == null)
                 {
                     Logger.Log(string.Format("Could not open registry key: {0}", hklmKey));
