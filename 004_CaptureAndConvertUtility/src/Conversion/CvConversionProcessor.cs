@@ -186,9 +186,13 @@ namespace CaptureAndConvertUtility.Conversion
 			}
 			catch (Exception exc)
 			{
-				// Every failure except a thread abort is logged and swallowed, including a missing
-				// source file, so the caller of Start sees no exception.
+				// Every failure except a thread abort is logged, sent to the pipe and swallowed,
+				// including a missing source file, so the caller of Start sees no exception.
 				CvLogger.RecordMessage(exc, null, "{8AD0F57B-E3DB-47eb-BC68-E1844CEF2943}");
+				CvConversionMessage msgFailure = new CvConversionMessage();
+				msgFailure.LogFilePath = CvLogger.Logger.LogFilePath;
+				msgFailure.Tag = exc;
+				SendMessageToPipe(msgFailure);
 			}
 		}
 
