@@ -590,9 +590,9 @@ namespace CaptureAndConvertUtility
                 {
                     if (i < (arrArgs.Length - 1))
                     {
-                        // Double.Parse uses the current culture, so "1.5" may fail or be read
-                        // differently where the decimal separator is a comma.
-                        lpCvConversionProcessor.AspectRatio = Double.Parse(TrimParameter(arrArgs[++i]));
+                        // Double.Parse uses the invariant culture, so "1.5" is read the same
+                        // whatever the machine's decimal separator is.
+                        lpCvConversionProcessor.AspectRatio = Double.Parse(TrimParameter(arrArgs[++i]), System.Globalization.CultureInfo.InvariantCulture);
                     }
                 }
                 else if (String.Compare(CvCommandAnalyzer.PARA_CMD_VIDEO_ID, strPara, true) == 0)
