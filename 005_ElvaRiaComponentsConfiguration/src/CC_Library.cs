@@ -932,9 +932,9 @@ namespace ElvaRia.Components.Configuration
 
                 try
                 {
-                    // Reads and writes the "supportImageCollections" value, the same one used by
-                    // SupportImageCollections. Any write through either property is seen by both.
-                    object oValue = RegistryHelper.GetLocalMachineRegistryKeyValue(@"Software\ElvaRia\ElvaRia Library", "supportImageCollections");
+                    // Reads and writes its own "supportPodcasts" value, separate from
+                    // SupportImageCollections.
+                    object oValue = RegistryHelper.GetLocalMachineRegistryKeyValue(@"Software\ElvaRia\ElvaRia Library", "supportPodcasts");
 
                     if (oValue != null)
                     {
@@ -949,7 +949,7 @@ namespace ElvaRia.Components.Configuration
             }
             set
             {
-                RegistryHelper.SetLocalMachineRegistryKeyValue(@"Software\ElvaRia\ElvaRia Library", "supportImageCollections", Convert.ToInt32(value).ToString());
+                RegistryHelper.SetLocalMachineRegistryKeyValue(@"Software\ElvaRia\ElvaRia Library", "supportPodcasts", Convert.ToInt32(value).ToString());
             }
         }
 
