@@ -11,12 +11,11 @@ namespace ElvaRia.Components.Configuration
             try
             {
                 // Registry key names are case-insensitive, so upper-casing does not change which
-                // key is read. A key created here gets the upper-case name.
+                // key is read. No key is created here.
                 masterKey = masterKey.ToUpper();
-                // CreateSubKey opens the key for writing and creates it if absent. A read
-                // therefore needs write access to HKLM, and without it the call throws and null is
-                // returned.
-                Microsoft.Win32.RegistryKey stuff = Microsoft.Win32.Registry.LocalMachine.CreateSubKey(masterKey);
+                // OpenSubKey opens the key read-only and returns null if it is absent, so a read
+                // needs only read access to HKLM.
+                Microsoft.Win32.RegistryKey stuff = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(masterKey);
 
                 if (stuff != null)
                 {
