@@ -180,7 +180,7 @@ namespace ElvaRia.Components.Net
                     // sent; Navigating is still raised for the cancelled one, with
                     // IsAuthenticationChallenge set.
                     e.cancel = true;
-                    m_axWebBrowser.Navigate(ev.Url, ref flags, ref flags, ref targetFrameName, ref postData);
+                    ((SHDocVw.IWebBrowser2)e.pDisp).Navigate(ev.Url, ref flags, ref flags, ref targetFrameName, ref postData);
                 }                
             }
 
@@ -700,7 +700,7 @@ namespace ElvaRia.Components.Net
 
         private void configurateProxySettings(String url)
         {
-            string proxyURL = this.Proxy.GetProxy(new Uri(url)).OriginalString;
+            string proxyURL = this.Proxy.GetProxy(new UriBuilder(url).Uri).OriginalString;
 
             INTERNET_PROXY_INFO proxyInfo;
             // Access type 3 is a named proxy; "local" is the bypass list.

@@ -1,6 +1,7 @@
-// Stand-in for the aximp-generated AxSHDocVw interop (the ActiveX web browser shdocvw.dll, CLSID
-// 8856F961-340A-11D0-A96B-00C04FD705A2). There is no COM host here: creating the control fails in
-// EndInit as an unregistered class does, so callers take their load-failure path.
+// Stand-in for the aximp-generated AxSHDocVw interop and the SHDocVw browser interface (the
+// ActiveX web browser shdocvw.dll, CLSID 8856F961-340A-11D0-A96B-00C04FD705A2). There is no COM
+// host here: creating the control fails in EndInit as an unregistered class does, so callers take
+// their load-failure path.
 using System;
 using System.ComponentModel;
 using System.Runtime.InteropServices;
@@ -105,5 +106,15 @@ namespace AxSHDocVw
             this.statusCode = statusCode;
             this.cancel = cancel;
         }
+    }
+}
+
+namespace SHDocVw
+{
+    // The browser object a BeforeNavigate2 event passes in pDisp: the top-level browser or the
+    // frame's own. None exists here, since the ActiveX browser cannot be created.
+    public interface IWebBrowser2
+    {
+        void Navigate(string URL, ref object Flags, ref object TargetFrameName, ref object PostData, ref object Headers);
     }
 }
