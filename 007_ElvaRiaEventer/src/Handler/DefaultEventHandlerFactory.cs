@@ -23,11 +23,10 @@ namespace ElvaRia.Eventer.Handler
             Task wrappedFunc(Event e) => handlerFunc((T)e);
             var type = typeof(T);
 
-            // The update delegate mutates the shared List without a lock, and AddOrUpdate may run
-            // it more than once.
-            _handlers.AddOrUpdate(type,
-                new List<Func<Event, Task>> { wrappedFunc },
-                (key, list) => { list.Add(wrappedFunc); return list; });
+            // The shared List is only changed or read while holding its own lock.
+            var list = _handlers.GetOrAdd(type, key => new List<Func<Event, Task>>());
+            lock (list)
+                list.Add(wrappedFunc);
         }
 
         public Task HandleAsync(Event evt)
@@ -40,7 +39,10 @@ namespace ElvaRia.Eventer.Handler
                 return Task.FromResult(0);
 
             // Handlers start in registration order; the task faults if any handler throws.
-            return Task.WhenAll(handlers.Select(h => h(evt)));
+            Func<Event, Task>[] snapshot;
+            lock (handlers)
+                snapshot = handlers.ToArray();
+            return Task.WhenAll(snapshot.Select(h => h(evt)));
         }
     }
 }
