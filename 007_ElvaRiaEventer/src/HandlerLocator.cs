@@ -62,10 +62,12 @@ namespace ElvaRia.Eventer
             // reflection accepts it through delegate contravariance, since T is a reference type.
             method.Invoke(registrar, new Func<object, Task>[] {
                 (e) => {
-                    // Tries the interface registration first, then the concrete class; if neither
-                    // resolves, the handler's task faults when the event is published.
-                    var handler = (_provider.GetService(handlerInterface)
-                        ?? _provider.GetService(handlerType))
+                    // Tries the concrete class first, then the interface registrations of this class;
+                    // if neither resolves, the handler's task faults when the event is published.
+                    var handler = (_provider.GetService(handlerType)
+                        ?? (_provider.GetService(typeof(IEnumerable<>).MakeGenericType(handlerInterface)) as IEnumerable<object>)
+                            ?.FirstOrDefault(h => handlerType.IsInstanceOfType(h))
+                        ?? (_provider.GetService(handlerInterface) is object single && handlerType.IsInstanceOfType(single) ? single : null))
                         ?? throw new Exception("Handler could not be resolved: " + handlerType.Name);
 
                     // Calls HandleEventAsync by name on the concrete type, so this fails if the
