@@ -95,7 +95,7 @@ namespace ElvaRia.LiveCaptionSync
                 var end = lines[i].Substring(separator + 3).Trim().Replace(",", ".");
                 i++;
 
-                if (string.IsNullOrEmpty(lines[i])) continue;
+                if (i >= lines.Length || string.IsNullOrEmpty(lines[i])) continue;
 
                 var paragraphs = new List<string>();
                 do
