@@ -672,6 +672,7 @@ namespace ElvaRia.MediaStore.Manager
             {
                 // removed from queue, but does not delete file automatically:
                 this.ImportQueue.Remove(e.Id);
+                this.BeginNextImport();
                 this.OnItemStateChanged(e);
 
                 this.BeginNextDownload();
