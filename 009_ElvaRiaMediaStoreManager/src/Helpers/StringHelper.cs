@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Generic;
+using System.Text;
 
 namespace ElvaRia.MediaStore.Manager.Helpers
 {
@@ -23,7 +24,7 @@ namespace ElvaRia.MediaStore.Manager.Helpers
         /// </summary>
         public static string GenerateJsonString(Dictionary<string, string> properties)
         {
-            string jsonString = "{{";
+            string jsonString = "{";
 
             int cnt = 0;
             foreach (string key in properties.Keys)
@@ -35,13 +36,36 @@ namespace ElvaRia.MediaStore.Manager.Helpers
                         jsonString += ", ";
                     }
 
-                    jsonString += String.Format("\"{0}\": \"{1}\"", key, properties[key]);
+                    jsonString += String.Format("\"{0}\": \"{1}\"", EscapeJson(key), EscapeJson(properties[key]));
                     cnt++;
                 }
             }
 
-            jsonString += "}}";
+            jsonString += "}";
             return jsonString;
+        }
+
+        private static string EscapeJson(string s)
+        {
+            StringBuilder sb = new StringBuilder();
+            foreach (char c in s)
+            {
+                switch (c)
+                {
+                    case '"': sb.Append("\\\""); break;
+                    case '\\': sb.Append("\\\\"); break;
+                    case '\n': sb.Append("\\n"); break;
+                    case '\r': sb.Append("\\r"); break;
+                    case '\t': sb.Append("\\t"); break;
+                    default:
+                        if (c < 0x20)
+                            sb.Append(String.Format("\\u{0:x4}", (int)c));
+                        else
+                            sb.Append(c);
+                        break;
+                }
+            }
+            return sb.ToString();
         }
     }
 }
