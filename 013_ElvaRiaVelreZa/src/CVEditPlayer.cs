@@ -257,6 +257,10 @@ namespace ElvaRia.VelreZa
                 {
                     playbackGraph = new TSH264PlaybackGraph();
                 }
+                else
+                {
+                    HandleError(E_FAIL, String.Format("Unsupported transport stream video format is detected: {0}", Enum.GetName(typeof(VideoFormat), format)));
+                }
                 playbackGraph.UsePitchShift = usePitchShift;
                 playbackGraph.SourceVideoFullPath = this.videoPath;
                 if (indexPath == null)
