@@ -21,7 +21,7 @@ namespace ElvaRia.VelreZa
 		private bool isDisposed = false;
 
 		// graph state
-		protected CVEditPlayerGraphState graphState = CVEditPlayerGraphState.InitialPhase;
+		protected CVEditPlayerGraphState graphState = CVEditPlayerGraphState.Init;
 
 		protected bool isStopping = false;
 
