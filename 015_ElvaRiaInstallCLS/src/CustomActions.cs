@@ -371,7 +371,7 @@ namespace ElvaRia.Install.CLS
 
                 RegistryAccessRule ruleUsers =
                     new RegistryAccessRule(account,
-                        RegistryRights.FullControl,
+                        RegistryRights.ReadKey | RegistryRights.WriteKey | RegistryRights.Delete,
                         InheritanceFlags.ContainerInherit |
                         InheritanceFlags.ObjectInherit,
                         PropagationFlags.None,
@@ -508,16 +508,18 @@ namespace ElvaRia.Install.CLS
                     string[] tokens = ustr.Split("\\".ToCharArray());
                     string d = tokens[0];
                     string u = tokens[1];
+                    ContextType contextType = ContextType.Domain;
                     // if domain name is empty, then use local machine name, as per IT feedback.
                     if (d.Length == 0)
                     {
                         d = System.Environment.MachineName;
+                        contextType = ContextType.Machine;
                     }
 
                     // do validation
                     try
                     {
-                        using (PrincipalContext ctx = new PrincipalContext(ContextType.Domain, d))
+                        using (PrincipalContext ctx = new PrincipalContext(contextType, d))
                         {
                             bool valid = ctx.ValidateCredentials(u, pstr);
                             ldap_out = valid.ToString();
