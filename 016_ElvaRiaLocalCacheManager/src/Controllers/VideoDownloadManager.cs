@@ -431,18 +431,12 @@ namespace ElvaRia.LocalCache.Manager.Controllers
                             UpdateControlPanelDisplay();
                         }
 
-                        if (!isScheduled)
-                        {
-                            Thread.Sleep(150);
-                            continue;
-                        }
-
                         // Peform download tasks        
                         var jobsToBeProcessed = from job in _downloadJobs.Values.ToList()
                                                 where (job.CurrentState & JobState.Queued) > 0
                                                 select job;
 
-                        if (jobsToBeProcessed != null && jobsToBeProcessed.Count() > 0)
+                        if (isScheduled && jobsToBeProcessed != null && jobsToBeProcessed.Count() > 0)
                         {
                             foreach (VideoDownloadJob job in jobsToBeProcessed)
                             {
