@@ -375,6 +375,10 @@ namespace ElvaRia.LocalCache.Manager.ViewModelControllers
                     VideoNodeViewModelHandler_IsCheckableChanged(vnViewModel);
                     break;
 
+                case "IsVisible":
+                    VideoNodeViewModelHandler_IsVisibleChanged(vnViewModel);
+                    break;
+
                 default:
                     break;
             }
