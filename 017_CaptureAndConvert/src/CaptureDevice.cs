@@ -140,12 +140,13 @@ namespace CaptureAndConvert
             this.registryInstance = registryInstance;
 
             this.driverVersion = driverVersion;
-            // dvrCultureInfo is null at this point, so the next line throws
-            // NullReferenceException. IsGraphSupportDvbtTV would also dereference it.
+            // dvrCultureInfo is null at this point, so it is only written when set.
+            // IsGraphSupportDvbtTV treats a null culture info as no DVB-T support.
             this.dvrCultureInfo = null;
             this.isCompositeSupported = false;
             this.isAnalogueTVSupported = false;
-            this.dvrCultureInfo.IsAnalogueTVSupported = false;
+            if (this.dvrCultureInfo != null)
+                this.dvrCultureInfo.IsAnalogueTVSupported = false;
 
             IsGraphSupportDvbtTV();
 
@@ -169,12 +170,13 @@ namespace CaptureAndConvert
             
             this.registryInstance = registryInstance;
             driverVersion = "N/A";
-            // The culture info is null here, so the assignment below dereferences null. The same
+            // The culture info is null here, so the assignment below is skipped. The same
             // applies in the next constructor.
             this.dvrCultureInfo = null;
             this.isCompositeSupported = false;
             this.isAnalogueTVSupported = false;
-            this.dvrCultureInfo.IsAnalogueTVSupported = false;
+            if (this.dvrCultureInfo != null)
+                this.dvrCultureInfo.IsAnalogueTVSupported = false;
             IsGraphSupportDvbtTV();
             captureDeviceDebugName = name + "[" + friendlyID + "]";
             Logger.Log(string.Format("id = {0}, registryInstance = {1}, friendlyID = {2}", id,
@@ -197,7 +199,8 @@ namespace CaptureAndConvert
             driverVersion = "N/A";
             this.dvrCultureInfo = null;
             this.isAnalogueTVSupported = false;
-            this.dvrCultureInfo.IsAnalogueTVSupported = false;
+            if (this.dvrCultureInfo != null)
+                this.dvrCultureInfo.IsAnalogueTVSupported = false;
             IsGraphSupportDvbtTV();
             captureDeviceDebugName = name + "[" + friendlyID + "]";
             Logger.Log(string.Format("id = {0}, registryInstance = {1}, friendlyID = {2}", id,
@@ -358,7 +361,7 @@ namespace CaptureAndConvert
         public void IsGraphSupportDvbtTV()
         {
 
-            if (dvrCultureInfo.IsDvbtTVSupported == false)
+            if (dvrCultureInfo == null || dvrCultureInfo.IsDvbtTVSupported == false)
             {
                 isDvbtTVSupported = false;
                 return;
