@@ -12,7 +12,7 @@ namespace CaptureAndConvert.Graphs
 	/// The GUID and IUnknown layout must match the native COM interface. PreserveSig returns the
 	/// HRESULT instead of throwing.
 	/// </summary>
-	[Guid("9B013038-923B-4b24-9785-193300B8AE5F"), InterfaceType(ComInterfaceType.InterfaceIsIUnknown)]
+	[Guid("0579154A-2B53-4994-B0D0-E773148EFF85"), InterfaceType(ComInterfaceType.InterfaceIsIUnknown)]
 	public interface  ISampleGrabberCB
 	{
 		[PreserveSig]
