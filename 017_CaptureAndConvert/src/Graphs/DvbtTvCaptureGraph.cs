@@ -789,7 +789,7 @@ namespace CaptureAndConvert.Graphs
 		protected void ScanAllDVBTChannels()
 		{
 			// Only one scan thread runs at a time; a call while it is running does nothing.
-			if(digitalTvChannelScanThread == null || digitalTvChannelScanThread.ThreadState != System.Threading.ThreadState.Running)
+			if(digitalTvChannelScanThread == null || !digitalTvChannelScanThread.IsAlive)
 			{
 				// create a new thread to scan the channels
 				digitalTvChannelScanThread = new Thread(new ThreadStart(OnScanAllDVBTChannels));
@@ -872,8 +872,8 @@ namespace CaptureAndConvert.Graphs
 			ushort pmtPid = 0;
 			ushort rtnVal = 0;
 			// Up to three tries: the given frequency, then one step down, then one step up from
-			// there, which is back to the original. With 125 and 500000 that is 500000, 499875,
-			// 500000.
+			// the given frequency. With 125 and 500000 that is 500000, 499875,
+			// 500125.
 			for (int scanStage = 0; scanStage < 3; ++scanStage)
 			{
 				if (scanStage == 1)
@@ -884,7 +884,7 @@ namespace CaptureAndConvert.Graphs
 				else if (scanStage == 2)
 				{
 					Trace.Write(string.Format("# Nothing found on {0} KHz. + {1} KHz,  ", frequency, freqDelta));
-					frequency += freqDelta;
+					frequency += 2 * freqDelta;
 				}
 
 				try
