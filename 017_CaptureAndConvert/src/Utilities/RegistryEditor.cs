@@ -323,10 +323,9 @@ namespace CaptureAndConvert.Utilities
                 {
                     //Create the key
                     captureDevice = Registry.LocalMachine.OpenSubKey(@"SOFTWARE\ElvaRia", true);
-                    // The key is created with FriendlyID but reopened with RegistryInstance; if
-                    // the two differ, the reopen returns null and SetValue throws, which is caught
-                    // and ends the method.
-                    captureDevice.CreateSubKey(Constants.REG_TalmeNex + @"\" + @"Source" + cd.FriendlyID.ToString());
+                    // The key is created and reopened with RegistryInstance; if the reopen
+                    // returns null, SetValue throws, which is caught and ends the method.
+                    captureDevice.CreateSubKey(Constants.REG_TalmeNex + @"\" + @"Source" + cd.RegistryInstance.ToString());
 
                     //open it
                     captureDevice = Registry.LocalMachine.OpenSubKey(subKey + @"\Source" + cd.RegistryInstance.ToString(), true);
