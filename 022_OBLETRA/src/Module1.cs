@@ -72,8 +72,8 @@ namespace OBLETRA
 
                 // Start and stop times are parsed with the custom culture set on this thread
                 // above, so that assignment must stay ahead of this parsing.
-                DateTime StartTime = CalbeVex.Instance().ParseDate(args[4], false);
-                DateTime StopTime = CalbeVex.Instance().ParseDate(args[5], false);
+                DateTime StartTime = CalbeVex.CalbeVex.Instance().ParseDate(args[4], false);
+                DateTime StopTime = CalbeVex.CalbeVex.Instance().ParseDate(args[5], false);
 
                 string CaptureFilename = args[6];
                 string ServerPipeName = args[7];
@@ -106,7 +106,7 @@ namespace OBLETRA
                             tc = new DVRUtility.TunerCaptureDVBT();
                             // For New Zealand the generic DVB-T object is replaced by the
                             // country-specific one.
-                            if (CalbeVex.Instance().CVCultureInfo.IsCountryCodeNZL)
+                            if (CalbeVex.CalbeVex.Instance().CVCultureInfo.IsCountryCodeNZL)
                             {
                                 tc = new DVRUtility.TunerCaptureDVBTNZ();
                             }
@@ -148,7 +148,7 @@ namespace OBLETRA
                         tcDVBT.SID = iSID;
                         // EPG capture needs both the argument and the per-tuner setting to be
                         // true.
-                        tcDVBT.CaptureEPG = Conversions.ToBoolean(args[14]) && CalbeVex.Instance().IsTunerEPGScanEnabled(TunerFriendlyID);
+                        tcDVBT.CaptureEPG = Conversions.ToBoolean(args[14]) && CalbeVex.CalbeVex.Instance().IsTunerEPGScanEnabled(TunerFriendlyID);
                         tcDVBT.ShowSharingEnabled = Conversions.ToBoolean(args[15]);
                         tcDVBT.IgnoreEPGScanError = Conversions.ToBoolean(args[16]);
                         tcDVBT.NumberOfAttemptedRecordingErrors = Conversions.ToInteger(args[17]);
