@@ -46,13 +46,14 @@ namespace ElvaRia.Upload.Accelerate.Wpf.ViewModelControllers
         {
             this.services = new ServiceContainer(parentProvider);
             // The view model starts with both values true from its constructor. Stored values are
-            // not read here, so the panel shows those defaults until SimpleSetting raises a
-            // change.
+            // copied in before the view model's handler is attached, with null read as false.
             this.viewModel = new ElvaRia.Upload.Accelerate.Wpf.ViewModels.SimpleSettingViewModel();
-            this.viewModel.PropertyChanged += viewModel_PropertyChanged;
 
             SimpleSetting simpleSettings = this.GetService<SimpleSetting>();
             simpleSettings.PropertyChanged += simpleSettings_PropertyChanged;
+            this.viewModel.IsSimpleSettingsPanelVisible = simpleSettings.IsSimpleSettingsEnabled == true;
+            this.viewModel.IsVideoUploadOptionEnabled = simpleSettings.IsVideoUploadEnabled == true;
+            this.viewModel.PropertyChanged += viewModel_PropertyChanged;
         }
 
         ~SimpleSettingViewModelController()
