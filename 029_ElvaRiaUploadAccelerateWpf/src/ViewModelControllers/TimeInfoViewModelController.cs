@@ -11,7 +11,7 @@ using ElvaRia.Upload.Accelerate.Wpf.ViewModels;
 namespace ElvaRia.Upload.Accelerate.Wpf.ViewModelControllers
 {
     /// <summary>
-    /// Estimates the remaining scan time from the average ticks per byte of chapters already
+    /// Estimates the remaining scan time from the average ticks per mebibyte of chapters already
     /// finished and writes it to a TimeInfoViewModel.
     /// </summary>
     internal class TimeInfoViewModelController : IDisposable, IServiceProvider
@@ -254,7 +254,7 @@ namespace ElvaRia.Upload.Accelerate.Wpf.ViewModelControllers
         }
 
         /// <summary>
-        /// The TimeSpan returned holds ticks per byte, not a duration. It is zero when no finished
+        /// The TimeSpan returned holds ticks per mebibyte (1,048,576 bytes), not a duration. It is zero when no finished
         /// chapter took longer than minimumTimeSpent.
         /// </summary>
         private TimeSpan GetAverageChapterTimeSpent()
@@ -283,9 +283,9 @@ namespace ElvaRia.Upload.Accelerate.Wpf.ViewModelControllers
                 return new TimeSpan();
             }
             long totalTicks = chapterTimeSpentArray.Sum(t => t.TimeSpent.Ticks);
-            // Integer division. For example, 900,000,000 ticks over 450,000,000 bytes gives 2
-            // ticks per byte. If there are more bytes than ticks, the result is 0.
-            TimeSpan timePerSize = new TimeSpan(totalTicks / totalSize);
+            // Floating-point division. For example, 900,000,000 ticks over 450,000,000 bytes gives
+            // 2,097,152 ticks per mebibyte.
+            TimeSpan timePerSize = new TimeSpan((long)((double)totalTicks * 1048576 / totalSize));
 
             return timePerSize;
         }
@@ -321,9 +321,9 @@ namespace ElvaRia.Upload.Accelerate.Wpf.ViewModelControllers
 
                 DispatchUtil.Dispatch(() =>
                 {
-                    // Ticks per byte times bytes left. For example, 2 × 150,000,000 = 300,000,000
-                    // ticks, which is 30 seconds.
-                    this.viewModel.TimeRemained = new TimeSpan(timePerSize.Ticks * remainedChapterSize);
+                    // Ticks per mebibyte times mebibytes left. For example, 2,097,152 × 150,000,000
+                    // / 1,048,576 = 300,000,000 ticks, which is 30 seconds.
+                    this.viewModel.TimeRemained = new TimeSpan((long)((double)timePerSize.Ticks * remainedChapterSize / 1048576));
                 });
             }
         }
