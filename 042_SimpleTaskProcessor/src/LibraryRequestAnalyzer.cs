@@ -10,8 +10,8 @@ using System.Xml;
 namespace SimpleTaskProcessor
 {
     /// <summary>
-    /// Holds caches that persist across calls, so a second GenerateReport on the same instance adds
-    /// chapter IDs already indexed.
+    /// Holds a category cache that persists across calls; the chapter index is rebuilt on each
+    /// GenerateReport.
     /// </summary>
     class LibraryRequestAnalyzer
     {
@@ -74,7 +74,7 @@ namespace SimpleTaskProcessor
             foreach (FileInfo tempRequestFileInfo in availableRequestLogs)
             {
                 // FileMode.Open throws if a log vanishes between listing and reading.
-                using (FileStream tempFileStrem = new FileStream(tempRequestFileInfo.FullName, FileMode.Open))
+                using (FileStream tempFileStrem = new FileStream(tempRequestFileInfo.FullName, FileMode.Open, FileAccess.Read, FileShare.ReadWrite))
                 using (StreamReader tempFileReader = new StreamReader(tempFileStrem))
                 {
                     while (!tempFileReader.EndOfStream)
@@ -165,6 +165,7 @@ namespace SimpleTaskProcessor
         private Dictionary<int, MediaRequestDetails> GetLibraryMediaList()
         {
             Dictionary<int, MediaRequestDetails> mediaDetails = new Dictionary<int, MediaRequestDetails>();
+            videoChapterIndexList.Clear();
 
             // All three sources open the same Access file.
             using (Database tempDatabse = new Database(databaseFilePath))
@@ -207,8 +208,7 @@ namespace SimpleTaskProcessor
                     foreach (ElvaRiaVideo.CV_VideoChaptersRow tempMediaChapter in mediaChapters)
                     {
                         tempMediaDetails.ChapterRequest.Add(tempMediaChapter.ID, new List<RequestDetails>());
-                        // Add throws on a repeated chapter ID, which includes a second run on the
-                        // same instance.
+                        // Add throws on a repeated chapter ID within one run.
                         videoChapterIndexList.Add(tempMediaChapter.ID, tempMedia.ID);
                     }
                     mediaDetails.Add(tempMedia.ID, tempMediaDetails);
@@ -285,7 +285,7 @@ namespace SimpleTaskProcessor
             XmlDeclaration xmldecl = outDoc.CreateXmlDeclaration("1.0", "utf-8", "yes");
             outDoc.AppendChild(xmldecl);
 
-            XmlElement rootEle = outDoc.CreateElement("RenvoVelRequestReport");
+            XmlElement rootEle = outDoc.CreateElement("RenvoVelRequestReport", "http://schemas.library-server.example/LibraryServer.xsd");
             // This attribute writes the xmlns literally. Elements take their namespace only from
             // the URI passed to CreateElement.
             rootEle.SetAttribute("xmlns", "http://schemas.library-server.example/LibraryServer.xsd");
