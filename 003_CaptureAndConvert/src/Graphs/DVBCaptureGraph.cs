@@ -1111,13 +1111,17 @@ namespace CaptureAndConvert.Graphs
                         HandleRecorderException(E_FAIL,
                             string.Format("Could not abort DVBCaptureGraph digital tv scanning thread!\r\n{0}", ex1.ToString()));
                 }
+                finally
+                {
+                    // OnFailure is reached only after the graph is stopped and the parser and COM
+                    // callbacks are released, also when the scan thread aborts itself above.
+                    this.OnFailure(ex);
+                }
                 #endregion
 
-                // OnFailure is reached only after the graph is stopped and the parser and COM
-                // callbacks are released.
-                this.OnFailure(ex);
                 LogLn("HandleTvScanFailure done.");
             }
+            catch (ThreadAbortException) { }
             catch(Exception ex1)
             {
                 OnFailure(ex1);
