@@ -144,7 +144,7 @@ namespace CaptureAndConvert.Graphs
 
 			// A new scan thread is started only when none exists or the previous one is no longer
 			// running, so a second call during a scan does not start another scan.
-			if( tvScanningThread == null || tvScanningThread.ThreadState != System.Threading.ThreadState.Running )
+			if( tvScanningThread == null || !tvScanningThread.IsAlive )
 			{
 				tvScanningThread = ThreadFactory.CreateThread(new ParameterizedThreadStart(this.OnScanAllTVChannels));
 				tvScanningThread.Name = "Analogue TV Channel Scanning Thread";
