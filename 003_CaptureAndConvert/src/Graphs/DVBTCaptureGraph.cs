@@ -682,7 +682,7 @@ namespace CaptureAndConvert.Graphs
             // A new scan thread starts only when no scan thread exists or the previous one is no
             // longer running.
             if (this.tvScanningThread == null ||
-                this.tvScanningThread.ThreadState != System.Threading.ThreadState.Running)
+                !this.tvScanningThread.IsAlive)
             {
                 threadScanTuner = ThreadFactory.CreateThread(new ParameterizedThreadStart(OnScanAllTVChannels));
                 this.tvScanningThread = threadScanTuner;
