@@ -296,11 +296,15 @@ namespace CaptureAndConvert.Graphs
     /// <returns></returns>
     public override bool Equals(object obj)
     {
-      // Throws on a null or foreign argument, like IsRoughlySame; teletext, subtitle, PMT and PCR
-      // are not compared.
+      // A null or foreign argument is never equal, and a network that is not set only matches
+      // another that is not set; teletext, subtitle, PMT and PCR are not compared.
       DvbService dvbService = obj as DvbService;
+      if (dvbService == null)
+      {
+        return false;
+      }
 
-      if (dvbService.pDVBNetwork.Equals(this.pDVBNetwork) && dvbService.serviceId == this.serviceId)
+      if (object.Equals(dvbService.pDVBNetwork, this.pDVBNetwork) && dvbService.serviceId == this.serviceId)
       {
         string theServiceName = dvbService.serviceName;
 
