@@ -147,5 +147,40 @@ namespace CsTests
             CaptureDeviceFinder finder = new CaptureDeviceFinder();
             Assert.Throws<MissingComponentException>(() => finder.FindAllTuners(ApplicationSource.ALROTIAService, 44));
         }
+
+        #region Channel scan
+
+        [Fact]
+        public void DvbtScanTunesEveryFrequencyOfTheCountry()
+        {
+            ALROTIACultureInfo culture = DirectShowUtils.Instance().CVCultureInfo;
+            DirectShowUtils.Instance().CVCultureInfo = new ALROTIACultureInfo(Constants.AUS_COUNTRY_CODE);
+            DirectShowUtils.Instance().CVCultureInfo.DVBTFreqencyList.AddRange(new[] { 177500, 184500 });
+            try
+            {
+                CaptureDevice device = new CaptureDevice(CV_TUNER.WINTV_HVR_1300, 0, 0, 0, typeof(HVR1300CaptureGraph), null);
+                CaptureGraph graph = GraphCreator.CreateTunerScanGraph(ApplicationSource.OBLETRA, IntPtr.Zero, device, TunerInput.DVBT);
+                var progress = new System.Collections.Generic.List<int>();
+                ManualResetEvent ended = new ManualResetEvent(false);
+                graph.EventCallback = (code, param1, param2) =>
+                {
+                    if (code == CaptureGraph.DIGITALTV_SCANNING_PROGRESS)
+                        progress.Add(param1);
+                    else if (code == CaptureGraph.END_OF_DIGITALTV_SCANNING)
+                        ended.Set();
+                };
+                graph.ScanTunerServices(null);
+                Assert.True(ended.WaitOne(10000));
+                // Half of the tuning share (70%) after the first of the two frequencies.
+                Assert.Equal(new[] { 35, 70, 100 }, progress);
+                graph.Stop();
+            }
+            finally
+            {
+                DirectShowUtils.Instance().CVCultureInfo = culture;
+            }
+        }
+
+        #endregion
     }
 }
