@@ -8,9 +8,9 @@ namespace CaptureAndConvert.Utilities
     /// Sorts chapter file names by the number after the chapter delimiter, e.g. "show_12.wtv" sorts
     /// after "show_3.wtv", where a plain string sort would put it first.
     /// </summary>
-    public class CVFilleNameComparer : IComparer
+    public class CVFileNameComparer : IComparer
     {
-        public CVFilleNameComparer()
+        public CVFileNameComparer()
         {
         }
 
