@@ -58,7 +58,7 @@ namespace CaptureAndConvert
 			get { return dvbtBandwidth; }
 		}
 		
-		public List<int> DVBTFreqencyList
+		public List<int> DVBTFrequencyList
 		{
 			get { return dvbtFreqList; }
 		}

@@ -155,7 +155,7 @@ namespace CsTests
         {
             ALROTIACultureInfo culture = DirectShowUtils.Instance().CVCultureInfo;
             DirectShowUtils.Instance().CVCultureInfo = new ALROTIACultureInfo(Constants.AUS_COUNTRY_CODE);
-            DirectShowUtils.Instance().CVCultureInfo.DVBTFreqencyList.AddRange(new[] { 177500, 184500 });
+            DirectShowUtils.Instance().CVCultureInfo.DVBTFrequencyList.AddRange(new[] { 177500, 184500 });
             try
             {
                 CaptureDevice device = new CaptureDevice(CV_TUNER.WINTV_HVR_1300, 0, 0, 0, typeof(HVR1300CaptureGraph), null);

@@ -234,8 +234,8 @@ namespace CaptureAndConvert.Graphs
             DirectShowUtils dsUtil = DirectShowUtils.Instance();
 
             List<Transponder> transponderList = new List<Transponder>();
-            List<int> frequencyList = dsUtil.CVCultureInfo.DVBTFreqencyList;
-            // Every entry of DVBTFreqencyList is turned into a transponder.
+            List<int> frequencyList = dsUtil.CVCultureInfo.DVBTFrequencyList;
+            // Every entry of DVBTFrequencyList is turned into a transponder.
             for (int i = 0; i < frequencyList.Count; i++)
             {
                 Transponder transponder = new Transponder();
