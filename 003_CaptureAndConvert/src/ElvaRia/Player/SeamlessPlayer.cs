@@ -607,7 +607,7 @@ namespace ElvaRia.Player
 
             Logger.Log(String.Format("player state: {0}", Enum.GetName(typeof(CVPlayerState), playerState)));
 
-			long critialPosWhenSegmentBoundaryIsMet = -1;
+			long criticalPosWhenSegmentBoundaryIsMet = -1;
 			ClipEntry c;
             switch (playerState)
             {
@@ -619,7 +619,7 @@ namespace ElvaRia.Player
                             // The boundary is captured before the clip search below moves
                             // currentClip, so it describes the clip that was playing when the step
                             // began.
-                            critialPosWhenSegmentBoundaryIsMet = c.AbsStartPos + c.Duration;
+                            criticalPosWhenSegmentBoundaryIsMet = c.AbsStartPos + c.Duration;
                         }
                     }
                     break;
@@ -628,7 +628,7 @@ namespace ElvaRia.Player
                         c = currentClip;
                         if (c != null && c.IsLoaded == true)
                         {
-                            critialPosWhenSegmentBoundaryIsMet = c.AbsStartPos;
+                            criticalPosWhenSegmentBoundaryIsMet = c.AbsStartPos;
                         }
                     }
                     break;
@@ -701,9 +701,9 @@ namespace ElvaRia.Player
                     {
                         // In fast-forward, stepping past the end of the previous clip means a
                         // chapter boundary, unless that end is also the end of the whole video.
-                        if (startPos >= critialPosWhenSegmentBoundaryIsMet)
+                        if (startPos >= criticalPosWhenSegmentBoundaryIsMet)
                         {
-                            if (critialPosWhenSegmentBoundaryIsMet >= totalDuration)
+                            if (criticalPosWhenSegmentBoundaryIsMet >= totalDuration)
                             {
                                 reachedEndOfVideo = true;
                             }
@@ -716,7 +716,7 @@ namespace ElvaRia.Player
                     break;
                 case CVPlayerState.rewind_play:
                     {
-                        if (startPos <= critialPosWhenSegmentBoundaryIsMet)
+                        if (startPos <= criticalPosWhenSegmentBoundaryIsMet)
                         {
                             // In rewind, tOffset of 0 is read as the start of the video. This
                             // holds for any clip entered at its first position, not only the first
@@ -775,7 +775,7 @@ namespace ElvaRia.Player
 	        if (toPrimeToNextChapter)
 	        {
                 long tmpPos = startPos;
-                Logger.Log(String.Format("EC_SEGMENT_BOUNDARY, startPos: {0}, critial point: {1}", tmpPos.ToString(), critialPosWhenSegmentBoundaryIsMet.ToString()));
+                Logger.Log(String.Format("EC_SEGMENT_BOUNDARY, startPos: {0}, critial point: {1}", tmpPos.ToString(), criticalPosWhenSegmentBoundaryIsMet.ToString()));
                 if (eventCallback != null)
                 {
                     eventCallback(EC_SEGMENT_BOUNDARY, 0, 0);
@@ -784,7 +784,7 @@ namespace ElvaRia.Player
 	        else if (reachedEndOfVideo)
 	        {
                 long td = totalDuration;
-                long cp = critialPosWhenSegmentBoundaryIsMet;
+                long cp = criticalPosWhenSegmentBoundaryIsMet;
                 long sp = startPos;
                 Logger.Log(String.Format("EC_COMPLETE, startPos: {0}, critial point: {1}, total duration: {2}", sp.ToString(), cp.ToString(), td.ToString()));
                 if (eventCallback != null)
@@ -796,7 +796,7 @@ namespace ElvaRia.Player
 	        {
 		        // EC_VIDEO_START event
                 long td = totalDuration;
-                long cp = critialPosWhenSegmentBoundaryIsMet;
+                long cp = criticalPosWhenSegmentBoundaryIsMet;
                 long sp = startPos;
                 Logger.Log(String.Format("EC_VIDEO_START, startPos: {0}, critial point: {1}, total duration: {2}", sp.ToString(), cp.ToString(), td.ToString()));
                 if (eventCallback != null)
