@@ -101,7 +101,7 @@ namespace CaptureAndConvert.VelreZa
     public void Open(string videoPath)
     {
       Logger.LnLog("Open...");
-      Logger.LnLog(string.Format("Source file: {0}", (object) videoPath));
+      Logger.LnLog(string.Format("Source file: {0}", videoPath));
 
       // An empty path means "close the current file"; UnLoad throws if nothing is loaded.
       if (videoPath.Equals(string.Empty))
@@ -129,60 +129,60 @@ namespace CaptureAndConvert.VelreZa
           {
             this.videoEncodingType = VideoEncodingType.wvc1;
             Logger.LnLog("Windows media file is detected.");
-            this.playbackGraph = (PlaybackGraph) new WMVPlaybackGraph();
+            this.playbackGraph = new WMVPlaybackGraph();
           }
           else if (videoContainerTypeByFileExt == VideoContainerType.TS)
           {
             Logger.LnLog("Transport stream file is detected.");
             VideoEncodingType tsVideoFormat = DirectShowUtils.Instance().GetTSVideoFormat(DirectShowUtils.appSrc, videoPath);
             this.videoEncodingType = tsVideoFormat;
-            Logger.LogLn(string.Format("Video encoding format: {0}", (object) Enum.GetName(typeof (VideoEncodingType), (object) tsVideoFormat)));
+            Logger.LogLn(string.Format("Video encoding format: {0}", Enum.GetName(typeof (VideoEncodingType), tsVideoFormat)));
             // Transport streams are probed for their codec; an MPEG-2 stream reuses the program
             // stream graph. Any other codec leaves the graph null, which fails just below.
             if (tsVideoFormat == VideoEncodingType.mpeg2)
             {
-              this.playbackGraph = (PlaybackGraph) new PSMpeg2PlaybackGraph();
+              this.playbackGraph = new PSMpeg2PlaybackGraph();
             }
             else if (tsVideoFormat == VideoEncodingType.h264)
             {
-              this.playbackGraph = (PlaybackGraph) new TSH264PlaybackGraph();
+              this.playbackGraph = new TSH264PlaybackGraph();
             }
           }
           else if (videoContainerTypeByFileExt == VideoContainerType.DVRMS)
           {
             this.videoEncodingType = VideoEncodingType.mpeg2;
             Logger.LnLog("Dvr-ms file is detected.");
-            this.playbackGraph = (PlaybackGraph) new DVRMSPlaybackGraph();
+            this.playbackGraph = new DVRMSPlaybackGraph();
           }
           else if (videoContainerTypeByFileExt == VideoContainerType.WTV)
           {
             this.videoEncodingType = VideoEncodingType.mpeg2;
             Logger.LnLog("WTV file is detected.");
-            this.playbackGraph = (PlaybackGraph) new WTVPlaybackGraph();
+            this.playbackGraph = new WTVPlaybackGraph();
           }
           else if (videoContainerTypeByFileExt == VideoContainerType.MPEG)
           {
             this.videoEncodingType = VideoEncodingType.mpeg2;
             Logger.LnLog("Mpeg file is detected.");
-            this.playbackGraph = (PlaybackGraph) new PSMpeg2PlaybackGraph();
+            this.playbackGraph = new PSMpeg2PlaybackGraph();
           }
           else if (videoContainerTypeByFileExt == VideoContainerType.AVI)
           {
             this.videoEncodingType = VideoEncodingType.divx;
             Logger.LnLog("AVI file is detected.");
-            this.playbackGraph = (PlaybackGraph) new AVIPlaybackGraph();
+            this.playbackGraph = new AVIPlaybackGraph();
           }
           else if (videoContainerTypeByFileExt == VideoContainerType.MP4Part14)
           {
             this.videoEncodingType = VideoEncodingType.h264;
             Logger.LnLog("MP4(H.264) file is detected.");
-            this.playbackGraph = (PlaybackGraph) new MP4PlaybackGraph();
+            this.playbackGraph = new MP4PlaybackGraph();
           }
           else if (videoContainerTypeByFileExt == VideoContainerType.MP3)
           {
             this.videoEncodingType = VideoEncodingType.other;
             Logger.LnLog("MP3 file is detected.");
-            this.playbackGraph = (PlaybackGraph) new MP3PlaybackGraph();
+            this.playbackGraph = new MP3PlaybackGraph();
           }
 
           PlaybackGraph playbackGraph = this.playbackGraph;
@@ -215,10 +215,10 @@ namespace CaptureAndConvert.VelreZa
             // The half-built graph is released before rethrowing so that a later Open starts from
             // a null graph.
             this.DisposePlaybackGraph();
-            this.HandleError(-2147467259, string.Format("Could not build a playback filter graph.\r\n\r\n{0}", (object) ex.ToString()));
+            this.HandleError(-2147467259, string.Format("Could not build a playback filter graph.\r\n\r\n{0}", ex.ToString()));
           }
           long duration = this.playbackGraph.DurationRef;
-          Logger.Log(string.Format("Video duration: {0}", (object) duration.ToString()));
+          Logger.Log(string.Format("Video duration: {0}", duration.ToString()));
           playbackGraph = this.playbackGraph;
           // Read back because the graph may refuse pitch shift for this source, keeping the
           // player's flag in step with it.
@@ -238,7 +238,7 @@ namespace CaptureAndConvert.VelreZa
     public void OpenURL(string url)
     {
       Logger.LnLog("OpenURL...");
-      Logger.Log(string.Format("URL: {0}", (object) url));
+      Logger.Log(string.Format("URL: {0}", url));
 
       // Only plain HTTP addresses are accepted; the check is case-insensitive, and HTTPS or file
       // paths are rejected.
@@ -252,7 +252,7 @@ namespace CaptureAndConvert.VelreZa
         {
           this.videoPath = url;
           WMVPlaybackGraph wmvPlaybackGraph = new WMVPlaybackGraph();
-          this.playbackGraph = (PlaybackGraph) wmvPlaybackGraph;
+          this.playbackGraph = wmvPlaybackGraph;
           // Streamed sources always use the Windows Media graph with pitch shift off.
           wmvPlaybackGraph.IsSourceDataURL = true;
           this.playbackGraph.UsePitchShift = false;
@@ -270,7 +270,7 @@ namespace CaptureAndConvert.VelreZa
           catch (Exception ex1)
           {
             ex = ex1;
-            Logger.Log(string.Format("Encountered an exception in building Windows media video playback graph.\r\n{0}", (object) ex.ToString()));
+            Logger.Log(string.Format("Encountered an exception in building Windows media video playback graph.\r\n{0}", ex.ToString()));
             // Unlike Open, the build exception is only logged; the null check below then throws a
             // generic error without its details.
             this.DisposePlaybackGraph();
@@ -648,7 +648,7 @@ namespace CaptureAndConvert.VelreZa
       }
       set
       {
-        Logger.LnLog(string.Format("Start to set playback rate to {0}...", (object) value));
+        Logger.LnLog(string.Format("Start to set playback rate to {0}...", value));
 
         if (this.playbackGraph != null)
         {
@@ -704,7 +704,7 @@ namespace CaptureAndConvert.VelreZa
         if (this.loaded)
           this.HandleError(-2147418113, "Pitch shift cannot be enabled while graph is still loaded.");
         this.usePitchShift = value;
-        Logger.Log(string.Format("usePitchShift: {0}", (object) value.ToString()));
+        Logger.Log(string.Format("usePitchShift: {0}", value.ToString()));
         PlaybackGraph playbackGraph = this.playbackGraph;
         if (playbackGraph == null)
           return;
@@ -823,7 +823,7 @@ namespace CaptureAndConvert.VelreZa
     private void BuildIntelliGraph(string fullPathToVideoPath)
     {
       Logger.LnLog("BuildIntelliGraph...");
-      this.playbackGraph = (PlaybackGraph) new IntelligentPlaybackGraph(this.videoContainerType, this.videoEncodingType);
+      this.playbackGraph = new IntelligentPlaybackGraph(this.videoContainerType, this.videoEncodingType);
       this.playbackGraph.UsePitchShift = this.usePitchShift;
       this.playbackGraph.SourceVideoFullPath = fullPathToVideoPath;
       string str = this.indexPath;
@@ -854,7 +854,7 @@ namespace CaptureAndConvert.VelreZa
     private void HandleError(int hr, string errMsg)
     {
       RecorderException exception = new RecorderException(hr, errMsg);
-      Logger.LnLog(string.Format("Encountered an exception:\r\n{0}", (object) exception.ToString()));
+      Logger.LnLog(string.Format("Encountered an exception:\r\n{0}", exception.ToString()));
       throw exception;
     }
 
@@ -894,7 +894,7 @@ namespace CaptureAndConvert.VelreZa
         if (playbackGraph != null)
         {
           playbackGraph.Dispose();
-          this.playbackGraph = (PlaybackGraph) null;
+          this.playbackGraph = null;
         }
         this.loaded = false;
         Logger.LogLn("UnLoad done.");
@@ -953,7 +953,7 @@ namespace CaptureAndConvert.VelreZa
       if (playbackGraph == null)
         return;
       playbackGraph.Dispose();
-      this.playbackGraph = (PlaybackGraph) null;
+      this.playbackGraph = null;
     }
   }
 }
