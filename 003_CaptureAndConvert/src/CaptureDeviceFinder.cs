@@ -74,7 +74,7 @@ namespace CaptureAndConvert
                     FindAllTunersInternalCVLive();
                     break;
                 default:
-                    DirectShowUtils.HandleRecorderException(unchecked((Int32)0x80004005), "Detected unsupported application source!");
+                    DirectShowUtils.HandleRecorderException(Constants.E_FAIL, "Detected unsupported application source!");
                     break;
             }
 
@@ -132,7 +132,7 @@ namespace CaptureAndConvert
             // set up.
             if (DirectShowUtils.Instance().IsValidTunerFriendlyID(tunerFriendlyID) == false)
             {
-                DirectShowUtils.HandleRecorderException(unchecked((Int32)0x80004005), "Detected invalid tuner friendly ID!");
+                DirectShowUtils.HandleRecorderException(Constants.E_FAIL, "Detected invalid tuner friendly ID!");
             }
 
             DirectShowUtils.Instance().Init(appSrc, countryCode);
@@ -162,7 +162,7 @@ namespace CaptureAndConvert
                     FindATunerInternalCVLive(tunerFriendlyID);
                     break;
                 default:
-                    DirectShowUtils.HandleRecorderException(unchecked((Int32)0x80004005), "Detected unsupported application source!");
+                    DirectShowUtils.HandleRecorderException(Constants.E_FAIL, "Detected unsupported application source!");
                     break;
             }
 
@@ -180,7 +180,7 @@ namespace CaptureAndConvert
             // This is static and does not touch the finder's state, so it can run before any scan.
             if (false == DirectShowUtils.IsAudioRendererSupported())
             {
-                DirectShowUtils.HandleRecorderException(unchecked((Int32)0x80004005), Messages.MissingAudioRenderer);
+                DirectShowUtils.HandleRecorderException(Constants.E_FAIL, Messages.MissingAudioRenderer);
             }
         }
 
@@ -254,7 +254,7 @@ namespace CaptureAndConvert
             // An unsupported tuner is reported before any detection is attempted.
             if (DirectShowUtils.Instance().TunerSupportALROTIA(tunerName) == false)
             {
-                DirectShowUtils.HandleRecorderException(unchecked((Int32)0x80004005), "Detected unsupported tuner card!");
+                DirectShowUtils.HandleRecorderException(Constants.E_FAIL, "Detected unsupported tuner card!");
             }
 
             // Search for the tuner
@@ -269,7 +269,7 @@ namespace CaptureAndConvert
 
             if (DirectShowUtils.Instance().TunerSupportOBLETRA(tunerName) == false)
             {
-                DirectShowUtils.HandleRecorderException(unchecked((Int32)0x80004005), "Detected unsupported tuner card!");
+                DirectShowUtils.HandleRecorderException(Constants.E_FAIL, "Detected unsupported tuner card!");
             }
 
             // Search for the tuner
@@ -388,7 +388,7 @@ namespace CaptureAndConvert
             Boolean isConnected = false;
             if (dict == null)
             {
-                DirectShowUtils.HandleRecorderException(unchecked((Int32)0x80004005), "Detected invalid parameter!");
+                DirectShowUtils.HandleRecorderException(Constants.E_FAIL, "Detected invalid parameter!");
             }
             String status = (String)dict[deviceFriendlyName];
             if (status.Equals("1"))
@@ -407,7 +407,7 @@ namespace CaptureAndConvert
         {
             if (dict == null)
             {
-                DirectShowUtils.HandleRecorderException(unchecked((Int32)0x80004005), "Detected invalid parameter!");
+                DirectShowUtils.HandleRecorderException(Constants.E_FAIL, "Detected invalid parameter!");
             }
             // Marking the device as "1" lets a later IsFilterConnected call skip it.
             dict[deviceFriendlyName] = "1";
@@ -479,20 +479,20 @@ namespace CaptureAndConvert
             // entry 0, 2/3 to entry 1, and 4/5 to entry 2.
             if (tunerID > 5)
             {
-                DirectShowUtils.HandleRecorderException(unchecked((Int32)0x80004005), "Invalid tuner id!");
+                DirectShowUtils.HandleRecorderException(Constants.E_FAIL, "Invalid tuner id!");
             }
 
             // Get current machine assignment of PCI slot numbers to HVR2200 device instances.
             if (this.tunerDeviceInfoList == null || this.tunerDeviceInfoList.Count != 3)
             {
-                DirectShowUtils.HandleRecorderException(unchecked((Int32)0x80004005), "Number of detected tuner devices is invalid!");
+                DirectShowUtils.HandleRecorderException(Constants.E_FAIL, "Number of detected tuner devices is invalid!");
             }
             for (Int32 i = 0; i < this.tunerDeviceInfoList.Count; i++)
             {
                 if (this.tunerDeviceInfoList[i] == null)
                 {
                     DirectShowUtils.HandleRecorderException(
-                        unchecked((Int32)0x80004005), "GetActualTunerID : tunerDeviceInfoList contains invalid values. Return.");
+                        Constants.E_FAIL, "GetActualTunerID : tunerDeviceInfoList contains invalid values. Return.");
                 }
                 else
                 {
@@ -568,7 +568,7 @@ namespace CaptureAndConvert
                             {
                                 // A slot that matches none of the three expected slots is treated
                                 // as an error, not passed through.
-                                DirectShowUtils.HandleRecorderException(unchecked((Int32)0x80004005), "Invalid PCI slot number is allocated to the tuner device!");
+                                DirectShowUtils.HandleRecorderException(Constants.E_FAIL, "Invalid PCI slot number is allocated to the tuner device!");
                             }
                         } break;
                     case 2:
@@ -598,7 +598,7 @@ namespace CaptureAndConvert
                             }
                             else
                             {
-                                DirectShowUtils.HandleRecorderException(unchecked((Int32)0x80004005), "Invalid PCI slot number is allocated to the tuner device!");
+                                DirectShowUtils.HandleRecorderException(Constants.E_FAIL, "Invalid PCI slot number is allocated to the tuner device!");
                             }
                         } break;
                     case 4:
@@ -628,7 +628,7 @@ namespace CaptureAndConvert
                             }
                             else
                             {
-                                DirectShowUtils.HandleRecorderException(unchecked((Int32)0x80004005), "Invalid PCI slot number is allocated to the tuner device!");
+                                DirectShowUtils.HandleRecorderException(Constants.E_FAIL, "Invalid PCI slot number is allocated to the tuner device!");
                             }
                         } break;
                     default:
@@ -731,7 +731,7 @@ namespace CaptureAndConvert
                 case 2:
                     return isNewLiveMachine ? Constants.T5_6_PCI_SLOT_NUMBER2 : Constants.T5_6_PCI_SLOT_NUMBER;
                 default:
-                    throw new RecorderException(unchecked((Int32)0x80004005), "Invalid PCI slot number array index!");
+                    throw new RecorderException(Constants.E_FAIL, "Invalid PCI slot number array index!");
             }
         }
 
@@ -832,7 +832,7 @@ namespace CaptureAndConvert
                 // A missing file is reported with its full path.
                 if (!System.IO.File.Exists(expectedFilter))
                 {
-                    DirectShowUtils.HandleMissingComponentException(unchecked((Int32)0x80004005), "Could not find .ax file!", expectedFilter);
+                    DirectShowUtils.HandleMissingComponentException(Constants.E_FAIL, "Could not find .ax file!", expectedFilter);
                 }
             }
 
@@ -856,7 +856,7 @@ namespace CaptureAndConvert
             if (numDevices > 16)
             {
                 Int32 MAX_NUMBER_OF_TUNERS = 16;
-                DirectShowUtils.HandleRecorderException(unchecked((Int32)0x80004005), $"Maximum number of tuner supported by ElvaRia is {MAX_NUMBER_OF_TUNERS}!");
+                DirectShowUtils.HandleRecorderException(Constants.E_FAIL, $"Maximum number of tuner supported by ElvaRia is {MAX_NUMBER_OF_TUNERS}!");
             }
 
             // Each quad card has four tuners, so the card count is the device count divided by 4,

@@ -47,7 +47,7 @@ namespace CaptureAndConvert
             : base(message)
         {
             // Without an explicit HRESULT, the exception uses the generic failure code.
-            this.hr = unchecked((int)0x80004005); // E_FAIL
+            this.hr = Constants.E_FAIL;
             this.eventCode = 0;
             this.errorCode = 0;
 

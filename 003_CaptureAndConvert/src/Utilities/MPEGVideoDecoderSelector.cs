@@ -156,7 +156,7 @@ namespace CaptureAndConvert.Utilities
 				default:
 					// Reports E_FAIL. If the handler returns, filterName stays null and
 					// Path.Combine throws on it.
-					DirectShowUtils.HandleRecorderException(unchecked((int)0x80004005), "Detected unsupported MPEG video decoder");
+					DirectShowUtils.HandleRecorderException(Constants.E_FAIL, "Detected unsupported MPEG video decoder");
 					break;
 			}
 			

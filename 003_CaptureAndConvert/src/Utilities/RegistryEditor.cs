@@ -195,7 +195,7 @@ namespace CaptureAndConvert.Utilities
                         elvaRiaRegKey = Registry.LocalMachine.OpenSubKey("SOFTWARE", true);
                         if (elvaRiaRegKey == null)
                         {
-                            DirectShowUtils.HandleRecorderException(unchecked((int)(0x80004005)), string.Format("Could not open subkey: HKEY_LOCAL_MACHINE\\SOFTWARE!"));
+                            DirectShowUtils.HandleRecorderException(Constants.E_FAIL, string.Format("Could not open subkey: HKEY_LOCAL_MACHINE\\SOFTWARE!"));
                         }
                         elvaRiaRegKey.CreateSubKey(Constants.REG_SUBKEY_ElvaRia.Substring("SOFTWARE".Length + 1));
                         // The handle to SOFTWARE is dropped here and the freshly created ElvaRia
@@ -318,7 +318,7 @@ namespace CaptureAndConvert.Utilities
             // HandleRecorderException.
             if (regKey == null || (!DirectShowUtils.Instance().IsValidTunerFriendlyID(tunerFriendlyID)))
             {
-                DirectShowUtils.HandleRecorderException(unchecked((int)(0x80004005)), "Invalid registry key/value!");
+                DirectShowUtils.HandleRecorderException(Constants.E_FAIL, "Invalid registry key/value!");
             }
 
             try
@@ -1100,7 +1100,7 @@ namespace CaptureAndConvert.Utilities
                 // which is created if it is missing.
                 if ((regKey == null) || (regValue == null) || (!DirectShowUtils.Instance().IsValidTunerFriendlyID(tunerFriendlyID)))
                 {
-                    DirectShowUtils.HandleRecorderException(unchecked((int)(0x80004005)), "Detected invalid parameter whilst writing a registry value!");
+                    DirectShowUtils.HandleRecorderException(Constants.E_FAIL, "Detected invalid parameter whilst writing a registry value!");
                 }
                 if (rvk == RegistryValueKind.String || rvk == RegistryValueKind.DWord ||
                     rvk == RegistryValueKind.QWord)
@@ -1112,7 +1112,7 @@ namespace CaptureAndConvert.Utilities
                 elvaRiaRegKey = this.CheckAndOpenElvaRiaSubKey(tunerFriendlyID, true);
                 if (elvaRiaRegKey == null)
                 {
-                    DirectShowUtils.HandleRecorderException(unchecked((int)(0x80004005)), "Could not open a registry!");
+                    DirectShowUtils.HandleRecorderException(Constants.E_FAIL, "Could not open a registry!");
                 }
                 // The kind is applied as given. SetValue converts the object to that kind or
                 // throws, and the exception reaches the caller.
@@ -1141,7 +1141,7 @@ namespace CaptureAndConvert.Utilities
                 Logger.LnLog("Write...");
                 if (regKey == null || regValue == null)
                 {
-                    DirectShowUtils.HandleRecorderException(unchecked((int)(0x80004005)), "Detected invalid parameter whilst writing a registry value!");
+                    DirectShowUtils.HandleRecorderException(Constants.E_FAIL, "Detected invalid parameter whilst writing a registry value!");
                 }
                 Logger.Log(string.Format("Application source: {0}", DirectShowUtils.appSrc.ToString()));
                 Logger.Log(string.Format("Key: {0}", regKey));
@@ -1155,7 +1155,7 @@ namespace CaptureAndConvert.Utilities
                 elvaRiaRegKey = this.CheckAndOpenElvaRiaSubKey(true);
                 if (elvaRiaRegKey == null)
                 {
-                    DirectShowUtils.HandleRecorderException(unchecked((int)(0x80004005)), "Could not open a registry!");
+                    DirectShowUtils.HandleRecorderException(Constants.E_FAIL, "Could not open a registry!");
                 }
                 // Global settings go to the application key, which is created if needed.
                 // Exceptions are not caught here.
@@ -1189,7 +1189,7 @@ namespace CaptureAndConvert.Utilities
                 Logger.LnLog("WriteCVLibraryRegistryValue...");
                 if (regKey == null || regValue == null)
                 {
-                    DirectShowUtils.HandleRecorderException(unchecked((int)(0x80004005)), "Invalid registry key/value!");
+                    DirectShowUtils.HandleRecorderException(Constants.E_FAIL, "Invalid registry key/value!");
                 }
                 Logger.Log(string.Format("Application source: {0}", DirectShowUtils.appSrc.ToString()));
                 Logger.Log(string.Format("Registry key-value: {0}-{1}", regKey, regValue));
@@ -1202,7 +1202,7 @@ namespace CaptureAndConvert.Utilities
                     CVLibRegKey = Registry.LocalMachine.OpenSubKey(Constants.REG_SUBKEY_ElvaRia, true);
                     if (CVLibRegKey == null)
                     {
-                        DirectShowUtils.HandleRecorderException(unchecked((int)(0x80004005)), string.Format("Could not open ElvaRia registry entry!"));
+                        DirectShowUtils.HandleRecorderException(Constants.E_FAIL, string.Format("Could not open ElvaRia registry entry!"));
                     }
                     // This assumes the library key sits directly under the ElvaRia key. The
                     // library key is then reopened by its full path so the value lands in it.
@@ -1244,7 +1244,7 @@ namespace CaptureAndConvert.Utilities
                 Logger.LnLog("SetIntelAVCEncoderOutputFPS...");
                 if (regKey == null)
                 {
-                    DirectShowUtils.HandleRecorderException(unchecked((int)(0x80004005)), "Invalid registry key/value!");
+                    DirectShowUtils.HandleRecorderException(Constants.E_FAIL, "Invalid registry key/value!");
                 }
                 Logger.Log(string.Format("Key: {0}", regKey));
                 Logger.Log(string.Format("Value: {0}", regValue.ToString()));
@@ -1338,7 +1338,7 @@ namespace CaptureAndConvert.Utilities
                 Logger.LnLog("DeleteIntelAVCEncoderOutputFPS...");
                 if (regKey == null)
                 {
-                    DirectShowUtils.HandleRecorderException(unchecked((int)(0x80004005)), "Invalid registry key/value!");
+                    DirectShowUtils.HandleRecorderException(Constants.E_FAIL, "Invalid registry key/value!");
                 }
                 string currentUserReg = "Software";                  // For HKEY_CURRENT_USER\\Software
                 string subKeyName = "Intel";                // For Software\\Intel
@@ -1348,7 +1348,7 @@ namespace CaptureAndConvert.Utilities
                 H264RegKey = Registry.CurrentUser.OpenSubKey(key3, true);
                 if (H264RegKey == null)
                 {
-                    DirectShowUtils.HandleRecorderException(unchecked((int)(0x80004005)), string.Format("Could not find registry to delete!"));
+                    DirectShowUtils.HandleRecorderException(Constants.E_FAIL, string.Format("Could not find registry to delete!"));
                 }
                 // Passing false means a value that is already absent is not an error. Only a
                 // missing encoder key is reported.
@@ -1379,7 +1379,7 @@ namespace CaptureAndConvert.Utilities
             if (!(DirectShowUtils.Instance().IsValidTunerFriendlyID(tunerFriendlyID)))
             {
                 DirectShowUtils.HandleRecorderException(
-                    unchecked((int)(0x80004005)),
+                    Constants.E_FAIL,
                     "Invalid registry key/value!");
             }
 
@@ -1400,7 +1400,7 @@ namespace CaptureAndConvert.Utilities
                     break;
                 default:
                     DirectShowUtils.HandleRecorderException(
-                        unchecked((int)(0x80004005)),
+                        Constants.E_FAIL,
                         "Detected unsupported application source!");
                     break;
             }

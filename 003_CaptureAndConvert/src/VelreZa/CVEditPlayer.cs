@@ -119,7 +119,7 @@ namespace CaptureAndConvert.VelreZa
         else
         {
           if (!File.Exists(videoPath))
-            this.HandleError(-2147467259, "Could not find source video file");
+            this.HandleError(Constants.E_FAIL, "Could not find source video file");
           this.videoPath = videoPath;
           VideoContainerType videoContainerTypeByFileExt = DirectShowUtils.Instance().GetSourceVideoContainerType(Path.GetExtension(videoPath));
           this.videoContainerType = videoContainerTypeByFileExt;
@@ -189,7 +189,7 @@ namespace CaptureAndConvert.VelreZa
           // Also reached for unrecognized extensions, since no branch above assigned a graph;
           // HandleError throws so nothing below runs.
           if (playbackGraph == null)
-            this.HandleError(-2147467259, "Could not create a playback filter graph.");
+            this.HandleError(Constants.E_FAIL, "Could not create a playback filter graph.");
           playbackGraph.UsePitchShift = this.usePitchShift;
           this.playbackGraph.SourceVideoFullPath = this.videoPath;
           string str = this.indexPath;
@@ -215,7 +215,7 @@ namespace CaptureAndConvert.VelreZa
             // The half-built graph is released before rethrowing so that a later Open starts from
             // a null graph.
             this.DisposePlaybackGraph();
-            this.HandleError(-2147467259, string.Format("Could not build a playback filter graph.\r\n\r\n{0}", ex.ToString()));
+            this.HandleError(Constants.E_FAIL, string.Format("Could not build a playback filter graph.\r\n\r\n{0}", ex.ToString()));
           }
           long duration = this.playbackGraph.DurationRef;
           Logger.Log(string.Format("Video duration: {0}", duration.ToString()));
@@ -276,7 +276,7 @@ namespace CaptureAndConvert.VelreZa
             this.DisposePlaybackGraph();
           }
           if (this.playbackGraph == null)
-            this.HandleError(-2147467259, "Could not create a playback filter graph.");
+            this.HandleError(Constants.E_FAIL, "Could not create a playback filter graph.");
           this.usePitchShift = this.playbackGraph.UsePitchShift;
           this.playbackGraph.StartThreadToMonitorDShowEvents();
           this.loaded = true;
@@ -844,7 +844,7 @@ namespace CaptureAndConvert.VelreZa
       catch (Exception ex)
       {
         // The graph is not disposed here, so a failed build leaves this.playbackGraph set.
-        this.HandleError(-2147467259, "Could not build a playback filter graph.");
+        this.HandleError(Constants.E_FAIL, "Could not build a playback filter graph.");
       }
     }
 

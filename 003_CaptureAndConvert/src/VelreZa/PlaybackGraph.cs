@@ -415,7 +415,7 @@ namespace CaptureAndConvert.VelreZa
             // once Run signals it.
             if (runThreadMREvent.Reset() == false)
             {
-                this.HandleRecorderException(unchecked((int)0x80004005), "Could not set runThreadMREvent to nonsignaled.");
+                this.HandleRecorderException(Constants.E_FAIL, "Could not set runThreadMREvent to nonsignaled.");
             }
 
             Thread t = ThreadFactory.CreateThread(this.Run);
@@ -431,7 +431,7 @@ namespace CaptureAndConvert.VelreZa
             // wait for signal from Run method that runThread is started
             if (runThreadMREvent.WaitOne() == false)
             {
-                this.HandleRecorderException(unchecked((int)0x80004005), "runThreadMREvent didn't receive signal.");
+                this.HandleRecorderException(Constants.E_FAIL, "runThreadMREvent didn't receive signal.");
             }
 
             runThreadMREvent.Close();

@@ -309,7 +309,7 @@ namespace ElvaRia.Player
                     {
                         if (currentClip == null || !currentClip.IsLoaded)
                         {
-                            HandleException(unchecked((int) 0x80004005), CaptureAndConvert.Messages.NullCurrentClipPtr);
+                            HandleException(E_FAIL, CaptureAndConvert.Messages.NullCurrentClipPtr);
                         }
                     }
 
