@@ -507,13 +507,10 @@ namespace CaptureAndConvert
             {
                 UInt32 expectedPCISlotNumber = this.GetPCISlotNumber(i, isNewLiveMachine);
                 Logger.Log($"expectedPCISlotNumber: {expectedPCISlotNumber.ToString()}");
-                UInt32 p1 = this.tunerDeviceInfoList[i].PciSlotNumber;
-                Logger.Log($"tunerDeviceInfoList->Item[{i.ToString()}]: {p1.ToString()}");
+                Logger.Log($"tunerDeviceInfoList->Item[{i.ToString()}]: {this.tunerDeviceInfoList[i].PciSlotNumber.ToString()}");
                 if (this.tunerDeviceInfoList[i].PciSlotNumber != expectedPCISlotNumber)
                 {
-                    UInt32 p_expectedPCISlotNumber = expectedPCISlotNumber;
-                    Int32 p_i = i;
-                    Logger.Log($"PCI number index({p_i.ToString()}) is not equal to {p_expectedPCISlotNumber.ToString()}.");
+                    Logger.Log($"PCI number index({i.ToString()}) is not equal to {expectedPCISlotNumber.ToString()}.");
                     // The flag becomes true at the first entry whose slot differs from its
                     // expected slot. When it is true, the IDs are remapped below.
                     IsPCISlotNumberMatch = true;
@@ -547,22 +544,17 @@ namespace CaptureAndConvert
                             Logger.Log($"Expected PCI number is {expectedPCISlotNumber.ToString()}");
                             if (device.PciSlotNumber == expectedPCISlotNumber)
                             {
-                                UInt32 p_expectedPCISlotNumber = expectedPCISlotNumber;
-                                Logger.Log($"Actual PCI number [{p_expectedPCISlotNumber.ToString()}] matchs expected PCI number.");
+                                Logger.Log($"Actual PCI number [{expectedPCISlotNumber.ToString()}] matchs expected PCI number.");
                             }
                             else if (device.PciSlotNumber == this.GetExpectedTuner34PCISlotNumber(isNewLiveMachine))
                             {
                                 actualTunerID = (Byte)(tunerID == 0 ? 2 : 3);
-                                Byte p_actualTunerID = actualTunerID;
-                                UInt32 p_pciSlotNumb = device.PciSlotNumber;
-                                Logger.Log($"Actual PCI number [{p_pciSlotNumb.ToString()}] does match expected PCI number. Return {p_actualTunerID.ToString()}");
+                                Logger.Log($"Actual PCI number [{device.PciSlotNumber.ToString()}] does match expected PCI number. Return {actualTunerID.ToString()}");
                             }
                             else if (device.PciSlotNumber == GetExpectedTuner56PCISlotNumber(isNewLiveMachine))
                             {
                                 actualTunerID = (Byte)(tunerID == 0 ? 4 : 5);
-                                Byte p_actualTunerID = actualTunerID;
-                                UInt32 p_pciSlotNumb = device.PciSlotNumber;
-                                Logger.Log($"Actual PCI number [{p_pciSlotNumb.ToString()}] does match expected PCI number. Return {p_actualTunerID.ToString()}");
+                                Logger.Log($"Actual PCI number [{device.PciSlotNumber.ToString()}] does match expected PCI number. Return {actualTunerID.ToString()}");
                             }
                             else
                             {
@@ -579,22 +571,17 @@ namespace CaptureAndConvert
                             Logger.Log($"Expected PCI number is {expectedPCISlotNumber.ToString()}");
                             if (device.PciSlotNumber == expectedPCISlotNumber)
                             {
-                                UInt32 p_expectedPCISlotNumber = expectedPCISlotNumber;
-                                Logger.Log($"Actual PCI number [{p_expectedPCISlotNumber.ToString()}] matchs expected PCI number.");
+                                Logger.Log($"Actual PCI number [{expectedPCISlotNumber.ToString()}] matchs expected PCI number.");
                             }
                             else if (device.PciSlotNumber == this.GetExpectedTuner12PCISlotNumber(isNewLiveMachine))
                             {
                                 actualTunerID = (Byte)(tunerID == 2 ? 0 : 1);
-                                Byte p_actualTunerID = actualTunerID;
-                                UInt32 p_pciSlotNumb = device.PciSlotNumber;
-                                Logger.Log($"Actual PCI number [{p_pciSlotNumb.ToString()}] does match expected PCI number. Return {p_actualTunerID.ToString()}");
+                                Logger.Log($"Actual PCI number [{device.PciSlotNumber.ToString()}] does match expected PCI number. Return {actualTunerID.ToString()}");
                             }
                             else if (device.PciSlotNumber == GetExpectedTuner56PCISlotNumber(isNewLiveMachine))
                             {
                                 actualTunerID = (Byte)(tunerID == 2 ? 4 : 5);
-                                Byte p_actualTunerID = actualTunerID;
-                                UInt32 p_pciSlotNumb = device.PciSlotNumber;
-                                Logger.Log($"Actual PCI number [{p_pciSlotNumb.ToString()}] does match expected PCI number. Return {p_actualTunerID.ToString()}");
+                                Logger.Log($"Actual PCI number [{device.PciSlotNumber.ToString()}] does match expected PCI number. Return {actualTunerID.ToString()}");
                             }
                             else
                             {
@@ -609,22 +596,17 @@ namespace CaptureAndConvert
                             Logger.Log($"Expected PCI number is {expectedPCISlotNumber.ToString()}");
                             if (device.PciSlotNumber == expectedPCISlotNumber)
                             {
-                                UInt32 p_expectedPCISlotNumber = expectedPCISlotNumber;
-                                Logger.Log($"Actual PCI number [{p_expectedPCISlotNumber.ToString()}] matchs expected PCI number.");
+                                Logger.Log($"Actual PCI number [{expectedPCISlotNumber.ToString()}] matchs expected PCI number.");
                             }
                             else if (device.PciSlotNumber == this.GetExpectedTuner12PCISlotNumber(isNewLiveMachine))
                             {
                                 actualTunerID = (Byte)(tunerID == 4 ? 0 : 1);
-                                Byte p_actualTunerID = actualTunerID;
-                                UInt32 p_pciSlotNumb = device.PciSlotNumber;
-                                Logger.Log($"Actual PCI number [{p_pciSlotNumb.ToString()}] does match expected PCI number. Return {p_actualTunerID.ToString()}");
+                                Logger.Log($"Actual PCI number [{device.PciSlotNumber.ToString()}] does match expected PCI number. Return {actualTunerID.ToString()}");
                             }
                             else if (device.PciSlotNumber == GetExpectedTuner34PCISlotNumber(isNewLiveMachine))
                             {
                                 actualTunerID = (Byte)(tunerID == 4 ? 2 : 3);
-                                Byte p_actualTunerID = actualTunerID;
-                                UInt32 p_pciSlotNumb = device.PciSlotNumber;
-                                Logger.Log($"Actual PCI number [{p_pciSlotNumb.ToString()}] does match expected PCI number. Return {p_actualTunerID.ToString()}");
+                                Logger.Log($"Actual PCI number [{device.PciSlotNumber.ToString()}] does match expected PCI number. Return {actualTunerID.ToString()}");
                             }
                             else
                             {
@@ -669,8 +651,7 @@ namespace CaptureAndConvert
                 List<DeviceInfo> deviceList = this.tunerDeviceInfoList;
                 if (deviceList != null)
                 {
-                    Int32 num = deviceList.Count;
-                    Logger.Log($"Number of installed tuner devices: {num.ToString()}");
+                    Logger.Log($"Number of installed tuner devices: {deviceList.Count.ToString()}");
                     for (Int32 i = 0; i < this.tunerDeviceInfoList.Count; i++)
                     {
                         DeviceInfo currentDevice = (DeviceInfo)tunerDeviceInfoList[i];
@@ -794,8 +775,7 @@ namespace CaptureAndConvert
             {
                 for (i = 1; i < devices.Count; i++)
                 {
-                    Int32 p_i = i;
-                    Logger.Log($"i: {p_i.ToString()}");
+                    Logger.Log($"i: {i.ToString()}");
                     Logger.Log($"TunerDevices.Item(i - 1).Name: {Enum.GetName(typeof(CV_TUNER), devices[i - 1].Name)}");
                     Logger.Log($"TunerDevices.Item(tunerFriendlyID - 1).Name: {Enum.GetName(typeof(CV_TUNER), devices[tunerFriendlyID - 1].Name)}");
                     // The loop stops at the first earlier device of the same model, so only a
@@ -808,8 +788,7 @@ namespace CaptureAndConvert
                 }
             }
 
-            Byte p_numberOfPrecedentDiffTuners = numberOfPrecedentDiffTuners;
-            Logger.Log($"numberOfPrecedentDiffTuners: {p_numberOfPrecedentDiffTuners.ToString()}");
+            Logger.Log($"numberOfPrecedentDiffTuners: {numberOfPrecedentDiffTuners.ToString()}");
             return numberOfPrecedentDiffTuners;
         }
 

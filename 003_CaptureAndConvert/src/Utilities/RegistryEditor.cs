@@ -1881,8 +1881,7 @@ namespace CaptureAndConvert.Utilities
             bool retVal;
             Logger.Log(string.Format("tunerFriendlyID: {0}", tunerFriendlyID.ToString()));
             retVal = ReadLiveStreamingMode(tunerFriendlyID) == LiveStreamingModes.AudioOnly;
-            byte i = tunerFriendlyID;
-            Logger.Log(string.Format("Tuner {0} audio-only streaming: {1}", i.ToString(), retVal.ToString()));
+            Logger.Log(string.Format("Tuner {0} audio-only streaming: {1}", tunerFriendlyID.ToString(), retVal.ToString()));
             Logger.LogLn("IsLiveStreamingAudioOnlyEnabled DONE.");
             return retVal;
         }
@@ -1893,8 +1892,7 @@ namespace CaptureAndConvert.Utilities
             bool retVal;
             Logger.Log(string.Format("tunerFriendlyID: {0}", tunerFriendlyID.ToString()));
             retVal = ReadLiveStreamingMode(tunerFriendlyID) == LiveStreamingModes.AudioVideo;
-            byte i = tunerFriendlyID;
-            Logger.Log(string.Format("Tuner {0} audio and video streaming: {1}", i.ToString(), retVal.ToString()));
+            Logger.Log(string.Format("Tuner {0} audio and video streaming: {1}", tunerFriendlyID.ToString(), retVal.ToString()));
             Logger.LogLn("IsLiveStreamingAudioVideoEnabled DONE.");
             return retVal;
 
@@ -2089,8 +2087,7 @@ namespace CaptureAndConvert.Utilities
                 {
                     retVal = defaultBufferTime;
                 }
-                int tempRetVal = retVal;
-                Log(string.Format("{0} value: {1}", Constants.REG_LIVE_AUDIO_STREAMING_BUFFER_TIME, tempRetVal.ToString()));
+                Log(string.Format("{0} value: {1}", Constants.REG_LIVE_AUDIO_STREAMING_BUFFER_TIME, retVal.ToString()));
                 LogLn("Read247LiveAudioStremingBufferingTime DONE.");
                 return retVal;
             }

@@ -329,8 +329,7 @@ namespace ElvaRia.Player
                         HandleException(1, CaptureAndConvert.Messages.NullClipEntryPtr);
                     }
 
-					long curStartPos = startPos;
-                    LnLog(String.Format("Unload(): before unloading the video, startPos: {0}", curStartPos.ToString()));
+                    LnLog(String.Format("Unload(): before unloading the video, startPos: {0}", startPos.ToString()));
 
                     clipName = clipToUnload.ToString();
                     if (!clipToUnload.IsLoaded)
@@ -392,8 +391,7 @@ namespace ElvaRia.Player
                                     startPos = 0;
                                 }
 
-                                long startPosAfterUnload = startPos;
-                                Log(String.Format("Unloaded clip sits before currentClip! updated startPos: {0}. {1}", currentClip.ToString(), startPosAfterUnload.ToString()));
+                                Log(String.Format("Unloaded clip sits before currentClip! updated startPos: {0}. {1}", currentClip.ToString(), startPos.ToString()));
                             }
                         }
 
@@ -418,9 +416,8 @@ namespace ElvaRia.Player
 
 						clipToUnload.Dispose();
 
-                        long startPosAfterUnloading = startPos;
 
-                        Log(String.Format("startPos: {0}", startPosAfterUnloading.ToString()));
+                        Log(String.Format("startPos: {0}", startPos.ToString()));
 
                         LogLn("Unload done.");
                     }
@@ -451,10 +448,8 @@ namespace ElvaRia.Player
 
             Logger.LnLog("GoToCurrentPositionWithinClip...");
 
-            int iClipIndex = clipIndex;
-            Logger.Log(String.Format("clipIndex: {0}", iClipIndex.ToString()));
-            long iPos = pos;
-            Logger.Log(String.Format("pos: {0}", iPos.ToString()));
+            Logger.Log(String.Format("clipIndex: {0}", clipIndex.ToString()));
+            Logger.Log(String.Format("pos: {0}", pos.ToString()));
 
             if (clipIndex < 0)
             {
@@ -644,8 +639,7 @@ namespace ElvaRia.Player
 	        {
 		        Logger.LnLog(String.Format("clip[{0}]", i.ToString()));
 		
-		        long pos = startPos;
-		        Logger.Log(String.Format("startPos: {0}", pos.ToString()));
+		        Logger.Log(String.Format("startPos: {0}", startPos.ToString()));
 		
 		        ClipEntry curClip = clipEntries[i];
 		        if (curClip != null && curClip.IsLoaded)
@@ -656,10 +650,8 @@ namespace ElvaRia.Player
 			        long ts = totalDur;
 
 			        Logger.Log(String.Format("clipAbsStartPos: {0}", ts.ToString()));
-	                long len = curClip.Duration;
-			        Logger.Log(String.Format("clip length: {0}", len.ToString()));
-	                long te = clipEnd;
-			        Logger.Log(String.Format("clipAbsStopPos: {0}", te.ToString()));
+			        Logger.Log(String.Format("clip length: {0}", curClip.Duration.ToString()));
+			        Logger.Log(String.Format("clipAbsStopPos: {0}", clipEnd.ToString()));
 
 			        // A clip owns the half-open range [ts, ts + Duration), so a position exactly
 			        // on a boundary belongs to the later clip. Example: clips of 100 and 50 give
@@ -672,9 +664,8 @@ namespace ElvaRia.Player
 				        long startPosForLastClip = startPos;
 				        lastAbsPosition = startPosForLastClip;
 				        tOffset = startPosForLastClip - totalDur;
-	                    long tOffsetFinal = tOffset;
 
-                        Logger.Log(String.Format("tOffset: {0}, current clip is changed to: {1}", tOffsetFinal.ToString(), curClip.ToString()));
+                        Logger.Log(String.Format("tOffset: {0}, current clip is changed to: {1}", tOffset.ToString(), curClip.ToString()));
 				        break;
 			        }
 
@@ -682,8 +673,7 @@ namespace ElvaRia.Player
 		        }
 	        }
 
-	        long endTotalDuration = tOffset;
-            Logger.Log(String.Format("tOffset: {0}", endTotalDuration.ToString()));
+            Logger.Log(String.Format("tOffset: {0}", tOffset.ToString()));
 
 	        if (currentClip == null)
 	        {
@@ -774,8 +764,7 @@ namespace ElvaRia.Player
 	        // end or the start of the video.
 	        if (toPrimeToNextChapter)
 	        {
-                long tmpPos = startPos;
-                Logger.Log(String.Format("EC_SEGMENT_BOUNDARY, startPos: {0}, critial point: {1}", tmpPos.ToString(), criticalPosWhenSegmentBoundaryIsMet.ToString()));
+                Logger.Log(String.Format("EC_SEGMENT_BOUNDARY, startPos: {0}, critial point: {1}", startPos.ToString(), criticalPosWhenSegmentBoundaryIsMet.ToString()));
                 if (eventCallback != null)
                 {
                     eventCallback(EC_SEGMENT_BOUNDARY, 0, 0);
@@ -783,10 +772,7 @@ namespace ElvaRia.Player
 	        }
 	        else if (reachedEndOfVideo)
 	        {
-                long td = totalDuration;
-                long cp = criticalPosWhenSegmentBoundaryIsMet;
-                long sp = startPos;
-                Logger.Log(String.Format("EC_COMPLETE, startPos: {0}, critial point: {1}, total duration: {2}", sp.ToString(), cp.ToString(), td.ToString()));
+                Logger.Log(String.Format("EC_COMPLETE, startPos: {0}, critial point: {1}, total duration: {2}", startPos.ToString(), criticalPosWhenSegmentBoundaryIsMet.ToString(), totalDuration.ToString()));
                 if (eventCallback != null)
                 {
                     eventCallback(EC_VIDEO_COMPLETE, 0, 0);
@@ -795,10 +781,7 @@ namespace ElvaRia.Player
 	        else if (reachedStartOfVideo)
 	        {
 		        // EC_VIDEO_START event
-                long td = totalDuration;
-                long cp = criticalPosWhenSegmentBoundaryIsMet;
-                long sp = startPos;
-                Logger.Log(String.Format("EC_VIDEO_START, startPos: {0}, critial point: {1}, total duration: {2}", sp.ToString(), cp.ToString(), td.ToString()));
+                Logger.Log(String.Format("EC_VIDEO_START, startPos: {0}, critial point: {1}, total duration: {2}", startPos.ToString(), criticalPosWhenSegmentBoundaryIsMet.ToString(), totalDuration.ToString()));
                 if (eventCallback != null)
                 {
                     eventCallback(EC_VIDEO_START, 0, 0);
@@ -831,8 +814,7 @@ namespace ElvaRia.Player
 
             totalDuration = curStartPos;
 	    
-            long td = totalDuration;
-            Logger.Log(String.Format("Total duration: {0}", td.ToString()));
+            Logger.Log(String.Format("Total duration: {0}", totalDuration.ToString()));
 
 			Logger.LogLn("UpdateClipsAbsStartPosition done.");
         }
@@ -906,13 +888,10 @@ namespace ElvaRia.Player
                     curPos = startPos;
                 }
 
-                long testStartPos = startPos;
-                long testCurPos = curPos;
-                long testTotalDur = totalDuration;
                 Log(String.Format("OnFastForward(): Total duration: {0}, current pos: {1}, startPos: {2}", 
-                    testTotalDur.ToString(), 
-                    testCurPos.ToString(), 
-                    testStartPos.ToString()));
+                    totalDuration.ToString(), 
+                    curPos.ToString(), 
+                    startPos.ToString()));
 
 				// Example: startPos 900, increment 200 and total 1000 give 1100, which is clamped
 				// to 1000. The timer is then stopped, and SeekSourceGraphs reports the end.
@@ -928,8 +907,7 @@ namespace ElvaRia.Player
 					StopFastForwardTimerAndWait();
 				}
 
-				long newSeekingPos = curPos;
-                Log(String.Format("New seeking pos: {0}", newSeekingPos.ToString()));
+                Log(String.Format("New seeking pos: {0}", curPos.ToString()));
 
 				SeekToAndPause(curPos);
             }
@@ -1002,9 +980,7 @@ namespace ElvaRia.Player
                     curPos = startPos;
                 }
 
-                long testCurPos = curPos;
-                long testTotalDur = totalDuration;
-                LnLog(String.Format("OnRewind(): Total duration = {0}, current pos = {1}", testTotalDur.ToString(), testCurPos.ToString()));
+                LnLog(String.Format("OnRewind(): Total duration = {0}, current pos = {1}", totalDuration.ToString(), curPos.ToString()));
 
 		        // Positions at or below zero are clamped to 0 and stop the rewind timer.
 		        // SeekSourceGraphs then reports the start of the video.
@@ -1018,8 +994,7 @@ namespace ElvaRia.Player
 			        StopRewindTimerAndWait();
 		        }
 
-		        long newSeekingPos = curPos;
-                Log(String.Format("New seeking pos: {0}", newSeekingPos.ToString()));
+                Log(String.Format("New seeking pos: {0}", curPos.ToString()));
 
 		        SeekToAndPause(curPos);
             }
@@ -1134,8 +1109,7 @@ namespace ElvaRia.Player
 
 		    CVPlayerState currentState;
 
-            long iPos = pos;
-            Logger.Log(String.Format("Seek position: {0}", iPos.ToString()));
+            Logger.Log(String.Format("Seek position: {0}", pos.ToString()));
 
             currentState = playerState;
             switch (currentState)
