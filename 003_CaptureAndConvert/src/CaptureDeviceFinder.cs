@@ -856,7 +856,7 @@ namespace CaptureAndConvert
             }
         }
 
-        public void hkd()
+        public void Destroy()
         {
             GC.SuppressFinalize(this);
         }

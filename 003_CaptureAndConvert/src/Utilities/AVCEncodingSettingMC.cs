@@ -628,7 +628,7 @@ namespace CaptureAndConvert.Utilities
         /// <summary>
         /// Suppresses finalization, then runs the clean-up path for the not-disposing case.
         /// </summary>
-        public void hec()
+        public void Destroy()
         {
             GC.SuppressFinalize(this);
             this.Dispose(false);

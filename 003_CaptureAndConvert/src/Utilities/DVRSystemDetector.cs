@@ -75,7 +75,7 @@ namespace CaptureAndConvert.Utilities
         /// <summary>
         /// Only suppresses finalization and releases nothing.
         /// </summary>
-        public void hed()
+        public void Destroy()
         {            
             GC.SuppressFinalize(this);
         }
