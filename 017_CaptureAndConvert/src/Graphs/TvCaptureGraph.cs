@@ -487,7 +487,7 @@ namespace CaptureAndConvert.Graphs
 			numScannedChannel = 0;
 			// Start analogue tv scanning thread
 			if (this.analogueTvScanningThread == null
-				|| this.analogueTvScanningThread.ThreadState != System.Threading.ThreadState.Running)
+				|| !this.analogueTvScanningThread.IsAlive)
 			{
 				Thread thr = new Thread(new ThreadStart(this.OnScanAllAnalogueTvChannels));
 				analogueTvScanningThread = thr;
