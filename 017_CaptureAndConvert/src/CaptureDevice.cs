@@ -286,7 +286,7 @@ namespace CaptureAndConvert
             get { return graphType; }
         }
 
-        public string GraphTypeDesce
+        public string GraphTypeDescription
         {
             get { return graphTypeDesc; }
         }

@@ -186,7 +186,7 @@ namespace CaptureAndConvert.Graphs
 		/// </summary>
 		public override void BuildCaptureGraph()
 		{
-			LnLog(String.Format("Building {0}.", captureDevice.GraphTypeDesce));
+			LnLog(String.Format("Building {0}.", captureDevice.GraphTypeDescription));
 
 			// Building is only allowed from the Created state; a second build is reported as
 			// E_FAIL.
@@ -225,8 +225,8 @@ namespace CaptureAndConvert.Graphs
 			CaptureDevice device = captureDevice as CaptureDevice;
 			// Saves the built graph under the device's friendly ID, once the state is already
 			// CaptureGraphBuilt.
-			DirectShowUtils.SaveGraphFile(pGraph, String.Format("{0}-built", device.GraphTypeDesce), device.FriendlyID);
-			Log(string.Format("{0} is built.\r\n", device.GraphTypeDesce));
+			DirectShowUtils.SaveGraphFile(pGraph, String.Format("{0}-built", device.GraphTypeDescription), device.FriendlyID);
+			Log(string.Format("{0} is built.\r\n", device.GraphTypeDescription));
 		}
 
 		public override void BuildTvScanGraph()
