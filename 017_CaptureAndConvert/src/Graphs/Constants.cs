@@ -80,8 +80,8 @@ namespace CaptureAndConvert.Graphs
         public static string TS_PIN = "TS"; //a.k.a SECTION LIST pin
         public static string SUBTITLE_PIN = "SUBTITLE";
 
-        public static string captureDevicePrsetSubKey = "CaptureDevicePreset";
-        public static string cpatureDeviceNameSubKey = "CaptureDevices";
+        public static string captureDevicePresetSubKey = "CaptureDevicePreset";
+        public static string captureDeviceNameSubKey = "CaptureDevices";
         public static string digitalTvKeyPrefix = "DigitalTvPreset";
         public static string analogueTvKeyPrefix = "AnalogueTvPreset";
         public static string compositeKeyprefix = "CompostiteAVPreset";

@@ -266,7 +266,7 @@ namespace CaptureAndConvert.Utilities
 
             // The preset is stored as a value inside the device's "Source<n>" key, not as a
             // subkey, despite the constant's name.
-            String thePresetSubKey = Constants.captureDevicePrsetSubKey;
+            String thePresetSubKey = Constants.captureDevicePresetSubKey;
 
             // The registry instance number picks the key, so "Source3" holds the settings for
             // instance 3.
@@ -310,8 +310,8 @@ namespace CaptureAndConvert.Utilities
         public static void WriteCaptureDevicePreset(CaptureDevice cd)
         {
             RegistryKey captureDevice = null;
-            String thePresetSubKey = Constants.captureDevicePrsetSubKey;
-            String theCaptureDeviceNameSubKey = Constants.cpatureDeviceNameSubKey;
+            String thePresetSubKey = Constants.captureDevicePresetSubKey;
+            String theCaptureDeviceNameSubKey = Constants.captureDeviceNameSubKey;
 
             Exception ex = null;
 
