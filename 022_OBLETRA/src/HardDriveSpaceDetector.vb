@@ -136,14 +136,14 @@ Public Class HardDriveSpaceDetector : Implements IDisposable
             End If
             Try
                 LnLog("Number of days since last xml backup is > 2. _xmlBackupLastDateTime: " & CalbeVex.Instance().ToLongTimeShortDateString(_xmlBackupLastDateTime))
-                Dim dirNmae1 As String = "C:\TalmeNexT" & _tunerCaptureProcess.TunerFriendlyID
-                If Not Directory.Exists(dirNmae1) Then
-                    Log("Creating " & dirNmae1 & " folder")
-                    Directory.CreateDirectory(dirNmae1)
+                Dim backupDirName As String = "C:\TalmeNexT" & _tunerCaptureProcess.TunerFriendlyID
+                If Not Directory.Exists(backupDirName) Then
+                    Log("Creating " & backupDirName & " folder")
+                    Directory.CreateDirectory(backupDirName)
                 End If
                 Dim sourceFileInfo As System.IO.FileInfo = _tunerCaptureProcess.CaptureXmlFileInfo
-                Log("Copy " & sourceFileInfo.FullName & " to " & dirNmae1 & "\")
-                Dim destFileInfo As System.IO.FileInfo = CalbeVex.Instance().GetFullPathToCaptureXmlFile(dirNmae1)
+                Log("Copy " & sourceFileInfo.FullName & " to " & backupDirName & "\")
+                Dim destFileInfo As System.IO.FileInfo = CalbeVex.Instance().GetFullPathToCaptureXmlFile(backupDirName)
                 If destFileInfo.Exists Then
                     ' Setting only Archive clears ReadOnly, so the overwriting CopyTo below is not
                     ' refused by a read-only copy.

@@ -107,8 +107,8 @@ Module Main
             tc.StartTime = tunerArg.ActionStarttime
             tc.StopTime = tunerArg.ActionStoptime
             tc.CaptureFileInfo = New FileInfo(tunerArg.FullPathToNewCaptureFile)
-            tc.ServerPipeName = tunerArg.ServerPipName
-            tc.ClientPipeName = tunerArg.ClientPipName
+            tc.ServerPipeName = tunerArg.ServerPipeName
+            tc.ClientPipeName = tunerArg.ClientPipeName
             tc.LogFileName = tunerArg.LogFile
             tc.Init()
 
@@ -175,8 +175,8 @@ Module Main
         tunerArg.ActionStarttime = CalbeVex.Instance.ParseDate(args(4), False)
         tunerArg.ActionStoptime = CalbeVex.Instance.ParseDate(args(5), False)
         tunerArg.FullPathToNewCaptureFile = args(6)
-        tunerArg.ServerPipName = args(7)
-        tunerArg.ClientPipName = args(8)
+        tunerArg.ServerPipeName = args(7)
+        tunerArg.ClientPipeName = args(8)
         ' Any extension is replaced, so "tuner1.txt" becomes "tuner1.log", and a name without one
         ' gets ".log" added.
         tunerArg.LogFile = Path.ChangeExtension(args(9), ".log")

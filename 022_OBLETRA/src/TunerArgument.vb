@@ -38,8 +38,8 @@ Public Class TunerArgument
     Public ActionStarttime As Date = Date.MinValue
     Public ActionStoptime As Date = Date.MinValue
     Public FullPathToNewCaptureFile As String = String.Empty
-    Public ServerPipName As String = String.Empty
-    Public ClientPipName As String = String.Empty
+    Public ServerPipeName As String = String.Empty
+    Public ClientPipeName As String = String.Empty
     Public LogFile As String = String.Empty
 
     ' DVBT/DVBS Args only

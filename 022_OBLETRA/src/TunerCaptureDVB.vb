@@ -233,12 +233,12 @@ Public Class TunerCaptureDVB
     Private Sub UpdateNowNextEPGThread()
         Try
             LnLog("UpdateNowNextEPGThread...")
-            Dim epfXml As String = GetFullPathtoEPGXmlFile()
+            Dim epgXml As String = GetFullPathtoEPGXmlFile()
             Dim dvbGraph As DVBCaptureGraph = CType(_captureGraph, DVBCaptureGraph)
             Dim recordingStopTime As DateTime = CalbeVex.Instance().GetTunerScheduleRecordingTime_Actual(TunerFriendlyID, RecordingEvents.Stop)
             ' If init fails, the thread ends and no now/next updates are made for this recording.
             If Not dvbGraph.InitEITEPG(TuningSchedule.DVBTunerService(),
-                                epfXml,
+                                epgXml,
                                 New DateTime(_startRecordingTicks),
                                 recordingStopTime) Then
                 LnLog("Failed to initialise capture graph for P/F EPG. Return.")
@@ -270,7 +270,7 @@ Public Class TunerCaptureDVB
                         Select Case (dvbGraph.UpdateEITEPG(TuningSchedule.DVBTunerService(),
                                                 New DateTime(_startRecordingTicks),
                                                 recordingStopTime,
-                                                epfXml,
+                                                epgXml,
                                                 numberOfEvent,
                                                 eitTableVersion))
                             Case CaptureAndConvert.Graphs.EITUpdateStatus.WaitLonger
@@ -528,16 +528,16 @@ Public Class TunerCaptureDVB
                 CaptureXmlFileInfo.Refresh()
             End If
 
-            Dim tunnerRecordingDoc As XElement = XElement.Load(Me.CaptureXmlFileInfo.FullName)
+            Dim tunerRecordingDoc As XElement = XElement.Load(Me.CaptureXmlFileInfo.FullName)
             Dim childrenChanged As Boolean = False
             ' Program elements are renamed to QItem and saved before ReadXmlTunerRecording. The
             ' file is saved only if at least one was renamed.
-            For Each qitem In tunnerRecordingDoc.Elements("Program")
+            For Each qitem In tunerRecordingDoc.Elements("Program")
                 qitem.Name = "QItem"
                 childrenChanged = True
             Next
             If childrenChanged Then
-                tunnerRecordingDoc.Save(Me.CaptureXmlFileInfo.FullName)
+                tunerRecordingDoc.Save(Me.CaptureXmlFileInfo.FullName)
             End If
             _tunerRecording = CalbeVex.Instance().ReadXmlTunerRecording(Me.CaptureXmlFileInfo)
             ' Only this channel's entries are kept. The written file holds no entries for other
@@ -615,12 +615,12 @@ Public Class TunerCaptureDVB
                 ' The name is "T" + tuner ID + "_" + target. For tuner 3 with transport stream
                 ' that gives "T3_WTV_Capture.xml", which is overwritten each time. Copy errors are
                 ' logged and not rethrown.
-                Dim wtvXmlPermanetFullPath As String = IO.Path.Combine(CalbeVex.Instance().GetCV247FileWatchDirectory().FullName,
+                Dim wtvXmlPermanentFullPath As String = IO.Path.Combine(CalbeVex.Instance().GetCV247FileWatchDirectory().FullName,
                                                                String.Format("T{0}_{1}",
                                                                              TunerFriendlyID.ToString(),
                                                                              targetXmlFileName))
-                Log("Copying " + CaptureXmlFileInfo.FullName + " to " + wtvXmlPermanetFullPath)
-                File.Copy(Me.CaptureXmlFileInfo.FullName, wtvXmlPermanetFullPath, True)
+                Log("Copying " + CaptureXmlFileInfo.FullName + " to " + wtvXmlPermanentFullPath)
+                File.Copy(Me.CaptureXmlFileInfo.FullName, wtvXmlPermanentFullPath, True)
             Catch ex As Exception
                 LogException(ex)
             End Try

@@ -77,7 +77,7 @@ Namespace OBLETRA
                 ' as no reception. After that, an empty reading repeats the previous values.
                 Dim _signalLock As Boolean = False
                 Dim _signalPresent As Boolean = False
-                Dim _signalStreangth As Integer = -100
+                Dim _signalStrength As Integer = -100
                 Dim _signalQuality As Integer = 0
                 Dim tunerSignalStatisticsXmlFile As New IO.FileInfo(IO.Path.Combine(CaptureFolder, "TunerSignalStatistics.xml"))
                 ' Creation time is read once here and afterwards only reset to Now on a wipe. It
@@ -110,7 +110,7 @@ Namespace OBLETRA
                             Dim receptionItems As String() = dvbtReception.Split(","c)
                             _signalLock = receptionItems(0).Equals("1")
                             _signalPresent = receptionItems(1).Equals("1")
-                            _signalStreangth = Convert.ToInt32(receptionItems(2))
+                            _signalStrength = Convert.ToInt32(receptionItems(2))
                             _signalQuality = Convert.ToInt32(receptionItems(3))
                         End If
                         ' Exists is cached by FileInfo and must be refreshed each pass.
@@ -145,7 +145,7 @@ Namespace OBLETRA
                             .LogTime = Now.ToString("HH:mm:ss, ddd, dd/MM/yyyy"),
                             .SignalLock = _signalLock,
                             .SignalPresent = _signalPresent,
-                            .SignalStreangth = _signalStreangth,
+                            .SignalStreangth = _signalStrength,
                             .SignalQuality = _signalQuality
                         }
                         xmlDVBTReception.ItemQueue.Add(dvbtReceptionItem)
