@@ -135,7 +135,7 @@ Module Main
             Try
                 If Not IsNothing(tc) Then
                     tc.LnLog("Encountered an exception in main." & vbCrLf & ex.ToString)
-                    tc.CheckNumberOfAttemptedRecordignError()
+                    tc.CheckNumberOfAttemptedRecordingError()
                     If Not TypeOf tc Is TunerCaptureDVBTTimeShift AndAlso Not TypeOf tc Is TunerScanDVBT Then
                         ' timeshift tuner class return don't record
                         tc.StopAndDisposeDShowGraph()

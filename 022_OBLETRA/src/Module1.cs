@@ -220,7 +220,7 @@ namespace OBLETRA
                         tc.LnLog("Encountered an exception in main." + "\r\n" + ex.ToString());
 
                         // check if the device that failed has reached it's number of allowed errors
-                        tc.CheckNumberOfAttemptedRecordignError();
+                        tc.CheckNumberOfAttemptedRecordingError();
 
                         // As with a bad drive, only recording processes stop the graph and exit
                         // here. Time-shift and scan processes fall through and return -1.

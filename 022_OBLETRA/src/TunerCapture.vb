@@ -62,7 +62,7 @@ Namespace OBLETRA
     Protected MustOverride Sub WriteRecordedFile(ByVal capturedFI As FileInfo, ByVal stopTimeTicks As Long)
     Protected MustOverride Sub GetReception()
 
-    Public Overridable Sub CheckNumberOfAttemptedRecordignError()
+    Public Overridable Sub CheckNumberOfAttemptedRecordingError()
     End Sub
 
     Public Overridable Sub Init()

@@ -54,10 +54,10 @@ Public Class TunerCaptureDABT
     ''' These empty overrides make StopAndDisposeDShowGraph skip the EPG scan stop and the 60 second
     ''' thread join.
     ''' </summary>
-    Protected Overrides Sub CheckAndWaiforEPGUpdateThreadToExit()
+    Protected Overrides Sub CheckAndWaitForEPGUpdateThreadToExit()
     End Sub
 
-    Protected Overrides Sub CheckAndStopEGPScan()
+    Protected Overrides Sub CheckAndStopEPGScan()
     End Sub
 
     Protected Overrides Sub CheckAndCopyTunerRecordingXmlFile(ByVal isValidWTVFile As Boolean, ByVal stopTimeTicks As Long)

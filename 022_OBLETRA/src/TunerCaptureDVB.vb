@@ -225,7 +225,7 @@ Public Class TunerCaptureDVB
         Catch ex As Exception
             LogException(ex)
             ' A failed scan is stopped on the graph so a retry can start cleanly.
-            CheckAndStopEGPScan()
+            CheckAndStopEPGScan()
         End Try
     End Sub
 
@@ -444,8 +444,8 @@ Public Class TunerCaptureDVB
                 'could try to check state to cancel possible ongoing scanning EPG operation first
                 'dvbGraph.ScanEITEPG() should check the same _stopAndDisposeGraphStarted flag to exit. 
                 'no need to be in synclock afterward because _scanEPGLockObj should be disposed after everything is done.
-                CheckAndStopEGPScan()
-                CheckAndWaiforEPGUpdateThreadToExit()
+                CheckAndStopEPGScan()
+                CheckAndWaitForEPGUpdateThreadToExit()
 
                 RaiseStopCapturingEvent()
                 'if the tuner is capturing, stop it...
@@ -569,7 +569,7 @@ Public Class TunerCaptureDVB
         Log(CaptureXmlFileInfo.FullName + " is backed up.")
 
         Dim isFakeCaptureFile As Boolean = False
-        ' "_fake" names come from CheckNumberOfAttemptedRecordignError. Such entries are never
+        ' "_fake" names come from CheckNumberOfAttemptedRecordingError. Such entries are never
         ' copied to the watch directory.
         If capturedFI.Name.Contains("_fake") Then
             isFakeCaptureFile = True
@@ -629,7 +629,7 @@ Public Class TunerCaptureDVB
 
 
     Protected Sub OnWriteRecordedFile(ByVal stopTimeTickObj As Object, ByVal capturedFI As System.IO.FileInfo)
-        ' The object must convert to Long. CheckNumberOfAttemptedRecordignError passes the start
+        ' The object must convert to Long. CheckNumberOfAttemptedRecordingError passes the start
         ' ticks, so that entry has StopTime equal to StartTime.
         WriteRecordedFile(capturedFI, CType(stopTimeTickObj, Long))
     End Sub
@@ -659,7 +659,7 @@ Public Class TunerCaptureDVB
         Return True
     End Function
 
-    Protected Overridable Sub CheckAndStopEGPScan()
+    Protected Overridable Sub CheckAndStopEPGScan()
         ' No-op before a graph exists, such as a stop before the start path built one.
         If IsNothing(_captureGraph) Then Exit Sub
         Log("Graph state: " + [Enum].GetName(GetType(GraphState), _captureGraph.State))
@@ -677,7 +677,7 @@ Public Class TunerCaptureDVB
 
 #End Region 'Capture Graph
 
-    Public Overrides Sub CheckNumberOfAttemptedRecordignError()
+    Public Overrides Sub CheckNumberOfAttemptedRecordingError()
         ' At 10 or more errors, writes an entry named after the capture file with "_fake" added.
         ' For example, "rec.ts" becomes "rec_fake.ts" in the capture directory.
         If Me.NumberOfAttemptedRecordingErrors >= 10 Then
@@ -714,7 +714,7 @@ Public Class TunerCaptureDVB
         LogLn("CheckAndStartEITEPGScan done.")
     End Sub
 
-    Protected Overridable Sub CheckAndWaiforEPGUpdateThreadToExit()
+    Protected Overridable Sub CheckAndWaitForEPGUpdateThreadToExit()
         If Not IsNothing(_epgUpdateThread) Then
             Log("_epgUpdateThread state: " + _epgUpdateThread.ThreadState.ToString())
             Log("_epgUpdateThread IsAlive: " + _epgUpdateThread.IsAlive.ToString())
@@ -739,7 +739,7 @@ Public Class TunerCaptureDVB
         Return "OBLETRA_ASF_RecordingCMD_T" + TunerFriendlyID.ToString()
     End Function
 
-    Protected Function GetStreaingClientPipeName() As String
+    Protected Function GetStreamingClientPipeName() As String
         Return "OBLETRA_ASF_StreamingCMD_T" + Me.TunerFriendlyID.ToString()
     End Function
 

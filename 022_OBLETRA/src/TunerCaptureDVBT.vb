@@ -61,7 +61,7 @@ Namespace OBLETRA
                     ' There is a chance that the smooth streaming process will hang
                     ' In this case, we want to kill the smooth streaming process and smooth streaming IPC pipe manager and start them again
                     ' Kill smooth streaming process
-                    StopIISmoothStreamingProcess()
+                    StopIISSmoothStreamingProcess()
                     ' Kill the smooth streaming pipe manager
                     StopIISSmoothStreamingPipeManager()
 
@@ -72,7 +72,7 @@ Namespace OBLETRA
                     ' Start the smoothstreaming again
                     CheckAndStartLiveStreaming()
 
-                    ' StopIISmoothStreamingProcess logs its own exceptions instead of throwing, so
+                    ' StopIISSmoothStreamingProcess logs its own exceptions instead of throwing, so
                     ' a failed stop of the old helper still ends in SUCCESS here.
                     bStatus = True
                 Else
@@ -112,12 +112,12 @@ Namespace OBLETRA
 
         Protected Overrides Sub CheckAndStopLiveStreaming()
             ' Stop smoothstreaming process
-            StopIISmoothStreamingProcess()
+            StopIISSmoothStreamingProcess()
         End Sub
 
         Protected Sub StartIISSmoothStreamingProcess()
             LnLog("StartIISSmoothStreamingProcess...")
-            ' streamingPs is cleared only by StopIISmoothStreamingProcess. A helper that exited by
+            ' streamingPs is cleared only by StopIISSmoothStreamingProcess. A helper that exited by
             ' itself still blocks a new start until that method runs.
             If Not IsNothing(streamingPs) Then
                 Log("SmoothStreaming process is created already. return.")
@@ -129,7 +129,7 @@ Namespace OBLETRA
             streamingPs.StartInfo.WorkingDirectory = "C:\TalmeNex"
 
             ' Create the iis client pipe name
-            Dim iisStreamServerPipeName As String = GetStreaingClientPipeName
+            Dim iisStreamServerPipeName As String = GetStreamingClientPipeName
             Dim iisStreamClientPipeName As String = GetRecorderToStreamingPipeName
             ' Every argument is quoted so a capture path with spaces stays one argument, e.g. "3"
             ' "D:\Rec\my show.ts" "<server pipe>" "<client pipe>".
@@ -152,7 +152,7 @@ Namespace OBLETRA
             LogLn("StartIISSmoothStreamingProcess done.")
         End Sub
 
-        Protected Sub StopIISmoothStreamingProcess()
+        Protected Sub StopIISSmoothStreamingProcess()
             Try
                 LnLog("StopIISmoothStreamingProcess...")
                 If IsNothing(streamingPs) Then
@@ -167,7 +167,7 @@ Namespace OBLETRA
                 ' The dispose request waits up to 40000 ms for a reply, then the helper gets 2 s
                 ' more to exit by itself before the kill below.
                 If Not streamingPs.HasExited Then
-                    SendSynchronousMessage(Me.GetStreaingClientPipeName, "OBLETRA::SmoothStreaming_DisposeGraph", _waitForPipeMsgEvent, 40000)
+                    SendSynchronousMessage(Me.GetStreamingClientPipeName, "OBLETRA::SmoothStreaming_DisposeGraph", _waitForPipeMsgEvent, 40000)
                     Threading.Thread.Sleep(2000)
                 End If
 

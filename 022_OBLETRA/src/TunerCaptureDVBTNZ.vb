@@ -239,7 +239,7 @@ Namespace OBLETRA
             Return True
         End Function
 
-        Protected Overrides Sub CheckAndStopEGPScan()
+        Protected Overrides Sub CheckAndStopEPGScan()
             ' Check and kill EPG process
             KillEPGProcess()
         End Sub
