@@ -558,10 +558,9 @@ Public Class HardDriveSpaceDetector : Implements IDisposable
                 Return
             End If
 
-            Dim tempFiList As List(Of FileInfo) = fiList
             ' Age is measured from LastWriteTime, and only files more than 14 days old are kept
             ' for deletion.
-            fiList = tempFiList.FindAll(Function(p1 As FileInfo) New TimeSpan(Now.Ticks - p1.LastWriteTime.Ticks).TotalDays > 14)
+            fiList = fiList.FindAll(Function(p1 As FileInfo) New TimeSpan(Now.Ticks - p1.LastWriteTime.Ticks).TotalDays > 14)
             Log("Number of old recordings to delete: " & fiList.Count)
             For Each fi As FileInfo In fiList
                 Try
