@@ -29,17 +29,17 @@ namespace RecorderPrototype.DeviceControl
         {
             if (allKeyFrames != null)
             {
-                long val = (long) this.frames[frameIndex];
-                long num = (long) allKeyFrames[0];
-                long num2 = Math.Abs((long) (num - val));
+                long frame = (long) this.frames[frameIndex];
+                long keyFrame = (long) allKeyFrames[0];
+                long closestDistance = Math.Abs((long) (keyFrame - frame));
                 int index = 0;
                 for (int i = 0; i < allKeyFrames.Count; i++)
                 {
-                    num = (long) allKeyFrames[i];
-                    long num4 = Math.Abs((long) (num - val));
-                    if (num4 < num2)
+                    keyFrame = (long) allKeyFrames[i];
+                    long distance = Math.Abs((long) (keyFrame - frame));
+                    if (distance < closestDistance)
                     {
-                        num2 = num4;
+                        closestDistance = distance;
                         index = i;
                     }
                 }
