@@ -29,14 +29,14 @@ namespace RecorderPrototype.DeviceControl
         {
             if (allKeyFrames != null)
             {
-                long frame = (long) this.frames[frameIndex];
+                long frame = this.frames[frameIndex];
                 long keyFrame = (long) allKeyFrames[0];
-                long closestDistance = Math.Abs((long) (keyFrame - frame));
+                long closestDistance = Math.Abs(keyFrame - frame);
                 int index = 0;
                 for (int i = 0; i < allKeyFrames.Count; i++)
                 {
                     keyFrame = (long) allKeyFrames[i];
-                    long distance = Math.Abs((long) (keyFrame - frame));
+                    long distance = Math.Abs(keyFrame - frame);
                     if (distance < closestDistance)
                     {
                         closestDistance = distance;
