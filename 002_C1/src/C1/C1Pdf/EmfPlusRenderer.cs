@@ -1047,10 +1047,10 @@ namespace C1.C1Pdf
 
         Pen DoSolidPen(System.IO.BinaryReader br)
         {
-            int unitUsed = br.ReadInt32();
+            int penStyle = br.ReadInt32();
             SizeF sizePen = ReadSize(br);
-            int mask = br.ReadInt32();
-            return GetDefPen( mask, sizePen.Width, unitUsed);
+            int penColor = br.ReadInt32();
+            return GetDefPen( penColor, sizePen.Width, penStyle);
         }
 
         Pen DoHatchPen(System.IO.BinaryReader br)
@@ -1070,13 +1070,13 @@ namespace C1.C1Pdf
             return GetDefPen( penColor, ToPdfLength(pw), penStyle & 0xF);
         }
 
-        Pen GetDefPen(int ic, float w, int len)
+        Pen GetDefPen(int penColor, float width, int penStyle)
         {
-            Color ec = len == 5 ?
-                Color.Transparent : ColorTranslator.FromWin32(ic);
+            Color ec = penStyle == 5 ?
+                Color.Transparent : ColorTranslator.FromWin32(penColor);
 
-            Pen np = new Pen(ec, w);
-            int mask = len;
+            Pen np = new Pen(ec, width);
+            int mask = penStyle;
 
             switch (mask)
             {
