@@ -1076,9 +1076,8 @@ namespace C1.C1Pdf
                 Color.Transparent : ColorTranslator.FromWin32(penColor);
 
             Pen np = new Pen(ec, width);
-            int mask = penStyle;
 
-            switch (mask)
+            switch (penStyle)
             {
                 case 1:
                     np.DashStyle = DashStyle.Dash;
