@@ -108,7 +108,7 @@ namespace ElvaRia.VelreZa
             VideoFormatDetector videoFormatDetector = null;
             VideoFormat format;
 
-            Exception hr = null, wmvException = null, tsException = null,
+            Exception qtException = null, wmvException = null, tsException = null,
                       dvrmsException = null, wtvException = null, mpegException = null, aviException = null;
 
             LnLog("***********************************************************");
@@ -178,8 +178,8 @@ namespace ElvaRia.VelreZa
                 }
                 catch (Exception e)
                 {
-                    hr = e;
-                    Log(String.Format("Encountered an exception in building Quick Time video playback graph.\r\n{0}", hr.ToString()));
+                    qtException = e;
+                    Log(String.Format("Encountered an exception in building Quick Time video playback graph.\r\n{0}", qtException.ToString()));
                     DisposePlaybackGraph();
                     // This fallback runs whenever the format-specific Build throws, whatever the
                     // machine setting for intelligent connection. The duration read below then
@@ -987,9 +987,9 @@ namespace ElvaRia.VelreZa
                     }
                     return false;
                 }
-                catch (Exception hr)
+                catch (Exception ex)
                 {
-                    Log(hr.ToString());
+                    Log(ex.ToString());
                     return false;
                 }
                 finally
