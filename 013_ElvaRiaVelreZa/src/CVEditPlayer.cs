@@ -98,8 +98,7 @@ namespace ElvaRia.VelreZa
                 HandleError(E_NOINTERFACE, "playbackGraph has a NULL reference");
             }
 
-            bool b = playbackGraph.IsGraphStateIntermediate();
-            return b;
+            return playbackGraph.IsGraphStateIntermediate();
         }
 
         public void Open(string videoPath)
