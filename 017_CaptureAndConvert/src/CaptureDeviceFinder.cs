@@ -18,7 +18,7 @@ namespace CaptureAndConvert
 		private bool foundAnalogueTuningFile;
 		private bool foundDigitalTuningFile;
         private bool dvbtCaptureDeviceDetected;
-        private ALROTIACultureInfo dvrCulureInfo;
+        private ALROTIACultureInfo dvrCultureInfo;
 
 		private ArrayList devices;
 
@@ -32,9 +32,9 @@ namespace CaptureAndConvert
         private string[] bdaReceiveDevices;
         private string[] bdaSourceDevices;
 
-        public ALROTIACultureInfo DvrCulureInfo
+        public ALROTIACultureInfo DvrCultureInfo
         {
-            get { return dvrCulureInfo; }
+            get { return dvrCultureInfo; }
         }
 
 		/// <summary>
@@ -72,7 +72,7 @@ namespace CaptureAndConvert
 			this.foundAnalogueTuningFile = false;
 			this.foundDigitalTuningFile = false;
             this.dvbtCaptureDeviceDetected = false;
-            this.dvrCulureInfo = null;
+            this.dvrCultureInfo = null;
 
 			this.devices = new ArrayList();
 
@@ -121,7 +121,7 @@ namespace CaptureAndConvert
         /// </summary>
         private void GetCultureInfo(short countryCode)
         {
-            dvrCulureInfo = new ALROTIACultureInfo();
+            dvrCultureInfo = new ALROTIACultureInfo();
 
             short theCode;
             string theCountryName;
@@ -151,11 +151,11 @@ namespace CaptureAndConvert
             Logger.Log(string.Format("\r\n\r\nCountry Code is set to {0} [{1}]", theCode, theCountryName));
 
             // The switch leaves theCode set on every path, so this conversion cannot fail.
-            dvrCulureInfo.CountryCode = Convert.ToInt32(theCode);
-            dvrCulureInfo.CountryFriendlyName = theCountryName;
+            dvrCultureInfo.CountryCode = Convert.ToInt32(theCode);
+            dvrCultureInfo.CountryFriendlyName = theCountryName;
 
-            dvrCulureInfo.IsAnalogueTVSupported = true;
-            dvrCulureInfo.IsDvbtTVSupported = true;
+            dvrCultureInfo.IsAnalogueTVSupported = true;
+            dvrCultureInfo.IsDvbtTVSupported = true;
         }
 
         private void CheckOSPlatform()

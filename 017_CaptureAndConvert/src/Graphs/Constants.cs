@@ -141,7 +141,7 @@ namespace CaptureAndConvert.Graphs
         public static string elecardColorSpaceConverterClsid = "Color converter";
 
         //DShow Filters above ME15(including ME15)
-        public static string ElecardMpgeSplitterVersion = "3.0.030001";
+        public static string ElecardMpegSplitterVersion = "3.0.030001";
         public static string ElecardMpegVideoDecoderVersion = "3.0.30001";
         public static string ElecardMpgeAudioDecoderVersion = "3.0.0010";
         public static string ElecardStreamCorrectorVersion = "3.0.30001";

@@ -42,8 +42,8 @@ namespace CaptureAndConvert.Graphs
 		protected IStreamBufferSink			pStreamBufferSink = null;
 		protected IBaseFilter				pSBSinkFilter = null;
 		protected IStreamBufferRecordControl pSBRControl = null;
-		protected IStreamBufferSource		pStreamBufferSouce = null;
-		protected IBaseFilter				pSBSourceFiter = null;
+		protected IStreamBufferSource		pStreamBufferSource = null;
+		protected IBaseFilter				pSBSourceFilter = null;
 		protected IBaseFilter				pMpeg2PSIParser = null;
 		protected IBaseFilter				pInfiniteTeeDvbSubtitle = null;
 		protected IBaseFilter				pMpeg2DemuxForPSI = null;

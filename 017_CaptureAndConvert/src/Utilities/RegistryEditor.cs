@@ -574,7 +574,7 @@ namespace CaptureAndConvert.Utilities
         /// Read number of capture devices from windows register.
         /// </summary>
         /// <returns>A value indicates that the number of capture devices in register.</returns>
-        public static int GetCapturDeviceNumberInRegistry()
+        public static int GetCaptureDeviceNumberInRegistry()
         {
             int i;
             int count = 0;
