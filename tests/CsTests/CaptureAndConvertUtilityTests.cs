@@ -66,12 +66,9 @@ namespace CsTests
             }
         }
 
-        [Fact]
-        public void VideoJobReportsTheMissingDirectShowComponentOverThePipe()
+        private static CvConversionMessage RunVideoJobOverThePipe(string src)
         {
             string pipeName = "h12-" + Guid.NewGuid().ToString("N");
-            string src = TempFile(".mpg");
-            File.WriteAllBytes(src, new byte[4096]);
             object received = null;
             using (NamedPipeServerStream server = new NamedPipeServerStream(pipeName, PipeDirection.In))
             {
@@ -80,13 +77,29 @@ namespace CsTests
                     server.WaitForConnection();
                     received = new BinaryFormatter().Deserialize(server);
                 });
+                reader.IsBackground = true;
                 reader.Start();
                 RunWorker("-cmd", "video", "-src", src, "-des", TempFile(".wmv"), "-pipe", pipeName);
                 Assert.True(reader.Join(10000));
             }
+            return Assert.IsType<CvConversionMessage>(received);
+        }
+
+        [Fact]
+        public void VideoJobReportsTheMissingDirectShowComponentOverThePipe()
+        {
+            string src = TempFile(".mpg");
+            File.WriteAllBytes(src, new byte[4096]);
+            CvConversionMessage message = RunVideoJobOverThePipe(src);
             File.Delete(src);
-            CvConversionMessage message = Assert.IsType<CvConversionMessage>(received);
             Assert.StartsWith("Missing Component:", Assert.IsAssignableFrom<Exception>(message.Tag).Message);
+        }
+
+        [Fact]
+        public void VideoJobReportsAMissingSourceFileOverThePipe()
+        {
+            CvConversionMessage message = RunVideoJobOverThePipe(TempFile(".mpg"));
+            Assert.IsType<FileNotFoundException>(message.Tag);
         }
     }
 }
