@@ -1,5 +1,6 @@
 using System;
 using System.IO;
+using System.Threading;
 using System.Threading.Tasks;
 using ElvaRia.Components.Configuration;
 using ElvaRia.Eventer;
@@ -15,6 +16,36 @@ namespace CsTests
         {
             CConfig.Library.CapturePath = "/tmp/ElvaRia/CaptureTest";
             Assert.Equal("/tmp/ElvaRia/CaptureTest", CConfig.Library.CapturePath);
+        }
+
+        [Fact]
+        public void ImageCollectionAndPodcastSwitchesAreStoredApart()
+        {
+            // The library window of the VB tests reads these values too, so they are put back.
+            const string library = @"Software\ElvaRia\ElvaRia Library";
+            string[] names = { "supportImageCollections", "supportPodcasts" };
+            object[] saved = Array.ConvertAll(names, name => RegistryHelper.GetLocalMachineRegistryKeyValue(library, name));
+            try
+            {
+                CConfig.Library.SupportImageCollections = false;
+                CConfig.Library.SupportPodcasts = true;
+                Assert.False(CConfig.Library.SupportImageCollections);
+                Assert.True(CConfig.Library.SupportPodcasts);
+            }
+            finally
+            {
+                using (Microsoft.Win32.RegistryKey key = Microsoft.Win32.Registry.LocalMachine.CreateSubKey(library))
+                    for (int i = 0; i < names.Length; i++)
+                        if (saved[i] == null) key.DeleteValue(names[i], false); else key.SetValue(names[i], saved[i]);
+            }
+        }
+
+        [Fact]
+        public void ReadingAnAbsentSettingCreatesNoKey()
+        {
+            string key = @"Software\ElvaRia\Absent " + Guid.NewGuid().ToString("N");
+            Assert.Null(RegistryHelper.GetLocalMachineRegistryKeyValue(key, "value"));
+            Assert.Null(Microsoft.Win32.Registry.LocalMachine.OpenSubKey(key));
         }
     }
 
@@ -36,6 +67,18 @@ namespace CsTests
             await eventer.PublishAsync(sent);
 
             Assert.Same(sent, received);
+        }
+
+        [Fact]
+        public async Task EveryHandlerRegisteredFromSeveralThreadsRuns()
+        {
+            var eventer = new Eventer();
+            int runs = 0;
+            Parallel.For(0, 20000, i => eventer.RegisterHandler<SampleEvent>(e => { Interlocked.Increment(ref runs); return Task.CompletedTask; }));
+
+            await eventer.PublishAsync(new SampleEvent());
+
+            Assert.Equal(20000, runs);
         }
     }
 
