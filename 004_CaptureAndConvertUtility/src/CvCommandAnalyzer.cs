@@ -105,7 +105,7 @@ namespace CaptureAndConvertUtility
                             }
                             else if (String.Compare(CvCommandAnalyzer.PARA_CMD_VALUE_UPLOAD, strPara) == 0)
                             {
-                                return GetAuzreUploadProcessor();
+                                return GetAzureUploadProcessor();
                             }
                             else if (String.Compare(CvCommandAnalyzer.PARA_CMD_VALUE_LIBRARY_VIDEO_CONVERSION, strPara) == 0)
                             {
@@ -370,7 +370,7 @@ namespace CaptureAndConvertUtility
         /// The error flag on this attribute makes any call to this method a compile error, so it
         /// cannot be used even if it is selected by name.
         /// </summary>
-        [Obsolete("Use GetAuzreUploadProcessor instead.", true)]
+        [Obsolete("Use GetAzureUploadProcessor instead.", true)]
         private CvUploadProcessor GetUploadProcessor()
         {
             CvUploadProcessor lpCvUploadProcessor = null;
@@ -476,7 +476,7 @@ namespace CaptureAndConvertUtility
         /// This builder has no try/catch, so a parsing exception reaches GetProcessor. There it is
         /// logged and null is returned.
         /// </summary>
-        private AzureUploadProcessor GetAuzreUploadProcessor()
+        private AzureUploadProcessor GetAzureUploadProcessor()
         {
             AzureUploadProcessor lpCvUploadProcessor = null;
             lpCvUploadProcessor = new AzureUploadProcessor();
