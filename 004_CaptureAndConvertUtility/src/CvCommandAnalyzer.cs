@@ -569,7 +569,7 @@ namespace CaptureAndConvertUtility
                 {
                     if (i < (arrArgs.Length - 1))
                     {
-                        lpCvConversionProcessor.DatbaseFilePath = TrimParameter(arrArgs[++i]);
+                        lpCvConversionProcessor.DatabaseFilePath = TrimParameter(arrArgs[++i]);
                     }
                 }
                 else if (String.Compare(CvCommandAnalyzer.PARA_CMD_BINARY_FOLDER_PATH, strPara, true) == 0)

@@ -19,7 +19,7 @@ namespace CaptureAndConvertUtility.Conversion
     /// </summary>
     class LibraryVideoProcessor:CvProcessor
     {
-        public string DatbaseFilePath { get; set; }
+        public string DatabaseFilePath { get; set; }
         public string BinaryDataPath { get; set; }
         public string ProfileFilePath { get; set; }
         public double AspectRatio { get; set; }
@@ -32,7 +32,7 @@ namespace CaptureAndConvertUtility.Conversion
 
         public LibraryVideoProcessor()
         {
-            DatbaseFilePath = null;
+            DatabaseFilePath = null;
             BinaryDataPath = null;
             ProfileFilePath = null;
             AspectRatio = 0;
@@ -97,7 +97,7 @@ namespace CaptureAndConvertUtility.Conversion
             {
                 using (ClkPackage clkReader = new ClkPackage())
                 {
-                    clkReader.ReadLibraryRecord(true, videoId, DatbaseFilePath, BinaryDataPath);
+                    clkReader.ReadLibraryRecord(true, videoId, DatabaseFilePath, BinaryDataPath);
 
                     CvLog.RecordMessage(null, string.Format("Convert video: ({0}){1}",
                         clkReader.ID, clkReader.Title), "{5483330E-5032-4e67-8202-4730A9494639}");
@@ -239,7 +239,7 @@ namespace CaptureAndConvertUtility.Conversion
                 }
             }
 
-            using (Database dtbLib = new Database(DatbaseFilePath))
+            using (Database dtbLib = new Database(DatabaseFilePath))
             {
                 using (ElvaRiaVideo dsLib = new ElvaRiaVideo())
                 {
@@ -279,7 +279,7 @@ namespace CaptureAndConvertUtility.Conversion
         private List<int> GetVideosByFolderId(int folderId)
         {
             List<int> vidIds = new List<int>();
-            using (Database dtbLib = new Database(DatbaseFilePath))
+            using (Database dtbLib = new Database(DatabaseFilePath))
             {
                 using (ElvaRiaVideo dsLib = new ElvaRiaVideo())
                 {
