@@ -478,8 +478,8 @@ namespace CaptureAndConvertUtility
         /// </summary>
         private AzureUploadProcessor GetAzureUploadProcessor()
         {
-            AzureUploadProcessor lpCvUploadProcessor = null;
-            lpCvUploadProcessor = new AzureUploadProcessor();
+            AzureUploadProcessor lpAzureUploadProcessor = null;
+            lpAzureUploadProcessor = new AzureUploadProcessor();
             for (int i = 0; i < arrArgs.Length; i++)
             {
                 String strPara = null;
@@ -493,7 +493,7 @@ namespace CaptureAndConvertUtility
                     {
                         strPara = TrimParameter(arrArgs[++i]);
 
-                        lpCvUploadProcessor.SourceFilePath = strPara;
+                        lpAzureUploadProcessor.SourceFilePath = strPara;
                     }
                 }
                 else if (String.Compare(CvCommandAnalyzer.PARA_CMD_SRC_FILE_CHECKSUM, strPara, true) == 0)
@@ -502,7 +502,7 @@ namespace CaptureAndConvertUtility
                     {
                         strPara = TrimParameter(arrArgs[++i]);
 
-                        lpCvUploadProcessor.FileChecksum = strPara;
+                        lpAzureUploadProcessor.FileChecksum = strPara;
                     }
                 }
                 else if (String.Compare(CvCommandAnalyzer.PARA_CMD_PIPE_CHANNEL, strPara, true) == 0)
@@ -511,7 +511,7 @@ namespace CaptureAndConvertUtility
                     {
                         strPara = TrimParameter(arrArgs[++i]);
 
-                        lpCvUploadProcessor.NamedPipePath = strPara;
+                        lpAzureUploadProcessor.NamedPipePath = strPara;
                     }
                 }
                 else if (String.Compare(CvCommandAnalyzer.PARA_CMD_USER_NAME, strPara, true) == 0)
@@ -520,7 +520,7 @@ namespace CaptureAndConvertUtility
                     {
                         strPara = TrimParameter(arrArgs[++i]);
 
-                        lpCvUploadProcessor.UserName = strPara;
+                        lpAzureUploadProcessor.UserName = strPara;
                     }
                 }
                 else if (String.Compare(CvCommandAnalyzer.PARA_CMD_PASSWORD, strPara, true) == 0)
@@ -529,7 +529,7 @@ namespace CaptureAndConvertUtility
                     {
                         strPara = TrimParameter(arrArgs[++i]);
 
-                        lpCvUploadProcessor.Password = strPara;
+                        lpAzureUploadProcessor.Password = strPara;
                     }
                 }
                 else if (String.Compare(CvCommandAnalyzer.PARA_CMD_DATA_LOCATION, strPara, true) == 0)
@@ -544,12 +544,12 @@ namespace CaptureAndConvertUtility
                             Int32.TryParse(strPara, out nNewPara);
                         }
 
-                        lpCvUploadProcessor.DataLocation = (DataLocations)nNewPara;
+                        lpAzureUploadProcessor.DataLocation = (DataLocations)nNewPara;
                     }
                 }
             }
 
-            return lpCvUploadProcessor;
+            return lpAzureUploadProcessor;
         }
 
         /// <summary>
@@ -558,7 +558,7 @@ namespace CaptureAndConvertUtility
         /// </summary>
         private LibraryVideoProcessor GetLibraryVideoProcessor()
         {
-            LibraryVideoProcessor lpCvConversionProcessor = new LibraryVideoProcessor();
+            LibraryVideoProcessor lpLibraryVideoProcessor = new LibraryVideoProcessor();
 
             for (int i = 0; i < arrArgs.Length; i++)
             {
@@ -569,21 +569,21 @@ namespace CaptureAndConvertUtility
                 {
                     if (i < (arrArgs.Length - 1))
                     {
-                        lpCvConversionProcessor.DatabaseFilePath = TrimParameter(arrArgs[++i]);
+                        lpLibraryVideoProcessor.DatabaseFilePath = TrimParameter(arrArgs[++i]);
                     }
                 }
                 else if (String.Compare(CvCommandAnalyzer.PARA_CMD_BINARY_FOLDER_PATH, strPara, true) == 0)
                 {
                     if (i < (arrArgs.Length - 1))
                     {
-                        lpCvConversionProcessor.BinaryDataPath = TrimParameter(arrArgs[++i]);
+                        lpLibraryVideoProcessor.BinaryDataPath = TrimParameter(arrArgs[++i]);
                     }
                 }
                 else if (String.Compare(CvCommandAnalyzer.PARA_CMD_VIDEO_PROFILE, strPara, true) == 0)
                 {
                     if (i < (arrArgs.Length - 1))
                     {
-                        lpCvConversionProcessor.ProfileFilePath = TrimParameter(arrArgs[++i]);
+                        lpLibraryVideoProcessor.ProfileFilePath = TrimParameter(arrArgs[++i]);
                     }
                 }
                 else if (String.Compare(CvCommandAnalyzer.PARA_CMD_ASPECT_RATIO, strPara, true) == 0)
@@ -592,7 +592,7 @@ namespace CaptureAndConvertUtility
                     {
                         // Double.Parse uses the invariant culture, so "1.5" is read the same
                         // whatever the machine's decimal separator is.
-                        lpCvConversionProcessor.AspectRatio = Double.Parse(TrimParameter(arrArgs[++i]), System.Globalization.CultureInfo.InvariantCulture);
+                        lpLibraryVideoProcessor.AspectRatio = Double.Parse(TrimParameter(arrArgs[++i]), System.Globalization.CultureInfo.InvariantCulture);
                     }
                 }
                 else if (String.Compare(CvCommandAnalyzer.PARA_CMD_VIDEO_ID, strPara, true) == 0)
@@ -608,7 +608,7 @@ namespace CaptureAndConvertUtility
 
                         foreach (String strSingleVideoId in arrVideoIds)
                         {
-                            lpCvConversionProcessor.VideoIds.Add(Int32.Parse(strSingleVideoId));
+                            lpLibraryVideoProcessor.VideoIds.Add(Int32.Parse(strSingleVideoId));
                         }
                     }
                 }
@@ -616,14 +616,14 @@ namespace CaptureAndConvertUtility
                 {
                     if (i < (arrArgs.Length - 1))
                     {
-                        lpCvConversionProcessor.FolderId = Int32.Parse(TrimParameter(arrArgs[++i]));
+                        lpLibraryVideoProcessor.FolderId = Int32.Parse(TrimParameter(arrArgs[++i]));
                     }
                 }
                 else if (String.Compare(CvCommandAnalyzer.PARA_CMD_FOLDER_PATH, strPara, true) == 0)
                 {
                     if (i < (arrArgs.Length - 1))
                     {
-                        lpCvConversionProcessor.FolderPath = TrimParameter(arrArgs[++i]);
+                        lpLibraryVideoProcessor.FolderPath = TrimParameter(arrArgs[++i]);
                     }
                 }
                 else if (String.Compare(CvCommandAnalyzer.PARA_CMD_INCLUDE_SUBFOLDER, strPara, true) == 0)
@@ -632,12 +632,12 @@ namespace CaptureAndConvertUtility
                     {
                         // IncludingSubfolders is read as an integer, not a boolean, so "true"
                         // throws here and "1" is accepted.
-                        lpCvConversionProcessor.IncludingSubfolders = Int32.Parse(TrimParameter(arrArgs[++i]));
+                        lpLibraryVideoProcessor.IncludingSubfolders = Int32.Parse(TrimParameter(arrArgs[++i]));
                     }
                 }
             }
 
-            return lpCvConversionProcessor;
+            return lpLibraryVideoProcessor;
         }
 
         /// <summary>
