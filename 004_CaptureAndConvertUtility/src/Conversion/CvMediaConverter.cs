@@ -425,8 +425,8 @@ namespace CaptureAndConvertUtility.Conversion
                     bool blThrowException = true;
                     try
                     {
-                        FileInfo fiAVI = new FileInfo(this.DestinationFilePath);
-                        if (fiAVI.Exists && fiAVI.Length > 0L)
+                        FileInfo fiDestination = new FileInfo(this.DestinationFilePath);
+                        if (fiDestination.Exists && fiDestination.Length > 0L)
                         {
                             LoggerManager<CvLogger>.RecordMessage(ioEx,
                                 "Conversion process was not able to move the converted file to the target location.",
@@ -560,10 +560,10 @@ namespace CaptureAndConvertUtility.Conversion
                     exOriginal = args.Exception;
                     if (exOriginal is MissingComponentException)
                     {
-                        MissingComponentException missingCompentEx = (MissingComponentException)exOriginal;
+                        MissingComponentException missingComponentEx = (MissingComponentException)exOriginal;
                         args.Exception =
                             new AlroTiaError(string.Format("Missing Component: {0}. Please install the missing component/codec.",
-                            missingCompentEx.MissingComponent));
+                            missingComponentEx.MissingComponent));
                     }
                     else if (exOriginal is MultimediaException)
                     {
