@@ -346,7 +346,6 @@ namespace CaptureAndConvertUtility.Conversion
 			CvConversionMessage           msgReport       = null;
 			double                        currentQuotient = 0.0d;
 			bool                          needReport      = false;
-			object                        objLocal        = null;		// An object for locking this code block
 		
 			try
 			{
@@ -393,7 +392,7 @@ namespace CaptureAndConvertUtility.Conversion
 						currentQuotient = hdlConverter.Progress;
 						// Thread pool callbacks can overlap, so the compare and the update happen
 						// under one lock. Only one callback reports a given progress value.
-						lock (objLocal = _processValueLock)							// We need this lock block for checking the value of progress. Then we need update it immediately.
+						lock (_processValueLock)							// We need this lock block for checking the value of progress. Then we need update it immediately.
 						{
 							if (currentQuotient != _oldConversionProgressValue)
 							{
