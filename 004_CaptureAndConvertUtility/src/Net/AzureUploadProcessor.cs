@@ -96,8 +96,7 @@ namespace CaptureAndConvertUtility.Net
             if (user.Proxy != null) services.AddService(typeof(IWebProxy), user.Proxy);
 
             var admin = new CvHomeAdmin();
-            // 300000 ms is 5 minutes.
-            admin.Timeout = 300000;
+            admin.Timeout = CacConstants.HOME_WEB_SERVICE_TIMEOUT;
             services.AddService(typeof(CvHomeAdmin), admin);
             
             // The displayer shares the same IpcUtil, so progress and errors go to the same pipe.

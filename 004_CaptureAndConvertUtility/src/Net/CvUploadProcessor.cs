@@ -262,8 +262,8 @@ namespace CaptureAndConvertUtility.Net
                     ws.Proxy = user.Proxy;
                 }
 
-                // 1000 * 60 * 5 = 300000 ms, a five-minute timeout for the web service call.
-                ws.Timeout = 1000 * 60 * 5;
+                // A five-minute timeout for the web service call.
+                ws.Timeout = CacConstants.HOME_WEB_SERVICE_TIMEOUT;
 
                 string strUserName = string.Empty;
                 string strPassword = string.Empty;
@@ -618,8 +618,8 @@ namespace CaptureAndConvertUtility.Net
                     ws.Proxy = user.Proxy;
                 }
 
-                // Same five-minute timeout (300000 ms) as the upload location request.
-                ws.Timeout = 1000 * 60 * 5;
+                // Same five-minute timeout as the upload location request.
+                ws.Timeout = CacConstants.HOME_WEB_SERVICE_TIMEOUT;
 
                 string strUserName = string.Empty;
                 string strPassword = string.Empty;
