@@ -15,13 +15,13 @@ namespace ElvaRia.Components.Configuration
                 masterKey = masterKey.ToUpper();
                 // OpenSubKey opens the key read-only and returns null if it is absent, so a read
                 // needs only read access to HKLM.
-                Microsoft.Win32.RegistryKey stuff = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(masterKey);
+                Microsoft.Win32.RegistryKey key = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(masterKey);
 
-                if (stuff != null)
+                if (key != null)
                 {
                     // GetValue returns null for a missing value name, which callers treat as "use
                     // the default".
-                    returnValue = stuff.GetValue(subKey);
+                    returnValue = key.GetValue(subKey);
                 }
             }
             catch { }
@@ -35,16 +35,16 @@ namespace ElvaRia.Components.Configuration
 
             try
             {
-                Microsoft.Win32.RegistryKey stuff = Microsoft.Win32.Registry.LocalMachine.CreateSubKey(masterKey);
+                Microsoft.Win32.RegistryKey key = Microsoft.Win32.Registry.LocalMachine.CreateSubKey(masterKey);
                 // The key is returned, not the value. A non-null result means only that the key
                 // opened, not that SetValue succeeded.
-                returnValue = stuff;
+                returnValue = key;
 
-                if (stuff != null)
+                if (key != null)
                 {
                     // Callers pass strings, so values are stored as REG_SZ and parsed back on
                     // read.
-                    stuff.SetValue(subKey, value);
+                    key.SetValue(subKey, value);
                 }
             }
             catch { }
@@ -58,11 +58,11 @@ namespace ElvaRia.Components.Configuration
 
             try
             {
-                Microsoft.Win32.RegistryKey stuff = Microsoft.Win32.Registry.CurrentUser.CreateSubKey(masterKey);
+                Microsoft.Win32.RegistryKey key = Microsoft.Win32.Registry.CurrentUser.CreateSubKey(masterKey);
 
-                if (stuff != null)
+                if (key != null)
                 {
-                    returnValue = stuff.GetValue(subKey);
+                    returnValue = key.GetValue(subKey);
                 }
             }
             catch { }
@@ -76,12 +76,12 @@ namespace ElvaRia.Components.Configuration
 
             try
             {
-                Microsoft.Win32.RegistryKey stuff = Microsoft.Win32.Registry.CurrentUser.CreateSubKey(masterKey);
-                returnValue = stuff;
+                Microsoft.Win32.RegistryKey key = Microsoft.Win32.Registry.CurrentUser.CreateSubKey(masterKey);
+                returnValue = key;
 
-                if (stuff != null)
+                if (key != null)
                 {
-                    stuff.SetValue(subKey, value);
+                    key.SetValue(subKey, value);
                 }
             }
             catch { }
