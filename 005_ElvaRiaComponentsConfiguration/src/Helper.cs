@@ -4,7 +4,7 @@ namespace ElvaRia.Components.Configuration
 {
     public class RegistryHelper
     {
-        public static object GetLocalMachineRegistryKeyValue(string masterKey, string subKey)
+        public static object GetLocalMachineRegistryKeyValue(string masterKey, string valueName)
         {
             object returnValue = null;
 
@@ -21,7 +21,7 @@ namespace ElvaRia.Components.Configuration
                 {
                     // GetValue returns null for a missing value name, which callers treat as "use
                     // the default".
-                    returnValue = key.GetValue(subKey);
+                    returnValue = key.GetValue(valueName);
                 }
             }
             catch { }
@@ -29,7 +29,7 @@ namespace ElvaRia.Components.Configuration
             return returnValue;
         }
 
-        public static object SetLocalMachineRegistryKeyValue(string masterKey, string subKey, object value)
+        public static object SetLocalMachineRegistryKeyValue(string masterKey, string valueName, object value)
         {
             object returnValue = null;
 
@@ -44,7 +44,7 @@ namespace ElvaRia.Components.Configuration
                 {
                     // Callers pass strings, so values are stored as REG_SZ and parsed back on
                     // read.
-                    key.SetValue(subKey, value);
+                    key.SetValue(valueName, value);
                 }
             }
             catch { }
@@ -52,7 +52,7 @@ namespace ElvaRia.Components.Configuration
             return returnValue;
         }
 
-        public static object GetCurrentUserRegistryKeyValue(string masterKey, string subKey)
+        public static object GetCurrentUserRegistryKeyValue(string masterKey, string valueName)
         {
             object returnValue = null;
 
@@ -62,7 +62,7 @@ namespace ElvaRia.Components.Configuration
 
                 if (key != null)
                 {
-                    returnValue = key.GetValue(subKey);
+                    returnValue = key.GetValue(valueName);
                 }
             }
             catch { }
@@ -70,7 +70,7 @@ namespace ElvaRia.Components.Configuration
             return returnValue;
         }
 
-        public static object SetCurrentUserRegistryKeyValue(string masterKey, string subKey, object value)
+        public static object SetCurrentUserRegistryKeyValue(string masterKey, string valueName, object value)
         {
             object returnValue = null;
 
@@ -81,7 +81,7 @@ namespace ElvaRia.Components.Configuration
 
                 if (key != null)
                 {
-                    key.SetValue(subKey, value);
+                    key.SetValue(valueName, value);
                 }
             }
             catch { }
