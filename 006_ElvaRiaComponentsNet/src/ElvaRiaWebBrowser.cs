@@ -479,9 +479,8 @@ namespace ElvaRia.Components.Net
 
         public void RefreshPage()
         {
-            object oFlag = new object();
             // Refresh level 3 forces a full reload instead of using cached content.
-            oFlag = 3;
+            object oFlag = 3;
             m_axWebBrowser.Refresh2(ref oFlag);
         }
 
