@@ -242,7 +242,7 @@ namespace ElvaRia.Components.Net
                 // next line needs; handlers are attached afterwards so this load raises no events.
                 m_axWebBrowser.Navigate("about:blank", ref nNavigateFlags, ref targetFrameName, ref postData, ref headers);
 
-                ((MsHtmHstInterop.ICustomDoc)(m_axWebBrowser.Document)).SetUIHandler((MsHtmHstInterop.IDocHostUIHandler)this);
+                ((MsHtmHstInterop.ICustomDoc)(m_axWebBrowser.Document)).SetUIHandler(this);
                 m_axWebBrowser.BeforeNavigate2 += new DWebBrowserEvents2_BeforeNavigate2EventHandler(axWebBrowser_BeforeNavigate2);
                 m_axWebBrowser.DocumentComplete += new DWebBrowserEvents2_DocumentCompleteEventHandler(axWebBrowser_DocumentCompleted);
                 m_axWebBrowser.NavigateError += new DWebBrowserEvents2_NavigateErrorEventHandler(axWebBrowser_NavigateError);
