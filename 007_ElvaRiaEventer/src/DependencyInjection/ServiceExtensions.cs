@@ -37,8 +37,8 @@ namespace ElvaRia.Eventer.DependencyInjection
         /// </summary>
         public static void ScanForHandlers(this IServiceProvider serviceProvider, params Assembly[] assemblies)
         {
-            var provider = serviceProvider.GetRequiredService<HandlerLocator>();
-            provider.AddHandlers(assemblies);
+            var locator = serviceProvider.GetRequiredService<HandlerLocator>();
+            locator.AddHandlers(assemblies);
         }
 
         public static void UseBus(this IEventerBuilder builder, Func<IServiceProvider, IEventBus> implementationFactory)
