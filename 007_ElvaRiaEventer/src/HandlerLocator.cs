@@ -28,7 +28,7 @@ namespace ElvaRia.Eventer
 
             // Abstract types are skipped because they cannot be resolved; a class implementing
             // IEventHandler<T> for several T registers once per interface.
-            var types = assemblies.SelectMany(au => au.GetTypes()
+            var types = assemblies.SelectMany(assembly => assembly.GetTypes()
                     .Select(t => new {Type = t, Interfaces = GetHandlerInterfaces(t)})
                     .Where(x => x.Interfaces != null && x.Interfaces.Any() && !x.Type.GetTypeInfo().IsAbstract));
 
