@@ -22,8 +22,8 @@ namespace ElvaRia.LiveCaptionSync
                 foreach (var line in this)
                 {
                     var sentence = string.Empty;
-                    foreach (var paragrah in line.Text)
-                        sentence = $"{sentence} {paragrah}";
+                    foreach (var paragraph in line.Text)
+                        sentence = $"{sentence} {paragraph}";
                     wordCount += sentence.Trim().Split(' ').Length;
                 }
 
@@ -129,8 +129,8 @@ namespace ElvaRia.LiveCaptionSync
                         var time = $"{start} --> {end}";
 
                         sw.WriteLine(time);
-                        foreach (var paragrah in line.Text)
-                            sw.WriteLine(paragrah);
+                        foreach (var paragraph in line.Text)
+                            sw.WriteLine(paragraph);
                         sw.WriteLine();
                     }
                 }
@@ -196,10 +196,10 @@ namespace ElvaRia.LiveCaptionSync
             {
                 var curLine = string.Empty;
                 var lastLine = string.Empty;
-                foreach (var paragrah in this[i].Text)
-                    curLine = $"{curLine} {paragrah}";
-                foreach (var paragrah in this[i - 1].Text)
-                    lastLine = $"{lastLine} {paragrah}";
+                foreach (var paragraph in this[i].Text)
+                    curLine = $"{curLine} {paragraph}";
+                foreach (var paragraph in this[i - 1].Text)
+                    lastLine = $"{lastLine} {paragraph}";
                 // Both strings start with a space, so the prefix test compares the joined
                 // paragraphs as they are.
                 if (curLine.Length >= lastLine.Length && curLine.StartsWith(lastLine))
@@ -258,10 +258,10 @@ namespace ElvaRia.LiveCaptionSync
             {
                 var curLine = string.Empty;
                 var lastLine = string.Empty;
-                foreach (var paragrah in this[i].Text)
-                    curLine = $"{curLine} {paragrah}";
-                foreach (var paragrah in this[i - 1].Text)
-                    lastLine = $"{lastLine} {paragrah}";
+                foreach (var paragraph in this[i].Text)
+                    curLine = $"{curLine} {paragraph}";
+                foreach (var paragraph in this[i - 1].Text)
+                    lastLine = $"{lastLine} {paragraph}";
                 if (!curLine.Equals(lastLine)) continue;
 
                 // The later of two identical lines is kept and takes the earlier start.
