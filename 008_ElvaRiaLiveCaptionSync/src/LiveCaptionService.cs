@@ -26,8 +26,8 @@ namespace ElvaRia.LiveCaptionSync
 
         public static Subtitles SyncAndCompress(Subtitles list)
         {
-            var subsOg = new Subtitles(list); // Keep a copy of the original in case the input is independent from sync and compress.
-            var sections = GetSections(subsOg);
+            var originalSubs = new Subtitles(list); // Keep a copy of the original in case the input is independent from sync and compress.
+            var sections = GetSections(originalSubs);
             var subs = new Subtitles();
 
 
