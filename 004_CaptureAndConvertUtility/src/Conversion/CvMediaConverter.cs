@@ -668,7 +668,7 @@ namespace CaptureAndConvertUtility.Conversion
                 // make sure -1 event is raised
                 if (args == null)
                 {
-                    base.OnProcedureAborted((EventArgs)e);
+                    base.OnProcedureAborted(e);
                 }
                 else
                 {
