@@ -84,7 +84,7 @@ namespace ElvaRia.LiveCaptionSync
             var lines = File.ReadAllLines(filePath);
             for (var i = 0; i < lines.Length; i++)
             {
-                if (!int.TryParse(lines[i], out var number)) continue;
+                if (!int.TryParse(lines[i], out var number) || i + 1 >= lines.Length) continue;
                 i++;
                 var separator = lines[i].IndexOf("-->");
 
