@@ -99,5 +99,18 @@ namespace CsTests
             Assert.Equal("Hello world again", string.Join(" ", result[0].Text));
             Assert.True(result.HasValidTimes());
         }
+
+        [Fact]
+        public void CaptionFileCutOffAfterATimingLineKeepsTheEarlierCues()
+        {
+            var srt = Path.GetTempFileName();
+            File.WriteAllText(srt,
+                "1\n00:00:01,000 --> 00:00:02,000\nHello\n\n" +
+                "2\n00:00:02,000 --> 00:00:03,000\n");
+
+            var result = LiveCaptionService.SyncAndCompress(srt);
+
+            Assert.Equal("Hello", string.Join(" ", Assert.Single(result).Text));
+        }
     }
 }

@@ -1,4 +1,5 @@
 using System;
+using System.Collections.Generic;
 using System.IO;
 using System.Linq;
 using System.Net;
@@ -11,6 +12,7 @@ using ElvaRia.Components.CommonFolder.Controllers;
 using ElvaRia.Components.Configuration;
 using ElvaRia.MediaStore.Components.DownloadManager;
 using ElvaRia.MediaStore.Manager;
+using ElvaRia.MediaStore.Manager.Helpers;
 using ElvaRia.MediaStore.Manager.StoreService;
 using ElvaRia.MediaStoreServer;
 using FenviNor;
@@ -120,6 +122,15 @@ namespace CsTests
             Assert.Equal(100000 - 8192, lastSeek);
             Assert.Equal(Video, File.ReadAllBytes(partial));
             File.Delete(partial);
+        }
+
+        [Fact]
+        public void UserAgentParametersAreOneJsonObject()
+        {
+            // As the manager builds them for the store's user agent; an empty value is left out.
+            Dictionary<string, string> parameters = new Dictionary<string, string> { { "msmv", "4.1" }, { "si", "" }, { "ci", "42" } };
+
+            Assert.Equal("{\"msmv\": \"4.1\", \"ci\": \"42\"}", StringHelper.GenerateJsonString(parameters));
         }
 
         [Fact]

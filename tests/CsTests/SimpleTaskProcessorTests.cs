@@ -65,6 +65,27 @@ namespace CsTests
         }
 
         [Fact]
+        public void RequestLogStillOpenForWritingIsRead()
+        {
+            string dir = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N")) + Path.DirectorySeparatorChar;
+            Directory.CreateDirectory(dir);
+            File.WriteAllLines(dir + "RenvoVelRequests.txt", new[] { "12|501.wmv|DOMAIN\\ann@pc1|3/4/2012|2:05:09 PM" });
+            try
+            {
+                // The server appends to its log as File.AppendAllText does: write access, others may read.
+                using (new FileStream(dir + "RenvoVelRequests.txt", FileMode.Append, FileAccess.Write, FileShare.Read))
+                {
+                    object requests = Call(new LibraryRequestAnalyzer(), "AnalyzeRequestDetails", dir);
+                    Assert.Equal(501, Assert.Single((List<RequestDetails>)requests).ChapterID);
+                }
+            }
+            finally
+            {
+                Directory.Delete(dir, true);
+            }
+        }
+
+        [Fact]
         public void RunWithoutRequestLogsEndsAbortedWithItsStatusMessages()
         {
             string dir = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"));
