@@ -74,8 +74,8 @@ namespace SimpleTaskProcessor
             foreach (FileInfo tempRequestFileInfo in availableRequestLogs)
             {
                 // FileMode.Open throws if a log vanishes between listing and reading.
-                using (FileStream tempFileStrem = new FileStream(tempRequestFileInfo.FullName, FileMode.Open, FileAccess.Read, FileShare.ReadWrite))
-                using (StreamReader tempFileReader = new StreamReader(tempFileStrem))
+                using (FileStream tempFileStream = new FileStream(tempRequestFileInfo.FullName, FileMode.Open, FileAccess.Read, FileShare.ReadWrite))
+                using (StreamReader tempFileReader = new StreamReader(tempFileStream))
                 {
                     while (!tempFileReader.EndOfStream)
                     {
@@ -168,7 +168,7 @@ namespace SimpleTaskProcessor
             videoChapterIndexList.Clear();
 
             // All three sources open the same Access file.
-            using (Database tempDatabse = new Database(databaseFilePath))
+            using (Database tempDatabase = new Database(databaseFilePath))
             using (FenviNor.ElvaRiaVideo cvVideoStructure = new ElvaRiaVideo())
             using (CvdbReader tempReader = new CvdbReader(databaseFilePath))
             {
@@ -181,11 +181,11 @@ namespace SimpleTaskProcessor
                 // the same way so they match the videos.
                 string strQuery = "SELECT c.* FROM CV_Categories a, CV_Videos b, CV_VideoChapters c WHERE a.ID=b.CategoryID AND " +
                     "b.ID=c.VideoID AND b.ObjectTypeID=1 ORDER BY a.ID, b.ID, c.ID";
-                tempDatabse.Fill(ref dsTempDataSet, cvVideoStructure.CV_VideoChapters.TableName, strQuery);
+                tempDatabase.Fill(ref dsTempDataSet, cvVideoStructure.CV_VideoChapters.TableName, strQuery);
 
                 strQuery = "SELECT b.* FROM CV_Categories a, CV_Videos b WHERE a.ID=b.CategoryID AND " +
                     "b.ObjectTypeID=1 ORDER BY a.ID, b.ID ";
-                tempDatabse.Fill(ref dsTempDataSet, cvVideoStructure.CV_Videos.TableName, strQuery);
+                tempDatabase.Fill(ref dsTempDataSet, cvVideoStructure.CV_Videos.TableName, strQuery);
 
                 foreach (ElvaRiaVideo.CV_VideosRow tempMedia in cvVideoStructure.CV_Videos.Rows)
                 {
