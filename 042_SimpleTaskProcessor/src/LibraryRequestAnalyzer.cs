@@ -194,7 +194,7 @@ namespace SimpleTaskProcessor
                     // (true).
                     if (categoryIndex.ContainsKey(tempMedia.CategoryID))
                     {
-                        tempCategory = (CvCategory)categoryIndex[tempMedia.CategoryID];
+                        tempCategory = categoryIndex[tempMedia.CategoryID];
                     }
                     else
                     {
@@ -227,7 +227,7 @@ namespace SimpleTaskProcessor
                 // are dropped.
                 if (videoChapterIndexList.ContainsKey(tempRequest.ChapterID))
                 {
-                    tempMediaId = (int)videoChapterIndexList[tempRequest.ChapterID];
+                    tempMediaId = videoChapterIndexList[tempRequest.ChapterID];
                     mediaRequestList[tempMediaId].ChapterRequest[tempRequest.ChapterID].Add(tempRequest);
                 }
             }
@@ -298,7 +298,7 @@ namespace SimpleTaskProcessor
 
             foreach (KeyValuePair<int, MediaRequestDetails> kVP in allMediaRequestDetails)
             {
-                MediaRequestDetails tempMediaDetails = (MediaRequestDetails)kVP.Value;
+                MediaRequestDetails tempMediaDetails = kVP.Value;
                 XmlElement mediaEle = outDoc.CreateElement("CvVideo", rootEle.NamespaceURI);
 
                 XmlElement tempEle = null;
@@ -307,7 +307,7 @@ namespace SimpleTaskProcessor
                 // many videos share one path.
                 if (categoryFullPathList.ContainsKey(tempMediaDetails.Category.ID))
                 {
-                    strFullCategoryTitle = (string)categoryFullPathList[tempMediaDetails.Category.ID];
+                    strFullCategoryTitle = categoryFullPathList[tempMediaDetails.Category.ID];
                 }
                 else
                 {
