@@ -12,13 +12,13 @@ namespace ElvaRia.Upload.Accelerate.Wpf
 	internal static class UiServiceProvider
 	{
 		/// <summary>
-		/// Stays null until IntializeServices runs, so BasicService and DisposeUnmanagedResources
+		/// Stays null until InitializeServices runs, so BasicService and DisposeUnmanagedResources
 		/// must be used only after that call.
 		/// </summary>
 		private static ServiceContainer services;
 
 		/// <summary>
-		/// Default basic service provider for the ui layer which is build when calling the  <see cref="IntializeServices"/>
+		/// Default basic service provider for the ui layer which is build when calling the  <see cref="InitializeServices"/>
 		/// </summary>
 		public static IServiceProvider BasicService
 		{
@@ -32,7 +32,7 @@ namespace ElvaRia.Upload.Accelerate.Wpf
 		/// Initialize the service of the default service provider
 		/// </summary>
 		/// <param name="parentProvider"></param>
-		public static void IntializeServices(IServiceProvider parentProvider)
+		public static void InitializeServices(IServiceProvider parentProvider)
 		{
 			// Lookups this container cannot answer fall through to parentProvider, which supplies
 			// the uploader, converter and progress objects.
