@@ -149,11 +149,11 @@ namespace ElvaRia.Upload.Accelerate.Wpf.ViewModelControllers
                 if (this.lastChapterId <= 0)
                 {
                     DateTime now = DateTime.UtcNow;
-                    TimeSpanInfo chapterTimeSpant = new TimeSpanInfo() { StartTime = now };
+                    TimeSpanInfo chapterTimeSpanInfo = new TimeSpanInfo() { StartTime = now };
 
                     // A chapter id that comes back after another chapter has started makes Add
                     // throw on the duplicate key.
-                    this.chapterTimeSpentList.Add(chapterId, chapterTimeSpant);
+                    this.chapterTimeSpentList.Add(chapterId, chapterTimeSpanInfo);
                     this.lastChapterId = chapterId;
 
                     DispatchUtil.Dispatch(() =>
@@ -169,8 +169,8 @@ namespace ElvaRia.Upload.Accelerate.Wpf.ViewModelControllers
 
                     if (this.chapterTimeSpentList.ContainsKey(this.lastChapterId))
                     {
-                        TimeSpanInfo lastChapterTimeSpant = this.chapterTimeSpentList[this.lastChapterId];
-                        lastChapterTimeSpant.EndTime = now;
+                        TimeSpanInfo lastChapterTimeSpanInfo = this.chapterTimeSpentList[this.lastChapterId];
+                        lastChapterTimeSpanInfo.EndTime = now;
                     }
 
                     TimeSpanInfo chapterTimeSpanInfo = new TimeSpanInfo() { StartTime = now };
