@@ -839,19 +839,19 @@ namespace ElvaRia.MediaStore.Manager
                 // Tags are split on commas, trimmed, stripped of blanks, de-duplicated with
                 // case-sensitive matching and sorted. For example, "b, a,,b" gives a, b. The
                 // package's tags are replaced only when TagsString is non-empty.
-                var splitedTagNames = asset.TagsString.Split(',');
+                var splitTagNames = asset.TagsString.Split(',');
 
                 var tagNameList = new List<string>();
 
-                foreach (var tagName in splitedTagNames)
+                foreach (var tagName in splitTagNames)
                 {
                     if (!string.IsNullOrEmpty(tagName))
                     {
-                        var trimedTagName = tagName.Trim();
+                        var trimmedTagName = tagName.Trim();
 
-                        if (!string.IsNullOrEmpty(trimedTagName))
+                        if (!string.IsNullOrEmpty(trimmedTagName))
                         {
-                            tagNameList.Add(trimedTagName);
+                            tagNameList.Add(trimmedTagName);
                         }
                     }
                 }
@@ -874,11 +874,11 @@ namespace ElvaRia.MediaStore.Manager
 
             // The same normalisation is used as for the package tags. Nothing is written when no
             // tag survives trimming.
-            var splitedTags = tagsStringValue.Split(',');
+            var splitTags = tagsStringValue.Split(',');
 
             var tags = new List<string>();
 
-            foreach (var tag in splitedTags)
+            foreach (var tag in splitTags)
             {
                 var trimmedTag = tag.Trim();
 

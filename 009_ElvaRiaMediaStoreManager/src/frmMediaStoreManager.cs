@@ -809,17 +809,17 @@ namespace ElvaRia.MediaStore.Manager
                         "User agent truncation enabled at length of: " + length.ToString(),
                         "{E4E30207-4C4F-44BC-A070-1B93B00410CD}");
 
-                    string currenUserAgent = Model.Browser.GetUserAgent();
+                    string currentUserAgent = Model.Browser.GetUserAgent();
 
                     //Proceed to truncate user agent if even our truncate length is less than current user agent.
-                    if (currenUserAgent.Length > length)
+                    if (currentUserAgent.Length > length)
                     {
                         MsUtilLog.RecordMessage(null,
-                            "Prepare to truncate user agent: " + currenUserAgent,
+                            "Prepare to truncate user agent: " + currentUserAgent,
                             "{F37E1EA1-CEB6-4604-B28F-FD91A3D6A17E}");
 
                         //Prepare to truncate user agent.
-                        string newUserAgent = currenUserAgent.Substring(0, length).Trim() + ")";
+                        string newUserAgent = currentUserAgent.Substring(0, length).Trim() + ")";
 
                         //Reset user agent. 
                         Model.Browser.SetUserAgent(newUserAgent);
