@@ -432,10 +432,10 @@ namespace ElvaRia.Install.CLS
                 }
             }
 
-            string userProifle = Path.GetFullPath(Environment.ExpandEnvironmentVariables("%userprofile%"));
+            string userProfile = Path.GetFullPath(Environment.ExpandEnvironmentVariables("%userprofile%"));
             string pathPattern = Path.GetFullPath(Environment.ExpandEnvironmentVariables("%temp%\\elvaria\\capture"));
-            pathPattern = GetRelativePath(userProifle + "\\", pathPattern);
-            string userProfileRoot = Path.GetDirectoryName(userProifle);
+            pathPattern = GetRelativePath(userProfile + "\\", pathPattern);
+            string userProfileRoot = Path.GetDirectoryName(userProfile);
             foreach (string dir in Directory.GetDirectories(userProfileRoot))
             {
                 string path = Path.Combine(dir, pathPattern);
