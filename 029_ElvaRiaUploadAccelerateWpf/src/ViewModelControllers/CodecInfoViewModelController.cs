@@ -71,11 +71,11 @@ namespace ElvaRia.Upload.Accelerate.Wpf.ViewModelControllers
 		{
 			if (e.PropertyName == "HardwareAccelerationInUse")
 			{
-				var codecec = (CodecInfo)sender;
+				var codecInfo = (CodecInfo)sender;
 				// A null HardwareAccelerationInUse leaves the current flag and text unchanged.
-				if (codecec.HardwareAccelerationInUse.HasValue)
+				if (codecInfo.HardwareAccelerationInUse.HasValue)
 				{
-					UpdateHardwareAccelerationInUseText(codecec.HardwareAccelerationInUse.Value);
+					UpdateHardwareAccelerationInUseText(codecInfo.HardwareAccelerationInUse.Value);
 				}
 			}
 		}
