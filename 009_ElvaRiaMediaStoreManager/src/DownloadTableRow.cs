@@ -181,8 +181,8 @@ namespace ElvaRia.MediaStore.Manager
             Id = String.Empty;
             title = new Cell();
             imageStatus = new Cell();
-            // Index 0 is SPACER_ICON_INDEX, so a new row shows the spacer until a state is set.
-            imageStatus.Image = icons[0];
+            // A new row shows the spacer until a state is set.
+            imageStatus.Image = icons[SPACER_ICON_INDEX];
             progress = new Cell();
             filesize = new Cell();
             resume = new Cell();
