@@ -91,8 +91,7 @@ namespace CaptureAndConvert.Graphs
 		}
 
 		/// <summary>
-		/// Frees each native mux object but does not null the pointer; Dispose nulls the pointers
-		/// later without freeing them again.
+		/// Frees each native mux object and nulls its pointer, so Dispose does not free it again.
 		/// </summary>
 		protected unsafe void On_EC_COMPLETE()
 		{
@@ -100,10 +99,12 @@ namespace CaptureAndConvert.Graphs
 			if (sampleGrabberCBVideoStream != null)
 			{
 				NativeMethods.deallocateResources(sampleGrabberCBVideoStream);
+				sampleGrabberCBVideoStream = null;
 			}
 			if (sampleGrabberCBAudioStream != null)
 			{
 				NativeMethods.deallocateResources(sampleGrabberCBAudioStream);
+				sampleGrabberCBAudioStream = null;
 			}
 			LogLn("ON_EC_COMPLETE done.");
 		}
@@ -141,14 +142,16 @@ namespace CaptureAndConvert.Graphs
 						System.Threading.Thread.Sleep(5000);
 					}
 
-					// Only drops the pointers; freeing the native objects is left to
-					// On_EC_COMPLETE.
+					// Any mux not already freed by On_EC_COMPLETE is freed here before its
+					// pointer is cleared.
 					if (sampleGrabberCBVideoStream != null)
 					{
+						NativeMethods.deallocateResources(sampleGrabberCBVideoStream);
 						sampleGrabberCBVideoStream = null;
 					}
 					if (sampleGrabberCBAudioStream != null)
 					{
+						NativeMethods.deallocateResources(sampleGrabberCBAudioStream);
 						sampleGrabberCBAudioStream = null;
 					}
 				}
