@@ -182,5 +182,50 @@ namespace CsTests
         }
 
         #endregion
+
+        // Joining MP3s with the converter program beside the recorder.
+
+        [Fact]
+        public void Mp3JoinThatTheConverterFailsIsReportedAsFailure()
+        {
+            string folder = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"));
+            Directory.CreateDirectory(folder);
+            string installFolder = Constants.DVRInstallFolder, tempFolder = Constants.DefaultDVRTempFolder;
+            ConvertGraph graph = null;
+            try
+            {
+                // The converter exits with an error, as ffmpeg does on inputs it cannot join.
+                string converter = Path.Combine(folder, Constants.ffmpegExeFileName);
+                File.WriteAllText(converter, "#!/bin/sh\nexit 1\n");
+                System.Diagnostics.Process.Start("chmod", "+x \"" + converter + "\"").WaitForExit();
+                Constants.DVRInstallFolder = folder + Path.DirectorySeparatorChar;
+                Constants.DefaultDVRTempFolder = folder;
+                string[] sources = { Path.Combine(folder, "part1.mp3"), Path.Combine(folder, "part2.mp3") };
+                foreach (string source in sources)
+                    File.WriteAllBytes(source, new byte[16]);
+
+                graph = GraphCreator.CreateConcatenateGraph(ApplicationSource.ALROTIAService, VideoContainerType.MP3,
+                    new long[0], false, new bool[] { true }, sources, folder);
+                Exception failure = null;
+                bool completed = false;
+                ManualResetEvent done = new ManualResetEvent(false);
+                graph.FailureCallback = ex => { failure = ex; done.Set(); };
+                graph.CompleteCallback = () => { completed = true; done.Set(); };
+                graph.Build();
+                graph.Start();
+                Assert.True(done.WaitOne(10000));
+                Assert.False(completed);
+                Assert.NotNull(failure);
+                Assert.Equal(GraphState.Error, graph.State);
+            }
+            finally
+            {
+                if (graph != null)
+                    graph.Dispose();
+                Constants.DVRInstallFolder = installFolder;
+                Constants.DefaultDVRTempFolder = tempFolder;
+                Directory.Delete(folder, true);
+            }
+        }
     }
 }
