@@ -885,9 +885,9 @@ namespace CaptureAndConvert.Graphs
     /// Is preview pin connection enabled to allow previewing video during capture?
     /// </summary>
     [return: MarshalAs(UnmanagedType.U1)]
-    protected bool IsCaptureWhilePrewingEnabled()
+    protected bool IsCaptureWhilePreviewingEnabled()
     {
-      LnLog("IsCaptureWhilePrewingEnabled...");
+      LnLog("IsCaptureWhilePreviewingEnabled...");
       bool captureWhilePreviewingEnabled = true;
       string value = RegistryEditor.Instance().Read(Constants.REG_RECORDWHILEPREVIEWING);
       string value2 = RegistryEditor.Instance().Read(this.captureDevice.FriendlyID, Constants.REG_RECORDINGMODE);
@@ -911,7 +911,7 @@ namespace CaptureAndConvert.Graphs
       }
       bool flag = captureWhilePreviewingEnabled;
       Log(string.Format("isCaptureWhilePreviewingEnabled: {0}", flag.ToString()));
-      LogLn("IsCaptureWhilePrewingEnabled DONE.");
+      LogLn("IsCaptureWhilePreviewingEnabled DONE.");
       return captureWhilePreviewingEnabled;
     }
 

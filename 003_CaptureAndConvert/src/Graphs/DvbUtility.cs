@@ -658,7 +658,7 @@ namespace CaptureAndConvert.Graphs
         /// Whether dvb Service id sis non zero
         /// </summary>
         /// <returns></returns>
-        public bool IsValidDvbtServideID()
+        public bool IsValidDvbtServiceID()
         {
             return DvbtServiceID != 0 ? true : false;
         }

@@ -485,8 +485,8 @@ namespace CaptureAndConvert.Graphs
 			set 
 			{ 
 				this.startTimeStampGPS = value;
-				DateTime gpgsEpoch = new DateTime(1970, 1, 1, 0, 0, 0);
-				DateTime startTimeAsUTC = new DateTime(gpgsEpoch.Ticks + value * 10000000L);
+				DateTime gpsEpoch = new DateTime(1970, 1, 1, 0, 0, 0);
+				DateTime startTimeAsUTC = new DateTime(gpsEpoch.Ticks + value * 10000000L);
 				this.startTimeStampUTC = startTimeAsUTC.Ticks;
 				// Same conversion as StopTimeStampGPS. The start string and local ticks are
 				// derived from the same UTC instant.
