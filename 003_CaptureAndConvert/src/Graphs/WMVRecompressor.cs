@@ -265,21 +265,21 @@ namespace CaptureAndConvert.Graphs
                // The extension is taken from the source, so the output keeps the source extension
                // and the WMV default in the constructor is replaced.
                targetFileExtension = sourceFilename.Substring(i);
-               String shade = Path.GetFileName(sourceFilename);
-               targetBasename = shade;
-               targetBasename = Path.GetFileNameWithoutExtension(shade);
+               String fileName = Path.GetFileName(sourceFilename);
+               targetBasename = fileName;
+               targetBasename = Path.GetFileNameWithoutExtension(fileName);
             }
             else
             {
                targetFileExtension = Constants.FILE_EXTENSION_WMV; // default assumption
                targetBasename = sourceFilename;
             }
-            String Lvaerlden = String.Format("Source Video Filename: [{0}]", sourceFilename);
-            Logger.Log(String.Format("{0} {1}", LogPrefix(), Lvaerlden));
-            String Bow = String.Format("File Extension Name: {0}", targetFileExtension);
-            Logger.Log(String.Format("{0} {1}", LogPrefix(), Bow));
-            String Coalescent = String.Format("File Base Name: {0}", targetBasename);
-            Logger.Log(String.Format("{0} {1}", LogPrefix(), Coalescent));
+            String sourceMessage = String.Format("Source Video Filename: [{0}]", sourceFilename);
+            Logger.Log(String.Format("{0} {1}", LogPrefix(), sourceMessage));
+            String extensionMessage = String.Format("File Extension Name: {0}", targetFileExtension);
+            Logger.Log(String.Format("{0} {1}", LogPrefix(), extensionMessage));
+            String basenameMessage = String.Format("File Base Name: {0}", targetBasename);
+            Logger.Log(String.Format("{0} {1}", LogPrefix(), basenameMessage));
          }
       }
 

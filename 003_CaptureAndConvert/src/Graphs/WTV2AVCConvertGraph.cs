@@ -57,19 +57,19 @@ namespace CaptureAndConvert.Graphs
             // The base class components are validated before the WTV-specific ones.
             base.ValidateConvertGraphFilters();
 
-            String elecardMPVdier;
-            String stockMPVdier;
+            String elecardFilterPath;
+            String stockFilterPath;
 
             foreach (String aFile in WTV2AVCConvertGraph.stockFilterFileNames) 
             {
                 LnLog(String.Format("Checking '{0}'...", aFile));
                 // The stock path is joined by plain concatenation, so stockDirectShowPath must end
                 // with a directory separator for this check to find the file.
-                stockMPVdier = DirectShowUtils.stockDirectShowPath + aFile;
-                if (!System.IO.File.Exists(stockMPVdier))
+                stockFilterPath = DirectShowUtils.stockDirectShowPath + aFile;
+                if (!System.IO.File.Exists(stockFilterPath))
                 {
                     DirectShowUtils.HandleMissingComponentException(-2147467259,
-                                        "Could not find .ax file!", stockMPVdier); 
+                                        "Could not find .ax file!", stockFilterPath); 
                 }
             }
 
@@ -92,11 +92,11 @@ namespace CaptureAndConvert.Graphs
                 foreach (String aFile in WTV2AVCConvertGraph.elecardFilterFileNames)
                 {
                     LnLog(String.Format("Checking '{0}'...", aFile));
-                    elecardMPVdier = Path.Combine(DirectShowUtils.cvDirectShowPath, aFile);
-                    if (!System.IO.File.Exists(elecardMPVdier))
+                    elecardFilterPath = Path.Combine(DirectShowUtils.cvDirectShowPath, aFile);
+                    if (!System.IO.File.Exists(elecardFilterPath))
                     {
                         DirectShowUtils.HandleMissingComponentException(-2147467259,
-                                            "Could not find .ax file!", elecardMPVdier);
+                                            "Could not find .ax file!", elecardFilterPath);
                     }
                 }
             }
