@@ -909,8 +909,7 @@ namespace CaptureAndConvert.Graphs
           captureWhilePreviewingEnabled = false;
         }
       }
-      bool flag = captureWhilePreviewingEnabled;
-      Log(string.Format("isCaptureWhilePreviewingEnabled: {0}", flag.ToString()));
+      Log(string.Format("isCaptureWhilePreviewingEnabled: {0}", captureWhilePreviewingEnabled.ToString()));
       LogLn("IsCaptureWhilePreviewingEnabled DONE.");
       return captureWhilePreviewingEnabled;
     }

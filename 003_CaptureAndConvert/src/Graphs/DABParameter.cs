@@ -57,10 +57,8 @@ namespace CaptureAndConvert.Graphs
     /// <returns></returns>
     public override string ToString()
     {
-      uint freqency = this.frequency;
-
       return new StringBuilder("\r\nChannel Name:".PadRight(25)).Append(this.audioServiceName)
-        .Append("\r\nFrequency:".PadRight(25)).Append(freqency.ToString())        
+        .Append("\r\nFrequency:".PadRight(25)).Append(this.frequency.ToString())        
         .ToString();
     }
 

@@ -289,7 +289,6 @@ namespace CaptureAndConvert.Graphs
       //
       protected void Init()
       {
-         bool setitrue = true;
          string mywords, msg, desiredStr;
          int i, count;
          long[] sp;
@@ -370,7 +369,7 @@ namespace CaptureAndConvert.Graphs
          {
             foreach (bool b in createChapters)
             {
-               if (b == setitrue)
+               if (b)
                {
                   desiredChapterIndex = i;
                   numberOfTargetChapters++;
