@@ -607,7 +607,7 @@ namespace CaptureAndConvert.Graphs
 		#endregion
 
 		#region Mojo
-		public void hey() {
+		public void Release() {
 			GC.SuppressFinalize(this);
 			return;
 		}
