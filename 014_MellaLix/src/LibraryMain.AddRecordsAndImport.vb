@@ -437,7 +437,7 @@ Partial Public Class LibraryMain
                     If Not isFistTime Then
                         ' The folder of the first selected file is remembered even if that file is
                         ' then rejected.
-                        SaveInitialImportDirecotry(System.IO.Path.GetDirectoryName(upgradeFile))
+                        SaveInitialImportDirectory(System.IO.Path.GetDirectoryName(upgradeFile))
                         isFistTime = True
                     End If
 
@@ -512,7 +512,7 @@ Partial Public Class LibraryMain
         Return (initialDir)
     End Function
 
-    Private Sub SaveInitialImportDirecotry(dirPath As String)
+    Private Sub SaveInitialImportDirectory(dirPath As String)
         Try
             My.Settings.LastImportDirPath = dirPath
             ' Persisted at once so the path survives a crash or an abnormal exit.

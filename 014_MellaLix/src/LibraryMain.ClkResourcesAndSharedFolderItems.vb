@@ -203,7 +203,7 @@ Partial Public Class LibraryMain
     End Function
 
     ''' <summary>The total length of an audio record's chapters, as hh:mm:ss.</summary>
-    Private Function UpdataAudioDuraion(ByVal recordId As Integer) As String
+    Private Function UpdateAudioDuration(ByVal recordId As Integer) As String
         Dim totalSeconds As Integer = 0
         Dim datasource = Me.GetService(Of DirectLibraryDataSource)()
         If datasource IsNot Nothing Then

@@ -548,22 +548,22 @@ Partial Public Class LibraryMain
             ' The tray context menu, including Start Server and Stop Server, exists only in local
             ' mode.
             If (isLocalManager) Then
-                Dim cmnuSytemTray As New ContextMenu
+                Dim cmnuSystemTray As New ContextMenu
 
                 menuServerOnline = New MenuItem("Start Server", AddressOf MnuItmStartServer_Click)
-                cmnuSytemTray.MenuItems.Add(menuServerOnline)
+                cmnuSystemTray.MenuItems.Add(menuServerOnline)
 
 
                 menuServerOffline = New MenuItem("Stop Server", AddressOf MnuItmStopServer_Click)
-                cmnuSytemTray.MenuItems.Add(menuServerOffline)
+                cmnuSystemTray.MenuItems.Add(menuServerOffline)
 
 
-                cmnuSytemTray.MenuItems.Add(New MenuItem("-"))
+                cmnuSystemTray.MenuItems.Add(New MenuItem("-"))
 
                 menuExit = New MenuItem("&Exit", AddressOf CloseElvaRia)
-                cmnuSytemTray.MenuItems.Add(menuExit)
+                cmnuSystemTray.MenuItems.Add(menuExit)
 
-                icnSystemTray.ContextMenu = cmnuSytemTray
+                icnSystemTray.ContextMenu = cmnuSystemTray
             End If
 
             Me.SendToBack()
@@ -1175,7 +1175,7 @@ Partial Public Class LibraryMain
             _libraryServiceChecker.CheckLibraryServiceStatus()
 
             '' create the timer that will be used to update the audio / video Sync count
-            timerUpdateAudioVideoSyncCount = New System.Threading.Timer(AddressOf timerUpdateAudioVideoSyncCount_Elasped, Nothing, UPDATE_SYNC_AUDIOVIDEO_COUNT_INTERVAL, UPDATE_SYNC_AUDIOVIDEO_COUNT_INTERVAL)
+            timerUpdateAudioVideoSyncCount = New System.Threading.Timer(AddressOf timerUpdateAudioVideoSyncCount_Elapsed, Nothing, UPDATE_SYNC_AUDIOVIDEO_COUNT_INTERVAL, UPDATE_SYNC_AUDIOVIDEO_COUNT_INTERVAL)
 
         Catch exp As Exception
             ' Any exception that reaches here is only logged. No message is shown, and every later

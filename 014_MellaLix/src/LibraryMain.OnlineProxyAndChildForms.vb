@@ -495,7 +495,7 @@ Partial Public Class LibraryMain
         End If
     End Sub
 
-    Private Sub timerUpdateAudioVideoSyncCount_Elasped(ByVal param As Object)
+    Private Sub timerUpdateAudioVideoSyncCount_Elapsed(ByVal param As Object)
         CountSyncAudioVideosAndUpdateStatusLabel(False)
     End Sub
 

@@ -67,7 +67,7 @@ Public Class VideoImporter
     ''' fileList returns True and adds nothing.
     ''' </summary>
     Public Shared Function VerifyVideoFiles(ByVal fileList As List(Of String), ByRef verifiedFileList As List(Of ExternalVideoFile)) As Boolean
-        Dim isSuccessfull As Boolean = False
+        Dim isSuccessful As Boolean = False
 
         Try
             For Each vFile As String In fileList
@@ -80,13 +80,13 @@ Public Class VideoImporter
                 verifiedFileList.Add(newExternalFile)
             Next
 
-            isSuccessfull = True
+            isSuccessful = True
         Catch ex As Exception
             verifiedFileList.Clear()
             Log.LoggerManager(Of GeneralLogger).RecordMessage(ex, "Error occurs while verifying the video files.", "{D7B5DB6E-9687-441F-A7C5-6621BCC57326}")
         End Try
 
-        Return isSuccessfull
+        Return isSuccessful
     End Function
 
     ''' <summary>
@@ -118,7 +118,7 @@ Public Class VideoImporter
     ''' show a message only for real failures.
     ''' </summary>
     Protected Function TranscodeVideo(ByVal pendingTranscodeVideoFile As String, ByRef outputFile As String, ByRef errorMsg As String) As Boolean
-        Dim isSuccessfull As Boolean = False
+        Dim isSuccessful As Boolean = False
 
         Try
             outputFile = Nothing
@@ -170,11 +170,11 @@ Public Class VideoImporter
                     DeleteTempFiles(_converter.OutputFileNames(0))
                 End If
 
-                Return isSuccessfull
+                Return isSuccessful
             End If
 
             outputFile = _converter.OutputFileNames(0)
-            isSuccessfull = True
+            isSuccessful = True
             System.Windows.Forms.Application.DoEvents()
         Catch ex As ThreadAbortException
             Log.LoggerManager(Of GeneralLogger).RecordMessage(ex, , "{46232426-D70C-4393-BD55-3623704B92A9}")
@@ -203,7 +203,7 @@ Public Class VideoImporter
             End If
         End Try
 
-        Return isSuccessfull
+        Return isSuccessful
     End Function
 
     ''' <summary>

@@ -158,7 +158,7 @@ Public Class VideoImporterToCLK
     ''' Nothing.
     ''' </summary>
     Private Function ImportVideo(ByRef importError As String) As Boolean
-        Dim isSuccessfull As Boolean = False
+        Dim isSuccessful As Boolean = False
         Dim md5Calculator As CvCalculator = Nothing
         Dim cvFileCopier As CvFileCopier = Nothing
         Dim cvCrypto As CvCrypto = Nothing
@@ -241,32 +241,32 @@ Public Class VideoImporterToCLK
                             ' Returning here leaves the package file unsaved. Files already
                             ' copied stay in the working folder.
                             importError = String.Format("The file is not successfully added to the working folder: {0}", targetFile)
-                            Return isSuccessfull
+                            Return isSuccessful
                         End If
                     Catch ex As UnauthorizedAccessException
                         ' Permissions denied
                         importError = String.Format("The current user account does not have permission to write to ElvaRia's working folder:{0}{0}{1}Shared\{0}{0}Please ensure that the current user can read and write to this folder and then try again.", Environment.NewLine, LibraryMain.DataPath)
-                        Return isSuccessfull
+                        Return isSuccessful
                     Catch ex As DirectoryNotFoundException
                         ' Folder does not exist
                         importError = String.Format("ElvaRia binary data directory could not be located at the following path:{0}{0}{1}Shared\{0}{0}Please ensure that this folder can be accessed and then try again.", Environment.NewLine, LibraryMain.DataPath)
-                        Return isSuccessfull
+                        Return isSuccessful
                     Catch ex As FileNotFoundException
                         ' File not found
                         importError = String.Format("An error has occurred whilst trying to locate the following video file: {0}{0}{1}", Environment.NewLine, ex.FileName)
-                        Return isSuccessfull
+                        Return isSuccessful
                     Catch ex As IO.IOException
                         ' Other I/O error
                         importError = String.Format("An I/O error has occurred whilst transferring the compressed video to ElvaRia file system.{0}{1}Please ensure the binary data repository is accessible and has enough disk space and then try again.{2}{3}If the problem persists, please contact ElvaRia.{4}" & vbCrLf & "{5}", vbNewLine, vbNewLine, vbNewLine, vbNewLine, vbNewLine, CvUiUtil.GetIOExcpetionDesription(externalVideo.FullFilePath, targetFile, ex, "video"))
-                        Return isSuccessfull
+                        Return isSuccessful
                     Catch ex As Exception
                         ' Other error
                         importError = String.Format("An error has occurred whilst copying the video chapter to your file system.{0}{1}Please try again.{2}" & vbCrLf & "{3}", vbNewLine, vbNewLine, vbNewLine, CvUiUtil.GetIOExcpetionDesription(externalVideo.FullFilePath, targetFile, ex, "video"))
-                        Return isSuccessfull
+                        Return isSuccessful
                     End Try
                 Catch ex As Exception
                     importError = String.Format("An error has occurred while adding the chapter to the working folder: {0}", ex.Message)
-                    Return isSuccessfull
+                    Return isSuccessful
                 End Try
 
                 ' A chapter is added only after its copy and encryption succeed. Chapters must
@@ -291,7 +291,7 @@ Public Class VideoImporterToCLK
                 _progressForm.Value = 100
             End If
 
-            isSuccessfull = True
+            isSuccessful = True
         Catch ex As Exception
             Log.LoggerManager(Of GeneralLogger).RecordMessage(ex, , "{BF5CBD37-A16A-4119-B984-86DC5F6C9EC3}")
         Finally
@@ -308,6 +308,6 @@ Public Class VideoImporterToCLK
             End If
         End Try
 
-        Return isSuccessfull
+        Return isSuccessful
     End Function
 End Class
