@@ -214,7 +214,6 @@ Partial Public Class LibraryMain
     ''' <param name="homeLink">the video's home link</param>
     ''' <returns></returns>
     ''' <remarks>
-    ''' The JIRA case: CLIC-551 [Prod][Pub]Playing from the library selected the downloaded videos and play an instant video 
     ''' 
     ''' </remarks>
     Private Function GenerateOnlineLibraryLink(ByVal homeLink As String) As String
@@ -302,7 +301,7 @@ Partial Public Class LibraryMain
 
                                   Task.WaitAll(taskInitialCustomerInfo)
 
-                                  'Ticket #13635 -	CVB 4906 [ElvaRia Publisher] Report current version number to ElvaRia Online
+                                  ' Report current version number to ElvaRia Online
                                   If Not CConfig.Library.SoftwareVersionSent Then
                                       UpdateInstallVersionToOnline()
                                   End If
