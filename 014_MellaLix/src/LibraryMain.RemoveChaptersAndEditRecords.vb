@@ -305,8 +305,7 @@ Partial Public Class LibraryMain
                     Next
                     ' The duration refresh sits inside the Try after the loop, so it is
                     ' skipped when any item fails. The hint check below runs either way.
-                    Dim sNduration = UpdateAudioDuration(CInt(txtSelectedRecordId.Text))
-                    audioDurationTextBox.Text = sNduration
+                    audioDurationTextBox.Text = UpdateAudioDuration(CInt(txtSelectedRecordId.Text))
                 Catch ex As Exception
                     MsgBox(String.Format("ElvaRia Publisher has encountered an error whilst removing the selected chapters from the ElvaRia database. Error: -1530{0}" & vbCrLf & "Error: {1}{2}" & vbCrLf & "Please restart ElvaRia Publisher and try again.", ControlChars.Cr, ex.Message, ControlChars.Cr), MsgBoxStyle.Exclamation, Text)
                 End Try
