@@ -324,12 +324,12 @@ Partial Public Class LibraryMain
                 Next i
 
             Else
-                Dim step0DSourceFolderID As Integer = 0
+                Dim draggedItemID As Integer = 0
                 ' This is an in-tree drag. The dragged node's tag holds the folder or record ID
                 ' that the move methods use.
                 draggedNode = DirectCast(e.Data.GetData(GetType(TreeNode)), TreeNode)
                 If Not draggedNode Is Nothing AndAlso Not draggedNode.Tag Is Nothing Then
-                    Integer.TryParse(draggedNode.Tag, step0DSourceFolderID)
+                    Integer.TryParse(draggedNode.Tag, draggedItemID)
                 End If
 
                 ' Dropping a node on itself, or where ContainsNode reports the destination inside
@@ -378,7 +378,7 @@ Partial Public Class LibraryMain
                                 Try
                                     'Move records
                                     Dim destinationCategoryID As Integer = destinationFolderId
-                                    Dim MovedFolderID As Integer = step0DSourceFolderID
+                                    Dim MovedFolderID As Integer = draggedItemID
                                     Dim newFolderPermissions As Integer = datasource.GetCategoryPermission(destinationCategoryID)
                                     Dim newFolderHomeStatus As Integer = datasource.GetCategoryHomeStatus(destinationCategoryID)
                                     datasource.MoveRecordContent(MovedFolderID, destinationCategoryID, newFolderPermissions, newFolderHomeStatus)
@@ -398,7 +398,7 @@ Partial Public Class LibraryMain
                                 Try
                                     'Move records
                                     Dim destinationCategoryID As Integer = destinationFolderId
-                                    Dim MovedFolderID As Integer = step0DSourceFolderID
+                                    Dim MovedFolderID As Integer = draggedItemID
                                     Dim newFolderPermissions As Integer = datasource.GetCategoryPermission(destinationCategoryID)
                                     Dim newFolderHomeStatus As Integer = datasource.GetCategoryHomeStatus(destinationCategoryID)
                                     datasource.MoveRecordContent(MovedFolderID, destinationCategoryID, newFolderPermissions, newFolderHomeStatus)
@@ -415,7 +415,7 @@ Partial Public Class LibraryMain
                                 Try
                                     'Move records
                                     Dim destinationCategoryID As Integer = destinationFolderId
-                                    Dim MovedFolderID As Integer = step0DSourceFolderID
+                                    Dim MovedFolderID As Integer = draggedItemID
                                     Dim newFolderPermissions As Integer = datasource.GetCategoryPermission(destinationCategoryID)
                                     Dim newFolderHomeStatus As Integer = datasource.GetCategoryHomeStatus(destinationCategoryID)
                                     datasource.MoveRecordContent(MovedFolderID, destinationCategoryID, newFolderPermissions, newFolderHomeStatus)
@@ -432,7 +432,7 @@ Partial Public Class LibraryMain
                                 Try
                                     'Move records
                                     Dim destinationCategoryID As Integer = destinationFolderId
-                                    Dim MovedFolderID As Integer = step0DSourceFolderID
+                                    Dim MovedFolderID As Integer = draggedItemID
                                     Dim newFolderPermissions As Integer = datasource.GetCategoryPermission(destinationCategoryID)
                                     Dim newFolderHomeStatus As Integer = datasource.GetCategoryHomeStatus(destinationCategoryID)
                                     datasource.MoveRecordContent(MovedFolderID, destinationCategoryID, newFolderPermissions, newFolderHomeStatus)
@@ -449,7 +449,7 @@ Partial Public Class LibraryMain
                                 Try
                                     'Move records
                                     Dim destinationCategoryID As Integer = destinationFolderId
-                                    Dim MovedFolderID As Integer = step0DSourceFolderID
+                                    Dim MovedFolderID As Integer = draggedItemID
                                     Dim newFolderPermissions As Integer = datasource.GetCategoryPermission(destinationCategoryID)
                                     Dim newFolderHomeStatus As Integer = datasource.GetCategoryHomeStatus(destinationCategoryID)
                                     datasource.MoveRecordContent(MovedFolderID, destinationCategoryID, newFolderPermissions, newFolderHomeStatus)
@@ -484,7 +484,7 @@ Partial Public Class LibraryMain
                                 'video to video
                                 Try
                                     'Move category
-                                    Dim MovedFolderID As Integer = step0DSourceFolderID
+                                    Dim MovedFolderID As Integer = draggedItemID
                                     Dim destinationCategoryID As Integer = destinationFolderId
                                     Dim newFolderPermissions As Integer = datasource.GetCategoryPermission(destinationCategoryID)
                                     Dim newFolderHomeStatus As Integer = datasource.GetCategoryHomeStatus(destinationCategoryID)
@@ -515,7 +515,7 @@ Partial Public Class LibraryMain
                                 'video to share
                                 Try
                                     'Move category
-                                    Dim MovedFolderID As Integer = step0DSourceFolderID
+                                    Dim MovedFolderID As Integer = draggedItemID
                                     ' A move to the share folder targets category 0, not
                                     ' destinationFolderId. Permissions and home status are read
                                     ' for category 0.
