@@ -764,10 +764,10 @@ Friend Class CVPackageImporterAsync
                 If stopGettingDiskInfo Then
                     Return 0
                 End If
-                Dim diskManaement As New Management.ManagementObject _
+                Dim diskManagement As New Management.ManagementObject _
                     ("win32_logicaldisk.deviceid=""" & LibraryMain.DataPath.Substring(0, 2) & """")
                 Try
-                    diskManaement.Get()
+                    diskManagement.Get()
                 Catch exp As Management.ManagementException
                     If exp.Message.Trim.ToLower = "not found" Then
                         stopGettingDiskInfo = True
@@ -775,7 +775,7 @@ Friend Class CVPackageImporterAsync
                     Return 0
                 End Try
 
-                Return CType(diskManaement.Item("FreeSpace"), Long)
+                Return CType(diskManagement.Item("FreeSpace"), Long)
 
             Else
                 Dim syncSocket As New SyncSocket

@@ -38,13 +38,13 @@ Public Class Driver
             Dim elvariaLogger As GeneralLog = New GeneralLog()
             Dim elvariaCacheLogger As ElvaRia.Cache.Manager.ManagerLog = New ElvaRia.Cache.Manager.ManagerLog()
 
-            Dim elvariaUpoadComponentLogger As ElvaRia.Upload.Components.CvLog = New ElvaRia.Upload.Components.CvLog()
+            Dim elvariaUploadComponentLogger As ElvaRia.Upload.Components.CvLog = New ElvaRia.Upload.Components.CvLog()
             Dim elvariaUploadFormLogger As ElvaRia.Upload.Forms.CvLog = New ElvaRia.Upload.Forms.CvLog()
             Dim elvaRiaUploadManagerLogger As ElvaRia.Upload.Manager.ManagerLog = New ElvaRia.Upload.Manager.ManagerLog()
 
 
             Dim selvoRaLogger As New SelvoRa.CvLog
-            Dim fenviNorLoger As New FenviNor.CvLog
+            Dim fenviNorLogger As New FenviNor.CvLog
 
             Dim usageReportLogger As New UsageReport.CvLog
             Dim elvariaIOLogger As New ElvaRia.CvIO.CvLog

@@ -425,7 +425,7 @@ Partial Public Class LibraryMain
             ' Only one import runs at a time. While an importer exists, the file dialog is not
             ' even shown.
             If packageImporterAsync Is Nothing AndAlso openFileDialog1.ShowDialog() = DialogResult.OK Then
-                Dim isFistTime As Boolean = False
+                Dim isFirstTime As Boolean = False
                 Dim currentNode As TreeNode = libraryTreeView.SelectedNode
                 Dim patchFileList As New List(Of String)
                 patchFileList.AddRange(openFileDialog1.FileNames)
@@ -434,11 +434,11 @@ Partial Public Class LibraryMain
                 ' longer Nothing, so later .clk files start nothing here. For example, picking
                 ' a.clk and b.clk gives FileName = a.clk and PatchFileList = {a.clk, b.clk}.
                 For Each upgradeFile As String In openFileDialog1.FileNames
-                    If Not isFistTime Then
+                    If Not isFirstTime Then
                         ' The folder of the first selected file is remembered even if that file is
                         ' then rejected.
                         SaveInitialImportDirectory(System.IO.Path.GetDirectoryName(upgradeFile))
-                        isFistTime = True
+                        isFirstTime = True
                     End If
 
                     ' The comparison ignores case. A non-.clk file gets a message and the loop

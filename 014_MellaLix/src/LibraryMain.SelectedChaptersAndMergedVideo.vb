@@ -421,11 +421,11 @@ Partial Public Class LibraryMain
                 AddVideoChapters(newVideoClkPkg.ID, oldVideoClkPkg, mergedVideo, selectedChaptersForMerging, True)
 
                 ' duplicate the existing cover, thumbnail and etc to the new video
-                Dim duplicatedResoureFiles As List(Of ClkPackage.Resource) = DuplicateVideoResourceFiles(newVideoClkPkg, oldVideoClkPkg, dataSource)
+                Dim duplicatedResourceFiles As List(Of ClkPackage.Resource) = DuplicateVideoResourceFiles(newVideoClkPkg, oldVideoClkPkg, dataSource)
 
                 ' update the resource list view
-                If duplicatedResoureFiles IsNot Nothing Then
-                    For Each resourceFile As ClkPackage.Resource In duplicatedResoureFiles
+                If duplicatedResourceFiles IsNot Nothing Then
+                    For Each resourceFile As ClkPackage.Resource In duplicatedResourceFiles
                         AddResourceToListView(videoResourcesListView, resourceFile.ID, resourceFile.Title, resourceFile.Extension)
                     Next
                 End If

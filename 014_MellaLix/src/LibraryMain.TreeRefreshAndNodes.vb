@@ -641,11 +641,11 @@ Partial Public Class LibraryMain
             Return Nothing
         End If
         Dim sourceCategoryNode As TreeNode = cachedNodeList.Item(sourceKey)
-        Dim targeKeyCategoryNode As String = GetLibraryTreeCategoryNodeKey(destinationId)
-        If Not cachedNodeList.ContainsKey(targeKeyCategoryNode) Then
+        Dim targetKeyCategoryNode As String = GetLibraryTreeCategoryNodeKey(destinationId)
+        If Not cachedNodeList.ContainsKey(targetKeyCategoryNode) Then
             Return Nothing
         End If
-        Dim destinationCategoryNode As TreeNode = cachedNodeList.Item(targeKeyCategoryNode)
+        Dim destinationCategoryNode As TreeNode = cachedNodeList.Item(targetKeyCategoryNode)
         ' The children are copied first, because removing them while enumerating Nodes would break
         ' the enumeration.
         Dim subNodes As New List(Of TreeNode)

@@ -186,7 +186,7 @@ Friend Class VerificationController
     ''' entries that are not CvdvVideoChapter.
     ''' </summary>
     Private Function GetTotalNumberOfSubtitles() As Integer
-        Dim totlaNumberOfSubtitles As Integer = 0
+        Dim totalNumberOfSubtitles As Integer = 0
         Dim chapterList As Dictionary(Of Integer, CvdvAttachedFile) = Nothing
         If (Result.ChapterList.ContainsKey(ClkPackage.ObjectType.Video)) Then
             chapterList = Result.ChapterList(ClkPackage.ObjectType.Video)
@@ -194,12 +194,12 @@ Friend Class VerificationController
                 If (TypeOf (chapterItem.Value) Is CvdvVideoChapter) Then
                     Dim chapter As CvdvVideoChapter = CType(chapterItem.Value, CvdvVideoChapter)
                     If (chapter.Subtitle IsNot Nothing) Then
-                        totlaNumberOfSubtitles += 1
+                        totalNumberOfSubtitles += 1
                     End If
                 End If
             Next
         End If
-        Return totlaNumberOfSubtitles
+        Return totalNumberOfSubtitles
     End Function
 
     ''' <summary>

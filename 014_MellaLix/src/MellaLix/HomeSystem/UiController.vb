@@ -111,7 +111,7 @@ Friend Class UiController
         End Try
     End Function
 
-    Public Function CreateMenuItem(ByVal menuLinkType As LinkType, ByVal recordId As Integer, ByVal delgateMethod As System.EventHandler, ByVal datasource As DirectLibraryDataSource) As System.Windows.Forms.MenuItem
+    Public Function CreateMenuItem(ByVal menuLinkType As LinkType, ByVal recordId As Integer, ByVal delegateMethod As System.EventHandler, ByVal datasource As DirectLibraryDataSource) As System.Windows.Forms.MenuItem
         Dim onlineHDMenu As System.Windows.Forms.MenuItem = Nothing
         Dim recordSync As RecordSyncManager = Me.GetService(Of RecordSyncManager)()
 
@@ -185,8 +185,8 @@ Friend Class UiController
 
         onlineHDMenu = New System.Windows.Forms.MenuItem() With {.Text = ONLINE_HD_MENU_TEXT}
 
-        If delgateMethod IsNot Nothing Then
-            AddHandler onlineHDMenu.Click, delgateMethod
+        If delegateMethod IsNot Nothing Then
+            AddHandler onlineHDMenu.Click, delegateMethod
         End If
 
         Return onlineHDMenu
@@ -238,9 +238,9 @@ Friend Class UiController
     Shared Sub New()
         Dim listId As String = GuidExtension.ToUpper(Guid.NewGuid())
         ' The status will expired after 10 minutes.
-        Dim expirtyTime As New TimeSpan(0, 10, 0)
+        Dim expiryTime As New TimeSpan(0, 10, 0)
         statusList = New TemporaryList(Of StatusState)(listId)
-        statusList.SlidingExpiryTime = expirtyTime
+        statusList.SlidingExpiryTime = expiryTime
     End Sub
 
     ''' <summary>
