@@ -44,7 +44,7 @@ Partial Public Class LibraryMain
         Dim strSql As String = String.Empty
         Dim objImgInfPart As FenviNor.ElvaRiaVideo = Nothing
         Dim objDatabase As FenviNor.Database = Nothing
-        Dim objCalculater As FenviNor.CvCalculator = Nothing
+        Dim objCalculator As FenviNor.CvCalculator = Nothing
         Dim objFileCopier As FenviNor.CvFileCopier = Nothing
         Dim objCrptString As FenviNor.CvCrypto = Nothing
 
@@ -57,7 +57,7 @@ Partial Public Class LibraryMain
 
             'instantiate class objects
             '**********************************************************************************
-            objCalculater = New FenviNor.CvCalculator()
+            objCalculator = New FenviNor.CvCalculator()
             objFileCopier = New FenviNor.CvFileCopier()
             objCrptString = New FenviNor.CvCrypto()
 
@@ -257,7 +257,7 @@ Partial Public Class LibraryMain
 
             'dispose of the class instances
             '**********************************************************************************
-            If objCalculater IsNot Nothing Then objCalculater.Dispose()
+            If objCalculator IsNot Nothing Then objCalculator.Dispose()
             If objFileCopier IsNot Nothing Then objFileCopier.Dispose()
             If objCrptString IsNot Nothing Then objCrptString.Dispose()
             If objImgInfPart IsNot Nothing Then objImgInfPart.Dispose()

@@ -32,8 +32,8 @@ Partial Public Class LibraryMain
         Return
       End If
 
-      Dim veriftiedFileList As New List(Of ExternalVideoFile)
-      Dim status As VideoStatusCode = ValidateVideoChapter(fileList, existingVideoPkg, veriftiedFileList)
+      Dim verifiedFileList As New List(Of ExternalVideoFile)
+      Dim status As VideoStatusCode = ValidateVideoChapter(fileList, existingVideoPkg, verifiedFileList)
       ' Only negative codes block the import here. Every non-negative code goes on to the
       ' resolution check and then the import, including codes not listed in the Select below.
       If status < 0 Then
@@ -89,7 +89,7 @@ Partial Public Class LibraryMain
       ' verifiedFileList is only filled on the paths that call VerifyVideoFiles. For mixed files
       ' or new non-MP4 files it arrives here empty, so fileList is the only full list passed in
       ' those cases.
-      Dim importer As New VideoImporterToLibrary(existingVideoPkg, addAttachment, fileList, veriftiedFileList, directLibrary)
+      Dim importer As New VideoImporterToLibrary(existingVideoPkg, addAttachment, fileList, verifiedFileList, directLibrary)
 
       ' The handler is attached before BeginImportingVideos, so a completion raised during that
       ' call is still caught.
@@ -113,9 +113,9 @@ Partial Public Class LibraryMain
         MessageBox.Show(Me, "Unable to load the working folder video details. Please ensure ElvaRia data path is accessible and then try again.", Me.Text, MessageBoxButtons.OK, MessageBoxIcon.Warning)
         Return
       End If
-      Dim veriftiedFileList As New List(Of ExternalVideoFile)
+      Dim verifiedFileList As New List(Of ExternalVideoFile)
 
-      Dim status As VideoStatusCode = ValidateVideoChapterCLK(fileList, clk, veriftiedFileList)
+      Dim status As VideoStatusCode = ValidateVideoChapterCLK(fileList, clk, verifiedFileList)
 
       If status < 0 Then
         Dim message As String = Nothing
@@ -154,7 +154,7 @@ Partial Public Class LibraryMain
           addAttachment = True
       End Select
 
-      Dim importer As New VideoImporterToCLK(clk, addAttachment, fileList, veriftiedFileList)
+      Dim importer As New VideoImporterToCLK(clk, addAttachment, fileList, verifiedFileList)
 
       AddHandler importer.ImportingCompletedCLK, AddressOf HandleVideoImportCompleteCLK
       importer.BeginImportingVideos()

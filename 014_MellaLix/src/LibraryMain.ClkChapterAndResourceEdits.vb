@@ -676,10 +676,10 @@ Partial Public Class LibraryMain
                 If (clkResource IsNot Nothing) Then
                     ' Resources have no subtitle file, so only this one file is removed, and the
                     ' CLK duration is not recomputed.
-                    Dim clkReousrceProbPath As String = System.IO.Path.Combine(clkParentPath, clkResource.Path)
-                    If IO.File.Exists(clkReousrceProbPath) Then
-                        System.IO.File.SetAttributes(clkReousrceProbPath, FileAttributes.Normal)
-                        System.IO.File.Delete(clkReousrceProbPath)
+                    Dim clkResourceProbPath As String = System.IO.Path.Combine(clkParentPath, clkResource.Path)
+                    If IO.File.Exists(clkResourceProbPath) Then
+                        System.IO.File.SetAttributes(clkResourceProbPath, FileAttributes.Normal)
+                        System.IO.File.Delete(clkResourceProbPath)
                     End If
 
                     targetClk.Resources.Remove(clkResource)

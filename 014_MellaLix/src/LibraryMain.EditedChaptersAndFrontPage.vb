@@ -51,7 +51,7 @@ Partial Public Class LibraryMain
         Dim cvPack As New ClkPackage()
 
         Dim percentProgressPerItem As Integer = 0
-        Dim percentCompeleted As Integer = 100
+        Dim percentCompleted As Integer = 100
 
         Try
             'sort out the chapter
@@ -106,13 +106,13 @@ Partial Public Class LibraryMain
                     End If
                     Dim extension As String = cvFI.Extension
                     Dim fileSize As Long = cvFI.Length
-                    Dim permissonValue As Integer = cvPack.PermissionValue
+                    Dim permissionValue As Integer = cvPack.PermissionValue
                     Dim hashValue As String = calc.MD5CalcFile(cvFI.FullName)
 
                     ' The row is added before the copy because its returned id names the stored
                     ' file. The chapter number advances right after, so the next file gets the
                     ' following number.
-                    Dim chapterId As Integer = dbSource.AddVideoChapter(libId, chapterOrderNo, duration, chapterName, extension, fileSize, permissonValue, hashValue, 0, 0)
+                    Dim chapterId As Integer = dbSource.AddVideoChapter(libId, chapterOrderNo, duration, chapterName, extension, fileSize, permissionValue, hashValue, 0, 0)
                     maxChapterNumber = maxChapterNumber + 1
                     Dim dest As String = Nothing
                     ' These handlers are ordered most specific first: DirectoryNotFoundException
@@ -174,13 +174,13 @@ Partial Public Class LibraryMain
                         insertedChapters.Add(newLvItem)
                     End If
 
-                    percentCompeleted = 10 + (i + 1) * percentProgressPerItem
-                    If percentCompeleted > 100 Then
-                        percentCompeleted = 100
+                    percentCompleted = 10 + (i + 1) * percentProgressPerItem
+                    If percentCompleted > 100 Then
+                        percentCompleted = 100
                     End If
 
                     If progressForm IsNot Nothing Then
-                        progressForm.Value = percentCompeleted
+                        progressForm.Value = percentCompleted
                     End If
                 Catch ex1 As ThreadAbortException
                     Throw ex1
@@ -230,7 +230,7 @@ Partial Public Class LibraryMain
         Dim cvPack As ClkPackage = New ClkPackage()
 
         Dim percentProgressPerItem As Integer = 0
-        Dim percentCompeleted As Integer = 100
+        Dim percentCompleted As Integer = 100
 
         Try
             ' Same steps as the video version, except chapter order is not sorted first and files
@@ -271,10 +271,10 @@ Partial Public Class LibraryMain
                     End If
                     Dim extension As String = cvFI.Extension
                     Dim fileSize As Long = cvFI.Length
-                    Dim permissonValue As Integer = cvPack.PermissionValue
+                    Dim permissionValue As Integer = cvPack.PermissionValue
                     Dim hashValue As String = calc.MD5CalcFile(cvFI.FullName)
 
-                    Dim chapterId As Integer = dbSource.AddAudioChapter(libId, chapterOrderNo, duration, chapterName, extension, fileSize, permissonValue, hashValue, 0)
+                    Dim chapterId As Integer = dbSource.AddAudioChapter(libId, chapterOrderNo, duration, chapterName, extension, fileSize, permissionValue, hashValue, 0)
                     maxChapterNumber = maxChapterNumber + 1
                     Dim dest As String = Nothing
                     Try
@@ -318,13 +318,13 @@ Partial Public Class LibraryMain
                         insertedChapters.Add(newLvItem)
                     End If
 
-                    percentCompeleted = 10 + (i + 1) * percentProgressPerItem
-                    If percentCompeleted > 100 Then
-                        percentCompeleted = 100
+                    percentCompleted = 10 + (i + 1) * percentProgressPerItem
+                    If percentCompleted > 100 Then
+                        percentCompleted = 100
                     End If
 
                     If progressForm IsNot Nothing Then
-                        progressForm.Value = percentCompeleted
+                        progressForm.Value = percentCompleted
                     End If
                 Catch ex1 As ThreadAbortException
                     Throw ex1

@@ -1041,10 +1041,10 @@ Partial Public Class LibraryMain
             environmentScanningAbortedHandler = Sub(scanner, scannerEvent)
                                                     CloseSplashScreen()
                                                 End Sub
-            Dim environementChecker As New PlayerEnvironmentScanner()
-            AddHandler environementChecker.ProcessAborting, environmentScanningAbortedHandler
-            environementChecker.CheckMPEG4VideoDecoderAvailable()
-            environementChecker.CheckForSoundCard()
+            Dim environmentChecker As New PlayerEnvironmentScanner()
+            AddHandler environmentChecker.ProcessAborting, environmentScanningAbortedHandler
+            environmentChecker.CheckMPEG4VideoDecoderAvailable()
+            environmentChecker.CheckForSoundCard()
 
 
             ' RootForm is set before StartProxyValidation runs.

@@ -404,17 +404,17 @@ Partial Public Class LibraryMain
     Private Sub ExtractVideoFromLibraryServer(ByVal sender As Object, ByVal e As System.EventArgs)
         Dim nodeType As Integer = 0
         Dim videoID As Integer = 0
-        Dim pakageUtilPath As String = Nothing
+        Dim packageUtilPath As String = Nothing
         Dim currentNode As TreeNode = Nothing
         Dim extractForm As ExtractObject = Nothing
 
         Try
-            pakageUtilPath = System.IO.Path.Combine(AppPath, "FenviNor.dll")
+            packageUtilPath = System.IO.Path.Combine(AppPath, "FenviNor.dll")
             ' The package utility must sit in AppPath; without it no extraction form opens.
-            If Not System.IO.File.Exists(pakageUtilPath) Then
+            If Not System.IO.File.Exists(packageUtilPath) Then
                 MsgBox("ElvaRia could not locate FenviNor.dll" + vbCrLf + vbCrLf + _
                     "Please re-install the application and try again." + vbCrLf + vbCrLf + _
-                    "File: " + vbCrLf + pakageUtilPath, MsgBoxStyle.Critical Or MsgBoxStyle.OkOnly, Me.Text)
+                    "File: " + vbCrLf + packageUtilPath, MsgBoxStyle.Critical Or MsgBoxStyle.OkOnly, Me.Text)
                 Exit Sub
             End If
 

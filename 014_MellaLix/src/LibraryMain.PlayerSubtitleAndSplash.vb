@@ -654,10 +654,10 @@ Partial Public Class LibraryMain
 
         Catch ex As Exception
             ' The caption stays "Unknown" for object types that have no message of their own.
-            Dim cption As String = "Unknown"
+            Dim caption As String = "Unknown"
             Select Case objType
                 Case FenviNor.ClkPackage.ObjectType.Audio
-                    cption = String.Format("Failed to import audio into ElvaRia library. Details: {0}", ex.Message)
+                    caption = String.Format("Failed to import audio into ElvaRia library. Details: {0}", ex.Message)
 
                 Case FenviNor.ClkPackage.ObjectType.Image
 
@@ -666,11 +666,11 @@ Partial Public Class LibraryMain
                 Case FenviNor.ClkPackage.ObjectType.RelatedDocument
 
                 Case FenviNor.ClkPackage.ObjectType.Video
-                    cption = String.Format("Failed to import video into ElvaRia library. Details: {0}", ex.Message)
+                    caption = String.Format("Failed to import video into ElvaRia library. Details: {0}", ex.Message)
 
             End Select
 
-            Dim view As New ErrorDialogs.ErrorDialogForm(ErrorConfigs.GenericErrorConfig.Code, ErrorConfigs.GenericErrorConfig.Title, cption, ErrorDialogs.ErrorDialogFormTypes.Snag, ErrorConfigs.GenericErrorConfig.KnowledgeBaseURL, Me.DefaultApplicationTitle)
+            Dim view As New ErrorDialogs.ErrorDialogForm(ErrorConfigs.GenericErrorConfig.Code, ErrorConfigs.GenericErrorConfig.Title, caption, ErrorDialogs.ErrorDialogFormTypes.Snag, ErrorConfigs.GenericErrorConfig.KnowledgeBaseURL, Me.DefaultApplicationTitle)
             view.ShowDialog()
 
         Finally

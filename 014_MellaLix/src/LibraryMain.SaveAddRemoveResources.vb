@@ -443,7 +443,7 @@ Partial Public Class LibraryMain
     End Sub
 
     Private Function AddVideoResource(resourceFilePath As String) As ClkPackage.Resource
-        Dim resouce As ClkPackage.Resource = Nothing
+        Dim resource As ClkPackage.Resource = Nothing
         Dim filmId = 0
         Try
             ' filmId stays 0 when the text is empty or not a number.
@@ -452,14 +452,14 @@ Partial Public Class LibraryMain
             End If
 
             Using writer = New LibraryDataRecordWriter
-                resouce = writer.AddResource(filmId, resourceFilePath)
+                resource = writer.AddResource(filmId, resourceFilePath)
             End Using
         Catch ex As Exception
             ' Failures are logged and Nothing is returned, so callers get Nothing rather than an
             ' exception.
             Log.LoggerManager(Of GeneralLogger).RecordMessage(ex, Nothing, "{AD281C67-4644-493F-8336-413032215A29}")
         End Try
-        Return resouce
+        Return resource
     End Function
     ''' <summary>
     ''' Runs the library add under a wait cursor. Any exception not handled inside, including a bad

@@ -12,32 +12,32 @@ Partial Friend Class MediaTypeSelectionPanel
   Private Const REG_LO As String = "supportLearningObjects"
   Private Const REG_PODCAST As String = "supportPodcasts"
 
-  Private stcCtrolStartLocation As New Drawing.Point(20, 46)
-  Private intCtrolVerticalGap As Integer = 6
+  Private stcControlStartLocation As New Drawing.Point(20, 46)
+  Private intControlVerticalGap As Integer = 6
 
   ''' <summary>
-  ''' Stacks the checkboxes from stcCtrolStartLocation, each one its height plus intCtrolVerticalGap
+  ''' Stacks the checkboxes from stcControlStartLocation, each one its height plus intControlVerticalGap
   ''' below the last. With 17-pixel boxes the tops are 46, 69, 92 and 115. A hidden learning-object
   ''' box takes no slot, so podcasts moves up.
   ''' </summary>
   Public Overrides Sub LoadParameters(ByVal parameters As System.Collections.Generic.Dictionary(Of String, String))
-    Dim x As Integer = stcCtrolStartLocation.X
-    Dim y As Integer = stcCtrolStartLocation.Y
+    Dim x As Integer = stcControlStartLocation.X
+    Dim y As Integer = stcControlStartLocation.Y
 
     chkAudio.Left = x
     chkAudio.Top = y
-    y += chkAudio.Height + intCtrolVerticalGap
+    y += chkAudio.Height + intControlVerticalGap
     chkAudio.Checked = GetSupportStatus(REG_AUDIO)
 
     chkImageCollection.Left = x
     chkImageCollection.Top = y
-    y += chkImageCollection.Height + intCtrolVerticalGap
+    y += chkImageCollection.Height + intControlVerticalGap
     chkImageCollection.Checked = GetSupportStatus(REG_IMAGE)
 
     If ElvaRia.Settings.Default.EnableLearningObject = True Then
       chkLearningObject.Left = x
       chkLearningObject.Top = y
-      y += chkLearningObject.Height + intCtrolVerticalGap
+      y += chkLearningObject.Height + intControlVerticalGap
       chkLearningObject.Visible = True
       chkLearningObject.Checked = GetSupportStatus(REG_LO)
     Else
@@ -48,7 +48,7 @@ Partial Friend Class MediaTypeSelectionPanel
 
     chkPodcast.Left = x
     chkPodcast.Top = y
-    y += chkPodcast.Height + intCtrolVerticalGap
+    y += chkPodcast.Height + intControlVerticalGap
     chkPodcast.Checked = GetSupportStatus(REG_PODCAST)
 
     MyBase.LoadParameters(parameters)

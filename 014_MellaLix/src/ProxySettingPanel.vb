@@ -167,15 +167,15 @@ Public Class ProxySettingPanel
         Dim usernameDomain As String = txtAuthenticateUserName.Text
         Dim ar As String() = usernameDomain.Split("\"c)
         If (Not ar Is Nothing) AndAlso ar.Length > 0 Then
-            Dim redential As New PlainCredential
+            Dim credential As New PlainCredential
             If (ar.Count > 1) Then
-                redential.Domain = ar(0)
-                redential.UserName = ar(1)
+                credential.Domain = ar(0)
+                credential.UserName = ar(1)
             Else
-                redential.UserName = ar(0)
+                credential.UserName = ar(0)
             End If
-            redential.Password = txtAuthenticatePassword.Text
-            Return redential
+            credential.Password = txtAuthenticatePassword.Text
+            Return credential
         End If
         Return Nothing
     End Function

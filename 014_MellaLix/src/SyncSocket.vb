@@ -585,20 +585,20 @@ Public Class SyncSocket
         Try
             System.IO.Directory.CreateDirectory(System.Windows.Forms.Application.StartupPath & "\ElvaRiaUpdate")
 
-            Dim reciveFile As String = System.Windows.Forms.Application.StartupPath & "\ElvaRiaUpdate\TEMPRenvoVel.exe"
-            DeleteFile(reciveFile)
+            Dim receiveFile As String = System.Windows.Forms.Application.StartupPath & "\ElvaRiaUpdate\TEMPRenvoVel.exe"
+            DeleteFile(receiveFile)
 
             Dim ReadData() As Byte
             Dim bytesSnt As Integer
             ReadData = System.Text.Encoding.ASCII.GetBytes(msg)
             bytesSnt = client.Send(ReadData)
-            myfile = New System.IO.FileStream(reciveFile, System.IO.FileMode.Create, System.IO.FileAccess.Write)
+            myfile = New System.IO.FileStream(receiveFile, System.IO.FileMode.Create, System.IO.FileAccess.Write)
             writer = New System.IO.BinaryWriter(myfile)
             ReadData = New Byte(1024000) {}
             bytes = client.Receive(ReadData)
             If bytes <= 100 Then
                 writer.Close()
-                DeleteFile(reciveFile)
+                DeleteFile(receiveFile)
                 CloseConnection(client)
                 Return 6
             End If

@@ -97,17 +97,17 @@ Friend Class ExchangeSettingManager
     Private Function GetClkSavingDirPath(configFilePath As String) As String
         Dim xdoc As XDocument = XDocument.Load(configFilePath)
         Dim workingDir As String = Path.GetDirectoryName(configFilePath)
-        Dim retsult As String = String.Empty
+        Dim result As String = String.Empty
         Dim fileSystemSaveElement As XElement = xdoc.Descendants("ExchangeFileSavingPath").FirstOrDefault
         If fileSystemSaveElement IsNot Nothing Then
-            retsult = fileSystemSaveElement.Value
-            If Not String.IsNullOrEmpty(retsult) Then
-                retsult = Path.Combine(workingDir, retsult)
-                retsult = Path.GetFullPath(retsult)
+            result = fileSystemSaveElement.Value
+            If Not String.IsNullOrEmpty(result) Then
+                result = Path.Combine(workingDir, result)
+                result = Path.GetFullPath(result)
             End If
         End If
 
-        Return retsult
+        Return result
     End Function
 
     Private Sub SetSettings(newExchangeSettings As ExchangeSettingModel)
