@@ -76,7 +76,7 @@ Partial Public Class Locate247Form
     End Sub
 
     ''' <summary>
-    ''' Runs Initalise on its own thread. Results arrive through the three handlers attached
+    ''' Runs Initialise on its own thread. Results arrive through the three handlers attached
     ''' below.
     ''' </summary>
     Public Sub SearchNetwork()
@@ -86,7 +86,7 @@ Partial Public Class Locate247Form
         AddHandler network.FoundNetworkMachine, AddressOf HandleFoundNetworkComputer
         AddHandler network.NetworkSearchComplete, AddressOf HandleSearchComplete
 
-        Dim thread As New System.Threading.Thread(AddressOf network.Initalise)
+        Dim thread As New System.Threading.Thread(AddressOf network.Initialise)
         thread.Start()
 
     End Sub

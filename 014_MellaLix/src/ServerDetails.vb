@@ -136,7 +136,7 @@ Public Class ServerDetails
 
     Private Sub updateStatusButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles updateStatusButton.Click
         ' Starting a new refresh aborts one that is still running.
-        StartProcess(New Threading.ThreadStart(AddressOf RefresServerInfo))
+        StartProcess(New Threading.ThreadStart(AddressOf RefreshServerInfo))
     End Sub
 
     ''' <summary>
@@ -1559,7 +1559,7 @@ Public Class ServerDetails
 
     End Sub
 
-    Private Sub RefresServerInfo()
+    Private Sub RefreshServerInfo()
         Try
             blRefreshDone = False
             Me.Cursor = Cursors.WaitCursor

@@ -223,11 +223,11 @@ Public Class VideoImporter
     End Sub
 
     ''' <summary>
-    ''' One file waiting to be imported. OrignalSourceFile True marks the user's own file, which
+    ''' One file waiting to be imported. OriginalSourceFile True marks the user's own file, which
     ''' cleanup must not delete.
     ''' </summary>
     Public Class TempConvertedFile
         Property FullPath() As String = String.Empty
-        Property OrignalSourceFile() As Boolean = False
+        Property OriginalSourceFile() As Boolean = False
     End Class
 End Class

@@ -63,11 +63,11 @@ Public Class VideoImporterToCLK
 
                         ' Flagged as original so that the cleanup in Finally leaves the user's
                         ' file in place.
-                        Dim orignalSourceFile As New TempConvertedFile
-                        orignalSourceFile.FullPath = currentSourceVideoFile
-                        orignalSourceFile.OrignalSourceFile = True
+                        Dim originalSourceFile As New TempConvertedFile
+                        originalSourceFile.FullPath = currentSourceVideoFile
+                        originalSourceFile.OriginalSourceFile = True
 
-                        tempImportingFiles.Add(orignalSourceFile)
+                        tempImportingFiles.Add(originalSourceFile)
                     Else
                         If Not (_progressForm Is Nothing) Then
                             _progressForm.UpdateMessage(String.Format("Transcoding video... ({0}/{1})", index + 1, _sourceFileList.Count))
@@ -94,7 +94,7 @@ Public Class VideoImporterToCLK
 
                         Dim transcodedFile As New TempConvertedFile
                         transcodedFile.FullPath = ppgFile
-                        transcodedFile.OrignalSourceFile = False
+                        transcodedFile.OriginalSourceFile = False
 
                         tempImportingFiles.Add(transcodedFile)
                     End If
@@ -144,7 +144,7 @@ Public Class VideoImporterToCLK
 
             'Remove all converted temporary files...
             If (Not tempImportingFiles Is Nothing) AndAlso (tempImportingFiles.Count > 0) Then
-                For Each importedFile In tempImportingFiles.Where(Function(tcf) Not tcf.OrignalSourceFile).Select(Function(tcf) tcf.FullPath)
+                For Each importedFile In tempImportingFiles.Where(Function(tcf) Not tcf.OriginalSourceFile).Select(Function(tcf) tcf.FullPath)
                     VideoImporter.DeleteTempFiles(importedFile)
                 Next
             End If

@@ -74,7 +74,7 @@ Public Class VideoImporterToLibrary
                         conFile.FullPath = sourceFile
                         ' Marked as original, so the cleanup in Finally never deletes the user's
                         ' own file.
-                        conFile.OrignalSourceFile = True
+                        conFile.OriginalSourceFile = True
                         transcodeFileList.Add(conFile)
                     Else
                         If _progressForm IsNot Nothing Then
@@ -84,7 +84,7 @@ Public Class VideoImporterToLibrary
                         If TranscodeVideo(sourceFile, videoFileName, errorDescription) Then
                             Dim convertedFile As New TempConvertedFile
                             convertedFile.FullPath = videoFileName
-                            convertedFile.OrignalSourceFile = False
+                            convertedFile.OriginalSourceFile = False
                             transcodeFileList.Add(convertedFile)
                         Else
                             ' Files converted before this one stay in transcodeFileList, so
@@ -150,7 +150,7 @@ Public Class VideoImporterToLibrary
             End If
             ' Runs on every exit, and deletes only files created by conversion.
             If transcodeFileList IsNot Nothing AndAlso transcodeFileList.Count > 0 Then
-                For Each filePath In (From tcf As TempConvertedFile In transcodeFileList Where tcf.OrignalSourceFile = False Select tcf.FullPath)
+                For Each filePath In (From tcf As TempConvertedFile In transcodeFileList Where tcf.OriginalSourceFile = False Select tcf.FullPath)
                     DeleteTempFiles(filePath)
                 Next
             End If

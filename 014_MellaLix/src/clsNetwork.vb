@@ -111,7 +111,7 @@ Public Class clsNetwork
     Private Declare Function WNetCloseEnum Lib "mpr.dll" (ByVal hEnum As Integer) As Integer
     Private Declare Function CopyPointer2String Lib "kernel32" Alias "lstrcpyA" (ByVal NewString As String, ByVal OldString As Integer) As Integer
 
-    Public Sub Initalise()
+    Public Sub Initialise()
         StartEnum()
         GetServerList()
         RaiseEvent NetworkSearchComplete(Me)

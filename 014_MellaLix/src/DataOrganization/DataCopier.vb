@@ -146,7 +146,7 @@ Friend Class DataCopier
         For Each pair As DataStatePair In CopyList
             If TypeOf pair.Source Is FenviNor.CvCategory Then
                 Dim sourceCategory As FenviNor.CvCategory = pair.Source
-                CopyCateogry(sourceCategory, pair.Destination, copyListWithIndex)
+                CopyCategory(sourceCategory, pair.Destination, copyListWithIndex)
             End If
         Next
 
@@ -194,7 +194,7 @@ Friend Class DataCopier
         Return newCat
     End Function
 
-    Private Function CopyCateogry(ByVal sourceCategory As FenviNor.CvCategory, _
+    Private Function CopyCategory(ByVal sourceCategory As FenviNor.CvCategory, _
                                   ByVal destinationCategory As FenviNor.CvCategory, _
                                   ByVal copyListWithIndex As Dictionary(Of Object, FenviNor.CvCategory)) As FenviNor.CvCategory
         Dim displayer As IProgressDisplayer = GetDisplayer(Of IProgressDisplayer)()
@@ -223,7 +223,7 @@ Friend Class DataCopier
         If Not (sourceCategory.Children Is Nothing) Then
             For Each childCat As FenviNor.CvCategory In sourceCategory.Children
                 If Not copyListWithIndex.ContainsKey(childCat) Then
-                    CopyCateogry(childCat, newCategory, copyListWithIndex)
+                    CopyCategory(childCat, newCategory, copyListWithIndex)
                 End If
             Next
         End If
