@@ -1,4 +1,0 @@
-Partial Class AccessManagerForm
-    Inherits System.Windows.Forms.Form
-
-End Class
