@@ -6,7 +6,7 @@ Public Class ConvertChapter
     ''' Joins with SEPERATE_CHAR, e.g. {"a","b"} gives "a@~!#b". A chapter containing "@~!#" splits
     ''' into extra entries when read back.
     ''' </summary>
-    Public Shared Function ConvertChpatersToString(ByVal chapters As String()) As String
+    Public Shared Function ConvertChaptersToString(ByVal chapters As String()) As String
         If chapters Is Nothing Then
             Throw New ArgumentException("chapters can't be nothing!")
         End If

@@ -118,7 +118,7 @@ Public Class DvbtTeletextDecoder
       index = GetSameSplicePoints(spList) '' find the index of the equivalent splice points
       ' GetSameSplicePoints has already removed the duplicate point, and the matching chapter is
       ' dropped here. Passing -1 does nothing, so the call needs no guard.
-      ShiftDisiredChapters(index) ' if the index is valid, shift the _disire chapters array 
+      ShiftDesiredChapters(index) ' if the index is valid, shift the _disire chapters array 
     Loop While index <> -1
 
     _adjustedSplicePoints = spList.ToArray(GetType(Long))
@@ -1006,7 +1006,7 @@ Public Class DvbtTeletextDecoder
   ''' </summary>
   ''' <param name="startIndex">The valid starting index of the shift operation.</param>
   ''' <remarks></remarks>
-  Private Sub ShiftDisiredChapters(ByVal startIndex As Integer)
+  Private Sub ShiftDesiredChapters(ByVal startIndex As Integer)
     Dim temDisChapList As ArrayList
     If Not IsNothing(_desiredChapters) Then
       ' it should contain at least 2 elements to perform the shift operation

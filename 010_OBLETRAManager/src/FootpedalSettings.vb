@@ -84,7 +84,7 @@ Public Class FootpedalSettings
     End Sub
 
     Private Sub lblQuickJumpFreq_MouseLeave(ByVal sender As Object, ByVal e As System.EventArgs) Handles lblQuickJumpFreq.MouseLeave
-        HideBallonTooltip(CType(sender, Control))
+        HideBalloonTooltip(CType(sender, Control))
     End Sub
 
     Private Sub TextBoxQuickJumpPeriod_MouseHover(ByVal sender As Object, ByVal e As System.EventArgs) Handles TextBoxQuickJumpPeriod.MouseHover
@@ -92,7 +92,7 @@ Public Class FootpedalSettings
     End Sub
 
     Private Sub TextBoxQuickJumpPeriod_MouseLeave(ByVal sender As Object, ByVal e As System.EventArgs) Handles TextBoxQuickJumpPeriod.MouseLeave
-        HideBallonTooltip(CType(sender, Control))
+        HideBalloonTooltip(CType(sender, Control))
     End Sub
 
     Private Sub lblRewindPauseFreq_MouseHover(ByVal sender As Object, ByVal e As System.EventArgs) Handles lblRewindPauseFreq.MouseHover
@@ -100,7 +100,7 @@ Public Class FootpedalSettings
     End Sub
 
     Private Sub lblRewindPauseFreq_MouseLeave(ByVal sender As Object, ByVal e As System.EventArgs) Handles lblRewindPauseFreq.MouseLeave
-        HideBallonTooltip(CType(sender, Control))
+        HideBalloonTooltip(CType(sender, Control))
     End Sub
 
     Private Sub TextBoxRewindPausePeriod_MouseHover(ByVal sender As Object, ByVal e As System.EventArgs) Handles TextBoxRewindPausePeriod.MouseHover
@@ -108,7 +108,7 @@ Public Class FootpedalSettings
     End Sub
 
     Private Sub TextBoxRewindPausePeriod_MouseLeave(ByVal sender As Object, ByVal e As System.EventArgs) Handles TextBoxRewindPausePeriod.MouseLeave
-        HideBallonTooltip(CType(sender, Control))
+        HideBalloonTooltip(CType(sender, Control))
     End Sub
 
     Private Sub lblPlayPeriod_MouseHover(ByVal sender As Object, ByVal e As System.EventArgs) Handles lblPlayPeriod.MouseHover
@@ -116,7 +116,7 @@ Public Class FootpedalSettings
     End Sub
 
     Private Sub lblPlayPeriod_MouseLeave(ByVal sender As Object, ByVal e As System.EventArgs) Handles lblPlayPeriod.MouseLeave
-        HideBallonTooltip(CType(sender, Control))
+        HideBalloonTooltip(CType(sender, Control))
     End Sub
 
     Private Sub TextBoxPlayPeriod_MouseHover(ByVal sender As Object, ByVal e As System.EventArgs) Handles TextBoxPlayPeriod.MouseHover
@@ -124,7 +124,7 @@ Public Class FootpedalSettings
     End Sub
 
     Private Sub TextBoxPlayPeriod_MouseLeave(ByVal sender As Object, ByVal e As System.EventArgs) Handles TextBoxPlayPeriod.MouseLeave
-        HideBallonTooltip(CType(sender, Control))
+        HideBalloonTooltip(CType(sender, Control))
     End Sub
 
     ''' <summary>
@@ -141,7 +141,7 @@ Public Class FootpedalSettings
                                            " the selected cursor forwards (right pedal) or backwards (left pedal) -" & vbCrLf & _
                                            "Maximum value of {0} seconds. Minimum value of {1} seconds.", MaximumQuickJumpPeriod, MinimumQuickJumpPeriod)
             ' The tip is built and shown before the old one is destroyed. If showing throws, the
-            ' old tip stays in Tag for HideBallonTooltip.
+            ' old tip stays in Tag for HideBalloonTooltip.
             objTip.CreateToolTip(ctrl.Handle.ToInt32)
             objTip.Show(ctrl.Left, ctrl.Top, Me.Handle.ToInt32)
             If Not IsNothing(ctrl.Tag) Then
@@ -202,7 +202,7 @@ Public Class FootpedalSettings
     ''' Destroys the tip stored in Tag but leaves the reference there. If Tag holds something that
     ''' is not a CBalloonToolTip, the cast throws and the exception is swallowed.
     ''' </summary>
-    Private Sub HideBallonTooltip(ByVal ctrl As Control)
+    Private Sub HideBalloonTooltip(ByVal ctrl As Control)
         Try
             Dim objTip As CBalloonToolTip = ctrl.Tag
             If Not IsNothing(objTip) Then

@@ -506,7 +506,7 @@ Partial Public Class MainForm
             AppendText(xmlDoc, edit, "EditStatus", CInt(VideoEditingStatus.NotImported).ToString())
             AppendText(xmlDoc, edit, "Error", "")
             AppendText(xmlDoc, edit, "ShowSubmitIcon", "0")
-            AddChaptersXmlElement(xmlDoc, edit, ConvertChapter.ConvertChpatersToString(chapters))
+            AddChaptersXmlElement(xmlDoc, edit, ConvertChapter.ConvertChaptersToString(chapters))
             Dim chapterNodes = edit.SelectNodes("chapters/chapter")
             For i As Integer = 0 To chapterNodes.Count - 1
                 CType(chapterNodes(i), XmlElement).SetAttribute("customNamed", (renamedChapters IsNot Nothing AndAlso i < renamedChapters.Length AndAlso renamedChapters(i)).ToString())

@@ -1022,7 +1022,7 @@ Partial Public Class MainForm
     ''' <summary>
     ''' Returns True only when more than two entries are True, i.e. three or more chapters.
     ''' </summary>
-    Private Function AreMultipleChatpersSelected(ByVal desiredChapters() As Boolean) As Boolean
+    Private Function AreMultipleChaptersSelected(ByVal desiredChapters() As Boolean) As Boolean
         Dim cc As Integer = 0
 
         For Each chap As Boolean In desiredChapters

@@ -519,7 +519,7 @@ Partial Public Class MainForm
     End Function
 
     'extract the binary file i.e. dll or ax file from assembly resources
-    Private Sub ExtractBinaryFileFromResourece(ByVal binaryFileName As String, ByVal destFolder As String, ByVal projectNameSpace As String, ByVal extractedFileVersion As String)
+    Private Sub ExtractBinaryFileFromResource(ByVal binaryFileName As String, ByVal destFolder As String, ByVal projectNameSpace As String, ByVal extractedFileVersion As String)
         LnLog("Start to extract " & binaryFileName & "...")
 
         Dim bytesRead As Integer = 0, tempFilePath As String = "", destFilePath As String = "", fileNameLocatedInAssembly As String = ""

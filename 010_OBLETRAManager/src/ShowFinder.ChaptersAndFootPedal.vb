@@ -50,14 +50,14 @@ Partial Public Class ShowFinder
         ' When playing, the first toggle stops playback so the seek happens paused. The toggle
         ' after the seek then runs whether or not playback was on.
         If player.State = VelreZa.PlayerState.Playing Then
-            PlayerToggoleStateChange(True)
+            PlayerToggleStateChange(True)
         End If
         Me.showBarBtn.Focus()
         ' This is an offset from the current position, not an absolute time. It is negative when
         ' the chapter starts before the current position.
         Dim ticks As Long = chapter.StartTime.Ticks - player.CurrentPositionIn100NanoSec
         NavigateOnGreenbar(ticks, True)
-        PlayerToggoleStateChange(True)
+        PlayerToggleStateChange(True)
         ChaptersListView1.ListView.Focus()
     End Sub
 
@@ -215,7 +215,7 @@ Partial Public Class ShowFinder
             '      <=> uiController.arrSplicePointRefTimes([(LeadingChapterIndex) : (LastChapterIndex)]
             For i As Integer = LastChapterIndex To LeadingChapterIndex + 1 Step -1
                 Dim label As Label = Me.splicePointLabels(i - 1)
-                RemoveASplictPointLabel(label)
+                RemoveASplicePointLabel(label)
                 selectedSplicePointLabels.Remove(label)
             Next
             ' After any merge, chapter 0 is re-enabled and loses its custom and virtual name.
@@ -654,7 +654,7 @@ Partial Public Class ShowFinder
                     End If
 
                     currentFrames = CType(navigateFrameList.Item(8), Bitmap())
-                    ResetNavigationIconsPostion()
+                    ResetNavigationIconsPosition()
                     imageIndex = 0
                     fadedIn = False
                     StartFadeinTimer()
@@ -726,7 +726,7 @@ Partial Public Class ShowFinder
                 ElseIf fPedal.RewindPressed Then
                     StartPlayWhileNavigate()
                 ElseIf Not IsPlayerPlaying() Then
-                    PlayerToggoleStateChange(True)
+                    PlayerToggleStateChange(True)
                 End If
                 ' The status bits are set with Or on press and flipped with Xor on release, so
                 ' every release must follow a recorded press of the same button.
@@ -779,7 +779,7 @@ Partial Public Class ShowFinder
             ' only one of them drives the player.
             WaitForPlayWhileNavigateToComplete(False)
             If IsPlayerPlaying() Then
-                PlayerToggoleStateChange(True)
+                PlayerToggleStateChange(True)
             End If
 
             If e.button.IsRewind Then
@@ -799,7 +799,7 @@ Partial Public Class ShowFinder
                 ' Seeking is forced to the current position so the player pauses and refreshes
                 ' before playback toggles.
                 UpdateCVPlayerCurrentPosition(player.CurrentPositionIn100NanoSec, editButton, True)
-                PlayerToggoleStateChange(True)
+                PlayerToggleStateChange(True)
             ElseIf fpc.IsFootPedalFF(Me.mFootPedalStatus) Then
                 NavigateOn(editButton, ReadFootpedalQuickJumpPeriod)
                 StartPlayWhileNavigate()

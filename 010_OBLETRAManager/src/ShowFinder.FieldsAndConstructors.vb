@@ -173,7 +173,7 @@ Partial Public Class ShowFinder
             strSubChannel = strSubChannel.Trim()
             txtSource.Text = strSubChannel
             cntAction = CurrentAction.None
-            ResetNavigationIconsPostion()
+            ResetNavigationIconsPosition()
             ' The 8 is only the starting capacity. The list grows as frames are added.
             navigateFrameList = New ArrayList(8)
             lpEpgInfo = New EPG()
@@ -247,7 +247,7 @@ Partial Public Class ShowFinder
             txtDescription.Text = lpTcqTag.Description
             txtProductionYear.Text = lpTcqTag.ProductionYear
             cntAction = CurrentAction.None
-            ResetNavigationIconsPostion()
+            ResetNavigationIconsPosition()
             navigateFrameList = New ArrayList(8)
             lpEpgInfo = New EPG()
             showID = lpTcqTag.ID

@@ -542,11 +542,11 @@ Partial Public Class ShowFinder
         Public Sub HandleChapterChanged(ByVal e As MediaChapterEventArgs) Implements IMediaEditListener.HandleChapterChanged
             Select Case e.PropertyName
                 Case "Enabled"
-                    SwichSliderBar(e.Chapter)
+                    SwitchSliderBar(e.Chapter)
             End Select
         End Sub
 
-        Private Sub SwichSliderBar(ByVal chapter As MediaChapter)
+        Private Sub SwitchSliderBar(ByVal chapter As MediaChapter)
             If _switching Then Exit Sub
             _switching = True
             Try
@@ -641,7 +641,7 @@ Partial Public Class ShowFinder
         Public dwTimeout As UInt32
     End Structure
 
-    Private Sub ResetNavigationIconsPostion()
+    Private Sub ResetNavigationIconsPosition()
         navigatePicLocationY = 246
     End Sub
 

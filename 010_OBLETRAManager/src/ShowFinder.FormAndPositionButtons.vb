@@ -260,7 +260,7 @@ Partial Public Class ShowFinder
     End Sub
 
     Private Sub btnLeftPosition_MouseLeave(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnLeftPosition.MouseLeave
-        HideBallonTooltip(CType(sender, Control))
+        HideBalloonTooltip(CType(sender, Control))
     End Sub
 
     Private Sub btnLeftPosition_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles btnLeftPosition.MouseMove
@@ -394,7 +394,7 @@ Partial Public Class ShowFinder
                     If player.CurrentPositionIn100NanoSec = Me.VideoDuration Then
                         Exit Select
                     End If
-                    PlayerToggoleStateChange(True)
+                    PlayerToggleStateChange(True)
                     If player.State = 2 Then
                         ' A half-second step and its reverse land back on the same position. Near
                         ' the end, the backward step goes first so the pair does not step past the
@@ -463,7 +463,7 @@ Partial Public Class ShowFinder
             cntAction = CurrentAction.NavigateOrangeBar
             ' If the player is in state 0, it is toggled before the orange bar timer starts.
             If (player.State = 0) Then
-                PlayerToggoleStateChange(True)
+                PlayerToggleStateChange(True)
             End If
 
             ButtonClicked = ButtonClickStatus.LeftButtonClicked
@@ -523,7 +523,7 @@ Partial Public Class ShowFinder
                         Exit Select
                     End If
 
-                    PlayerToggoleStateChange(True)
+                    PlayerToggleStateChange(True)
                     If player.State = 2 Then
                         If Not IsPlayerCurrentPositionNearEnd() Then
                             NavigateOnOrangebarRight(5000000L, True)
@@ -667,7 +667,7 @@ Partial Public Class ShowFinder
     End Sub
 
     Private Sub btnRightPosition_MouseLeave(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnRightPosition.MouseLeave
-        HideBallonTooltip(CType(sender, Control))
+        HideBalloonTooltip(CType(sender, Control))
     End Sub
 
     Private Sub OnMouseDownRightOrangeButton(ByVal checkSplicePoints As Boolean)
@@ -679,7 +679,7 @@ Partial Public Class ShowFinder
             End If
 
             If (player.State = 0) Then
-                PlayerToggoleStateChange(True)
+                PlayerToggleStateChange(True)
             End If
             ButtonClicked = ButtonClickStatus.RightButtonClicked
 
@@ -750,7 +750,7 @@ Partial Public Class ShowFinder
                     If player.CurrentPositionIn100NanoSec = Me.VideoDuration Then
                         Exit Select
                     End If
-                    PlayerToggoleStateChange(True)
+                    PlayerToggleStateChange(True)
                     If player.State = 2 Then
                         If Not IsPlayerCurrentPositionNearEnd() Then
                             NavigateOnGreenbar(5000000L, True)

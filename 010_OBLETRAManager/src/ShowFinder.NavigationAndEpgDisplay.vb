@@ -43,14 +43,14 @@ Partial Public Class ShowFinder
     '******************************************************** 
     'Purpose:   Play/Pause button click  
     '********************************************************
-    Private Sub PlayerToggoleStateChange(Optional ByVal showIcon As Boolean = True)
+    Private Sub PlayerToggleStateChange(Optional ByVal showIcon As Boolean = True)
         Try
             ' When playing, this pauses and commits the point of whichever orange button is
             ' active. When paused, it checks the bounds below and then resumes. The showIcon flag
             ' only affects the resume branch.
             If player.State = PlayerState.Playing Then  'current state - play
                 currentFrames = CType(navigateFrameList.Item(9), Bitmap())
-                ResetNavigationIconsPostion()
+                ResetNavigationIconsPosition()
                 imageIndex = 0
                 fadedIn = False
                 StartFadeinTimer()
@@ -92,7 +92,7 @@ Partial Public Class ShowFinder
 
                 If showIcon Then
                     currentFrames = CType(navigateFrameList.Item(8), Bitmap())
-                    ResetNavigationIconsPostion()
+                    ResetNavigationIconsPosition()
                     imageIndex = 0
                     fadedIn = False
                     StartFadeinTimer()
@@ -194,7 +194,7 @@ Partial Public Class ShowFinder
         Try
             Dim CurrentPlayerState As PlayerState = player.State
 
-            ResetNavigationIconsPostion()
+            ResetNavigationIconsPosition()
             imageIndex = 0
             fadedIn = False
             ' When isRelativeToCurrentPos is False, newValue is an absolute tick position. The
@@ -232,9 +232,9 @@ Partial Public Class ShowFinder
                 InsertSelectedChapter(268)
             End If
             ' This uses the state captured before the seek, so playback that was running is handed
-            ' back to PlayerToggoleStateChange.
+            ' back to PlayerToggleStateChange.
             If CurrentPlayerState = PlayerState.Playing Then
-                PlayerToggoleStateChange(False)
+                PlayerToggleStateChange(False)
             End If
             Me.Update()
         Catch ex As Exception
@@ -249,7 +249,7 @@ Partial Public Class ShowFinder
         Try
             Dim CurrentPlayerState As PlayerState = player.State
 
-            ResetNavigationIconsPostion()
+            ResetNavigationIconsPosition()
             imageIndex = 0
             fadedIn = False
             If isRelativeToCurrentPos Then
@@ -278,7 +278,7 @@ Partial Public Class ShowFinder
                 InsertSelectedChapter(268)
             End If
             If CurrentPlayerState = PlayerState.Playing Then
-                PlayerToggoleStateChange(False)
+                PlayerToggleStateChange(False)
             End If
             Me.Update()
         Catch ex As Exception
@@ -296,7 +296,7 @@ Partial Public Class ShowFinder
             Try
                 Dim CurrentPlayerState As PlayerState = player.State
 
-                ResetNavigationIconsPostion()
+                ResetNavigationIconsPosition()
                 imageIndex = 0
                 fadedIn = False
                 If isRelativeToCurrentPos Then
@@ -331,7 +331,7 @@ Partial Public Class ShowFinder
                 UpdateShowBarButtonLeftPosition(leftPos)
                 UpdateShowBarDisplayTime()
                 If CurrentPlayerState = PlayerState.Playing Then
-                    PlayerToggoleStateChange(False)
+                    PlayerToggleStateChange(False)
                 End If
             Catch ex As Exception
                 LogException(ex)

@@ -33,7 +33,7 @@ Partial Public Class ShowFinder
                 Return
             End If
             If player.State = PlayerState.Playing Then
-                PlayerToggoleStateChange(True)
+                PlayerToggleStateChange(True)
             End If
             tmpMouseX1 = Cursor.Position.X
             tmpMouseY1 = Cursor.Position.Y
@@ -107,7 +107,7 @@ Partial Public Class ShowFinder
 
 
     Private Sub showBarBtn_MouseLeave(sender As Object, e As EventArgs) Handles showBarBtn.MouseLeave
-        HideBallonTooltip(GreenbarTooltip)
+        HideBalloonTooltip(GreenbarTooltip)
     End Sub
     Private Sub showBarBtn_MouseHover(sender As Object, e As EventArgs) Handles showBarBtn.MouseHover
         ShowToolTipGreenbar(sender, showBar_TOP)
@@ -247,7 +247,7 @@ Partial Public Class ShowFinder
     End Sub
 
     Private Sub pbDuration_MouseLeave(sender As Object, e As EventArgs) Handles pbDuration.MouseLeave
-        HideBallonTooltip(GreenbarTooltip)
+        HideBalloonTooltip(GreenbarTooltip)
     End Sub
 
     Private Sub pbDuration_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles pbDuration.Paint
@@ -367,7 +367,7 @@ Partial Public Class ShowFinder
                 ' means the loop ends when the selection is empty.
                 While (selectedSplicePointLabels.Count > 0)
                     Dim lbl As Label = selectedSplicePointLabels(0)
-                    RemoveASplictPointLabel(lbl)
+                    RemoveASplicePointLabel(lbl)
                     selectedSplicePointLabels.Remove(lbl)
 
                 End While
@@ -398,7 +398,7 @@ Partial Public Class ShowFinder
     End Sub
 
     Private Sub SelectedSection_MouseLeave(sender As Object, e As EventArgs)
-        HideBallonTooltip(GreenbarTooltip)
+        HideBalloonTooltip(GreenbarTooltip)
     End Sub
 
 #End Region
@@ -468,7 +468,7 @@ Partial Public Class ShowFinder
     End Sub
 
     Private Sub orangebarPictureBox_MouseLeave(sender As Object, e As EventArgs) Handles orangebarPictureBox.MouseLeave
-        HideBallonTooltip(CType(sender, Control))
+        HideBalloonTooltip(CType(sender, Control))
     End Sub
 
     Private Sub orangebarPictureBox_Click(sender As Object, e As EventArgs) Handles orangebarPictureBox.Click

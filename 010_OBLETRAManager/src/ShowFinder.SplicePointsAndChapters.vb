@@ -316,7 +316,7 @@ Partial Public Class ShowFinder
         End Try
     End Sub
 
-    Private Sub RemoveASplictPointLabel(ByVal lb As Label)
+    Private Sub RemoveASplicePointLabel(ByVal lb As Label)
         Try
             Dim i As Integer = 0
             Dim i2 As Integer = -1
@@ -669,7 +669,7 @@ Partial Public Class ShowFinder
             Me.selectedChapters.Clear()
 
             While Me.splicePointLabels.Count > 0
-                RemoveASplictPointLabel(Me.splicePointLabels(0))
+                RemoveASplicePointLabel(Me.splicePointLabels(0))
             End While
             Me.splicePointLabels.Clear()
 

@@ -81,7 +81,7 @@ Partial Public Class ShowFinder
         ' Character 13 is Enter, which hides the hint and then runs the same path as the Go
         ' button.
         If Asc(e.KeyChar) = 13 Then
-            HideBallonTooltip(CType(sender, Control))
+            HideBalloonTooltip(CType(sender, Control))
             pbGoToTime_Click(pbGoToTime, Nothing)
         End If
 
@@ -94,7 +94,7 @@ Partial Public Class ShowFinder
 
 
     Private Sub txtBoxTimePoint_MouseLeave(ByVal sender As Object, ByVal e As EventArgs) Handles txtBoxTimePoint.MouseLeave
-        HideBallonTooltip(CType(sender, Control))
+        HideBalloonTooltip(CType(sender, Control))
     End Sub
 
     Private Sub orangebarTimer_Elapsed(ByVal sender As Object, ByVal e As System.Timers.ElapsedEventArgs) Handles orangebarTimer.Elapsed
@@ -563,7 +563,7 @@ Partial Public Class ShowFinder
 
     End Sub
 
-    Private Sub HideBallonTooltip(ByVal tt As CBalloonToolTip)
+    Private Sub HideBalloonTooltip(ByVal tt As CBalloonToolTip)
 
         Try
             If IsNothing(tt) = False Then
@@ -574,7 +574,7 @@ Partial Public Class ShowFinder
         End Try
     End Sub
 
-    Private Sub HideBallonTooltip(ByVal ctrl As Control)
+    Private Sub HideBalloonTooltip(ByVal ctrl As Control)
 
         Try
             ' The Tag must hold a CBalloonToolTip; any other value throws and is logged.

@@ -1429,7 +1429,7 @@ Public Class SmoothStreamingPlayer
         Catch ex As Exception
         End Try
     End Sub
-    Private Sub HideBallonTooltip(ByVal ctrl As Control)
+    Private Sub HideBalloonTooltip(ByVal ctrl As Control)
         Try
             Dim tt As CBalloonToolTip = ctrl.Tag
             If Not IsNothing(tt) Then
