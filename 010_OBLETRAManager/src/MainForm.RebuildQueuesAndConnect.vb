@@ -81,8 +81,8 @@ Partial Public Class MainForm
                                 Dim dummy3 As Boolean = titleAt.Name.Equals("Title")
                                 ' Attributes three and four hold the start and end times as
                                 ' DateTime tick counts.
-                                Dim recodStarTimeBinaryTicks As Long = Convert.ToInt64(CType(TagAttributeCollectionTmp.Item(2), Xml.XmlAttribute).Value)
-                                Dim recordStartTime As Date = New DateTime(recodStarTimeBinaryTicks)
+                                Dim recordStartTimeBinaryTicks As Long = Convert.ToInt64(CType(TagAttributeCollectionTmp.Item(2), Xml.XmlAttribute).Value)
+                                Dim recordStartTime As Date = New DateTime(recordStartTimeBinaryTicks)
                                 Dim recordEndTimeBinaryTicks As Long = Convert.ToInt64(CType(TagAttributeCollectionTmp.Item(3), Xml.XmlAttribute).Value)
                                 Dim recordEndTime As Date = New DateTime(recordEndTimeBinaryTicks)
                                 Dim earlyEndRec As Boolean = False

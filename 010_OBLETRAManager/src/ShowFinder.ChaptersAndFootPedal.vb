@@ -241,9 +241,9 @@ Partial Public Class ShowFinder
         ' New splice points needed are Ceiling(duration / range) - 1, added to the existing count.
         ' A 25-minute chapter with a 10-minute range needs Ceiling(2.5) - 1 = 2 more, so one
         ' existing chapter makes 3.
-        Dim chanpterCount As Integer = CInt(Ceiling(chapterDuration.TotalSeconds / range.TotalSeconds) - 1 + Controller.Media.Chapters.Count) ' total chapters needed.
+        Dim chapterCount As Integer = CInt(Ceiling(chapterDuration.TotalSeconds / range.TotalSeconds) - 1 + Controller.Media.Chapters.Count) ' total chapters needed.
 
-        If (chanpterCount <= 50) Then
+        If (chapterCount <= 50) Then
             Dim InsertIndex = 0
             ' Insert positions shift by one when Media.StartTime is not zero; LoadChapterization
             ' uses the same offset.

@@ -452,9 +452,9 @@ Partial Public Class ShowFinder
     Private Sub UpdateDABEPGSelection()
         Dim startTime As DateTime = Nothing
         Dim endTime As DateTime = Nothing
-        Dim selectedPrograme As DABEPGMap = CType(Me.cmbTitle.SelectedItem, DABEPGMap)
-        startTime = selectedPrograme.EPGObj.EPGStartTime
-        endTime = selectedPrograme.EPGObj.EPGStopTime
+        Dim selectedProgramme As DABEPGMap = CType(Me.cmbTitle.SelectedItem, DABEPGMap)
+        startTime = selectedProgramme.EPGObj.EPGStartTime
+        endTime = selectedProgramme.EPGObj.EPGStopTime
 
         ' Offsets from the recording start are taken in UTC ticks, so a clock change inside the
         ' recording does not shift them.
