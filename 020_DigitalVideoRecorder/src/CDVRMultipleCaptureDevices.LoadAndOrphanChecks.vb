@@ -239,9 +239,9 @@ Partial Public Class CDVRMultipleCaptureDevices
                         If String.IsNullOrEmpty(Colossus2Check) OrElse Not Colossus2Check.Equals("1") Then
                             RegistryEditor.Instance().Write("Colossus2Check", "1")
 
-                            Dim sWarningMesage As String = "HDMI connections support High Definition Copy Protection (HDCP), as such devices connected to the Colossus 2 cards via HDMI, and that support HDCP, will be not display copy protected content." & vbCrLf & vbCrLf
+                            Dim sWarningMessage As String = "HDMI connections support High Definition Copy Protection (HDCP), as such devices connected to the Colossus 2 cards via HDMI, and that support HDCP, will be not display copy protected content." & vbCrLf & vbCrLf
 
-                            MsgBox(sWarningMesage, MsgBoxStyle.Information, "ElvaRia Digital Video Recorder")
+                            MsgBox(sWarningMessage, MsgBoxStyle.Information, "ElvaRia Digital Video Recorder")
 
                         End If
                     End If

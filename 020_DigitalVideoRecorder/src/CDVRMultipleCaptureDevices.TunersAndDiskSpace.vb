@@ -296,8 +296,8 @@ Partial Public Class CDVRMultipleCaptureDevices
         Return False
     End Function
 
-    Private Function GetDVRMetadataFileList(ByVal otuputFileNamWithExtension As String, ByVal isExternalFile As Boolean) As IList(Of FileInfo)
-        Dim outputFileNameNoExt As String = Path.GetFileNameWithoutExtension(otuputFileNamWithExtension)
+    Private Function GetDVRMetadataFileList(ByVal outputFileNameWithExtension As String, ByVal isExternalFile As Boolean) As IList(Of FileInfo)
+        Dim outputFileNameNoExt As String = Path.GetFileNameWithoutExtension(outputFileNameWithExtension)
         Dim fileList As New List(Of FileInfo)
 
         ' Sidecar files are named after the output file without its extension, for example
@@ -309,7 +309,7 @@ Partial Public Class CDVRMultipleCaptureDevices
 
         If (isExternalFile) Then
             ' The .inx name keeps the full file name, for example "show.wmv.inx".
-            fileList.Add(New FileInfo(Path.Combine(Me.GetDVRCaptureFolder, Path.GetFileName(otuputFileNamWithExtension) & ".inx")))
+            fileList.Add(New FileInfo(Path.Combine(Me.GetDVRCaptureFolder, Path.GetFileName(outputFileNameWithExtension) & ".inx")))
         End If
 
         ' Numbered copies such as "show(1).add" are also collected.

@@ -197,7 +197,7 @@ Public Class DVRListView
     ''' <param name="bShow">Whether to show the bar.</param>
     ''' <returns>A value indicating success or failure.</returns>
     ''' <remarks></remarks>
-    Public Function ShowViticalScrollBar(ByVal bShow As Boolean) As Boolean
+    Public Function ShowVerticalScrollBar(ByVal bShow As Boolean) As Boolean
         ' SB_VERT (1) selects the vertical bar. The return value is ShowScrollBar's success
         ' flag.
         Return ShowScrollBar(Me.Handle, DVRListView.SB_VERT, bShow)

@@ -651,10 +651,10 @@ Public Class DVRVideoTranscoder
 
                 If targetSubtitleDocs IsNot Nothing Then
                     ' Enumerate enabled segments
-                    Dim enabledSegements As IEnumerable(Of Boolean) = segments.Where(Function(seg) seg)
+                    Dim enabledSegments As IEnumerable(Of Boolean) = segments.Where(Function(seg) seg)
                     ' The result has one slot per enabled segment, matching the converter's output
                     ' files.
-                    subtitleProcessedFiles = New String(enabledSegements.Count - 1) {}
+                    subtitleProcessedFiles = New String(enabledSegments.Count - 1) {}
 
                     Dim enabledSegIndex As Integer = 0
                     For i As Integer = 0 To segments.Length - 1
