@@ -13,7 +13,7 @@ Friend Class CvPlaybackControl
         Private intNavigationSpeedScale As Int32 = 10
 
         ''' <summary>
-        ''' Starts at 3, the same value ResetNavigationAccurary restores.
+        ''' Starts at 3, the same value ResetNavigationAccuracy restores.
         ''' </summary>
         Friend Sub New()
             intNaviAccuracy = 3
@@ -47,12 +47,12 @@ Friend Class CvPlaybackControl
         End Property
 
         Friend Sub Reset()
-            ResetNavigationAccurary()
+            ResetNavigationAccuracy()
             ResetNavigationSpeed()
             ResetNavigationSpeedScale()
         End Sub
 
-        Friend Sub ResetNavigationAccurary()
+        Friend Sub ResetNavigationAccuracy()
             SetNavigationAccuracy(3)
         End Sub
 
