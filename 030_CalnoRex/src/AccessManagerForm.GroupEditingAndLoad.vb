@@ -404,7 +404,7 @@ Partial Public Class AccessManagerForm
         End If
 
         'LDAP Tab
-        IntialiseHostInfo()
+        InitialiseHostInfo()
 
         RefreshCategoriesTree()
 

@@ -183,7 +183,7 @@ Partial Public Class AccessManagerForm
 
     End Sub
 
-    Private Sub IntialiseHostInfo()
+    Private Sub InitialiseHostInfo()
         RefreshHostList()
         If HostComboBox.Items.Count > 0 Then
             HostComboBox.SelectedIndex = 0
