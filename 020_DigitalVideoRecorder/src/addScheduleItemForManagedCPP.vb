@@ -384,7 +384,6 @@ scheduledStopMinuteNumericUpDown.Leave
             Dim stopDateTime As Date = GetStopDateTime(startDateTime)
             Dim coaxChannel As String = Nothing
 
-            ' Bug#76
             ' Add 1 more DateTime comparison: "stopDateTime <= Now"
             If startDateTime >= Now() AndAlso stopDateTime >= Now() AndAlso startDateTime <= stopDateTime Then
                 'ok
@@ -393,7 +392,6 @@ scheduledStopMinuteNumericUpDown.Leave
                 Exit Sub
             End If
 
-            ' Bug#114
             If startDateTime < Now.AddSeconds(5) Then
                 MsgBox("The selected schedule item cannot be added. The start time is too close to current time.", MsgBoxStyle.Information, "ElvaRia Digital Video Recorder")
                 Exit Sub
