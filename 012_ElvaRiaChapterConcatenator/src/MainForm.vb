@@ -176,7 +176,7 @@ Partial Public Class MainForm
 
 #Region " Startup Functions "
 
-    Private Sub Form1_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub MainForm_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         If Not String.IsNullOrEmpty(My.Settings.KbArticle) Then
             _kbArticle = My.Settings.KbArticle
         End If
