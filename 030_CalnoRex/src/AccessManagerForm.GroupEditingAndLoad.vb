@@ -296,7 +296,7 @@ Partial Public Class AccessManagerForm
 
     End Sub
 
-    Private Sub Form1_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub AccessManagerForm_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Try
             ' The connection is opened and closed only to prove the database can be reached. If it
             ' cannot, the form closes before anything else loads.
@@ -569,7 +569,7 @@ Partial Public Class AccessManagerForm
         End If
 
         mappingDataset = New DataSet("Mappings")
-        ' The file is read again here, so it must exist. Form1_Load writes the default file before
+        ' The file is read again here, so it must exist. AccessManagerForm_Load writes the default file before
         ' calling this.
         mappingDataset.ReadXml(CvLibraryServerInfo.ProfileConfigurationFilePath)
         If mappingDataset.Tables.Contains("Mapping") Then

@@ -647,4 +647,4 @@ Partial Public Class AccessManagerForm
 
 #End Region
 
-End Class 'Form1
+End Class

@@ -203,7 +203,7 @@ Partial Public Class AccessManagerForm
         Return escaped.ToString()
     End Function
 
-    Private Sub Form1_Closing(ByVal sender As System.Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
+    Private Sub AccessManagerForm_Closing(ByVal sender As System.Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
 
         Try
             ' Aborting keeps the background directory lookup from running on after the form has
