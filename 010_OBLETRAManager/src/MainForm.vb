@@ -158,7 +158,7 @@ Partial Public Class MainForm
     Private _isStartUpError As Boolean
 
     Private _searchtext As String
-    Private blSeachInResults As Boolean
+    Private blSearchInResults As Boolean
     ''' <summary>
     ''' Stays Nothing until assigned, so callers must check before reading its Length.
     ''' </summary>

@@ -12,7 +12,7 @@ Public Class XPTableProcessMonitor
     Private _sourceRow As Row
     Private _waitHandle As EventWaitHandle
     Private _maximum As Integer = 100
-    Private _minmum As Integer = 0
+    Private _minimum As Integer = 0
     Private _value As Integer = 0
     Private _status As String
 
@@ -39,10 +39,10 @@ Public Class XPTableProcessMonitor
 
     Public Property Minimum() As Integer Implements IProgressMonitor.Minimum
         Get
-            Return _minmum
+            Return _minimum
         End Get
         Set(ByVal value As Integer)
-            _minmum = value
+            _minimum = value
         End Set
     End Property
 
