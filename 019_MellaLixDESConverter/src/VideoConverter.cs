@@ -17,7 +17,7 @@ namespace MellaLix.DESConverter
 	/// <summary>
 	/// Delegate contains any action if the conversion failed.
 	/// </summary>
-	public delegate void FailureHanlder(ApplicationException ae);
+	public delegate void FailureHandler(ApplicationException ae);
 
 	/// <summary>
 	/// VideoConverter is the base wrapper class for video converter.
@@ -37,7 +37,7 @@ namespace MellaLix.DESConverter
 		/// <summary>
 		/// Fires when an unrecoverable failure occurs during rendering
 		/// </summary>
-		public event FailureHanlder OnFailure;
+		public event FailureHandler OnFailure;
 
 		/// <summary>
 		/// The timeline.
