@@ -243,7 +243,7 @@ Public Class CV247Host : Implements IDisposable
 
     Public Sub LoadConfigFile()
         ' config.xml is read only once per host. Later calls reuse the cached object, including
-        ' one already loaded by InitilizeRecordVideoPath.
+        ' one already loaded by InitializeRecordVideoPath.
         If IsNothing(LastConfigObj) Then
             LastConfigObj = CalbeVex.Instance.ReadXmlConfigUtility(New IO.FileInfo(UNCPathToCV247ConfigFile))
         End If
@@ -278,7 +278,7 @@ Public Class CV247Host : Implements IDisposable
 
     End Sub
 
-    Private Sub InitilizeRecordVideoPath()
+    Private Sub InitializeRecordVideoPath()
         ' Without config.xml no capture folders are found. GetValidChannelsNumber is then 0, and
         ' every tuner ID is rejected as out of range.
         If (File.Exists(UNCPathToCV247ConfigFile)) Then
@@ -350,7 +350,7 @@ Public Class CV247Host : Implements IDisposable
         UNCCV247Directory = New DirectoryInfo(Path.Combine("\\", HostIP, "TalmeNex"))
         UNCCV247SubtitleDirectory = New DirectoryInfo(Path.Combine(UNCCV247Directory.FullName, "IndexCache"))
         UNCCV247SubtitleSegmentFile = New FileInfo(Path.Combine(UNCCV247SubtitleDirectory.FullName, "segments"))
-        InitilizeRecordVideoPath()
+        InitializeRecordVideoPath()
     End Sub
 
     Public Sub CheckSharedFoldersAccessible(ByRef errMsg As String)

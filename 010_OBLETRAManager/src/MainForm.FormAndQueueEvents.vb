@@ -85,10 +85,10 @@ Partial Public Class MainForm
             LogException(ex)
         End Try
 
-        gloablTCQueueWatchThread = New Thread(AddressOf MonitorGlobalTCQueueForShows)
-        gloablTCQueueWatchThread.IsBackground = True
-        gloablTCQueueWatchThread.Name = "Conversion queue watch"
-        gloablTCQueueWatchThread.Start()
+        globalTCQueueWatchThread = New Thread(AddressOf MonitorGlobalTCQueueForShows)
+        globalTCQueueWatchThread.IsBackground = True
+        globalTCQueueWatchThread.Name = "Conversion queue watch"
+        globalTCQueueWatchThread.Start()
 
         CV247SpashForm.Instance().HideSplash()
 
@@ -150,7 +150,7 @@ Partial Public Class MainForm
                 .Location = New Point(4, top),
                 .Size = New Size(channelLabelsPanel.Width - 10, 42)}
             sc.ChannelLabel = label
-            sc.SetChannelLebalBackgroundImage(True)
+            sc.SetChannelLabelBackgroundImage(True)
             AddHandler label.MouseClick, AddressOf lblChannel_MouseClick
             channelLabelsPanel.Controls.Add(label)
             top += 46

@@ -342,9 +342,9 @@ Partial Public Class MainForm
                     ' The capture directory is read only when at least eight attributes exist.
                     ' Otherwise the previous capturedPath stays in use.
                     If iAtt.Count >= 8 Then
-                      Dim ndCapureDir As XmlNode = iAtt.Item(7)
-                      If Not String.IsNullOrEmpty(ndCapureDir.Value) Then
-                        capturedPath = System.IO.Path.Combine("\\" & m_obletra.HostIP, ndCapureDir.Value.Substring(3))
+                      Dim ndCaptureDir As XmlNode = iAtt.Item(7)
+                      If Not String.IsNullOrEmpty(ndCaptureDir.Value) Then
+                        capturedPath = System.IO.Path.Combine("\\" & m_obletra.HostIP, ndCaptureDir.Value.Substring(3))
                       End If
                     End If
                   Catch ex As InvalidCastException

@@ -160,7 +160,7 @@ Partial Public Class MainForm
                 For Each m As CV247Host In CV247HostList
                     '    'BOG logo need to be off if searching are sent to devices.
                     For Each cc In m.SubChannelList
-                        cc.SetChannelLebalBackgroundImage(True)
+                        cc.SetChannelLabelBackgroundImage(True)
                     Next
                 Next
                 pnlSearchResults.Show()
@@ -788,7 +788,7 @@ Partial Public Class MainForm
             If sub1.ChannelLabel.Name.ToLower.Equals(result.Channel.ToLower) Then
 
                 lblChannel_MouseClick(sub1.ChannelLabel, Nothing)
-                sub1.SetChannelLebalBackgroundImage(True)
+                sub1.SetChannelLabelBackgroundImage(True)
                 hittingSubChannel = sub1
                 Exit For
             End If
@@ -886,7 +886,7 @@ Partial Public Class MainForm
                 'make the logo to be invisible
 
 
-                hittingSubChannel.SetChannelLebalBackgroundImage(False)
+                hittingSubChannel.SetChannelLabelBackgroundImage(False)
                 pnlSearchResults.Hide()
                 pnlSearchResults.SendToBack()
             End If

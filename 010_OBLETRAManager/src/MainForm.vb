@@ -74,7 +74,7 @@ Partial Public Class MainForm
     End Property
 
     Private transcodeForAShowThread As Threading.Thread
-    Private gloablTCQueueWatchThread As Threading.Thread
+    Private globalTCQueueWatchThread As Threading.Thread
     ''' <summary>
     ''' A ManualResetEvent stays signaled until it is explicitly Reset, so every thread waiting on
     ''' it is released. Reusing one of these for a second start requires a Reset in between.

@@ -185,11 +185,11 @@ Partial Public Class ShowFinder
         Dim LastChapterIndex As Integer
 
         Try
-            Dim mergeIndicies = New List(Of Integer)
+            Dim mergeIndices = New List(Of Integer)
             Dim IsAudioOnlyDisabledChapters As Boolean
-            Controller.CanMergeSelectedChapters(mergeIndicies, IsAudioOnlyDisabledChapters)
-            LeadingChapterIndex = mergeIndicies(0)
-            LastChapterIndex = mergeIndicies(mergeIndicies.Count - 1)
+            Controller.CanMergeSelectedChapters(mergeIndices, IsAudioOnlyDisabledChapters)
+            LeadingChapterIndex = mergeIndices(0)
+            LastChapterIndex = mergeIndices(mergeIndices.Count - 1)
 
             ' On the audio-only path chapters are merged by giving them a shared virtual name, and
             ' no splice points are removed.
@@ -200,7 +200,7 @@ Partial Public Class ShowFinder
                 Dim newName = dialog.NewChapterName
                 ' A cancelled dialog or an empty name leaves the chapters unchanged.
                 If (Not String.IsNullOrEmpty(newName)) Then
-                    For Each index In mergeIndicies
+                    For Each index In mergeIndices
                         Controller.Media.Chapters(index).VirtualChapter = newName
                         Controller.Media.Chapters(index).CustomNamed = True
                     Next

@@ -287,7 +287,7 @@ Partial Public Class ShowFinder
             LogException(ex)
         End Try
 
-        Dim newShowbartBtnLeftPosition As Integer
+        Dim newShowbarBtnLeftPosition As Integer
         Try
 
             If player.State = CaptureAndConvert.VelreZa.PlayerState.Playing Then
@@ -310,18 +310,18 @@ Partial Public Class ShowFinder
                 End If
 
             ElseIf ButtonClicked = ButtonClickStatus.LeftButtonClicked Then
-                newShowbartBtnLeftPosition = pnlBackground.PointToClient(MousePosition).X
+                newShowbarBtnLeftPosition = pnlBackground.PointToClient(MousePosition).X
 
                 If _showBarBtnLastXPosition > 0 Then
-                    If (_showBarBtnLastXPosition <= newShowbartBtnLeftPosition) And (newShowbartBtnLeftPosition <= _showBarBtnLastXPosition + showBarBtn.Width) Then Return
-                    If newShowbartBtnLeftPosition < _showBarBtnLastXPosition Then
+                    If (_showBarBtnLastXPosition <= newShowbarBtnLeftPosition) And (newShowbarBtnLeftPosition <= _showBarBtnLastXPosition + showBarBtn.Width) Then Return
+                    If newShowbarBtnLeftPosition < _showBarBtnLastXPosition Then
                         _showBarBtnLastXPosition = 0
-                    ElseIf newShowbartBtnLeftPosition > _showBarBtnLastXPosition + showBarBtn.Width Then
+                    ElseIf newShowbarBtnLeftPosition > _showBarBtnLastXPosition + showBarBtn.Width Then
                         _showBarBtnLastXPosition = 0
                     End If
                 End If
 
-                UpdateShowBarButtonLeftPosition(CInt(newShowbartBtnLeftPosition - showBarBtn.Width / 2))
+                UpdateShowBarButtonLeftPosition(CInt(newShowbarBtnLeftPosition - showBarBtn.Width / 2))
 
                 ' This is the inverse of the mapping above: a button middle at 278 gives the start
                 ' marker plus half the range.

@@ -200,7 +200,7 @@ Public Class SubChannel
             Return isHDChannel
         End Get
     End Property
-    Public Sub SetChannelLebalBackgroundImage(ByVal isDefault As Boolean)
+    Public Sub SetChannelLabelBackgroundImage(ByVal isDefault As Boolean)
         ChannelLabel.ChannelImage = If(isDefault, DefaultImg, DefaultImg)
     End Sub
     Public Function IsLiveStreamingEnabled() As Boolean
