@@ -37,7 +37,7 @@ Class CvUiUtil
 		UpdateControlContent(targetControl, New UiEventArgs("Enabled", Nothing, enabled))
 	End Sub
 
-	Public Overloads Shared Sub UpdateControlVisiableStatus(targetControl As Control, visible As Boolean)
+	Public Overloads Shared Sub UpdateControlVisibleStatus(targetControl As Control, visible As Boolean)
 		UpdateControlContent(targetControl, New UiEventArgs("Visible", Nothing, visible))
 	End Sub
 

@@ -110,9 +110,9 @@ Public Class Database
 	''' </summary>
 	Public Shared Function IsDatabaseEmpty() As Boolean
 		Try
-			Using exisitng = New CvAccessConnetion(MainForm.LibraryDatabasePath)
+			Using existing = New CvAccessConnetion(MainForm.LibraryDatabasePath)
 				Dim sql As String = "SELECT COUNT(ID) FROM CV_VideoChapters;"
-				Dim count As Integer = exisitng.ExecuteScalar(Of Integer)(sql)
+				Dim count As Integer = existing.ExecuteScalar(Of Integer)(sql)
 				Return (count <= 0)
 			End Using
 		Catch ex As Exception
@@ -146,8 +146,8 @@ Public Class Database
     End Sub
 
     Public Function ExecuteQueryOC(ByVal sql As String) As Integer
-		Using exisitng = New CvAccessConnetion(MainForm.LibraryDatabasePath)
-				Dim result As Integer = exisitng.ExecuteScalar(Of Integer)(sql)
+		Using existing = New CvAccessConnetion(MainForm.LibraryDatabasePath)
+				Dim result As Integer = existing.ExecuteScalar(Of Integer)(sql)
 				Return result
 		End Using
 	End Function

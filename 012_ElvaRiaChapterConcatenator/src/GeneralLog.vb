@@ -17,22 +17,22 @@ Public Class GeneralLogger
     Inherits FenviNor.Log.LoggerBase
 
     Public Sub New()
-            Dim libaryType As String
+            Dim libraryType As String
             Dim libraryRunning As Boolean = False
             Using cvNet = New FenviNor.CvNetEx()
                 libraryRunning = cvNet.IsLocalLibraryServer()
             End Using
 
-            libaryType = Nothing
+            libraryType = Nothing
             If libraryRunning Then
-                libaryType = "Chapter Concatenator"
+                libraryType = "Chapter Concatenator"
             Else
-                libaryType = "Chapter Concatenator"
+                libraryType = "Chapter Concatenator"
             End If
 
             ' Both branches give the same name, so logs always go under BaseDirectory\Logs\Chapter
             ' Concatenator\.
-            DirectoryPath = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, String.Format("{0}{1}\", "Logs\", libaryType))
+            DirectoryPath = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, String.Format("{0}{1}\", "Logs\", libraryType))
             FilePrefix = "ChapterConcatenatorLog"
         End Sub
 End Class

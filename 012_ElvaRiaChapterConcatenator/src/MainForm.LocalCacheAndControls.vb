@@ -359,15 +359,15 @@ Partial Public Class MainForm
                 End If
 
                 ' CVVideoBinding is compared with Is below, so it is a reference type.
-                ' selectedChapter and itemChatper are the same object as item.
+                ' selectedChapter and itemChapter are the same object as item.
                 Dim selectedChapter As CVVideoBinding = item
                 selectedChapter.NumbreOfFailures += 1
                 item.MergeStatus = MergeStates.MergeFailure
-                Dim itemChatper = selectedChapter
-                itemChatper.errorIcon = My.Resources.Exclamation
+                Dim itemChapter = selectedChapter
+                itemChapter.errorIcon = My.Resources.Exclamation
 
                 'Find the associated row
-                Dim selectedRow = dgvVideos.Rows.Cast(Of DataGridViewRow).FirstOrDefault(Function(row As DataGridViewRow) row.DataBoundItem Is itemChatper)
+                Dim selectedRow = dgvVideos.Rows.Cast(Of DataGridViewRow).FirstOrDefault(Function(row As DataGridViewRow) row.DataBoundItem Is itemChapter)
 
                 'Update the corresponding view cell
                 Dim errorStatusCell As System.Windows.Forms.DataGridViewCell = selectedRow.Cells(2)
@@ -522,16 +522,16 @@ Partial Public Class MainForm
 
     Public Sub ShowStartMergeControl() Implements IProgressMonitor.ShowStartMergeControl
         'Hide stop button if it is visible
-        CvUiUtil.UpdateControlVisiableStatus(btnStopMerge, False)
+        CvUiUtil.UpdateControlVisibleStatus(btnStopMerge, False)
         EnableControl(btnStartMerge, True)
-        CvUiUtil.UpdateControlVisiableStatus(btnStartMerge, True)
+        CvUiUtil.UpdateControlVisibleStatus(btnStartMerge, True)
     End Sub
 
     Public Sub ShowStopMergeControl() Implements IProgressMonitor.ShowStopMergeControl
         'Hide start button if it is visible
-        CvUiUtil.UpdateControlVisiableStatus(btnStartMerge, False)
+        CvUiUtil.UpdateControlVisibleStatus(btnStartMerge, False)
         EnableControl(btnStopMerge, True)
-        CvUiUtil.UpdateControlVisiableStatus(btnStopMerge, True)
+        CvUiUtil.UpdateControlVisibleStatus(btnStopMerge, True)
     End Sub
 
     ''' <summary>
