@@ -59,7 +59,7 @@ Partial Public Class CDVRMultipleCaptureDevices
   End Function
 
   Private Sub CDVRMultipleCaptureDevices_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
-    Dim recoringTuners As String
+    Dim recordingTuners As String
     LnLog("Closing DVR form...")
 
     ' FormClosing can be raised again while this handler is still showing a message box. The
@@ -95,10 +95,10 @@ Partial Public Class CDVRMultipleCaptureDevices
     Next
 
 
-    recoringTuners = String.Empty
+    recordingTuners = String.Empty
     For Each controlDevice As CDVRRecordControl In deviceControls
       If controlDevice.IsTunerManualCapturing Then
-        recoringTuners = recoringTuners & String.Format("- {0} (tuner {1})", ActionQueue.Instance(controlDevice.TunerFriendlyID).GetTunerDisplayName, controlDevice.TunerFriendlyID.ToString()) & vbNewLine & _
+        recordingTuners = recordingTuners & String.Format("- {0} (tuner {1})", ActionQueue.Instance(controlDevice.TunerFriendlyID).GetTunerDisplayName, controlDevice.TunerFriendlyID.ToString()) & vbNewLine & _
             vbNewLine
       End If
     Next
@@ -106,10 +106,10 @@ Partial Public Class CDVRMultipleCaptureDevices
 
     ' An empty list means no tuner is manually capturing. Otherwise every capturing tuner is
     ' listed in one message and the close is refused.
-    If Not recoringTuners.Equals(String.Empty) Then
+    If Not recordingTuners.Equals(String.Empty) Then
       MsgBox("The ElvaRia Digital Video Recorder has detected that following tuners are currently recording." & vbNewLine & vbNewLine & _
               "Please stop recording before closing the ElvaRia Digital Video Recorder." & vbNewLine & vbNewLine & _
-              recoringTuners, MsgBoxStyle.Information, "ElvaRia Digital Video Recorder")
+              recordingTuners, MsgBoxStyle.Information, "ElvaRia Digital Video Recorder")
 
       e.Cancel = True
       _isClosingDVR = False

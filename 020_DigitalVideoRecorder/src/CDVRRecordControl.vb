@@ -36,7 +36,7 @@ Partial Public Class CDVRRecordControl
     ''' <summary>
     ''' Kept as text because they are only ever drawn in the scan progress message.
     ''' </summary>
-    Private numScanedChannels As String = "0"
+    Private numScannedChannels As String = "0"
     Private scanDonePercentage As String = "0"
 
     Private scanningDigitalTv As Boolean = False
@@ -1338,7 +1338,7 @@ Partial Public Class CDVRRecordControl
 
         Dim textBoxRect As New RectangleF(New PointF(11, 10), New SizeF(400, 80))
         Me.DrawText(g, "Scanning Freeview (DVBT) ... " & _
-                    scanDonePercentage & " %  (" & numScanedChannels & " channels found)", textBoxRect)
+                    scanDonePercentage & " %  (" & numScannedChannels & " channels found)", textBoxRect)
 
     End Sub
 
@@ -2147,7 +2147,7 @@ Partial Public Class CDVRRecordControl
             If Not IsNothing(progress) Then
                 scanDonePercentage = progress.ScanProgress.ToString
                 Log("scanDonePercentage : " & scanDonePercentage.ToString)
-                numScanedChannels = progress.NumberOfChannelsFound.ToString
+                numScannedChannels = progress.NumberOfChannelsFound.ToString
                 previewPanel.Invalidate()
             End If
         End If
@@ -2276,7 +2276,7 @@ Partial Public Class CDVRRecordControl
         legacyTuningXmlFileMsg = String.Empty
 
         scanDonePercentage = "0"
-        numScanedChannels = "0"
+        numScannedChannels = "0"
 
         ' UI update. Have to call this tunerActionDone before SubmitTunerAction to
         ' avoid the UI update of freeview scan completes (at VideoInputChanged) earlier than 

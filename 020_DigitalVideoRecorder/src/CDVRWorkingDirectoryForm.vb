@@ -200,7 +200,7 @@ Public Class CDVRWorkingDirectoryForm
     End Sub
 
 
-    Private Sub CDVRWorkingDirecotryForm_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub CDVRWorkingDirectoryForm_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         capturePath = Utilities.DirectShowUtils.Instance.GetFullPathToDefaultCaptureFolder(ApplicationSource.DigitalVideoRecorder)
         workingFoldTextBox.Text = capturePath
 

@@ -6,14 +6,14 @@ Imports System.Collections
 Public Class CompoundAssertor
     Implements IAssertor
 
-    Private _asserotrs() As IAssertor
+    Private _assertors() As IAssertor
     Private _condition As String
     Private _message As String
 
     Public Sub New(assertors() As IAssertor)
         ' Cloning the array means later changes to the caller's array do not change the
         ' children. The child assertors themselves are shared, not copied.
-        Me._asserotrs = CType(assertors.Clone, IAssertor())
+        Me._assertors = CType(assertors.Clone, IAssertor())
     End Sub
 
     Public Property Condition() As String
@@ -54,7 +54,7 @@ Public Class CompoundAssertor
     ''' exception; otherwise the child's exception is rethrown.
     ''' </summary>
     Public Sub AssertAnd(context As Hashtable, services As IServiceProvider)
-        For Each asserotr As IAssertor In _asserotrs
+        For Each asserotr As IAssertor In _assertors
             Try
                 asserotr.Assert(context, services)
             Catch ex As Exception
@@ -74,7 +74,7 @@ Public Class CompoundAssertor
     ''' </summary>
     Public Sub AssertOr(context As Hashtable, services As IServiceProvider)
         Dim msg As String = String.Empty
-        For Each asserotr As IAssertor In _asserotrs
+        For Each asserotr As IAssertor In _assertors
             Try
                 asserotr.Assert(context, services)
                 Return
@@ -94,11 +94,11 @@ Public Class CompoundAssertor
     ''' failing.
     ''' </summary>
     Public Sub AssertNot(context As Hashtable, services As IServiceProvider)
-        If _asserotrs.Length <> 1 Then
+        If _assertors.Length <> 1 Then
             Throw New AssertFailedException("CompoundAssertor with not condition must has only one child")
         End If
         Try
-            _asserotrs(0).Assert(context, services)
+            _assertors(0).Assert(context, services)
         Catch ex As Exception
             Return
         End Try

@@ -26,7 +26,7 @@ Public Class DVRVideoTranscoder
 
     Private _hasTranscodingCancelled As Boolean = False
     Private _hasImportCompleteAcknowledged As Boolean = False
-    Private _deleteSourceFilesRquired As Boolean = True
+    Private _deleteSourceFilesRequired As Boolean = True
     Private _silentMode As Boolean = False
     Private _skipTranscoding As Boolean = False
     Private _progressForm As frmDVRVideoTranscodingProgress = Nothing
@@ -155,7 +155,7 @@ Public Class DVRVideoTranscoder
     ''' </summary>
     Public Sub BeginOptimizeVideo(Optional ByVal deleteSourceFiles As Boolean = True, Optional ByVal mediaObjectType As ClkPackage.ObjectType = ClkPackage.ObjectType.Video)
         Try
-            _deleteSourceFilesRquired = deleteSourceFiles
+            _deleteSourceFilesRequired = deleteSourceFiles
 
             ' ThreadFactory.CreateThread is given TranscodeVideo.
             _transcodingThread = ThreadFactory.CreateThread(AddressOf TranscodeVideo)
@@ -304,7 +304,7 @@ Public Class DVRVideoTranscoder
                 _sourceVideoFilePath = sourceVideoTempFilePath
                 ' From here on, the source path is the temp copy. Cleanup therefore deletes the
                 ' copy, not the captured original, but it still deletes the source subtitle file.
-                _deleteSourceFilesRquired = True
+                _deleteSourceFilesRequired = True
             End If
 
             If _skipTranscoding Then
@@ -605,7 +605,7 @@ Public Class DVRVideoTranscoder
             ' Delete transcoded temp files and metadata files (like Chapterization.xml) of DVR video editing
             DeleteVideoEditingTempFiles(_sourceVideoFilePath, transcodingFiles)
 
-            If _deleteSourceFilesRquired Then
+            If _deleteSourceFilesRequired Then
                 ' Delete Source Video file
                 DeleteTempFiles(_sourceVideoFilePath)
                 ' Delete Source Caption file
