@@ -37,7 +37,7 @@ Friend Class CommandLineInfo
     Private strLibDbFilePath As String
     Private m_SourceClk As ElvaRia.Components.CommonFolder.CLK = Nothing
     Private m_ClkChapterChecksum As String = Nothing
-    Private m_startSekingPosition As Long = Nothing
+    Private m_startSeekingPosition As Long = Nothing
     Private m_local247Location As String = String.Empty
     Private m_parentFormHandle As Long
     Private _binaryDataAvailable = True
@@ -98,7 +98,7 @@ Friend Class CommandLineInfo
 
     Friend ReadOnly Property StartSeekingPosition() As Long
         Get
-            Return m_startSekingPosition
+            Return m_startSeekingPosition
         End Get
     End Property
 
@@ -215,7 +215,7 @@ Friend Class CommandLineInfo
                         ElseIf String.Compare(strArg, CommandLineInfo.COMMAND_ARGS_FILE_SEEK, True) = 0 Then
                             If strArgs.Length > i + 1 Then
                                 strArg = strArgs(i + 1)
-                                Me.m_startSekingPosition = Convert.ToInt64(strArg)
+                                Me.m_startSeekingPosition = Convert.ToInt64(strArg)
                                 i = i + 1
                             End If
                         ElseIf String.Compare(strArg, CommandLineInfo.COMMAND_ARGS_SUBTITLE_FILE_PATH, True) = 0 Then

@@ -536,7 +536,7 @@ Partial Friend Class ElvaRiaSubtitleEditForm
 
         Dim intCntCount As Integer
         Dim miOpnOnMovie As ToolStripMenuItem
-        Dim entOpnedMovie As CvMovieSubtitleEditEntry
+        Dim entOpenedMovie As CvMovieSubtitleEditEntry
 
         Try
 
@@ -568,19 +568,19 @@ Partial Friend Class ElvaRiaSubtitleEditForm
 
                 'Try to create new edit entry
                 miOpnOnMovie = Nothing
-                entOpnedMovie = Nothing
+                entOpenedMovie = Nothing
 
                 ' A failing entry is logged and skipped, and the remaining entries still load.
                 Try
 
                     'Create new edit entry
-                    entOpnedMovie = New CvMovieSubtitleEditEntry()
-                    entOpnedMovie.SourceVideoPath = My.Settings.OpenedMovies.Item(intCntCount)
-                    entOpnedMovie.SourceSubtitleFilePath = My.Settings.OpenedMovieSubtitleFiles.Item(intCntCount)
+                    entOpenedMovie = New CvMovieSubtitleEditEntry()
+                    entOpenedMovie.SourceVideoPath = My.Settings.OpenedMovies.Item(intCntCount)
+                    entOpenedMovie.SourceSubtitleFilePath = My.Settings.OpenedMovieSubtitleFiles.Item(intCntCount)
 
                     'Create the menu entry
-                    miOpnOnMovie = New ToolStripMenuItem(entOpnedMovie.SourceVideoPath, Nothing, AddressOf Me.OnRecentOpenedVideoMenuItemClick)
-                    miOpnOnMovie.Tag = entOpnedMovie
+                    miOpnOnMovie = New ToolStripMenuItem(entOpenedMovie.SourceVideoPath, Nothing, AddressOf Me.OnRecentOpenedVideoMenuItemClick)
+                    miOpnOnMovie.Tag = entOpenedMovie
 
                     'Add to the file-> recent opened movie(s)
                     Me.miFileRecentOpenedMovieFiles.DropDownItems.Insert(0, miOpnOnMovie)

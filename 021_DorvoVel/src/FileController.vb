@@ -155,7 +155,7 @@ Friend Class FileController
     ''' </summary>
     Private Sub Initialize()
         Try
-            Me.LoadVidoeFile()
+            Me.LoadVideoFile()
             Me.LoadSubtitleFilePath()
             Me.SetAutoSavedFilePath()
         Catch ex As System.Threading.ThreadAbortException
@@ -165,7 +165,7 @@ Friend Class FileController
         End Try
     End Sub
 
-    Private Sub LoadVidoeFile()
+    Private Sub LoadVideoFile()
         Dim lpTmpVidePath As String = String.Empty
         Dim lpCurrentCmdInfo As CommandLineInfo = Nothing
         Dim ctrlFileCopier As CvFileCopier = Nothing

@@ -392,7 +392,7 @@ Friend Class pnlNavigation
     End Sub
 
     Private Sub cmbNaviAccuracy_KeyDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles cmbNaviAccuracy.KeyDown, cmbNaviAccuracy.KeyDown
-        Dim intNaviAccurancy As Integer = 0
+        Dim intNaviAccuracy As Integer = 0
         Try
             If cntPlayer Is Nothing Then
                 Return
@@ -402,8 +402,8 @@ Friend Class pnlNavigation
             End If
             ' Typed text is committed only on a plain Enter, and only if it parses as an integer.
             ' Picking from the list goes through SelectedIndexChanged instead.
-            If e.Control = False And e.Shift = False And e.Alt = False And e.KeyCode = Keys.Enter AndAlso Integer.TryParse(cmbNaviAccuracy.Text, intNaviAccurancy) Then
-                cntPlayer.PlaybackControl.NaviSpeed.NavigationAccuracy = intNaviAccurancy
+            If e.Control = False And e.Shift = False And e.Alt = False And e.KeyCode = Keys.Enter AndAlso Integer.TryParse(cmbNaviAccuracy.Text, intNaviAccuracy) Then
+                cntPlayer.PlaybackControl.NaviSpeed.NavigationAccuracy = intNaviAccuracy
             End If
         Catch ex As Exception
             Call CvLog.RecordMessage(ex, "Error occurred while handling navigation accuracy combobox key down event.", "{F2BD5B0A-5A58-4f5c-BCB4-17644009FC38}")
@@ -411,7 +411,7 @@ Friend Class pnlNavigation
     End Sub
 
     Private Sub cmbNaviAccuracy_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmbNaviAccuracy.SelectedIndexChanged, cmbNaviAccuracy.SelectedIndexChanged
-        Dim intNaviAccurancy As Integer = 0
+        Dim intNaviAccuracy As Integer = 0
         Try
             If cntPlayer Is Nothing Then
                 Return
@@ -419,8 +419,8 @@ Friend Class pnlNavigation
             If blUpdating Then
                 Return
             End If
-            If Integer.TryParse(cmbNaviAccuracy.Text, intNaviAccurancy) Then
-                cntPlayer.PlaybackControl.NaviSpeed.NavigationAccuracy = intNaviAccurancy
+            If Integer.TryParse(cmbNaviAccuracy.Text, intNaviAccuracy) Then
+                cntPlayer.PlaybackControl.NaviSpeed.NavigationAccuracy = intNaviAccuracy
             End If
         Catch ex As Exception
             Call CvLog.RecordMessage(ex, "Error occurred while handling navigation accuracy combobox index changed event.", "{BC007803-3F8D-4584-8A88-DE39743A08B3}")
