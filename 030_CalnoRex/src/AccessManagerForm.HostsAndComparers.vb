@@ -23,7 +23,7 @@ Partial Public Class AccessManagerForm
 
     Private Sub RemoveHost_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles RemoveHostButton.Click
 
-        Dim currentSelectedHostComboxIndex As Int32 = HostComboBox.SelectedIndex
+        Dim currentSelectedHostComboBoxIndex As Int32 = HostComboBox.SelectedIndex
 
         Try
 
@@ -99,8 +99,8 @@ Partial Public Class AccessManagerForm
                 RefreshHostList()
                 ' The list is reloaded from the file, so the old index is restored only if it
                 ' still exists.
-                If HostComboBox.Items.Count - 1 >= currentSelectedHostComboxIndex Then
-                    HostComboBox.SelectedIndex = currentSelectedHostComboxIndex
+                If HostComboBox.Items.Count - 1 >= currentSelectedHostComboBoxIndex Then
+                    HostComboBox.SelectedIndex = currentSelectedHostComboBoxIndex
                 End If
             End If
 
@@ -235,7 +235,7 @@ Partial Public Class AccessManagerForm
 
             ' The index is saved so that the same entry can be reselected after the list is
             ' rebuilt on Save.
-            m_CurrentSelectedHostComboxIndex = HostComboBox.SelectedIndex
+            m_CurrentSelectedHostComboBoxIndex = HostComboBox.SelectedIndex
 
             If m_CurrentLdapHostInfo Is Nothing Then
                 m_CurrentLdapHostInfo = New LdapHostInfo
@@ -289,7 +289,7 @@ Partial Public Class AccessManagerForm
             refreshButton.Visible = True
 
             RefreshHostList()
-            HostComboBox.SelectedIndex = m_CurrentSelectedHostComboxIndex
+            HostComboBox.SelectedIndex = m_CurrentSelectedHostComboBoxIndex
 
         End If
     End Sub

@@ -20,7 +20,7 @@ Partial Public Class AccessManagerForm
     Private tooltip1 As New CBalloonToolTip
 
     ' index of the combobox
-    Private m_CurrentSelectedHostComboxIndex As Integer = 0
+    Private m_CurrentSelectedHostComboBoxIndex As Integer = 0
     ' currently selected information for HostComboBox
 
     ''' <summary>
