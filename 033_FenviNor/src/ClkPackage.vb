@@ -217,9 +217,9 @@ Partial Public Class ClkPackage
 	''' Read the record info from ElvaRia Library
 	''' </summary>
 	''' <param name="recordId">Record Id</param>
-	''' <param name="databaeFilePath">ElvaRia Library database file path</param>
+	''' <param name="databaseFilePath">ElvaRia Library database file path</param>
 	''' <remarks></remarks>
-	Public Sub ReadLibraryRecord(recordId As Integer, ByVal databaeFilePath As String)
+	Public Sub ReadLibraryRecord(recordId As Integer, ByVal databaseFilePath As String)
 		' Only the binary path is fetched; the database path argument is used as given.
 		If String.IsNullOrEmpty(Me.BinaryPath) Then
 
@@ -228,7 +228,7 @@ Partial Public Class ClkPackage
 			End Using
 		End If
 
-		ReadLibraryRecord(recordId, databaeFilePath, Me.BinaryPath)
+		ReadLibraryRecord(recordId, databaseFilePath, Me.BinaryPath)
 	End Sub
 
 	''' <summary>
@@ -323,8 +323,8 @@ Partial Public Class ClkPackage
 	''' Obsolete with error set to True, so any call fails to compile.
 	''' </summary>
 	<Obsolete("Use ReadLibraryRecord instead.", True)> _
-	Public Sub ReadVideo(recordId As Integer, ByVal databaeFilePath As String)
-		ReadLibraryRecord(recordId, databaeFilePath)
+	Public Sub ReadVideo(recordId As Integer, ByVal databaseFilePath As String)
+		ReadLibraryRecord(recordId, databaseFilePath)
 	End Sub
 
 

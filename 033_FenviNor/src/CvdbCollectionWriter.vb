@@ -53,11 +53,11 @@ Public Class CvdbCollectionWriter
                 collWriter.DeleteTagMaps(lostTagMapList)
             End If
 
-            Dim removeingTagList As New List(Of Integer)(cleanTagList.Keys)
+            Dim removingTagList As New List(Of Integer)(cleanTagList.Keys)
             For Each tagMap As KeyValuePair(Of Integer, List(Of CvTag)) In tagMapHash
                 For Each tag As CvTag In tagMap.Value
-                    If (removeingTagList.Contains(tag.ID)) Then
-                        removeingTagList.Remove(tag.ID)
+                    If (removingTagList.Contains(tag.ID)) Then
+                        removingTagList.Remove(tag.ID)
                     End If
                 Next
             Next
@@ -65,9 +65,9 @@ Public Class CvdbCollectionWriter
             ' A tag counts as unused when no valid link uses it. If no record has any valid
             ' tag link, no named tag is deleted, though empty tags and broken links have
             ' already been removed above.
-            If (tagMapHash.Count > 0 AndAlso removeingTagList.Count > 0) Then
-                collWriter.DeleteTags(removeingTagList)
-                For Each removingTag As Integer In removeingTagList
+            If (tagMapHash.Count > 0 AndAlso removingTagList.Count > 0) Then
+                collWriter.DeleteTags(removingTagList)
+                For Each removingTag As Integer In removingTagList
                     cleanTagList.Remove(removingTag)
                 Next
             End If

@@ -112,7 +112,7 @@ Public Class CvdbReader
     ''' Fills clkPkg.Audios for one audio record, in ChapterNumber order with ties broken by ID.
     ''' The connection is closed in Finally even when a read fails.
     ''' </summary>
-    Private Sub LoadAuidoCollectionInfo(ByVal intRecordID As Integer,
+    Private Sub LoadAudioCollectionInfo(ByVal intRecordID As Integer,
                                         ByVal clkPkg As ClkPackage)
         Dim intOrder As Integer = 1
         Dim psSQLText As String = String.Empty
@@ -1627,7 +1627,7 @@ Public Class CvdbReader
 
         Select Case clkPkg.Package_Type
             Case ClkPackage.ObjectType.Audio
-                Me.LoadAuidoCollectionInfo(intRecordID, clkPkg)
+                Me.LoadAudioCollectionInfo(intRecordID, clkPkg)
 
             Case ClkPackage.ObjectType.ImageCollection
                 Me.LoadImageCollectionInfo(intRecordID, clkPkg)

@@ -450,7 +450,7 @@ Public Class CvdbReaderFromDataSet
 
 #Region "ClkPackage.ObjectType.Audio"
 
-    Private Sub LoadAuidoCollectionInfo(id As Integer, clkPkg As ClkPackage)
+    Private Sub LoadAudioCollectionInfo(id As Integer, clkPkg As ClkPackage)
 
         Dim audioList = (From audioRow In dsLib.CV_AudioChapters
                           Where audioRow.AudioID = id
@@ -768,7 +768,7 @@ Public Class CvdbReaderFromDataSet
 
                 Case ClkPackage.ObjectType.Audio
 
-                    LoadAuidoCollectionInfo(id, clkPkg)
+                    LoadAudioCollectionInfo(id, clkPkg)
 
                 Case ClkPackage.ObjectType.ImageCollection
                     LoadImageCollectionInfo(id, clkPkg)
