@@ -29,7 +29,7 @@ namespace MellaLix.DESConverter
 		/// Renders the file in a graph of its own: S_OK when it renders, else the failing HRESULT
 		/// (a missing file, or an extension no source filter takes).
 		/// </summary>
-		public int CanRenderSorceFile()
+		public int CanRenderSourceFile()
 		{
 			if (!File.Exists(this.clipName))
 				return E_FILE_NOT_FOUND;

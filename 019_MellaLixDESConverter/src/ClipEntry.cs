@@ -66,7 +66,7 @@ namespace MellaLix.DESConverter
 		/// Retrieve the duration in 100 nanoseconds
 		/// </summary>
 		/// <returns>duration in 100 nanoseconds</returns>
-		public long GetClipDurationInRefenceTime()
+		public long GetClipDurationInReferenceTime()
 		{
 			// Reference time counts 100-nanosecond units, so seconds are multiplied by 10,000,000;
 			// 2.5 s gives 25,000,000. The cast truncates any fraction of a unit.

@@ -75,7 +75,7 @@ namespace MellaLix.DESConverter
 				if (!File.Exists(clip.GetClipName()))
 					throw new VideoConverterException(unchecked((int)0x80070002), VideoConverterMessages.CannotFindSourceClip);
 				this.graphFilters.Add(clip.GetClipName());
-				this.timelineStartTime += clip.GetClipDurationInRefenceTime();
+				this.timelineStartTime += clip.GetClipDurationInReferenceTime();
 				this.totalClipDuration += clip.GetClipDuration();
 			}
 			this.renderGraph.AddFilter(VIDEO_GROUP);

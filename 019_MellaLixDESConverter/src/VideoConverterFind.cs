@@ -161,7 +161,7 @@ namespace MellaLix.DESConverter
 
 		        int hr;
 		        // Test if clip can be rendered
-		        hr = item.CanRenderSorceFile();
+		        hr = item.CanRenderSourceFile();
 		        // Render results are only traced and never fail validation, so checking continues
 		        // after any HRESULT.
 		        if( hr == 0)
