@@ -29,7 +29,7 @@ Namespace ServiceIPC
             ' provider is created, and every Send returns False.
             If trkProvider IsNot Nothing Then Return
 
-            Dim ipcUri As String = GetSerivceIpcUri()
+            Dim ipcUri As String = GetServiceIpcUri()
             If Not String.IsNullOrEmpty(ipcUri) Then
                trkMgr = TracksManagerAccessor.Default.GetManager(ipcUri)
                trkProvider = trkMgr.CreateProvider("Service", "ElvaRiaOnline", Nothing)
@@ -86,7 +86,7 @@ Namespace ServiceIPC
       ''' the channel named "Ipc". Returns Nothing when the type is not registered or the channel
       ''' gives no URLs.
       ''' </summary>
-      Private Shared Function GetSerivceIpcUri() As String
+      Private Shared Function GetServiceIpcUri() As String
          Dim pcServerUri As String = Nothing
          Dim pcEndpointUri As String = Nothing
 

@@ -15,7 +15,7 @@ Namespace Controller.CacheProcess
 
 		Private Const CONTROLLER_ACCESS_TIMEOUT As Integer = 30000
 		Private controllerAccessToken As Integer
-		Private hdlScheduleInvokderHost As CvCacheProcessInvokerHost
+		Private hdlScheduleInvokerHost As CvCacheProcessInvokerHost
 		Private hdlCacheProcessHost As CvCacheProcessControllerHost
 		Private hdlScheduleConfig As CvScheduleConfigure
 
@@ -34,12 +34,12 @@ Namespace Controller.CacheProcess
 					.ProcessHost = hdlCacheProcessHost
 				}
 
-				hdlScheduleInvokderHost = New CvCacheProcessInvokerHost() With {
+				hdlScheduleInvokerHost = New CvCacheProcessInvokerHost() With {
 					.ScheduleConfig = hdlScheduleConfig,
 					.ProcessHost = hdlCacheProcessHost
 				}
 
-				hdlScheduleInvokderHost.StartMonitoring()
+				hdlScheduleInvokerHost.StartMonitoring()
 			Catch ex As Threading.ThreadAbortException
 				Throw
 			Catch ex As Exception
@@ -64,10 +64,10 @@ Namespace Controller.CacheProcess
 					Console.WriteLine(ex.ToString())
 				End Try
 				Try
-					If hdlScheduleInvokderHost IsNot Nothing Then
-						hdlScheduleInvokderHost.Dispose()
+					If hdlScheduleInvokerHost IsNot Nothing Then
+						hdlScheduleInvokerHost.Dispose()
 					End If
-					hdlScheduleInvokderHost = Nothing
+					hdlScheduleInvokerHost = Nothing
 				Catch ex As Exception
 					Console.WriteLine(ex.ToString())
 				End Try

@@ -1132,7 +1132,7 @@ Namespace Controller.Conversion
                 ' itself is present and non-empty. If the file is missing or empty,
                 ' PhysicalFileStatusValid has already recorded that error instead.
                 If Me.PhysicalFileStatusValid(chapter) Then
-                    ClkPackageWrite.RecordDatebaseEntryNotUpdatedError(chapter)
+                    ClkPackageWrite.RecordDatabaseEntryNotUpdatedError(chapter)
                 End If
 
                 Return False
@@ -1164,7 +1164,7 @@ Namespace Controller.Conversion
         Protected Function FileChecksumStatusValid(ByVal chapter As FenviNor.ClkPackage.Audio) As Boolean
             If String.IsNullOrEmpty(chapter.Checksum) Then
                 If Me.PhysicalFileStatusValid(chapter) Then
-                    ClkPackageWrite.RecordDatebaseEntryNotUpdatedError(chapter)
+                    ClkPackageWrite.RecordDatabaseEntryNotUpdatedError(chapter)
                 End If
 
                 Return False

@@ -29,7 +29,7 @@ Namespace Controller.Conversion
         ''' </summary>
         Const MEDIA_CONVERSION_TIMEOUT As Integer = -1
 
-        Private _currentCoverter As CvMediaConvertAlternative = Nothing
+        Private _currentConverter As CvMediaConvertAlternative = Nothing
         Private _currentProgress As Double = 0
 
         Sub New(ByVal parentProvider As IServiceProvider)
@@ -45,7 +45,7 @@ Namespace Controller.Conversion
                 ' Failures while releasing the converter or services are swallowed so the base
                 ' Dispose always runs.
                 Try
-                    _currentCoverter = Nothing
+                    _currentConverter = Nothing
                     If services IsNot Nothing Then
                         services.Dispose()
                     End If
@@ -64,8 +64,8 @@ Namespace Controller.Conversion
         ''' </summary>
         Sub StopConversion()
             Try
-                If _currentCoverter IsNot Nothing Then
-                    _currentCoverter.Stop()
+                If _currentConverter IsNot Nothing Then
+                    _currentConverter.Stop()
                 End If
             Catch ex As Exception
                 Log.ServiceLog.RecordMessage(ex, , "{EDC45993-FBDE-47AF-A2CC-CF3F251A22C2}")
@@ -85,8 +85,8 @@ Namespace Controller.Conversion
 
         Public ReadOnly Property LogFilePath As String
             Get
-                If _currentCoverter IsNot Nothing Then
-                    Return _currentCoverter.LogFilePath
+                If _currentConverter IsNot Nothing Then
+                    Return _currentConverter.LogFilePath
                 End If
                 Return String.Empty
             End Get
@@ -107,7 +107,7 @@ Namespace Controller.Conversion
                 Using converter As CvMediaConvertAlternative = CvMediaConvertFactory.CreateConverter(Me.SourceFileFilePath, Me.LocalCacheRootDirPath, Me.ChapterChecksum, Me.Location, 3, Me.MediaType)
                     ' StopConversion and LogFilePath reach the running converter through this
                     ' field.
-                    _currentCoverter = converter
+                    _currentConverter = converter
                     ' Read before Start so callers can find the output path while the conversion
                     ' runs.
                     Me.DestinationFilePath = converter.DestinationFilePath

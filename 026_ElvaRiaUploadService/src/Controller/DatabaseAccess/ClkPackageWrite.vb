@@ -187,7 +187,7 @@ Namespace Controller.DatabaseAccess
         ''' <summary>
         ''' Reports the failure to the log and clients only; the record status is not changed.
         ''' </summary>
-        Public Sub RecordDatebaseEntryNotUpdatedError(ByVal chapter As ClkPackage.Chapter)
+        Public Sub RecordDatabaseEntryNotUpdatedError(ByVal chapter As ClkPackage.Chapter)
             Try
                 Service.Log.ServiceLog.RecordMessage((Nothing), String.Format("Cannot update chapter file info in database. {0}", GetInfo(chapter)), "{BF58D5AF-BF62-4355-9C3D-DCD8CA8B5055}")
                 Dim serviceError As New ProcessError()
@@ -205,7 +205,7 @@ Namespace Controller.DatabaseAccess
             End Try
         End Sub
 
-        Public Sub RecordDatebaseEntryNotUpdatedError(ByVal chapter As ClkPackage.Audio)
+        Public Sub RecordDatabaseEntryNotUpdatedError(ByVal chapter As ClkPackage.Audio)
             Try
                 Service.Log.ServiceLog.RecordMessage((Nothing), String.Format("Cannot update audio chapter file info in database. {0}", GetInfo(chapter)), "{99908B27-AC5C-4744-A8CC-CCFA6F8E75E9}")
                 Dim serviceError As New ProcessError()

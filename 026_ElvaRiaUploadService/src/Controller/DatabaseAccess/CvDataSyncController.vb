@@ -757,14 +757,14 @@ Namespace Controller.DatabaseAccess
                 If (cvPkg.Package_Type = ClkPackage.ObjectType.Video) Then
                     For Each chapter As ClkPackage.Chapter In cvPkg.Chapters
                         If (String.IsNullOrEmpty(chapter.Checksum)) Then
-                            ClkPackageWrite.RecordDatebaseEntryNotUpdatedError(chapter)
+                            ClkPackageWrite.RecordDatabaseEntryNotUpdatedError(chapter)
                             Throw New Exception(String.Format("Video chapter checksum is missing. {0}", ClkPackageRead.GetInfo(chapter)))
                         End If
                     Next chapter
                 ElseIf (cvPkg.Package_Type = ClkPackage.ObjectType.Audio) Then
                     For Each audio As ClkPackage.Audio In cvPkg.Audios
                         If (String.IsNullOrEmpty(audio.Checksum)) Then
-                            ClkPackageWrite.RecordDatebaseEntryNotUpdatedError(audio)
+                            ClkPackageWrite.RecordDatabaseEntryNotUpdatedError(audio)
                             Throw New Exception(String.Format("Audio chapter checksum is missing. {0}", ClkPackageRead.GetInfo(audio)))
                         End If
                     Next audio

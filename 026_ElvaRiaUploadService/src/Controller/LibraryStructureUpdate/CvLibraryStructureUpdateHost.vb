@@ -27,7 +27,7 @@ Namespace Controller.LibraryStructureUpdate
         ''' </summary>
         Private _controllerAccessToken As Integer = 0
 
-        Private _hdlScheduleInvokderHost As CvLibraryStructureUpdateInvokerHost
+        Private _hdlScheduleInvokerHost As CvLibraryStructureUpdateInvokerHost
         Private _hdlCtrlStructureUpdate As CvLibraryStructureUpdateControllerHost
         Private _hdlScheduleConfig As CvScheduleConfigure
 #End Region
@@ -56,13 +56,13 @@ Namespace Controller.LibraryStructureUpdate
                 '
                 ' Start CvLibraryStructureUpdateInvokerHost
                 '
-                Me._hdlScheduleInvokderHost = New CvLibraryStructureUpdateInvokerHost With {
+                Me._hdlScheduleInvokerHost = New CvLibraryStructureUpdateInvokerHost With {
                     .ScheduleConfig = Me._hdlScheduleConfig,
                     .ProcessHost = Me._hdlCtrlStructureUpdate
                 }
                 ' Started last because the invokers can call the start delegate, which needs the
                 ' config and the controller to exist.
-                Me._hdlScheduleInvokderHost.StartMonitoring()
+                Me._hdlScheduleInvokerHost.StartMonitoring()
 
             Catch ex As ThreadAbortException
                 Throw
@@ -85,13 +85,13 @@ Namespace Controller.LibraryStructureUpdate
                 End Try
 
                 Try
-                    If Me._hdlScheduleInvokderHost IsNot Nothing Then
-                        Me._hdlScheduleInvokderHost.Dispose()
+                    If Me._hdlScheduleInvokerHost IsNot Nothing Then
+                        Me._hdlScheduleInvokerHost.Dispose()
                     End If
 
                     ' Fields are set to Nothing so that a start or stop delegate that fires after
                     ' disposal finds Nothing and leaves the controller alone.
-                    Me._hdlScheduleInvokderHost = Nothing
+                    Me._hdlScheduleInvokerHost = Nothing
                 Catch ex As Exception
                     Console.WriteLine(ex.ToString())
                 End Try

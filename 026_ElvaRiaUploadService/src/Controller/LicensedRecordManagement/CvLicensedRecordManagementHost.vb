@@ -151,7 +151,7 @@ Namespace Controller.LicensedRecordManagement
         Private Const CONTROLLER_ACCESS_TIMEOUT As Integer = 30000
         Private controllerAccessToken As Integer
 
-        Private hdlScheduleInvokderHost As CvLicensedRecordMgrInvokerHost
+        Private hdlScheduleInvokerHost As CvLicensedRecordMgrInvokerHost
         Private hdlCtrlLicensedRecord As CvLicensedRecordControllerHost
         Private hdlScheduleConfig As CvScheduleConfigure
 
@@ -177,12 +177,12 @@ Namespace Controller.LicensedRecordManagement
                    .ProcessHost = hdlCtrlLicensedRecord}
 
                 ' The invoker host and the config receive the same controller as ProcessHost.
-                hdlScheduleInvokderHost = New CvLicensedRecordMgrInvokerHost() With {
+                hdlScheduleInvokerHost = New CvLicensedRecordMgrInvokerHost() With {
                     .ScheduleConfig = hdlScheduleConfig,
                     .ProcessHost = hdlCtrlLicensedRecord
                 }
 
-                hdlScheduleInvokderHost.StartMonitoring()
+                hdlScheduleInvokerHost.StartMonitoring()
 
             Catch ex As ThreadAbortException
                 Throw
@@ -208,12 +208,12 @@ Namespace Controller.LicensedRecordManagement
 
                 Try
 
-                    If Me.hdlScheduleInvokderHost IsNot Nothing Then
+                    If Me.hdlScheduleInvokerHost IsNot Nothing Then
 
-                        Me.hdlScheduleInvokderHost.Dispose()
+                        Me.hdlScheduleInvokerHost.Dispose()
                     End If
 
-                    Me.hdlScheduleInvokderHost = Nothing
+                    Me.hdlScheduleInvokerHost = Nothing
 
                 Catch ex As Exception
                     Console.WriteLine(ex.ToString)

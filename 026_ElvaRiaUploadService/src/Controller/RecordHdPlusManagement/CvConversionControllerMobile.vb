@@ -980,7 +980,7 @@ Namespace Controller.RecordHdPlusManagement
         Protected Function FileChecksumStatusValid(ByVal chapter As ClkPackage.Chapter) As Boolean
             If String.IsNullOrEmpty(chapter.Checksum) Then
                 If Me.PhysicalFileStatusValid(chapter) Then
-                    ClkPackageWrite.RecordDatebaseEntryNotUpdatedError(chapter)
+                    ClkPackageWrite.RecordDatabaseEntryNotUpdatedError(chapter)
                 Else
                     'file is not found and can't add an ID. do nothing
                 End If

@@ -22,7 +22,7 @@ Friend Class CvSyncRecordMobileHost
     Private controllerAccessToken As Int32
 
     ''passing between th main thread and schedule thread
-    Private hdlScheduleInvokderHost As CvSyncRecordMobileControllerInvokerHost
+    Private hdlScheduleInvokerHost As CvSyncRecordMobileControllerInvokerHost
     ''variables that can only be accessed by the Schedule Thread
     Private hdlCtrlSyncRecordMobile As CvSyncRecordMobileControllerHost
     Private hdlScheduleConfig As CvScheduleConfigure
@@ -74,11 +74,11 @@ Friend Class CvSyncRecordMobileHost
                 .ProcessHost = hdlCtrlSyncRecordMobile
             }
 
-            Me.hdlScheduleInvokderHost = New CvSyncRecordMobileControllerInvokerHost() With {
+            Me.hdlScheduleInvokerHost = New CvSyncRecordMobileControllerInvokerHost() With {
                 .ScheduleConfig = Me.hdlScheduleConfig,
                 .ProcessHost = hdlCtrlSyncRecordMobile
             }
-            Me.hdlScheduleInvokderHost.StartMonitoring()
+            Me.hdlScheduleInvokerHost.StartMonitoring()
 
 
         Catch ex As ThreadAbortException
@@ -107,10 +107,10 @@ Friend Class CvSyncRecordMobileHost
                 Console.WriteLine(ex.ToString)
             End Try
             Try
-                If Not Me.hdlScheduleInvokderHost Is Nothing Then
-                    Me.hdlScheduleInvokderHost.Dispose()
+                If Not Me.hdlScheduleInvokerHost Is Nothing Then
+                    Me.hdlScheduleInvokerHost.Dispose()
                 End If
-                Me.hdlScheduleInvokderHost = Nothing
+                Me.hdlScheduleInvokerHost = Nothing
             Catch ex As Exception
                 Console.WriteLine(ex.ToString)
             End Try

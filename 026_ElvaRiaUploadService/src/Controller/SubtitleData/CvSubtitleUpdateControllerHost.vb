@@ -205,7 +205,7 @@ Namespace Controller.SubtitleData
         Private Const CONTROLLER_ACCESS_TIMEOUT As Integer = 30000
         Private controllerAccessToken As Integer
 
-        Private hdlSubtitleUpdateInvokderHost As CvSubtitleUpdateInvoderHost
+        Private hdlSubtitleUpdateInvokerHost As CvSubtitleUpdateInvokerHost
         Private hdlCtrlSubtitleUpdate As CvSubtitleUpdateControllerHost
         Private hdlScheduleConfig As CvScheduleConfigure
 
@@ -231,11 +231,11 @@ Namespace Controller.SubtitleData
                    .ProcessHost = hdlCtrlSubtitleUpdate}
 
 
-                hdlSubtitleUpdateInvokderHost = New CvSubtitleUpdateInvoderHost() With {
+                hdlSubtitleUpdateInvokerHost = New CvSubtitleUpdateInvokerHost() With {
                     .ScheduleConfig = hdlScheduleConfig,
                     .ProcessHost = hdlCtrlSubtitleUpdate}
 
-                hdlSubtitleUpdateInvokderHost.StartMonitoring()
+                hdlSubtitleUpdateInvokerHost.StartMonitoring()
 
             Catch ex As ThreadAbortException
                 Throw ex
@@ -261,9 +261,9 @@ Namespace Controller.SubtitleData
 
                 Try
 
-                    If Me.hdlSubtitleUpdateInvokderHost IsNot Nothing Then Me.hdlSubtitleUpdateInvokderHost.Dispose()
+                    If Me.hdlSubtitleUpdateInvokerHost IsNot Nothing Then Me.hdlSubtitleUpdateInvokerHost.Dispose()
 
-                    Me.hdlSubtitleUpdateInvokderHost = Nothing
+                    Me.hdlSubtitleUpdateInvokerHost = Nothing
 
                 Catch ex As Exception
                     Console.WriteLine(ex.ToString)

@@ -28,7 +28,7 @@ Namespace Controller.SyncProcess
 		''' Start and stop both acquire this same token before touching the controller.
 		''' </summary>
 		Private controllerAccessToken As Integer
-		Private hdlScheduleInvokderHost As CvSyncRecordFileInvokerHost
+		Private hdlScheduleInvokerHost As CvSyncRecordFileInvokerHost
 		Private hdlCtrlSyncRecordImage As CvSyncRecordFileControllerHost
 		Private hdlScheduleConfig As CvScheduleConfigure
 
@@ -46,11 +46,11 @@ Namespace Controller.SyncProcess
 					.StopSyncScheduleDelegate = AddressOf StopProcessLicensedRecords,
 					.ProcessHost = hdlCtrlSyncRecordImage
 					}
-				hdlScheduleInvokderHost = New CvSyncRecordFileInvokerHost With {
+				hdlScheduleInvokerHost = New CvSyncRecordFileInvokerHost With {
 					.ScheduleConfig = hdlScheduleConfig,
 					.ProcessHost = hdlCtrlSyncRecordImage
 					}
-				hdlScheduleInvokderHost.StartMonitoring()
+				hdlScheduleInvokerHost.StartMonitoring()
 			Catch ex As ThreadAbortException
 				Throw
 			Catch ex As Exception
@@ -76,10 +76,10 @@ Namespace Controller.SyncProcess
 				End Try
 
 				Try
-					If hdlScheduleInvokderHost IsNot Nothing Then
-						hdlScheduleInvokderHost.Dispose()
+					If hdlScheduleInvokerHost IsNot Nothing Then
+						hdlScheduleInvokerHost.Dispose()
 					End If
-					hdlScheduleInvokderHost = Nothing
+					hdlScheduleInvokerHost = Nothing
 				Catch ex As Exception
 					Console.WriteLine(ex.ToString)
 				End Try
@@ -261,7 +261,7 @@ Namespace Controller.SyncProcess
 
 		Private Const CONTROLLER_ACCESS_TIMEOUT As Integer = 30000
 		Private controllerAccessToken As Integer
-		Private hdlScheduleInvokderHost As CvSyncProcessInvokerHost
+		Private hdlScheduleInvokerHost As CvSyncProcessInvokerHost
 		Private hdlSyncProcessHost As CvSyncProcessControllerHost
 		Private hdlScheduleConfig As CvScheduleConfigure
 
@@ -277,11 +277,11 @@ Namespace Controller.SyncProcess
 					.StopSyncScheduleDelegate = AddressOf StopSyncSchedule,
 					.ProcessHost = hdlSyncProcessHost
 					}
-				hdlScheduleInvokderHost = New CvSyncProcessInvokerHost With {
+				hdlScheduleInvokerHost = New CvSyncProcessInvokerHost With {
 					.ScheduleConfig = hdlScheduleConfig,
 					.ProcessHost = hdlSyncProcessHost
 					}
-				hdlScheduleInvokderHost.StartMonitoring()
+				hdlScheduleInvokerHost.StartMonitoring()
 			Catch ex As ThreadAbortException
 				Throw
 			Catch ex As Exception
@@ -302,10 +302,10 @@ Namespace Controller.SyncProcess
 				End Try
 
 				Try
-					If hdlScheduleInvokderHost IsNot Nothing Then
-						hdlScheduleInvokderHost.Dispose()
+					If hdlScheduleInvokerHost IsNot Nothing Then
+						hdlScheduleInvokerHost.Dispose()
 					End If
-					hdlScheduleInvokderHost = Nothing
+					hdlScheduleInvokerHost = Nothing
 				Catch ex As Exception
 					Console.WriteLine(ex.ToString)
 				End Try

@@ -383,7 +383,7 @@ Namespace Controller.SyncRecordUpdate
         Const CONTROLLER_ACCESS_TIMEOUT As Integer = 30000
 
         Private controllerAccessToken As Integer
-        Private hdlScheduleInvokderHost As CvSyncRecordUpdateInvokerHost
+        Private hdlScheduleInvokerHost As CvSyncRecordUpdateInvokerHost
         Private hdlCtrlRecordUpdate As CvSyncRecordUpdateControllerHost
         Private hdlScheduleConfig As CvScheduleConfigure
         Private disposedValue As Boolean
@@ -406,8 +406,8 @@ Namespace Controller.SyncRecordUpdate
                     , .ProcessHost = hdlCtrlRecordUpdate}
                 ' The invoker host receives the same config and controller host that the schedule
                 ' delegates act on.
-                hdlScheduleInvokderHost = New CvSyncRecordUpdateInvokerHost() With {.ScheduleConfig = hdlScheduleConfig, .ProcessHost = hdlCtrlRecordUpdate}
-                hdlScheduleInvokderHost.StartMonitoring()
+                hdlScheduleInvokerHost = New CvSyncRecordUpdateInvokerHost() With {.ScheduleConfig = hdlScheduleConfig, .ProcessHost = hdlCtrlRecordUpdate}
+                hdlScheduleInvokerHost.StartMonitoring()
             Catch ex2 As Threading.ThreadAbortException
                 Throw
             Catch ex As Exception
@@ -429,10 +429,10 @@ Namespace Controller.SyncRecordUpdate
                 End Try
 
                 Try
-                    If hdlScheduleInvokderHost IsNot Nothing Then
-                        hdlScheduleInvokderHost.Dispose()
+                    If hdlScheduleInvokerHost IsNot Nothing Then
+                        hdlScheduleInvokerHost.Dispose()
                     End If
-                    hdlScheduleInvokderHost = Nothing
+                    hdlScheduleInvokerHost = Nothing
                 Catch ex As Exception
                     Console.WriteLine(ex.ToString)
                 End Try
@@ -459,14 +459,14 @@ Namespace Controller.SyncRecordUpdate
         ''' </summary>
         ''' <remarks></remarks>
         Private Sub StartSyncRecordUpdate()
-            Dim isAccessAquired As Boolean = False
+            Dim isAccessAcquired As Boolean = False
             Try
                 ' Start and stop share controllerAccessToken, so they never run at the same time.
                 ' If access is not granted within 30000 ms (30 s), the request is dropped without
                 ' logging.
-                isAccessAquired = ThreadSafeAccessor.AcquireAccess(controllerAccessToken, CONTROLLER_ACCESS_TIMEOUT)
+                isAccessAcquired = ThreadSafeAccessor.AcquireAccess(controllerAccessToken, CONTROLLER_ACCESS_TIMEOUT)
 
-                If isAccessAquired = False Then
+                If isAccessAcquired = False Then
                     Exit Sub
                 End If
 
@@ -482,7 +482,7 @@ Namespace Controller.SyncRecordUpdate
             Finally
                 ' Access is returned only if it was acquired. Returning an unheld token is avoided
                 ' even when AcquireAccess throws.
-                If isAccessAquired Then
+                If isAccessAcquired Then
                     ThreadSafeAccessor.ReturnAccess(controllerAccessToken)
                 End If
             End Try
@@ -493,11 +493,11 @@ Namespace Controller.SyncRecordUpdate
         ''' </summary>
         ''' <remarks></remarks>
         Private Sub StopSyncRecordUpdate()
-            Dim isAccessAquired As Boolean = False
+            Dim isAccessAcquired As Boolean = False
             Try
-                isAccessAquired = ThreadSafeAccessor.AcquireAccess(controllerAccessToken, CONTROLLER_ACCESS_TIMEOUT)
+                isAccessAcquired = ThreadSafeAccessor.AcquireAccess(controllerAccessToken, CONTROLLER_ACCESS_TIMEOUT)
 
-                If isAccessAquired = False Then
+                If isAccessAcquired = False Then
                     Exit Sub
                 End If
 
@@ -511,7 +511,7 @@ Namespace Controller.SyncRecordUpdate
             Catch ex As Exception
                 ServiceLog.RecordMessage(ex, Nothing, "{DF470900-749B-41D7-BE03-67A467C353F7}")
             Finally
-                If isAccessAquired Then
+                If isAccessAcquired Then
                     ThreadSafeAccessor.ReturnAccess(controllerAccessToken)
                 End If
             End Try

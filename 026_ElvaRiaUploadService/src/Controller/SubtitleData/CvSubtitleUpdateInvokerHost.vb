@@ -5,7 +5,7 @@ Namespace Controller.SubtitleData
     ''' <summary>
     ''' Watches the schedule file and the library database for the subtitle update host.
     ''' </summary>
-    Friend Class CvSubtitleUpdateInvoderHost
+    Friend Class CvSubtitleUpdateInvokerHost
         Implements IScheduleInvoker
         Implements IDisposable
 
