@@ -13,18 +13,18 @@ Friend Class EnvironmentAnalyst
         End Using
     End Sub
 
-    Public Shared Sub AnalzyeFolderPermissionsBinaryDirPath(ByVal dirPath As String)
+    Public Shared Sub AnalyzeFolderPermissionsBinaryDirPath(ByVal dirPath As String)
         AnalyzeFolderPermissions(dirPath)
     End Sub
 
-    Public Shared Sub AnalzyeFolderPermissionsLocalCacheDirPath(ByVal dirPath As String)
+    Public Shared Sub AnalyzeFolderPermissionsLocalCacheDirPath(ByVal dirPath As String)
         AnalyzeFolderPermissions(dirPath)
     End Sub
 
     ''' <summary>
     ''' Takes the database file path; its folder is checked.
     ''' </summary>
-    Public Shared Sub AnalzyeFolderPermissionsDatabaseFileDirPath(ByVal databaseFilePath As String)
+    Public Shared Sub AnalyzeFolderPermissionsDatabaseFileDirPath(ByVal databaseFilePath As String)
         AnalyzeFolderPermissions(Path.GetDirectoryName(databaseFilePath))
     End Sub
 

@@ -550,7 +550,7 @@ Public Class Service1
         'check permission for dataPath
         Try
 
-            EnvironmentAnalyst.AnalzyeFolderPermissionsBinaryDirPath(dataPath)
+            EnvironmentAnalyst.AnalyzeFolderPermissionsBinaryDirPath(dataPath)
 
         Catch ex As Exception
             If (_healthStatusManager IsNot Nothing) Then
@@ -566,7 +566,7 @@ Public Class Service1
         'check permission for local cache path
         Try
 
-            EnvironmentAnalyst.AnalzyeFolderPermissionsLocalCacheDirPath(localCachePath)
+            EnvironmentAnalyst.AnalyzeFolderPermissionsLocalCacheDirPath(localCachePath)
 
         Catch ex As Exception
             If (_healthStatusManager IsNot Nothing) Then
@@ -582,7 +582,7 @@ Public Class Service1
         'check permission for database path
         Try
 
-            EnvironmentAnalyst.AnalzyeFolderPermissionsDatabaseFileDirPath(databasePath)
+            EnvironmentAnalyst.AnalyzeFolderPermissionsDatabaseFileDirPath(databasePath)
 
         Catch ex As Exception
             If (_healthStatusManager IsNot Nothing) Then

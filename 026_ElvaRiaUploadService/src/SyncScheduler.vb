@@ -198,7 +198,7 @@ Friend Class SyncScheduler
 
          'Check basic user environment such as folder permission, they may be a reason why sync process do not play.
          If _enableFolderPermissionValidation Then
-            EnvironmentAnalyst.AnalzyeFolderPermissions()
+            EnvironmentAnalyst.AnalyzeFolderPermissions()
          End If
 
          '------------------------------------------------------------------------------------

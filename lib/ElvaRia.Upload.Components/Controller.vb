@@ -109,7 +109,7 @@ Namespace ElvaRia.Upload.Components.Controller
         ''' Tries to write and delete a file in each library folder and logs each folder that
         ''' refuses it. Returns True when every folder can be written.
         ''' </summary>
-        Public Shared Function AnalzyeFolderPermissions() As Boolean
+        Public Shared Function AnalyzeFolderPermissions() As Boolean
             Dim allWritable As Boolean = True
             Dim folders As New List(Of String)
             Dim libraryPaths As New List(Of String)
