@@ -63,7 +63,7 @@ Friend Class BackupController
         ' The watcher is stopped first so no config event can restart the timer or a backup thread
         ' during teardown. Later calls do nothing.
         If Not Me.disposedValue Then
-            StopConfigurationFileWather()
+            StopConfigurationFileWatcher()
             StopTimer()
             TryToStopBackupProcess()
         End If
@@ -92,7 +92,7 @@ Friend Class BackupController
             Thread.CurrentPrincipal = New WindowsPrincipal(WindowsIdentity.GetCurrent)
 
             ' Initializes the configuration file watcher
-            InitializeConfigurationFileWather()
+            InitializeConfigurationFileWatcher()
 
             ' The first check waits for the computed delay, then repeats every 30 minutes on a
             ' thread-pool thread.
@@ -181,7 +181,7 @@ Friend Class BackupController
     ''' <summary>
     ''' Initializes the configuration file watcher
     ''' </summary>
-    Private Sub InitializeConfigurationFileWather()
+    Private Sub InitializeConfigurationFileWatcher()
         Try
             configFilePath = CvBackupConfiguration.GetConfigurationFilePath
             ' The watcher covers every file with the config's extension in its folder, so each
@@ -321,7 +321,7 @@ Friend Class BackupController
     ''' <summary>
     ''' Disposes configuration file watcher.
     ''' </summary>
-    Private Sub StopConfigurationFileWather()
+    Private Sub StopConfigurationFileWatcher()
         Try
             If configFileWatcher IsNot Nothing Then
                 configFileWatcher.Dispose()

@@ -143,7 +143,7 @@ Class SyncServer
                 End If
 
                 Try
-                    Dim connPara As ConnectionParamters = New ConnectionParamters() With {.State = serverState, .ThreadCulture = Thread.CurrentThread.CurrentCulture, .ThreadPriority = ThreadPriority.AboveNormal}
+                    Dim connPara As ConnectionParameters = New ConnectionParameters() With {.State = serverState, .ThreadCulture = Thread.CurrentThread.CurrentCulture, .ThreadPriority = ThreadPriority.AboveNormal}
                     Dim delegateAccept As WaitCallback = New WaitCallback(AddressOf AcceptConnectionWithParameter)
                     ThreadPool.QueueUserWorkItem(delegateAccept, connPara)
                     serverState.ListenerSignaller.WaitOne()
@@ -172,7 +172,7 @@ Class SyncServer
         End Try
     End Sub
 
-    Private Sub AcceptConnectionWithParameter(ByVal connPara As ConnectionParamters)
+    Private Sub AcceptConnectionWithParameter(ByVal connPara As ConnectionParameters)
         Dim currentThread As Thread = Thread.CurrentThread
         currentThread.CurrentCulture = connPara.ThreadCulture
         currentThread.Priority = connPara.ThreadPriority

@@ -4,7 +4,7 @@ Imports System.Globalization
 ''' <summary>
 ''' Carries a thread culture, a thread priority and a sync server state together as one object.
 ''' </summary>
-Class ConnectionParamters
+Class ConnectionParameters
     Public Property ThreadCulture() As CultureInfo
     Public Property ThreadPriority() As System.Threading.ThreadPriority
     Public Property State() As SyncServerState
