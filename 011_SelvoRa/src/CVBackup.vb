@@ -1514,8 +1514,8 @@ Public Class CVBackup
                 For Each filePath As String In files
 
                     ' Get file name
-                    Dim inputfleinfo As New FileInfo(filePath)
-                    Dim filename As String = inputfleinfo.Name
+                    Dim inputFileInfo As New FileInfo(filePath)
+                    Dim filename As String = inputFileInfo.Name
 
                     'check file exists
 
@@ -1567,8 +1567,8 @@ Public Class CVBackup
                 For Each filePath As String In files
 
                     ' Get file name
-                    Dim inputfleinfo As New FileInfo(filePath)
-                    Dim filename As String = inputfleinfo.Name
+                    Dim inputFileInfo As New FileInfo(filePath)
+                    Dim filename As String = inputFileInfo.Name
 
                     'check file exists
 
@@ -1623,8 +1623,8 @@ Public Class CVBackup
                 For Each filePath As String In files
 
                     ' Get file name
-                    Dim inputfleinfo As New FileInfo(filePath)
-                    Dim filename As String = inputfleinfo.Name
+                    Dim inputFileInfo As New FileInfo(filePath)
+                    Dim filename As String = inputFileInfo.Name
 
                     'check file exists
 
