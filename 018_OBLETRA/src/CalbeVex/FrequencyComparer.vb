@@ -5,9 +5,9 @@ Public Class FrequencyComparer
 	''' Matches only when equal or exactly one tolerance apart. With code 61, 1000 matches 875 and
 	''' 1125 but not 1050. Values above Int32.MaxValue throw OverflowException.
 	''' </summary>
-	Public Shared Function IsEquals(ByVal contryCode As Short, ByVal freq1 As UInt32, ByVal freq2 As UInt32) As Boolean
+	Public Shared Function IsEquals(ByVal countryCode As Short, ByVal freq1 As UInt32, ByVal freq2 As UInt32) As Boolean
 		Dim fDiff As Integer
-		Select Case contryCode
+		Select Case countryCode
 			Case 61 'AU
 				fDiff = 125
 			Case 44 'UK
@@ -28,9 +28,9 @@ Public Class FrequencyComparer
 	''' <summary>
 	''' Returns f, f minus tolerance, f plus tolerance. Other codes give three equal values.
 	''' </summary>
-	Public Shared Function GetAcceptableFrequencies(ByVal contryCode As Short, ByVal freq1 As UInt32) As Integer()
+	Public Shared Function GetAcceptableFrequencies(ByVal countryCode As Short, ByVal freq1 As UInt32) As Integer()
 		Dim fDiff As Integer
-		Select Case contryCode
+		Select Case countryCode
 			Case 61 'AU
 				fDiff = 125
 			Case 44 'UK

@@ -7,7 +7,7 @@ Namespace OBLETRA
 
         Delegate Sub TrackDelegate(ByVal sender As Object, ByVal id As Guid)
 
-        Private _trackes As New Hashtable
+        Private _tracks As New Hashtable
 
         Public Overloads Function CreateProvider(ByVal name As String, ByVal kind As String, Optional ByVal minValue As Integer = 0, _
             Optional ByVal maxValue As Integer = 100, _
@@ -20,7 +20,7 @@ Namespace OBLETRA
 
             SyncLock Me
                 AddHandler task.Disposed, AddressOf ProviderDisposed
-                _trackes.Add(task.ID, task)
+                _tracks.Add(task.ID, task)
             End SyncLock
 
             Me.OnTrackAdded(task.ID)
@@ -30,7 +30,7 @@ Namespace OBLETRA
 
         Private Sub ProviderDisposed(ByVal sender As Object, ByVal e As EventArgs)
             SyncLock Me
-                _trackes.Remove(CType(sender, Track).ID)
+                _tracks.Remove(CType(sender, Track).ID)
             End SyncLock
         End Sub
 
@@ -78,8 +78,8 @@ Namespace OBLETRA
 
         Public Function GetListeners() As ITrackListener()
             SyncLock Me
-                Dim trackList As New ArrayList(_trackes.Count)
-                For Each de In _trackes.Values
+                Dim trackList As New ArrayList(_tracks.Count)
+                For Each de In _tracks.Values
                     Dim track As Track = CType(de, Track)
                     trackList.Add(track)
                 Next de
@@ -89,7 +89,7 @@ Namespace OBLETRA
         End Function
         Public Function GetListenerByID(ByVal id As Guid) As ITrackListener
             SyncLock Me
-                Return CType(_trackes(id), ITrackListener)
+                Return CType(_tracks(id), ITrackListener)
             End SyncLock
         End Function
         Public Event TrackAdded As TrackDelegate
