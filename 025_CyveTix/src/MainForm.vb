@@ -111,7 +111,7 @@ Public Class MainForm
     Private Sub LoadMasterRatingsAsync()
         Task.Factory.StartNew(Sub()
 
-                                  Dim arrayRatings = ExchangeServiceProvider.Instance.ExchangeVideoManager.GetVieoRatings()
+                                  Dim arrayRatings = ExchangeServiceProvider.Instance.ExchangeVideoManager.GetVideoRatings()
 
                                   ' A Nothing or empty result leaves _ratings unchanged.
                                   If (Not arrayRatings Is Nothing AndAlso arrayRatings.Count > 0) Then
@@ -138,7 +138,7 @@ Public Class MainForm
     ''' </summary>
     Private Sub LoadMasterSeriesAsync()
         Task.Factory.StartNew(Sub()
-                                  Dim series = ExchangeServiceProvider.Instance.ExchangeVideoManager.GetVieoSeries()
+                                  Dim series = ExchangeServiceProvider.Instance.ExchangeVideoManager.GetVideoSeries()
 
                                   SyncLock (_seriesLock)
 
@@ -520,17 +520,17 @@ Public Class MainForm
             End If
 
             ' Fetches size and duration from DB
-            Dim videoWithsizeAndDuration = GetLibraryVideoWithSizeAndDuration(selectedVideo)
+            Dim videoWithSizeAndDuration = GetLibraryVideoWithSizeAndDuration(selectedVideo)
             ' Zero here also covers a missing connection, a database error, or a video with no
             ' usable chapters. Each of those paths returns the video unchanged, with the zeros set
             ' when the list was filled.
-            If (videoWithsizeAndDuration.TotalFileSize <= 0) OrElse (videoWithsizeAndDuration.Duration <= 0) Then
+            If (videoWithSizeAndDuration.TotalFileSize <= 0) OrElse (videoWithSizeAndDuration.Duration <= 0) Then
                 Dim validationMessage = "The selected video might be corrupted as it contains zero video duration and zero video file size."
                 MessageBox.Show(Me, validationMessage, Me.Text, MessageBoxButtons.OK, MessageBoxIcon.Error)
                 Return
             End If
 
-            frmLocalVideoInfo = New UploadVideoDetails(videoWithsizeAndDuration, Me)
+            frmLocalVideoInfo = New UploadVideoDetails(videoWithSizeAndDuration, Me)
             frmLocalVideoInfo.ShowDialog()
         Catch ex As Exception
             FenviNor.Log.LoggerManager(Of ExchangeLoggerManager).RecordMessage(ex, "Failed to load the video for ElvaRia Exchange contribution", "{770C317F-6FE2-4E63-BD20-7D9ECE5C48BF}")

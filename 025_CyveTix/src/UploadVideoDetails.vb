@@ -415,7 +415,7 @@ Public Class UploadVideoDetails
     ''' </summary>
     Private Function ValidateSeries(seriesNameToBeValidate As String) As VideoSeries
         Try
-            Dim series As IEnumerable(Of VideoSeries) = ElvaRia.Exchange.Client.Component.ExchangeServiceProvider.Instance.ExchangeVideoManager.SearchVieoSeries(seriesNameToBeValidate)
+            Dim series As IEnumerable(Of VideoSeries) = ElvaRia.Exchange.Client.Component.ExchangeServiceProvider.Instance.ExchangeVideoManager.SearchVideoSeries(seriesNameToBeValidate)
             If series Is Nothing = False Then
                 Return series.FirstOrDefault
             Else

@@ -207,15 +207,15 @@ Namespace ElvaRia.Exchange.Client.Component
             Return categories.OrderBy(Function(c) c.Name).ToList()
         End Function
 
-        Public Function GetVieoRatings() As List(Of VideoRating)
+        Public Function GetVideoRatings() As List(Of VideoRating)
             Return [Get](Of List(Of VideoRating))("ratings")
         End Function
 
-        Public Function GetVieoSeries() As IEnumerable(Of VideoSeries)
+        Public Function GetVideoSeries() As IEnumerable(Of VideoSeries)
             Return [Get](Of List(Of VideoSeries))("series")
         End Function
 
-        Public Function SearchVieoSeries(ByVal seriesName As String) As IEnumerable(Of VideoSeries)
+        Public Function SearchVideoSeries(ByVal seriesName As String) As IEnumerable(Of VideoSeries)
             Return [Get](Of List(Of VideoSeries))("series?name=" & Uri.EscapeDataString(seriesName))
         End Function
 
