@@ -1518,7 +1518,7 @@ reurn:
                     ' This is the same cancel handling as in the read loop below. It runs here
                     ' because this path throws before that loop is reached.
                     Dim deleteItemList As ArrayList = New ArrayList
-                    Dim deeleteEpisodeItemList As ArrayList = New ArrayList
+                    Dim deleteEpisodeItemList As ArrayList = New ArrayList
                     For i As Integer = 0 To queueView.Items.Count - 1
                         Dim qitem As ListViewItem = queueView.Items(i)
                         If qitem.Selected Then
@@ -1527,11 +1527,11 @@ reurn:
                             End If
                             deleteItemList.Add(qitem)
                             Dim episodeItem As ListViewItem = episodeQueue(i)
-                            deeleteEpisodeItemList.Add(episodeItem)
+                            deleteEpisodeItemList.Add(episodeItem)
                         End If
                     Next
-                    For i As Integer = 0 To deeleteEpisodeItemList.Count - 1
-                        episodeQueue.Remove(deeleteEpisodeItemList(i))
+                    For i As Integer = 0 To deleteEpisodeItemList.Count - 1
+                        episodeQueue.Remove(deleteEpisodeItemList(i))
                     Next
                     For i As Integer = 0 To deleteItemList.Count - 1
                         queueView.Items.Remove(CType(deleteItemList(i), ListViewItem))
@@ -1611,7 +1611,7 @@ reurn:
                     MyClass.retryCount = 0
                     Dim deleteQueue As Boolean = True
                     Dim deleteItemList As ArrayList = New ArrayList
-                    Dim deeleteEpisodeItemList As ArrayList = New ArrayList
+                    Dim deleteEpisodeItemList As ArrayList = New ArrayList
                     For i As Integer = 0 To queueView.Items.Count - 1
                         Dim qitem As ListViewItem = queueView.Items(i)
                         If qitem.Selected Then
@@ -1620,11 +1620,11 @@ reurn:
                             End If
                             deleteItemList.Add(qitem)
                             Dim episodeItem As ListViewItem = episodeQueue(i)
-                            deeleteEpisodeItemList.Add(episodeItem)
+                            deleteEpisodeItemList.Add(episodeItem)
                         End If
                     Next
-                    For i As Integer = 0 To deeleteEpisodeItemList.Count - 1
-                        episodeQueue.Remove(deeleteEpisodeItemList(i))
+                    For i As Integer = 0 To deleteEpisodeItemList.Count - 1
+                        episodeQueue.Remove(deleteEpisodeItemList(i))
                     Next
                     For i As Integer = 0 To deleteItemList.Count - 1
                         queueView.Items.Remove(CType(deleteItemList(i), ListViewItem))
@@ -1860,7 +1860,7 @@ reurn:
         Dim podCastXMLDocument As XmlDocument = New XmlDocument
 
         ' Holds the address of the url which gets parsed.
-        Dim retrievedPodCastikLink As String = Nothing
+        Dim retrievedPodcastLink As String = Nothing
         ' Always runs on the UI thread, since it is reached only through refreshEpisodeView's
         ' Invoke.
         Dim successful As Boolean = True
@@ -1992,7 +1992,7 @@ reurn:
                             End Try
                             Try
                                 channelListViewItem.SubItems.Add(podCastXMLNode.ChildNodes.Item(downloadsection).Attributes.GetNamedItem("url").Value)
-                                retrievedPodCastikLink = podCastXMLNode.ChildNodes.Item(downloadsection).Attributes.GetNamedItem("url").Value
+                                retrievedPodcastLink = podCastXMLNode.ChildNodes.Item(downloadsection).Attributes.GetNamedItem("url").Value
                             Catch ex As Exception
                                 Log.al("refreshEpisodeView : " & ex.ToString())
                             End Try
@@ -2002,8 +2002,8 @@ reurn:
                             ' "ep12.MP3?src=rss", then "ep12.MP3", then "mp3" after ToLower. A
                             ' name with no dot yields the whole name as the extension, which fails
                             ' the check.
-                            fileNameSplittedLength = Split(retrievedPodCastikLink, "/").Length
-                            fileNameWithoutExtension = Split(retrievedPodCastikLink, "/").GetValue(fileNameSplittedLength - 1)
+                            fileNameSplittedLength = Split(retrievedPodcastLink, "/").Length
+                            fileNameWithoutExtension = Split(retrievedPodcastLink, "/").GetValue(fileNameSplittedLength - 1)
                             fileNameSplitted = Split(fileNameWithoutExtension, "?").GetValue(0)
                             Dim fileExtensionSplittedLength As Integer = Split(fileNameSplitted, ".").Length
                             fileExtension = Split(fileNameSplitted, ".").GetValue(fileExtensionSplittedLength - 1)
@@ -2060,7 +2060,7 @@ reurn:
                                 ' Status is matched by link. The XML marks an episode Downloaded,
                                 ' and a row still in episodeQueue then overrides that with its
                                 ' live status.
-                                If dr.Item("Link") = retrievedPodCastikLink Then
+                                If dr.Item("Link") = retrievedPodcastLink Then
                                     channelListViewItem.SubItems(4).Text = "Downloaded"
                                     channelListViewItem.BackColor = Color.FromArgb(219, 255, 224)
 
@@ -2069,7 +2069,7 @@ reurn:
                         End If
                         For q As Integer = 0 To episodeQueue.Count - 1
                             Dim existitem As ListViewItem = CType(episodeQueue(q), ListViewItem)
-                            If existitem.SubItems(2).Text = retrievedPodCastikLink Then
+                            If existitem.SubItems(2).Text = retrievedPodcastLink Then
                                 'Change the podcast status
                                 channelListViewItem.SubItems(4).Text = existitem.SubItems(4).Text
                             End If
