@@ -1,6 +1,6 @@
 Public Class PredictiveTextBoxControl
     Const MAX_LISTBOX_HEIGHT As Integer = 197
-    Const LISTBOX_SEPERATOR_HEIGHT As Integer = 1
+    Const LISTBOX_SEPARATOR_HEIGHT As Integer = 1
 
     Private wordAutoCompleteMode As Boolean = False
     Private wordRecoverMode As Boolean = False
@@ -201,15 +201,15 @@ Public Class PredictiveTextBoxControl
         ' Each row is ItemHeight plus one separator pixel. For example, with ItemHeight 13, five
         ' items give 70, fifteen items give 210, which is capped at 197, and zero items give a
         ' 17-pixel strip.
-        Dim test As Object = ListBox.ItemHeight + LISTBOX_SEPERATOR_HEIGHT
-        If (test * ListBox.Items.Count) < MAX_LISTBOX_HEIGHT Then
-            ListBox.Height = test * ListBox.Items.Count
-            If ListBox.Height < (test + 1) Then
-                ListBox.Height = (test + 3)
+        Dim rowHeight As Object = ListBox.ItemHeight + LISTBOX_SEPARATOR_HEIGHT
+        If (rowHeight * ListBox.Items.Count) < MAX_LISTBOX_HEIGHT Then
+            ListBox.Height = rowHeight * ListBox.Items.Count
+            If ListBox.Height < (rowHeight + 1) Then
+                ListBox.Height = (rowHeight + 3)
             End If
 
             Me.Height = TextBox.Height + ListBox.Height
-        ElseIf (test * ListBox.Items.Count) >= MAX_LISTBOX_HEIGHT Then
+        ElseIf (rowHeight * ListBox.Items.Count) >= MAX_LISTBOX_HEIGHT Then
             ListBox.Height = MAX_LISTBOX_HEIGHT
             Me.Height = TextBox.Height + ListBox.Height
         End If
