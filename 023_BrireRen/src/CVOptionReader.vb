@@ -8,7 +8,7 @@ Friend Class CVOptionReader
 
     Private Const LIBRARY_KEY_NAME As String = "Software\\ElvaRia\\ElvaRia Library"
 
-    Public Shared Function GetProxyUsename() As String
+    Public Shared Function GetProxyUsername() As String
         Return GetLibraryStringValue("ProxyUsername")
     End Function
 

@@ -136,15 +136,15 @@ Public Class Service1
 
         If isClrTerminating Then
             Dim nextEx As System.Exception = e.ExceptionObject
-            Dim seperate As String = vbCrLf
+            Dim separator As String = vbCrLf
 
             While Not nextEx Is Nothing
-                sbExceptionDetail.AppendFormat(seperate + "type: {0}", nextEx.GetType().AssemblyQualifiedName)
-                sbExceptionDetail.AppendFormat(seperate + "message : {0}", nextEx.Message)
-                sbExceptionDetail.AppendFormat(seperate + "source : {0}", nextEx.Source)
-                sbExceptionDetail.AppendFormat(seperate + "targetSite : {0}", nextEx.TargetSite.ToString())
-                sbExceptionDetail.AppendFormat(seperate + "stackTrace : {0}", nextEx.StackTrace)
-                sbExceptionDetail.AppendFormat(seperate + "helpLink : {0}", nextEx.HelpLink)
+                sbExceptionDetail.AppendFormat(separator + "type: {0}", nextEx.GetType().AssemblyQualifiedName)
+                sbExceptionDetail.AppendFormat(separator + "message : {0}", nextEx.Message)
+                sbExceptionDetail.AppendFormat(separator + "source : {0}", nextEx.Source)
+                sbExceptionDetail.AppendFormat(separator + "targetSite : {0}", nextEx.TargetSite.ToString())
+                sbExceptionDetail.AppendFormat(separator + "stackTrace : {0}", nextEx.StackTrace)
+                sbExceptionDetail.AppendFormat(separator + "helpLink : {0}", nextEx.HelpLink)
 
                 ' Members declared on System.Exception were written above, so only properties
                 ' added by derived exception types are listed here.
@@ -159,16 +159,16 @@ Public Class Service1
                         Continue For
                     End If
 
-                    sbExceptionDetail.AppendFormat(seperate + "{0} : {1}", Prop.Name, Prop.GetValue(nextEx, Nothing))
+                    sbExceptionDetail.AppendFormat(separator + "{0} : {1}", Prop.Name, Prop.GetValue(nextEx, Nothing))
                 Next
 
                 nextEx = nextEx.InnerException
                 If nextEx IsNot Nothing Then
-                    sbExceptionDetail.AppendLine(seperate + "InnerException:")
+                    sbExceptionDetail.AppendLine(separator + "InnerException:")
                 End If
                 ' Each level of InnerException is indented four more spaces, so the nesting is
                 ' visible in the log.
-                seperate += "    "
+                separator += "    "
             End While
         Else
             sbExceptionDetail.AppendLine(e.ExceptionObject.ToString())

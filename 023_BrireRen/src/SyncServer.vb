@@ -2519,7 +2519,7 @@ Class SyncServer
         proxyTable.Columns.Add("Password")
         Dim proxyRow As DataRow = proxyTable.NewRow()
         proxyRow(0) = CVOptionReader.GetProxyIP()
-        proxyRow(1) = CVOptionReader.GetProxyUsename()
+        proxyRow(1) = CVOptionReader.GetProxyUsername()
         proxyRow(2) = CVOptionReader.GetProxyPassword()
         proxyTable.Rows.Add(proxyRow)
         destDsLib.Tables.Add(proxyTable)
