@@ -87,12 +87,12 @@ Public Class Database
             Dim DS As New DataSet()
             DA.Fill(DS, "Chapters")
             Dim DT As DataTable = DS.Tables("Chapters")
-            Dim countColoumn As Integer
+            Dim countColumn As Integer
             Try
                 ' A count of 0, or a value that cannot be read, leaves True. A count of 12 gives
                 ' False.
-                countColoumn = CInt(DT.Rows(0).Item(0))
-                If countColoumn > 0 Then
+                countColumn = CInt(DT.Rows(0).Item(0))
+                If countColumn > 0 Then
                     found = False
                 End If
             Catch ex As Exception
