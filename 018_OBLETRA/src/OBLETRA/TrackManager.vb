@@ -52,12 +52,12 @@ Namespace OBLETRA
                     invocations = TrackAddedEvent.GetInvocationList()
                 End SyncLock
 
-                For Each trackAddedDeledate As System.Delegate In invocations
+                For Each trackAddedDelegate As System.Delegate In invocations
                     Dim info As New TrackAddedEventInfo
                     info.ID = id
-                    info.Invocation = CType(trackAddedDeledate, TrackDelegate)
+                    info.Invocation = CType(trackAddedDelegate, TrackDelegate)
                     ThreadPool.QueueUserWorkItem(AddressOf Me.InvokeTrackAddedEvent, info)
-                Next trackAddedDeledate
+                Next trackAddedDelegate
             End If
         End Sub
 
