@@ -190,7 +190,7 @@ Friend Class BackupController
             AddHandler configFileWatcher.Changed, AddressOf OnConfigurationDirectoryChanged
             AddHandler configFileWatcher.Deleted, AddressOf OnConfigurationDirectoryDeleted
             AddHandler configFileWatcher.Created, AddressOf OnConfigurationDirectoryCreated
-            AddHandler configFileWatcher.Renamed, AddressOf OnCongfigurationDirectoryRenamed
+            AddHandler configFileWatcher.Renamed, AddressOf OnConfigurationDirectoryRenamed
             configFileWatcher.IncludeSubdirectories = False
             configFileWatcher.EnableRaisingEvents = True
         Catch ex As Exception
@@ -284,7 +284,7 @@ Friend Class BackupController
     ''' <param name="sender">Event frouce.</param>
     ''' <param name="e">Event arg.</param>
     ''' <remarks></remarks>
-    Private Sub OnCongfigurationDirectoryRenamed(ByVal sender As Object, ByVal e As RenamedEventArgs)
+    Private Sub OnConfigurationDirectoryRenamed(ByVal sender As Object, ByVal e As RenamedEventArgs)
         Try
             If e.ChangeType = WatcherChangeTypes.Renamed Then
                 ' Renaming the config file away is handled like deletion, and renaming a file onto

@@ -36,13 +36,13 @@ Public Class CVDBUpdater
 
             ' A stored version v runs package v and then records v+1. For example, a missing
             ' version table reads as 0, so packages 0 and 1 run and the database ends at 2.
-            For vesion As Integer = DatabaseVersion To CurrentVersion - 1
+            For version As Integer = DatabaseVersion To CurrentVersion - 1
                 _dbTx = Connection.BeginTransaction()
                 Try
-                    _updatePackages(vesion).Update(Me)
+                    _updatePackages(version).Update(Me)
                     ' The version bump shares the step's transaction, so a rolled-back step leaves
                     ' the stored version unchanged.
-                    ExecuteNoQuery("Update CV_DBVersion set version = " & vesion + 1)
+                    ExecuteNoQuery("Update CV_DBVersion set version = " & version + 1)
                     _dbTx.Commit()
                 Catch ex As Exception
                     _dbTx.Rollback()

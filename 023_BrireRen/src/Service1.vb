@@ -403,7 +403,7 @@ Public Class Service1
             ' throw this off onto ThreadPool
             ThreadPool.QueueUserWorkItem(AddressOf InitializeHomeService)
 
-            ThreadPool.QueueUserWorkItem(AddressOf WriteVersinInfo)
+            ThreadPool.QueueUserWorkItem(AddressOf WriteVersionInfo)
 
             ' start new download service (ICE)
             ThreadPool.QueueUserWorkItem(AddressOf StartDownloadService)
@@ -628,7 +628,7 @@ Public Class Service1
         End Try
     End Sub
 
-    Private Sub WriteVersinInfo()
+    Private Sub WriteVersionInfo()
         Try
             Dim componentVersionRecorder As New ComponentVersionRecorder
 

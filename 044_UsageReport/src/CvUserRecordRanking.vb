@@ -93,7 +93,7 @@ Public Class CvUserRecordRankingManager
     ''' <summary>
     ''' Drops every stored ranking before they are built again.
     ''' </summary>
-    Public Shared Sub CleanRankingDirecotry()
+    Public Shared Sub CleanRankingDirectory()
         SyncLock rankingDirectory
             rankingDirectory.Clear()
         End SyncLock

@@ -108,7 +108,7 @@ Namespace Search
                     isRankingEnabled = Nothing
                     If RankingEnabled Then
                         UsageReport.CvLibraryData.Refresh()
-                        CvUserRecordRankingManager.CleanRankingDirecotry()
+                        CvUserRecordRankingManager.CleanRankingDirectory()
 
                         Dim rankingList = CvUserRecordRankingManager.InitializeRanking
                         Dim rankedGroupList = GetRankedGroups(rankingList)
