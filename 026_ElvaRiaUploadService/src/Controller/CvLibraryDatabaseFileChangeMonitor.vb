@@ -65,7 +65,7 @@ Friend Class CvLibraryDatabaseFileChangeMonitor
         Me.services = New ServiceContainer(parentProvider)
     End Sub
 
-    Protected Overridable Sub InitilizeDatabaseFileInfo()
+    Protected Overridable Sub InitializeDatabaseFileInfo()
         Using c As New CvNetEx
             _dbFilePath = c.GetLibraryServerDatabasePath
             Dim fi As New IO.FileInfo(_dbFilePath)
@@ -81,7 +81,7 @@ Friend Class CvLibraryDatabaseFileChangeMonitor
     ''' </summary>
     Public Overridable Sub StartMonitoring() Implements IScheduleInvoker.StartMonitoring
         Try
-            InitilizeDatabaseFileInfo()
+            InitializeDatabaseFileInfo()
 
             If _processTimerPeriod < 0 Then
                 _processTimerPeriod = CvLibraryDatabaseFileChangeMonitor.MONITOR_WAIT_TIME

@@ -128,17 +128,17 @@ Namespace Log
                 lpHdlArrLogFiles = New ArrayList()
                 ' Only .txt files are considered.
                 Dim lpAryFiInfs() As FileInfo = lpCtrDirInfo.GetFiles("*.txt")
-                For Each lpCtrFileInfor As FileInfo In lpAryFiInfs
+                For Each lpCtrFileInfo As FileInfo In lpAryFiInfs
                     Try
                         ' Files whose names start with the base name are kept as candidates. Files
                         ' that only contain it further in, e.g. "OldUploadLog.txt" for base
                         ' "UploadLog", are deleted outright.
-                        If lpCtrFileInfor.Name.StartsWith(lpStrFileName) Then
-                            lpHdlArrLogFiles.Add(lpCtrFileInfor)
+                        If lpCtrFileInfo.Name.StartsWith(lpStrFileName) Then
+                            lpHdlArrLogFiles.Add(lpCtrFileInfo)
                         Else
-                            If lpCtrFileInfor.Name.Contains(lpStrFileName) Then
+                            If lpCtrFileInfo.Name.Contains(lpStrFileName) Then
                                 '--- We will physically delete non-qualified files
-                                lpCtrFileInfor.Delete()
+                                lpCtrFileInfo.Delete()
                             End If
                         End If
 

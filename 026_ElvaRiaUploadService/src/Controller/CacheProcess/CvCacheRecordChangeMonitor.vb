@@ -159,12 +159,12 @@ Namespace Controller.CacheProcess
 
 		Private Function CreateNewRecordIdList(ByVal listId As String) As NumberList
 			' listId must be a GUID string, or New Guid throws FormatException.
-			Dim uniquId As New Guid(listId)
+			Dim uniqueId As New Guid(listId)
 			Dim listName As String = Me.GetType().FullName
 			' Both lists expire after 12 hours, which drives the reset at the top and the forced
 			' restart.
 			Dim validPeriod As New TimeSpan(12, 0, 0)
-			Return New NumberList(uniquId) With {.Name = listName, .ValidPeriod = validPeriod}
+			Return New NumberList(uniqueId) With {.Name = listName, .ValidPeriod = validPeriod}
 		End Function
 
 		Private Sub AddRecordCacheStatus(ByVal recordId As Integer, ByVal datasource As DirectLibraryOnlineServiceDataSource)

@@ -919,7 +919,7 @@ Namespace Controller.Conversion
         ''' Returns Nothing when there is no exception or when the exception type is not listed. The
         ''' caller then builds a generic "Conversion failed" message.
         ''' </summary>
-        Private Function GetDvrErrorMessage(ByVal orignalChapterFilePath As String, ByVal orgEx As Exception) As String
+        Private Function GetDvrErrorMessage(ByVal originalChapterFilePath As String, ByVal orgEx As Exception) As String
             If orgEx Is Nothing Then
                 Return Nothing
             End If
@@ -934,7 +934,7 @@ Namespace Controller.Conversion
                 ' The extension comes from the temporary copy, which GetTempFile built from
                 ' chapter.Extension. For example, "C:\tmp\x.mkv" gives "mkv" once the leading dot
                 ' is trimmed.
-                errorMessage = String.Format("Conversion failed. File format {0} is not supported. {1}", Path.GetExtension(orignalChapterFilePath).Trim("."c), usEx.Message)
+                errorMessage = String.Format("Conversion failed. File format {0} is not supported. {1}", Path.GetExtension(originalChapterFilePath).Trim("."c), usEx.Message)
 
             ElseIf TypeOf orgEx Is RecorderException Then
                 Dim rcdrEx As RecorderException = CType(orgEx, RecorderException)

@@ -923,8 +923,8 @@ Namespace Controller.RecordHdPlusManagement
                     oldErrorState = oldErrorStates(oldErrorStates.Count - 1)
                     Dim newErrorState As New ProcessError With {.ID = chapter.ID, .Identifier = oldErrorState.Identifier, .LogFilePath = oldErrorState.LogFilePath, .Message = oldErrorState.Message, .Object = oldErrorState.Object, .Progress = 0, .StackTrace = oldErrorState.StackTrace, .UpdateTime = DateTime.Now}
                     ErrorStateBroadcaster.SendErrorMessage(newErrorState)
-                    Dim serialier As New ProcessErrorStateSerializer
-                    serialier.SerializeState(newErrorState)
+                    Dim serializer As New ProcessErrorStateSerializer
+                    serializer.SerializeState(newErrorState)
                     oldErrorStates.Add(newErrorState)
                     Return oldErrorState.ID
                 End If

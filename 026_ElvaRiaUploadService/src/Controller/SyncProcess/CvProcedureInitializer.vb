@@ -24,7 +24,7 @@ Namespace Controller.SyncProcess
 					CvProcedureInitializer.CalculateResourceChecksum()
 					CvProcedureInitializer.ProcessHotFix()
 
-					CvProcedureInitializer.IntializeProcessingRecordList()
+					CvProcedureInitializer.InitializeProcessingRecordList()
 				End If
 			Catch ex As Threading.ThreadAbortException
 				Throw
@@ -94,7 +94,7 @@ Namespace Controller.SyncProcess
 			End Using
 		End Sub
 
-		Private Shared Sub IntializeProcessingRecordList()
+		Private Shared Sub InitializeProcessingRecordList()
 			Dim blnLoadRecordSuccessful As Boolean = False
 			Dim libInfo As ILibraryServerInfo = CvSyncState.LibraryInfo
 			Dim syncState As CvSyncState = CvSyncState.GetSyncState()

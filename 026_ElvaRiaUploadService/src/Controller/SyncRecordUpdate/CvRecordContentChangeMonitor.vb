@@ -85,8 +85,8 @@ Namespace Controller.SyncRecordUpdate
             Dim homeUser As New ElvaRia.Upload.Components.CvHomeUser
             Me.services.AddService(GetType(ElvaRia.Upload.Components.CvHomeUser), homeUser)
 
-            Dim homeCalulator As New ElvaRia.Upload.Components.CvHomeCalculator(homeUser)
-            Me.services.AddService(GetType(ElvaRia.Upload.Components.CvHomeCalculator), homeCalulator)
+            Dim homeCalculator As New ElvaRia.Upload.Components.CvHomeCalculator(homeUser)
+            Me.services.AddService(GetType(ElvaRia.Upload.Components.CvHomeCalculator), homeCalculator)
 
             Dim proxy As System.Net.IWebProxy = homeUser.Proxy
             ' The proxy is registered only when the user has one. CvHomeAdmin gets the value even
