@@ -200,12 +200,12 @@ Class CvRequestDataParser
             Return Nothing
         End If
         Dim id As Integer = 0
-        Dim extention As String = Nothing
+        Dim extension As String = Nothing
         If Integer.TryParse(IO.Path.GetFileNameWithoutExtension(fileName), id) = False Then
             Return Nothing
         End If
-        extention = IO.Path.GetExtension(fileName)
-        Return New CvBinaryFileInfo With {.ID = id, .Extension = extention}
+        extension = IO.Path.GetExtension(fileName)
+        Return New CvBinaryFileInfo With {.ID = id, .Extension = extension}
     End Function
 
     ''' <summary>
