@@ -54,7 +54,7 @@ Friend Class CvExcelDatabase
     ''' In the row of the range whose column selectCell.ColumnNumber holds selectCell.Content, puts
     ''' dataCell.Content into column dataCell.ColumnNumber. No matching row changes nothing.
     ''' </summary>
-    Public Sub SaveStatistiscInfo(ByVal rangeName As String, ByVal selectCell As CvExcelCellContent, ByVal dataCell As CvExcelCellContent)
+    Public Sub SaveStatisticsInfo(ByVal rangeName As String, ByVal selectCell As CvExcelCellContent, ByVal dataCell As CvExcelCellContent)
         Dim range = OpenRange(rangeName)
         Dim row = FindRow(range, selectCell.ColumnNumber, selectCell.Content)
         If row IsNot Nothing Then
@@ -66,7 +66,7 @@ Friend Class CvExcelDatabase
     ''' Writes a title and its access count into the first two columns: over the row whose title
     ''' is selectCell.Title, or, with no selectCell, as a new row below the range.
     ''' </summary>
-    Public Sub SaveStatistiscInfo(ByVal rangeName As String, ByVal selectCell As CvExcelStatisticsCells, ByVal dataCell As CvExcelStatisticsCells)
+    Public Sub SaveStatisticsInfo(ByVal rangeName As String, ByVal selectCell As CvExcelStatisticsCells, ByVal dataCell As CvExcelStatisticsCells)
         Dim range = OpenRange(rangeName)
         Dim row As IRow
         If selectCell IsNot Nothing Then

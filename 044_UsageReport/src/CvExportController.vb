@@ -311,20 +311,20 @@ Friend Class CvExportController
 
                 slctCell = New CvExcelCellContent() With {.ColumnNumber = 1, .Content = "{2983EAAF-D367-4695-9D8E-0075244B2E5B}"}
                 dataCell = New CvExcelCellContent() With {.ColumnNumber = 1, .Content = CvRequestDataAccess.Criteria.UserName}
-                .SaveStatistiscInfo("SearchCriteria", slctCell, dataCell)
+                .SaveStatisticsInfo("SearchCriteria", slctCell, dataCell)
 
                 slctCell = New CvExcelCellContent() With {.ColumnNumber = 1, .Content = "{18F0965F-0EE1-481e-89E9-BCB02E978571}"}
                 dataCell = New CvExcelCellContent() With {.ColumnNumber = 1, .Content = CvRequestDataAccess.Criteria.Domain}
-                .SaveStatistiscInfo("SearchCriteria", slctCell, dataCell)
+                .SaveStatisticsInfo("SearchCriteria", slctCell, dataCell)
 
 
                 slctCell = New CvExcelCellContent() With {.ColumnNumber = 2, .Content = "{BA837EE9-A6A7-485c-ACEE-9FE19F321406}"}
                 dataCell = New CvExcelCellContent() With {.ColumnNumber = 2, .Content = CvRequestDataAccess.Criteria.DateFrom}
-                .SaveStatistiscInfo("SearchCriteria", slctCell, dataCell)
+                .SaveStatisticsInfo("SearchCriteria", slctCell, dataCell)
 
                 slctCell = New CvExcelCellContent() With {.ColumnNumber = 2, .Content = "{AD43900A-EAE9-492b-8F47-1DE5332E273A}"}
                 dataCell = New CvExcelCellContent() With {.ColumnNumber = 2, .Content = CvRequestDataAccess.Criteria.DateTo}
-                .SaveStatistiscInfo("SearchCriteria", slctCell, dataCell)
+                .SaveStatisticsInfo("SearchCriteria", slctCell, dataCell)
             End With
 
         Catch ex As ThreadAbortException
@@ -362,7 +362,7 @@ Friend Class CvExportController
                 progressDisp.Message = "Saving video accessed summary..."
                 slctCell = New CvExcelCellContent() With {.ColumnNumber = 2, .Content = "98765000"}
                 dataCell = New CvExcelCellContent() With {.ColumnNumber = 2, .Content = CvRequestDataAccess.GetRecordRequestList(DetailRequests.Video).Count}
-                .SaveStatistiscInfo("StatisticsSummary", slctCell, dataCell)
+                .SaveStatisticsInfo("StatisticsSummary", slctCell, dataCell)
 
 
                 progressDisp.Message = "Saving video chapter downloaded summary..."
@@ -370,72 +370,72 @@ Friend Class CvExportController
                 ' Video chapter downloads are the chapter binary requests plus the discovery
                 ' binary requests. For example, 40 + 5 writes 45.
                 dataCell = New CvExcelCellContent() With {.ColumnNumber = 2, .Content = CvRequestDataAccess.GetBinaryRequest(BinaryRequests.VideoChapter).Count + CvRequestDataAccess.GetDiscoveryBinaryRequest.Count}
-                .SaveStatistiscInfo("StatisticsSummary", slctCell, dataCell)
+                .SaveStatisticsInfo("StatisticsSummary", slctCell, dataCell)
 
                 progressDisp.Message = "Saving distinct video chapter downloaded summary..."
                 slctCell = New CvExcelCellContent() With {.ColumnNumber = 2, .Content = "98765020"}
                 dataCell = New CvExcelCellContent() With {.ColumnNumber = 2, .Content = CvRequestDataAccess.GetAttachedFileRequest(BinaryRequests.VideoChapter).Count}
-                .SaveStatistiscInfo("StatisticsSummary", slctCell, dataCell)
+                .SaveStatisticsInfo("StatisticsSummary", slctCell, dataCell)
 
 
                 progressDisp.Message = "Saving audio accessed summary..."
                 slctCell = New CvExcelCellContent() With {.ColumnNumber = 2, .Content = "98765030"}
                 dataCell = New CvExcelCellContent() With {.ColumnNumber = 2, .Content = CvRequestDataAccess.GetRecordRequestList(DetailRequests.Audio).Count}
-                .SaveStatistiscInfo("StatisticsSummary", slctCell, dataCell)
+                .SaveStatisticsInfo("StatisticsSummary", slctCell, dataCell)
 
 
                 progressDisp.Message = "Saving audio chapter downloaded summary..."
                 slctCell = New CvExcelCellContent() With {.ColumnNumber = 2, .Content = "98765040"}
                 dataCell = New CvExcelCellContent() With {.ColumnNumber = 2, .Content = CvRequestDataAccess.GetBinaryRequest(BinaryRequests.AudioChapter).Count}
-                .SaveStatistiscInfo("StatisticsSummary", slctCell, dataCell)
+                .SaveStatisticsInfo("StatisticsSummary", slctCell, dataCell)
 
                 progressDisp.Message = "Saving distinct audio chapter downloaded summary..."
                 slctCell = New CvExcelCellContent() With {.ColumnNumber = 2, .Content = "98765050"}
                 dataCell = New CvExcelCellContent() With {.ColumnNumber = 2, .Content = CvRequestDataAccess.GetAttachedFileRequest(BinaryRequests.AudioChapter).Count}
-                .SaveStatistiscInfo("StatisticsSummary", slctCell, dataCell)
+                .SaveStatisticsInfo("StatisticsSummary", slctCell, dataCell)
 
 
                 progressDisp.Message = "Saving image collection accessed summary..."
                 slctCell = New CvExcelCellContent() With {.ColumnNumber = 2, .Content = "98765060"}
                 dataCell = New CvExcelCellContent() With {.ColumnNumber = 2, .Content = CvRequestDataAccess.GetRecordRequestList(DetailRequests.ImageCollection).Count}
-                .SaveStatistiscInfo("StatisticsSummary", slctCell, dataCell)
+                .SaveStatisticsInfo("StatisticsSummary", slctCell, dataCell)
 
                 progressDisp.Message = "Saving image collection item downloaded summary..."
                 slctCell = New CvExcelCellContent() With {.ColumnNumber = 2, .Content = "98765070"}
                 dataCell = New CvExcelCellContent() With {.ColumnNumber = 2, .Content = CvRequestDataAccess.GetBinaryRequest(BinaryRequests.ImageFile).Count}
-                .SaveStatistiscInfo("StatisticsSummary", slctCell, dataCell)
+                .SaveStatisticsInfo("StatisticsSummary", slctCell, dataCell)
 
                 progressDisp.Message = "Saving distinct image collection item downloaded summary..."
                 slctCell = New CvExcelCellContent() With {.ColumnNumber = 2, .Content = "98765080"}
                 dataCell = New CvExcelCellContent() With {.ColumnNumber = 2, .Content = CvRequestDataAccess.GetAttachedFileRequest(BinaryRequests.ImageFile).Count}
-                .SaveStatistiscInfo("StatisticsSummary", slctCell, dataCell)
+                .SaveStatisticsInfo("StatisticsSummary", slctCell, dataCell)
 
 
                 progressDisp.Message = "Saving learning object accessed summary..."
                 slctCell = New CvExcelCellContent() With {.ColumnNumber = 2, .Content = "98765090"}
                 dataCell = New CvExcelCellContent() With {.ColumnNumber = 2, .Content = CvRequestDataAccess.GetRecordRequestList(DetailRequests.LearningObject).Count}
-                .SaveStatistiscInfo("StatisticsSummary", slctCell, dataCell)
+                .SaveStatisticsInfo("StatisticsSummary", slctCell, dataCell)
 
                 progressDisp.Message = "Saving learning object item downloaded summary..."
                 slctCell = New CvExcelCellContent() With {.ColumnNumber = 2, .Content = "98765100"}
                 dataCell = New CvExcelCellContent() With {.ColumnNumber = 2, .Content = CvRequestDataAccess.GetBinaryRequest(BinaryRequests.LearningObjectFile).Count}
-                .SaveStatistiscInfo("StatisticsSummary", slctCell, dataCell)
+                .SaveStatisticsInfo("StatisticsSummary", slctCell, dataCell)
 
                 progressDisp.Message = "Saving distinct learning object item downloaded summary..."
                 slctCell = New CvExcelCellContent() With {.ColumnNumber = 2, .Content = "98765110"}
                 dataCell = New CvExcelCellContent() With {.ColumnNumber = 2, .Content = CvRequestDataAccess.GetAttachedFileRequest(BinaryRequests.LearningObjectFile).Count}
-                .SaveStatistiscInfo("StatisticsSummary", slctCell, dataCell)
+                .SaveStatisticsInfo("StatisticsSummary", slctCell, dataCell)
 
 
                 progressDisp.Message = "Saving lesson accessed summary..."
                 slctCell = New CvExcelCellContent() With {.ColumnNumber = 2, .Content = "98765120"}
                 dataCell = New CvExcelCellContent() With {.ColumnNumber = 2, .Content = CvRequestDataAccess.GetLessonDetailRequestList().Count}
-                .SaveStatistiscInfo("StatisticsSummary", slctCell, dataCell)
+                .SaveStatisticsInfo("StatisticsSummary", slctCell, dataCell)
 
                 progressDisp.Message = "Saving resource accessed summary..."
                 slctCell = New CvExcelCellContent() With {.ColumnNumber = 2, .Content = "98765130"}
                 dataCell = New CvExcelCellContent() With {.ColumnNumber = 2, .Content = CvRequestDataAccess.GetBinaryRequest(BinaryRequests.ResourceFile).Count}
-                .SaveStatistiscInfo("StatisticsSummary", slctCell, dataCell)
+                .SaveStatisticsInfo("StatisticsSummary", slctCell, dataCell)
 
 
                 progressDisp.Message = "Saving library search summary..."
@@ -443,7 +443,7 @@ Friend Class CvExportController
                 ' Library searches are advanced plus normal searches. For example, 12 + 30 writes
                 ' 42.
                 dataCell = New CvExcelCellContent() With {.ColumnNumber = 2, .Content = CvRequestDataAccess.GetSearchRequest(SearchRequests.AdvanceSearch).Count + CvRequestDataAccess.GetSearchRequest(SearchRequests.Normal).Count}
-                .SaveStatistiscInfo("StatisticsSummary", slctCell, dataCell)
+                .SaveStatisticsInfo("StatisticsSummary", slctCell, dataCell)
 
                 ' The connection is closed explicitly only on success. The Finally block disposes
                 ' it on every path.
@@ -507,7 +507,7 @@ Friend Class CvExportController
 
 
                     dataCell = New CvExcelStatisticsCells() With {.Title = request.Record.Title, .AccessCount = request.AccessCount}
-                    .SaveStatistiscInfo(rangeName, selectwsCell, dataCell)
+                    .SaveStatisticsInfo(rangeName, selectwsCell, dataCell)
                 Next
 
                 ' With no requests, the marker is still written once, with an empty title and a
@@ -516,7 +516,7 @@ Friend Class CvExportController
                     selectwsCell = New CvExcelStatisticsCells() With {.Title = conNoAccessEntry, .AccessCount = 0}
                     dataCell = New CvExcelStatisticsCells() With {.Title = String.Empty, .AccessCount = 0}
 
-                    .SaveStatistiscInfo(rangeName, selectwsCell, dataCell)
+                    .SaveStatisticsInfo(rangeName, selectwsCell, dataCell)
                 End If
 
 
