@@ -1878,7 +1878,6 @@ reurn:
             Dim fileNameSplittedLength As Integer
             Dim fileNameWithoutExtension As String
             Dim WebRequests As HttpWebRequest = Nothing
-            Dim Proxys As WebProxy = New WebProxy
 
             Try
                 'Delete everything 
