@@ -184,7 +184,7 @@ Public Class CVBackup
     Public Sub New()
 
         ' A default displayer means the progress calls work when the caller assigns none.
-        ProgressDisplayer = New BackupProgressDisplayerTrival()
+        ProgressDisplayer = New BackupProgressDisplayerTrivial()
 
         Using cvnet As New CvNetEx
             databasePath = cvnet.GetLibraryServerDatabasePath

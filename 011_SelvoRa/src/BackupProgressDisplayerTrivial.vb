@@ -2,7 +2,7 @@
 ''' The displayer a CVBackup starts with: it shows nothing, so a backup run without a window
 ''' (or before one is assigned) can report progress safely.
 ''' </summary>
-Public Class BackupProgressDisplayerTrival
+Public Class BackupProgressDisplayerTrivial
     Implements IBackupProgressDisplayer
 
     Public Sub SetStatusText(ByVal status As String) Implements IBackupProgressDisplayer.SetStatusText
