@@ -657,7 +657,7 @@ Public Class CvdbReaderFromDataSet
             End If
 
             If String.IsNullOrEmpty(LocalCacheDirPath) Then
-                LocalCacheDirPath = netEx.GetLibraryServerLocalCachePath()  ' Issue 987
+                LocalCacheDirPath = netEx.GetLibraryServerLocalCachePath()
                 If String.IsNullOrEmpty(LocalCacheDirPath) Then
                     LocalCacheDirPath = biDirPath
                 End If
@@ -680,7 +680,7 @@ Public Class CvdbReaderFromDataSet
         If Not Me.disposedValue Then
             Try
                 If dsLib IsNot Nothing Then
-                    UnloadLibraryContent() ' Issue 1044: to prevent the reload the data table with same table name
+                    UnloadLibraryContent() ' To prevent the reload the data table with same table name
                     dsLib.Dispose()
                     dsLib = Nothing
                 End If

@@ -171,7 +171,7 @@ Public Class PodcastChannelManager
                     podcastLibraryLabel.Text = " Podcast Channel List - Loading Channel : " & CStr(channelNumber) & "/" & channelTable.Rows.Count
 
                     Dim newChannelNode As PodcastChannelNode = PodcastChannelNode.CreateNodeFromDataRow(channelRow)
-                    'Try Catch block added for nonexistent channel errors Bug #370
+                    'Try Catch block added for nonexistent channel errors
                     Try
                         Dim request As HttpWebRequest = CType(HttpWebRequest.Create(channelRow("URL")), HttpWebRequest)
                         request.Proxy = GetCurrentProxy()
@@ -200,7 +200,7 @@ Public Class PodcastChannelManager
                                 pubDate = node.InnerText
                             Next
 
-                            ' Bug #365: Not all channels have all possible elements
+                            ' Not all channels have all possible elements
                             For m = 0 To itemNode.ChildNodes.Count - 1
                                 If itemNode.ChildNodes(m).Name = "enclosure" Then
 
@@ -335,7 +335,7 @@ Public Class PodcastChannelManager
             request.AllowAutoRedirect = True
             request.UserAgent = CvPodcastInfo.HttpUserAgentString
             request.Proxy = GetCurrentProxy()
-            'Try Catch block added for nonexistent channel errors Bug #370
+            'Try Catch block added for nonexistent channel errors
             pcmDocument.Load(request.GetResponse().GetResponseStream())
 
         Catch ex As System.Xml.XmlException
@@ -648,7 +648,7 @@ Public Class PodcastChannelManager
 
     End Sub
     Private Sub ChannelTreeView_ItemDrag(ByVal sender As Object, ByVal e As System.Windows.Forms.ItemDragEventArgs) Handles channelTreeView.ItemDrag
-        ' Matching error correction for assigning categories, when dragging and dropping, Bug #374
+        ' Matching error correction for assigning categories, when dragging and dropping
         DoDragDrop(e.Item, DragDropEffects.Move)
     End Sub
     Private Sub elvariaCategoriesView_BeforeCollapse(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeViewCancelEventArgs) Handles elvariaCategoriesView.BeforeCollapse
