@@ -257,7 +257,7 @@ Partial Public Class LibraryMain
 
     Private Sub LibraryMain_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
         ' The remote service is shut down only when this form closes.
-        RemoteService.Instance.UninitalizeSerivce()
+        RemoteService.Instance.UninitializeService()
     End Sub
 
     Private Function IsWorkingFolderNode(ByVal node As TreeNode) As Boolean

@@ -202,14 +202,14 @@ Namespace ElvaRia.Components.CommonFolder
         End Function
 
         Public Sub InitializeService()
-            UninitalizeSerivce()
+            UninitializeService()
             If String.IsNullOrEmpty(SharedDirPath) OrElse Not Directory.Exists(SharedDirPath) Then Return
             watcher = New FileSystemWatcher(SharedDirPath, "*.xml") With {.IncludeSubdirectories = True}
             AddHandler watcher.Created, AddressOf OnCreated
             watcher.EnableRaisingEvents = True
         End Sub
 
-        Public Sub UninitalizeSerivce()
+        Public Sub UninitializeService()
             If watcher Is Nothing Then Return
             watcher.EnableRaisingEvents = False
             watcher.Dispose()

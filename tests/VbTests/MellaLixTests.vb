@@ -158,7 +158,7 @@ Public Class MellaLixTests
             body(main)
         Finally
             RemoveHandler RemoteService.Instance.Added, added
-            RemoteService.Instance.UninitalizeSerivce()
+            RemoteService.Instance.UninitializeService()
             uiInvoker.SetValue(Nothing, Nothing)
             LibraryMain.DataPath = Nothing
             Directory.Delete(dir, True)
