@@ -145,7 +145,7 @@ Public Class VideoImporter
 
             Try
                 If Not (IsNothing(_progressForm)) Then
-                    progressMonitorContainer.AddMoniter(_progressForm)
+                    progressMonitorContainer.AddMonitor(_progressForm)
                 End If
             Catch ex As Exception
                 currentSliceConvertRequest.RemoveService(GetType(IProgressMonitor))

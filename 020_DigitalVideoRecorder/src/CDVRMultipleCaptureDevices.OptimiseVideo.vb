@@ -221,8 +221,8 @@ Partial Public Class CDVRMultipleCaptureDevices
                     Dim progressEvaluator As New ElvaRia.Components.MediaEditor.ProgressTimeEvaluator()
                     Dim progressContainer As New ProgressMonitorContainer
 
-                    progressContainer.AddMoniter(progressBarMonitor)
-                    progressContainer.AddMoniter(progressEvaluator)
+                    progressContainer.AddMonitor(progressBarMonitor)
+                    progressContainer.AddMonitor(progressEvaluator)
                     AddHandler progressEvaluator.Changed, AddressOf ConversionTimeChanged
 
                     converter = VideoConverterFactory.CreateConverter(context)
@@ -231,7 +231,7 @@ Partial Public Class CDVRMultipleCaptureDevices
                         CalbeVex.Instance.UIThreadInvoke(Me, New Action(AddressOf ShowTimeLabel))
                         If Not IsNothing(splitProgressForm) Then
                             splitProgressForm.UpdateMessage($"Transcoding {VideoTitle}...")
-                            progressContainer.AddMoniter(splitProgressForm)
+                            progressContainer.AddMonitor(splitProgressForm)
                         End If
                         progressEvaluator.Start()
                     Catch ex As Exception

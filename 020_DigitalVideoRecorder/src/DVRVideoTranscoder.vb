@@ -437,7 +437,7 @@ Public Class DVRVideoTranscoder
                 ' Update progress form
                 Try
                     If Not IsNothing(_progressForm) Then
-                        proMoniter.AddMoniter(_progressForm)
+                        proMoniter.AddMonitor(_progressForm)
                     End If
                 Catch ex As Exception
                     services.RemoveService(GetType(IProgressMonitor))

@@ -103,7 +103,7 @@ Namespace ElvaRia.Components.MediaEditor
         Public Property Minimum As Integer = 0 Implements IProgressMonitor.Minimum
         Public Property Maximum As Integer = 100 Implements IProgressMonitor.Maximum
 
-        Public Sub AddMoniter(ByVal monitor As IProgressMonitor)
+        Public Sub AddMonitor(ByVal monitor As IProgressMonitor)
             _monitors.Add(monitor)
         End Sub
 
