@@ -177,7 +177,7 @@ Public Class Driver
             ' These helpers are given the main form before Application.Run shows it.
             ActionExtension.BaseForm = libMain
             ElvaRia.Player.Ui.Windows.UiInvokerExtension.SetBaseControl(libMain)
-            ElvaRia.Upload.Forms.UiInvokeExtensioncs.SetBaseForm(libMain)
+            ElvaRia.Upload.Forms.UiInvokeExtension.SetBaseForm(libMain)
             Application.Run(libMain)
             ' Reached only after the main window has closed.
             CloseLogManagers()

@@ -334,7 +334,7 @@ Partial Public Class LibraryMain
                                                               Log.LoggerManager(Of GeneralLogger).RecordMessage(ex, "Error occurred while setting binary content deletion menu item visibility.", "{03189E7F-082C-4D43-A4F6-69F39541BF2C}")
                                                           End Try
 
-                                                          ElvaRia.Upload.Forms.UiInvokeExtensioncs.Dispatch(Sub()
+                                                          ElvaRia.Upload.Forms.UiInvokeExtension.Dispatch(Sub()
                                                                                                                   Me.menuOpenBinaryFolder.Visible = isDeletionEnabled
                                                                                                                   Me.menuSeparatorBeforeOpenBinaryPath.Visible = isDeletionEnabled
                                                                                                               End Sub)

@@ -7,7 +7,7 @@ using System.Windows.Forms;
 
 namespace ElvaRia.Upload.Forms
 {
-    public static partial class UiInvokeExtensioncs
+    public static partial class UiInvokeExtension
     {
         private static Form baseForm;
 

@@ -102,7 +102,7 @@ namespace ElvaRia.LocalCache.Manager.Commands {
 		}
 
 		private void RaiseCanExecuteChangedEvent() {
-			UiInvokeExtensioncs.DispatchWpf(() => OnCanExecuteChanged(EventArgs.Empty));
+			UiInvokeExtension.DispatchWpf(() => OnCanExecuteChanged(EventArgs.Empty));
 		}
 	}
 }

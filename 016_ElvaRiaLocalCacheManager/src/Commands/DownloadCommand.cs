@@ -115,7 +115,7 @@ namespace ElvaRia.LocalCache.Manager.Commands {
 		}
 
 		private void RaiseCanExecuteChangedEvent() {
-			UiInvokeExtensioncs.DispatchWpf(() => OnCanExecuteChanged(EventArgs.Empty));
+			UiInvokeExtension.DispatchWpf(() => OnCanExecuteChanged(EventArgs.Empty));
 		}
 
 		/// <summary>

@@ -6,7 +6,7 @@ namespace ElvaRia.Upload.Forms
     /// <summary>
     /// Runs UI updates on the UI thread.
     /// </summary>
-    public static partial class UiInvokeExtensioncs
+    public static partial class UiInvokeExtension
     {
         /// <summary>
         /// Runs the action on the WPF application's dispatcher; on that thread it runs at once.
