@@ -450,7 +450,7 @@ Public Class ActionQueue : Inherits AbstractService : Implements IDisposable
         Return itemToReturn
     End Function
 
-    Public Function GetScheduleItems_CommingSoon() As Tuner
+    Public Function GetScheduleItems_ComingSoon() As Tuner
         Dim itemToReturn As Tuner = Nothing
         Dim items As List(Of Tuner) = TunerActionQueue.ItemQueue.FindAll(Function(p1 As Tuner) p1.IsTunerAction_START_CAPTURE_SCHEDULE AndAlso p1.IsTunerScheduleCapturingStartSoon())
         If Not IsNothing(items) AndAlso items.Count > 0 Then itemToReturn = items.First()

@@ -2410,7 +2410,7 @@ Partial Public Class CDVRRecordControl
             End If
 
             If toTune Then
-                Dim nextScheduleItem As Tuner = ActionQueue.Instance(TunerFriendlyID).GetScheduleItems_CommingSoon()
+                Dim nextScheduleItem As Tuner = ActionQueue.Instance(TunerFriendlyID).GetScheduleItems_ComingSoon()
                 If Not IsNothing(nextScheduleItem) Then
                     blockingMsg = String.Format("a schedule recording will start in less than {0} seconds.", 30)
                     toTune = False

@@ -66,7 +66,7 @@ Public Class DigitalVideoRecorderTests
 
             Assert.Equal("Soon", queue.GetNextScheduleItem().SubChannel)
             Assert.Equal(2, queue.GetScheduledItems().Count)
-            Assert.Null(queue.GetScheduleItems_CommingSoon())
+            Assert.Null(queue.GetScheduleItems_ComingSoon())
         Finally
             file.Refresh()
             If file.Exists Then file.Delete()
