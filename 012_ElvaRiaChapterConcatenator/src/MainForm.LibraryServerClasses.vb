@@ -326,7 +326,7 @@ Public Class CVVideoBinding
     Public Property VideoTitle As String = String.Empty
     Public Property VideoObj() As CvdbRecord = Nothing
     Public Property MergeStatus() As MergeStates = MergeStates.ReadyForMerge
-    Public Property NumbreOfFailures As Integer = 0
+    Public Property NumberOfFailures As Integer = 0
     Public Property TranscodeIndex As Integer = 0
     Public Property errorIcon As Image = Nothing
 
@@ -352,7 +352,7 @@ Public Class CVVideoBinding
         ' VideoObj must be set before calling this, because its ID is read directly.
         sbr.Append(String.Format("VideoObj: {0}{1}", VideoObj.ID, vbCrLf))
         sbr.Append(String.Format("MergeStatus: {0}{1}", MergeStatus.ToString(), vbCrLf))
-        sbr.Append(String.Format("NumbreOfFailures: {0}", NumbreOfFailures.ToString()))
+        sbr.Append(String.Format("NumbreOfFailures: {0}", NumberOfFailures.ToString()))
         Return sbr.ToString()
     End Function
 

@@ -361,7 +361,7 @@ Partial Public Class MainForm
                 ' CVVideoBinding is compared with Is below, so it is a reference type.
                 ' selectedChapter and itemChapter are the same object as item.
                 Dim selectedChapter As CVVideoBinding = item
-                selectedChapter.NumbreOfFailures += 1
+                selectedChapter.NumberOfFailures += 1
                 item.MergeStatus = MergeStates.MergeFailure
                 Dim itemChapter = selectedChapter
                 itemChapter.errorIcon = My.Resources.Exclamation

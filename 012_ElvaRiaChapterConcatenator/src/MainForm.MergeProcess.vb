@@ -224,7 +224,7 @@ Partial Public Class MainForm
 
                     'Update the Mergestatus to failure
                     If Not isStopped AndAlso Not IsNothing(item) Then
-                        item.NumbreOfFailures += 1
+                        item.NumberOfFailures += 1
                         item.MergeStatus = MergeStates.MergeFailure
                         Dim failedItem As CVVideoBinding = item
                         failedItem.errorIcon = My.Resources.Exclamation

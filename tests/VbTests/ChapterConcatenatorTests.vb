@@ -152,7 +152,7 @@ Public Class ChapterConcatenatorTests
 
                             Field("isWarningDisplayedToUsers").SetValue(form, True)
                             Run(form, "btnStartMerge_Click", form, EventArgs.Empty)
-                            Pump(20, Function() queued.NumbreOfFailures > 0)
+                            Pump(20, Function() queued.NumberOfFailures > 0)
                             Assert.Equal(MergeStates.MergeFailure, queued.MergeStatus)
                         End Using
                     End Sub)
@@ -180,7 +180,7 @@ Public Class ChapterConcatenatorTests
                             Field("isWarningDisplayedToUsers").SetValue(form, True)
                             Run(form, "btnStartMerge_Click", form, EventArgs.Empty)
                             Dim startButton = DirectCast(GetType(MainForm).GetProperty("btnStartMerge", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(form), Control)
-                            Pump(20, Function() startButton.Visible AndAlso queued.All(Function(video) video.NumbreOfFailures > 0))
+                            Pump(20, Function() startButton.Visible AndAlso queued.All(Function(video) video.NumberOfFailures > 0))
 
                             Assert.All(queued, Sub(video) Assert.Equal(MergeStates.MergeFailure, video.MergeStatus))
                             Assert.True(startButton.Visible)
@@ -193,7 +193,7 @@ Public Class ChapterConcatenatorTests
         OnGuiThread(Sub()
                         Using form As New MainForm()
                             Dim unselected As New CVVideoBinding("A", New ClkPackage With {.ID = 901}) With {.Selected = False}
-                            Dim failedBefore As New CVVideoBinding("B", New ClkPackage With {.ID = 902}) With {.MergeStatus = MergeStates.MergeFailure, .NumbreOfFailures = 1}
+                            Dim failedBefore As New CVVideoBinding("B", New ClkPackage With {.ID = 902}) With {.MergeStatus = MergeStates.MergeFailure, .NumberOfFailures = 1}
                             Dim queued As New CVVideoBinding("C", New ClkPackage With {.ID = 903})
                             GetType(MainForm).GetField("VideoBindingList", BindingFlags.Instance Or BindingFlags.NonPublic).SetValue(form, New List(Of CVVideoBinding) From {unselected, failedBefore, queued})
                             Run(form, "UpdateDataGridViewVideos")
@@ -202,16 +202,16 @@ Public Class ChapterConcatenatorTests
                             controlThread.Start()
                             ' The video's record can't be read here (no library database), so its merge ends in the failure entry.
                             Dim deadline = Now.AddSeconds(20)
-                            While queued.NumbreOfFailures = 0 AndAlso Now < deadline
+                            While queued.NumberOfFailures = 0 AndAlso Now < deadline
                                 Application.DoEvents()
                                 Thread.Sleep(20)
                             End While
 
                             Assert.Equal(MergeStates.MergeFailure, queued.MergeStatus)
-                            Assert.Equal(1, queued.NumbreOfFailures)
+                            Assert.Equal(1, queued.NumberOfFailures)
                             Assert.Equal(MergeStates.ReadyForMerge, unselected.MergeStatus)
-                            Assert.Equal(0, unselected.NumbreOfFailures)
-                            Assert.Equal(1, failedBefore.NumbreOfFailures)
+                            Assert.Equal(0, unselected.NumberOfFailures)
+                            Assert.Equal(1, failedBefore.NumberOfFailures)
                         End Using
                     End Sub)
     End Sub
