@@ -156,7 +156,7 @@ Public Class Database
 	''' The connection must be closed on entry, because Open throws if it is already open. It is
 	''' always closed on exit.
 	''' </summary>
-	Public Shared Function ExecuateScalar(Of T)(sql As String, dbConn As OleDbConnection) As T
+	Public Shared Function ExecuteScalar(Of T)(sql As String, dbConn As OleDbConnection) As T
 		Try
 			dbConn.Open()
 			Using rCmd As New OleDbCommand(sql, dbConn)

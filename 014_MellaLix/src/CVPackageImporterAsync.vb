@@ -250,7 +250,7 @@ Friend Class CVPackageImporterAsync
             'Get new record ID
             strQuery = "SELECT ID FROM CV_Videos WHERE  " _
                 & "VideoTitle = '-1' AND CoverImageFile = '-1';"
-            NewRecordID = Database.ExecuateScalar(Of Integer)(strQuery, dbConn)
+            NewRecordID = Database.ExecuteScalar(Of Integer)(strQuery, dbConn)
             Try
                 NewRecordTitle = Convert.ToString(row("VideoTitle"))
             Catch
@@ -270,7 +270,7 @@ Friend Class CVPackageImporterAsync
                     strQuery = String.Format("SELECT HomeStatus FROM CV_Categories WHERE ID={0};",
                                              newVideoLocation)
                     Dim folderHomeStatus As Integer =
-                        Database.ExecuateScalar(Of Integer)(strQuery, dbConn)
+                        Database.ExecuteScalar(Of Integer)(strQuery, dbConn)
                     If (folderHomeStatus And 1) > 0 Then
                         newVideoHomeStatus = 1
                     End If
@@ -510,7 +510,7 @@ Friend Class CVPackageImporterAsync
                                                & " VALUES ({0},{1},'{2}','{3}');",
                                                recordId, number, Replace(title, "'", "''"), Replace(extension, "'", "''")), dbConn)
 
-        Return Database.ExecuateScalar(Of Integer)(String.Format("SELECT ID FROM CV_VideoChapters WHERE VideoID={0} AND ChapterNumber ={1};",
+        Return Database.ExecuteScalar(Of Integer)(String.Format("SELECT ID FROM CV_VideoChapters WHERE VideoID={0} AND ChapterNumber ={1};",
                                                                  recordId, number), dbConn)
     End Function
 
@@ -545,7 +545,7 @@ Friend Class CVPackageImporterAsync
                             & "', " & (i + 1) & ",'" & checksum & "');"
                         Database.ExecuteNonQuery(strQuery, dbConn)
 
-                        Dim resourceId As Integer = Database.ExecuateScalar(Of Integer)("SELECT ID FROM CV_Resources WHERE VideoID=" &
+                        Dim resourceId As Integer = Database.ExecuteScalar(Of Integer)("SELECT ID FROM CV_Resources WHERE VideoID=" &
                                                                                         CStr(NewRecordID) & " AND ResourceTitle ='" _
                                                                                         & Replace(CStr(row("ResourceTitle")), _
                                                                                         "'", "''") & "' ORDER BY ID DESC;", dbConn)

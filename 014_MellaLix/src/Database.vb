@@ -122,7 +122,7 @@ Friend Class Database
     ''' The connection must be closed on entry and is closed again on exit. A DBNull or empty result
     ''' returns Nothing, which is 0 for Integer.
     ''' </summary>
-    Public Shared Function ExecuateScalar(Of T)(ByVal sql As String, ByVal dbConn As OleDbConnection) As T
+    Public Shared Function ExecuteScalar(Of T)(ByVal sql As String, ByVal dbConn As OleDbConnection) As T
         Try
             dbConn.Open()
             Using cmd As OleDbCommand = New OleDb.OleDbCommand(sql, dbConn)
