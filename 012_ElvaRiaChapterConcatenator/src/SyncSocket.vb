@@ -777,7 +777,7 @@ Public Class SyncSocket
         End Try
     End Sub
 
-    Public Function RecieveDataFile(ByVal filename As String, ByVal client As Socket) As Boolean
+    Public Function ReceiveDataFile(ByVal filename As String, ByVal client As Socket) As Boolean
         Dim data() As Byte
         data = New Byte(102400) {}
         Dim rc As Integer = client.Receive(data, 65536, SocketFlags.None)

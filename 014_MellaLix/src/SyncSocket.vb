@@ -678,7 +678,7 @@ Public Class SyncSocket
 
 
     'Recive video uploads
-    Public Function RecieveDataFile(ByVal filename As String, ByVal client As Socket) As Boolean
+    Public Function ReceiveDataFile(ByVal filename As String, ByVal client As Socket) As Boolean
         Dim readBuf(102400) As Byte
         Dim buf As IO.MemoryStream
         Dim bin As IO.BinaryReader

@@ -384,7 +384,7 @@ Public Class SyncSocket
     ''' <param name="client">The incoming socket.</param>
     ''' <returns>True for successful, False for unsuccessful.</returns>
     ''' <remarks></remarks>
-    Friend Function RecieveDataFile(ByVal lpSrcFile As String, ByVal client As Socket) As Boolean
+    Friend Function ReceiveDataFile(ByVal lpSrcFile As String, ByVal client As Socket) As Boolean
         Const BUFSIZE As Integer = 102400
         Dim buf(BUFSIZE) As Byte
         Dim ln As Integer = client.Receive(buf)
