@@ -83,7 +83,7 @@ Friend Class LibraryVideoDataProvider
 
 	Protected Sub New()
 		Me.hdlCtrlTmpFile = New FenviNor.CvTempFileController("ElvaRia\Files\") With { _
-			 .DeteleTempDirectoryRecursively = False _
+			 .DeleteTempDirectoryRecursively = False _
 		}
 	End Sub
 

@@ -31,7 +31,7 @@ Public Class CvTempFileController
 
 #Region "Property"
 
-    Public Property DeteleTempDirectoryRecursively() As Boolean
+    Public Property DeleteTempDirectoryRecursively() As Boolean
 
 
     Public Property DataExpiryPeriod() As TimeSpan
@@ -110,7 +110,7 @@ Public Class CvTempFileController
         Me.tempFileList = New List(Of String)
         ' The default expiry is one day.
         Me.DataExpiryPeriod = New TimeSpan(1, 0, 0, 0)
-        Me.DeteleTempDirectoryRecursively = True
+        Me.DeleteTempDirectoryRecursively = True
     End Sub
 
 #End Region
@@ -285,7 +285,7 @@ Public Class CvTempFileController
         ' folder regardless of age. Last come expired leftovers of other instances under the
         ' shared prefix.
         Me.ClearTempFiles()
-        CvTempFileController.DeleteDirectory(Me.TempPath, Me.DeteleTempDirectoryRecursively, Me.DataExpiryPeriod)
+        CvTempFileController.DeleteDirectory(Me.TempPath, Me.DeleteTempDirectoryRecursively, Me.DataExpiryPeriod)
         Try
             If Directory.Exists(Me.TempPath) Then
                 ' Errors here are ignored so the shared-prefix cleanup below still runs.
@@ -296,7 +296,7 @@ Public Class CvTempFileController
 
         CvTempFileController.DeleteDirectory( _
             String.Format("{0}{1}", Me.RootTempDirPath, "ElvaRia\ElvaRiaUtil\"), _
-            Me.DeteleTempDirectoryRecursively, Me.DataExpiryPeriod)
+            Me.DeleteTempDirectoryRecursively, Me.DataExpiryPeriod)
     End Sub
 
 #End Region
