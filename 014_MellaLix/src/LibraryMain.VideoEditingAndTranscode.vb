@@ -109,9 +109,9 @@ Partial Public Class LibraryMain
                 Else
                     If Not progressForm Is Nothing Then
                         progressForm.UpdateVideoTitle(strNewTitle)
-                        ' IntializeVideoTitleForVideoEditing runs through Invoke so that it
+                        ' InitializeVideoTitleForVideoEditing runs through Invoke so that it
                         ' executes on the progress form's UI thread.
-                        Dim ui = New Action(AddressOf progressForm.IntializeVideoTitleForVideoEditing)
+                        Dim ui = New Action(AddressOf progressForm.InitializeVideoTitleForVideoEditing)
                         progressForm.Invoke(ui)
                     End If
                     videoTrans.BeginOptimizeVideo(True, ClkPackage.ObjectType.Video)

@@ -57,7 +57,7 @@ Public Class frmDVRVideoTranscodingProgress
     ''' Puts the form back in its transcoding state for the optimisation pass of an edited video,
     ''' after UpdateVideoTitle has set the new title: progress 0 and Cancel available, Ok hidden.
     ''' </summary>
-    Public Sub IntializeVideoTitleForVideoEditing()
+    Public Sub InitializeVideoTitleForVideoEditing()
         Me.Text = "ElvaRia Publisher"
         lblMessage.Text = "Transcoding video..."
         prgProgress.Value = 0
