@@ -93,7 +93,7 @@ Public Class VideoEditFormForDrDivX
         ButtonInput.Focus()
         ButtonInput.Select()
 
-        ' SpltFileList returns Nothing until a split has run.
+        ' SplitFileList returns Nothing until a split has run.
         fileList = Nothing
         focusButton.PerformClick()
         Me.BringToFront()
@@ -751,7 +751,7 @@ Public Class VideoEditFormForDrDivX
     ''' <summary>
     ''' The list of files that were created from the split process
     ''' </summary>
-    Public ReadOnly Property SpltFileList() As String()
+    Public ReadOnly Property SplitFileList() As String()
         Get
             Return fileList
         End Get

@@ -60,7 +60,7 @@ Public Class VideoSplitLoaderForm
                 Me.vsf.ShowDialog()
                 ' Replaces the single-file list with the editor's chapters; if LoadMovie fails,
                 ' the form stays open.
-                Me.outputFileNames = Me.vsf.SpltFileList
+                Me.outputFileNames = Me.vsf.SplitFileList
                 Me.vsf.Close()
             End If
         End If

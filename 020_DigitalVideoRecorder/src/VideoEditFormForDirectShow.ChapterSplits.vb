@@ -758,7 +758,7 @@ Partial Public Class VideoEditFormForDirectShow
 		End Set
 	End Property
 
-	Public ReadOnly Property SpltFileList As String()
+	Public ReadOnly Property SplitFileList As String()
 		Get
 			Return fileList
 		End Get
