@@ -21,13 +21,13 @@ Public Class ExternalVideoFile
 	''' The file extension eg. ".wmv"
 	''' </summary>
 	''' <remarks></remarks>
-	Private _fileExtention As String
+	Private _fileExtension As String
 	Public Property FileExtension() As String
 		Get
-			Return _fileExtention
+			Return _fileExtension
 		End Get
 		Set(ByVal Value As String)
-			_fileExtention = value
+			_fileExtension = value
 		End Set
 	End Property
 

@@ -4,7 +4,7 @@
 ''' </summary>
 Public Class ExternalVideoFile
     Private _fullFilePath As String
-    Private _fileExtention As String
+    Private _fileExtension As String
     Private _videoDuration As Integer
     Private _fileSize As Long
     Private _isH264Encoded As Boolean
@@ -20,10 +20,10 @@ Public Class ExternalVideoFile
 
     Property FileExtension() As String
         Get
-            Return Me._fileExtention
+            Return Me._fileExtension
         End Get
         Set(ByVal value As String)
-            Me._fileExtention = value
+            Me._fileExtension = value
         End Set
     End Property
 
