@@ -34,7 +34,7 @@ Friend Class CvUiUtil
         UpdateControlContent(targetControl, uiArgs)
     End Sub
 
-    Public Shared Sub UpdateControlVisiableStatus(targetControl As Control, visible As Boolean)
+    Public Shared Sub UpdateControlVisibleStatus(targetControl As Control, visible As Boolean)
         Dim uiArgs = New UiEventArgs("Visible", Nothing, visible)
         UpdateControlContent(targetControl, uiArgs)
     End Sub
