@@ -1088,8 +1088,8 @@ Friend Class EditCLKVideoAdvancedForm
                 Dim tagValue As String = tagString.Trim()
                 If Not String.IsNullOrEmpty(tagValue) Then
                     'Split by ";"
-                    Dim splitedTags As String() = tagValue.Split(";"c)
-                    For Each t As String In splitedTags
+                    Dim splitTags As String() = tagValue.Split(";"c)
+                    For Each t As String In splitTags
                         Dim tag As New CvTag With {.Name = t}
                         tagList.Add(tag)
                     Next
@@ -1135,8 +1135,8 @@ Friend Class EditCLKVideoAdvancedForm
             End If
             ' Input is split on commas, but tags are stored joined by ";". A typed "a;b"
             ' becomes one tag here and two after the next load.
-            Dim splitedTags As String() = strTag.Split(","c)
-            For Each tagText As String In splitedTags
+            Dim splitTags As String() = strTag.Split(","c)
+            For Each tagText As String In splitTags
                 Dim cntTagValue As String = tagText.Trim()
                 Try
                     'check the new tag doesn't already exist
