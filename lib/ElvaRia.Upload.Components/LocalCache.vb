@@ -74,15 +74,15 @@ Namespace ElvaRia.Upload.Components.Controller.Files
 
         Public Sub New(ByVal sourceFilePath As String, ByVal destinationFilePath As String)
             Me.SourceFilePath = sourceFilePath
-            DestionFilePath = destinationFilePath
+            Me.DestinationFilePath = destinationFilePath
         End Sub
 
         Public ReadOnly Property SourceFilePath As String
-        Public ReadOnly Property DestionFilePath As String
+        Public ReadOnly Property DestinationFilePath As String
 
         Public Sub ExecuteFileCopy()
             Try
-                Using source = FileUtil.GetReadOnlyFileStream(SourceFilePath), target = File.Create(DestionFilePath)
+                Using source = FileUtil.GetReadOnlyFileStream(SourceFilePath), target = File.Create(DestinationFilePath)
                     Dim buffer(BLOCK_SIZE - 1) As Byte
                     Dim copied As Long = 0
                     Dim lastPercentage = -1
@@ -100,7 +100,7 @@ Namespace ElvaRia.Upload.Components.Controller.Files
                     Loop
                 End Using
                 If abortRequested Then
-                    File.Delete(DestionFilePath)
+                    File.Delete(DestinationFilePath)
                     RaiseEvent FileCopyCancelled(Me, EventArgs.Empty)
                 Else
                     RaiseEvent FileCopyFinished(Me, EventArgs.Empty)

@@ -1044,7 +1044,7 @@ namespace ElvaRia.LocalCache.Manager.Controllers
             // whether encryption succeeds or fails.
             try
             {
-                string destinationFilePath = fileCopier.DestionFilePath;
+                string destinationFilePath = fileCopier.DestinationFilePath;
 
                 if(File.Exists(destinationFilePath))
                 {
