@@ -483,7 +483,7 @@ Public Class ActionQueue : Inherits AbstractService : Implements IDisposable
     End Function
 
     Public Function GetDVBTScanItem() As Tuner
-        Return TunerActionQueue.ItemQueue.Find(Function(p1 As Tuner) p1.IsScanDVBTIntheMiddle())
+        Return TunerActionQueue.ItemQueue.Find(Function(p1 As Tuner) p1.IsScanDVBTInTheMiddle())
     End Function
 
     Public Function GetUpdatedTunerActionItem(ByVal lviTunerItem As Tuner) As Tuner

@@ -54,7 +54,7 @@ Namespace OBLETRA
                 Return Status = TunerWorkStates.TUNER_FAILED OrElse Status = TunerWorkStates.TUNER_CAPTURING_FAILED
             End Function
 
-            Public Function IsScanDVBTIntheMiddle() As Boolean
+            Public Function IsScanDVBTInTheMiddle() As Boolean
                 Return IsScanDVBT AndAlso Status = TunerWorkStates.TUNER_SCAN_DVBT_MIDDLE
             End Function
 
