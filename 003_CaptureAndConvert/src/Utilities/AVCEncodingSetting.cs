@@ -704,7 +704,7 @@ namespace CaptureAndConvert.Utilities
 		#endregion
 
 		#region Mojo
-		public void hex() {
+		public void Destroy() {
 			GC.SuppressFinalize(this);
 			this.Dispose(false);
 			return;
