@@ -613,8 +613,7 @@ namespace CaptureAndConvert.Graphs
                 for (int pfEventIndex = 0; pfEventIndex < updatedEPGList.Count; pfEventIndex++)
                 {
                     // Log each event found in the PFTable
-                    long eventyIndex = pfEventIndex;
-                    LnLog(string.Format("Next p/f: {0}", eventyIndex.ToString()));
+                    LnLog(string.Format("Next p/f: {0}", pfEventIndex.ToString()));
 
                     // Index 0 is "now" and index 1 is "next". This selects which of the two ref
                     // indices is read and written below.
