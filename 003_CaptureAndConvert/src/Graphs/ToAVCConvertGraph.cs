@@ -314,8 +314,8 @@ namespace CaptureAndConvert.Graphs
                             // first (or only) pass
                             Transcode(lastSplit, currSplit, splitIndex, 1.0f);
 
-                            // A stop request aborts the remaining segments; RunEnd is skipped and
-                            // the state stays Aborting.
+                            // A stop request leaves the loop early; RunEnd then reports the
+                            // abort as a failure.
                             if (isStopping)
                             {
                                 graphState = GraphState.Aborting;
