@@ -349,8 +349,8 @@ namespace CaptureAndConvert
     public static string msNP = "Microsoft Network Provider";
     public static string msNPAXFileName = "MCEDVBT.ax";
 
-    public static string mpeg2Demxer = "Microsoft MPEG-2 Demultiplexer";
-    public static string mpeg2DemxerAXFileName = "MSMPEG2DEMUX.AX";
+    public static string mpeg2Demuxer = "Microsoft MPEG-2 Demultiplexer";
+    public static string mpeg2DemuxerAXFileName = "MSMPEG2DEMUX.AX";
 
     public static string PSIParser = "MPEG-2 Sections and Tables";
 

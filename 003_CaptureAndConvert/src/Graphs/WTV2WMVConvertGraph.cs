@@ -30,7 +30,7 @@ namespace CaptureAndConvert.Graphs
                                                 Constants.dShowRuntimeFileName,
                                                 Constants.dShowRuntimeFileName2,
 	                                            Constants.dShowEditingFileName,
-	                                            Constants.mpeg2DemxerAXFileName,
+	                                            Constants.mpeg2DemuxerAXFileName,
 	                                            Constants.officialTIsPlitterFileName
                                             };
         /// <summary>
@@ -38,7 +38,7 @@ namespace CaptureAndConvert.Graphs
         /// must keep the same length and order.
         /// </summary>
         public static string[] NeededFilterNames = {
-			Constants.mpeg2Demxer,
+			Constants.mpeg2Demuxer,
 			Constants.microsoftDTVDVDVideoDecoder,
 			Constants.microsoftDTVDVDAudioDecoder,
 			"CyberlinkDTSDecoder"

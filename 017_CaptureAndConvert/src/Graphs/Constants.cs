@@ -32,7 +32,7 @@ namespace CaptureAndConvert.Graphs
         public static string divXEncoder = "DivX ;-) Pro Subscribed Version MPEG 4 v3";
         public static string pcm = "PCM";
         public static string dvbtNP = "DVBT Network Provider";
-        public static string mpeg2Demxer = "MPEG-2 Demultiplexer";
+        public static string mpeg2Demuxer = "MPEG-2 Demultiplexer";
         public static string bdaMpeg2TIF = "BDA MPEG2 Transport Information Filter";
         public static string mpeg2SectionTable = "MPEG-2 Sections and Tables";
         public static string infiniteTee = "Infinite Tee";
