@@ -1011,7 +1011,7 @@ namespace CaptureAndConvert
     public static string ElecardMpegVideoDecoderVersion = "3.48";
     public static string ElecardMpegVideoDecoderSDVersion = "4.1";
     public static string ElecardMpegVideoDecoderHDVersion = "4.1";
-    public static string ElecardMpgeAudioDecoderVersion = "2.0.1.5"; //used by ASI dab tuner
+    public static string ElecardMpegAudioDecoderVersion = "2.0.1.5"; //used by ASI dab tuner
     public static string ElecardStreamCorrectorVersion = "2.9.1.0";
     public static string ElecardColorSpaceConverterVersion = "2.9.10.8";
     public static string MainConceptImageScalerVersion = "3.12.0.8";

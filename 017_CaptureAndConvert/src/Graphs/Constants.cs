@@ -143,7 +143,7 @@ namespace CaptureAndConvert.Graphs
         //DShow Filters above ME15(including ME15)
         public static string ElecardMpegSplitterVersion = "3.0.030001";
         public static string ElecardMpegVideoDecoderVersion = "3.0.30001";
-        public static string ElecardMpgeAudioDecoderVersion = "3.0.0010";
+        public static string ElecardMpegAudioDecoderVersion = "3.0.0010";
         public static string ElecardStreamCorrectorVersion = "3.0.30001";
         public static string ElecardColorSpaceConverterVersion = "3.0.30002";
 
