@@ -1201,7 +1201,7 @@ namespace CaptureAndConvert
     /// <summary>
     /// 5,000,000 * 100 ns = 0.5 s.
     /// </summary>
-    public const long DvrMsGranuality = 5000000; // 500msec in 100-nsec units
+    public const long DvrMsGranularity = 5000000; // 500msec in 100-nsec units
     /// <summary>
     /// Maximum number of simultaneous streams.
     /// </summary>

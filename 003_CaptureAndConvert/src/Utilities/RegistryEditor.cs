@@ -583,7 +583,7 @@ namespace CaptureAndConvert.Utilities
             }
         }
 
-        public string ReadDvrIndexGranualityInMillis()
+        public string ReadDvrIndexGranularityInMillis()
         {
             RegistryKey dvrRegKey = null;
             Exception exp = null;

@@ -250,7 +250,7 @@ namespace CaptureAndConvert.Graphs
         public const int NZL_DVBT_FREQ_OFFSET = 0;
 
         // Constant for the granularity for dvr-ms, offset unit is in 100ns, originally 5000000L
-        public const long DvrMsGranuality = 5000000L;
+        public const long DvrMsGranularity = 5000000L;
         
         public const int MAXIMUM_STREAM_SUPPORTED = 2;
 
