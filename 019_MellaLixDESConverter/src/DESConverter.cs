@@ -6,7 +6,7 @@ namespace MellaLix.DESConverter
 	/// <summary>
 	/// The parameters match one asynchronous run: files, target clip name and compressor.
 	/// </summary>
-	public delegate void AyncDelegate(string[] FileCollection, string targetClipName,
+	public delegate void AsyncDelegate(string[] FileCollection, string targetClipName,
 		SupportedCompressors videoCompressor);
 	#endregion
 

@@ -1,6 +1,6 @@
 namespace CaptureAndConvert.Graphs
 {
-    public delegate void AyncDelegate();
+    public delegate void AsyncDelegate();
 
     /// <summary>
     /// Init is first, so a new graph's default state is Init.

@@ -6,7 +6,7 @@ using osDetector = CaptureAndConvert.Utilities.OperatingSystemDetector;
 
 namespace CaptureAndConvert.Graphs
 {
-	public delegate void AyncDelegate();
+	public delegate void AsyncDelegate();
 	public delegate void DeviceFindDelegate(short countryCode);
 	/// <summary>
 	/// The GUID and IUnknown layout must match the native COM interface. PreserveSig returns the
