@@ -23,14 +23,14 @@ namespace MellaLix.DESConverter
         public static String CannotSetMediaName = "Could not set media name to the source object";
         public static String CannotSetMediaTime = "Could not set media time to the source object";
         public static String CannotSetTrackPos2 = "Could not set track start and stop position";
-        public static String CannotCreateRnederEngine = "Could not create render engine for timeline";
+        public static String CannotCreateRenderEngine = "Could not create render engine for timeline";
         public static String CannotAddSourceClipToTrack = "Could not add source clip to track";
         /// <summary>
         /// This text is identical to CannotCreateIMediaDetObj below, so a logged message does not
         /// show which of the two fields produced it.
         /// </summary>
         public static String CannotCreateMediaDetectorObj = "Could not create IMediaDet object";
-        public static String CannotBuidFrontEndFromTimeline = "Could not build front end of filter graph from timeline";
+        public static String CannotBuildFrontEndFromTimeline = "Could not build front end of filter graph from timeline";
         public static String CannotGetGroupCount = "Could not get number of group contained in the timeline";
         public static String CannotGetGroupOutputPin = "Cold not get group output pin";
         public static String CannotGetTimelineGraphManager = "Could not get filter graph manager from timeline";
@@ -92,7 +92,7 @@ namespace MellaLix.DESConverter
         /// was absent.
         /// </summary>
         public static String NULLElecardAACEncoderPointer = "Elecard AAC Encoder object has a NULL reference";
-        public static String NULLElecardMP4MultiplxerPointer = "Elecard MP4 Multiplexer object has a NULL reference";
+        public static String NULLElecardMP4MultiplexerPointer = "Elecard MP4 Multiplexer object has a NULL reference";
         public static String NULLIModuleConfigInterface = "Elecard IModuleConfig interface has a NULL refernece";
         public static String NULLVideoEncoderInterface = "Video Encoder has a NULL reference";
         
@@ -210,7 +210,7 @@ namespace MellaLix.DESConverter
         public static String InvalidAudioStreamIndex = "Invalid audio stream index";
         public static String UnsupportedConvertPath = "Supplied convert path is not supported";
         public static String UnsupportedConvertPathCode = "Invalid convert path code";
-        public static String UnsupportedSourceFileExtensioName = "Source file format is not supported";
+        public static String UnsupportedSourceFileExtensionName = "Source file format is not supported";
         /// <summary>
         /// One text per Elecard AAC encoder property, so a failure names the property that was
         /// rejected.
@@ -225,7 +225,7 @@ namespace MellaLix.DESConverter
         /// </summary>
         public static String CannotSetProfileProp = "Could not set Elecard MP4 Video Encoder's profile property";
         public static String CannotSetLevel = "Could not set Elecard MP4 Video Encoder's level property";
-        public static String CannotSetMaximuKeyFrameInterval = "Could not set Elecard MP4 Video Encoder's maximum key frame interval property";
+        public static String CannotSetMaximumKeyFrameInterval = "Could not set Elecard MP4 Video Encoder's maximum key frame interval property";
         public static String CannotSetConsecutiveBFrames = "Could not set Elecard MP4 Video Encoder's consecutive B-frame property";
         public static String CannotSetDeInterlaceMode = "Could not set Elecard MP4 Video Encoder's de-interlace property";
         public static String CannotSetSceneChangeDetection = "Could not set Elecard MP4 Video Encoder's scene change detection property";
