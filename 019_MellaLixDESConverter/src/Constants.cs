@@ -35,7 +35,7 @@ namespace MellaLix.DESConverter
 		public static readonly ushort* DIVX_DECODER		= (ushort *)Marshal.StringToHGlobalUni("DivX MPEG-4 Source").ToPointer();
 		// Avi splitter/mux filters
 		public static readonly ushort* AVI_SPLITTER		= (ushort *)Marshal.StringToHGlobalUni("AVI Splitter").ToPointer();
-		public static readonly ushort* AVI_MULTIMPLXER	= (ushort *)Marshal.StringToHGlobalUni("AVI Mux").ToPointer();
+		public static readonly ushort* AVI_MULTIPLEXER	= (ushort *)Marshal.StringToHGlobalUni("AVI Mux").ToPointer();
 		// MP3 encoder
 		public static readonly ushort* MP3_ENCODER		= (ushort *)Marshal.StringToHGlobalUni("MPEG Layer-3 Encoder Filter").ToPointer();
 		// MP3 decoder
@@ -47,7 +47,7 @@ namespace MellaLix.DESConverter
 		public static readonly ushort* ELECARD_MP4_VIDEO_DECODER = (ushort *)Marshal.StringToHGlobalUni("ELECARD Video Decoder Filter").ToPointer();
 		public static readonly ushort* ELECARD_MP4_VIDEO_ENCODER = (ushort *)Marshal.StringToHGlobalUni("ELECARD Video Encoder Filter").ToPointer();
 		public static readonly ushort* ELECARD_AAC_ENCODER		 = (ushort *)Marshal.StringToHGlobalUni("ELECARD Audio Encoder Filter").ToPointer();
-		public static readonly ushort* ELECARD_MP4_MULTIPLXER	 = (ushort *)Marshal.StringToHGlobalUni("ELECARD MP4 Mux").ToPointer();
+		public static readonly ushort* ELECARD_MP4_MULTIPLEXER	 = (ushort *)Marshal.StringToHGlobalUni("ELECARD MP4 Mux").ToPointer();
 		// Elecard Audio Encoder configurables
 		public const int AUDIO_OUTPUT_BITRATE			= 16;
 		public const int AUDIO_OUTPUT_MPEG_VER			= 0;

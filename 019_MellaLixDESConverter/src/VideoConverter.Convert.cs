@@ -94,18 +94,18 @@ namespace MellaLix.DESConverter
 			{
 				case SupportedConvertPathCode.AVI_NULL_MP4_MP4:
 					videoEncoder = new string((char*)Constants.ELECARD_MP4_VIDEO_ENCODER);
-					multiplexer = new string((char*)Constants.ELECARD_MP4_MULTIPLXER);
+					multiplexer = new string((char*)Constants.ELECARD_MP4_MULTIPLEXER);
 					extension = SupportedTargetFileExtNames.names[0];
 					break;
 				case SupportedConvertPathCode.AVI_NULL_DIVX_AVI:
 					videoEncoder = new string((char*)Constants.DIVX_ENCODER);
-					multiplexer = new string((char*)Constants.AVI_MULTIMPLXER);
+					multiplexer = new string((char*)Constants.AVI_MULTIPLEXER);
 					extension = SupportedTargetFileExtNames.names[1];
 					break;
 				case SupportedConvertPathCode.WMV_WMA_DIVX_AVI:
 					videoEncoder = new string((char*)Constants.DIVX_ENCODER);
 					audioEncoder = new string((char*)Constants.MP3_ENCODER);
-					multiplexer = new string((char*)Constants.AVI_MULTIMPLXER);
+					multiplexer = new string((char*)Constants.AVI_MULTIPLEXER);
 					extension = SupportedTargetFileExtNames.names[1];
 					break;
 				default:
