@@ -306,20 +306,20 @@ namespace MellaLix.DESConverter
 				this.OnConvertCompleteEvent();
 		}	
 
-		protected void raise_OnDShowEvent(int i1, int i2, int i3) 
+		protected void raise_OnDShowEvent(int code, int param1, int param2) 
 		{
 			if (OnDShowEvent != null)
-				OnDShowEvent(i1, i2, i3);
+				OnDShowEvent(code, param1, param2);
 		}
 
 		/// <summary>
 		/// The exception is handed to listeners and not rethrown here; with no listener attached,
 		/// the failure is dropped silently.
 		/// </summary>
-		protected void raise_OnFailure(ApplicationException i1) 
+		protected void raise_OnFailure(ApplicationException ae) 
 		{
 			if (OnFailure != null)
-				OnFailure(i1);
+				OnFailure(ae);
 		}
 	}
 }
