@@ -32,9 +32,9 @@ namespace MellaLix.DESConverter
             // Frame 0 is this method, so frame 1 is its caller. Called from ValidateSourceClip, it
             // returns "ValidateSourceClip:".
             StackFrame sf = st.GetFrame(1);
-            System.Reflection.MethodBase currentMethodName = sf.GetMethod();
+            System.Reflection.MethodBase invokingMethod = sf.GetMethod();
 
-            return String.Format("{0}:", currentMethodName.Name);
+            return String.Format("{0}:", invokingMethod.Name);
         }
 
         /// <summary>
