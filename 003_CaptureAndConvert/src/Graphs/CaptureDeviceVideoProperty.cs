@@ -114,14 +114,9 @@ namespace CaptureAndConvert.Graphs
 
     public override string ToString()
     {
-      int num = currentVal;
-      int num2 = defaultVal;
-      int num3 = steppingDelta;
-      int num4 = maxVal;
-      int num5 = minVal;
       // Lists min, max, stepping delta, default and current value, one per line, each label padded
       // to 25 characters and the text starting with a line break. IsAuto is left out.
-      string result = new StringBuilder("\r\n").Append("Min value:".PadRight(25)).Append(num5.ToString()).Append("\r\n").Append("Max value:".PadRight(25)).Append(num4.ToString()).Append("\r\n").Append("Stepping delta:".PadRight(25)).Append(num3.ToString()).Append("\r\n").Append("Default value:".PadRight(25)).Append(num2.ToString()).Append("\r\n").Append("Current value:".PadRight(25)).Append(num.ToString()).ToString();
+      string result = new StringBuilder("\r\n").Append("Min value:".PadRight(25)).Append(minVal.ToString()).Append("\r\n").Append("Max value:".PadRight(25)).Append(maxVal.ToString()).Append("\r\n").Append("Stepping delta:".PadRight(25)).Append(steppingDelta.ToString()).Append("\r\n").Append("Default value:".PadRight(25)).Append(defaultVal.ToString()).Append("\r\n").Append("Current value:".PadRight(25)).Append(currentVal.ToString()).ToString();
       return result;
     }
   }

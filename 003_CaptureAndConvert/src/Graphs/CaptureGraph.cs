@@ -683,8 +683,7 @@ namespace CaptureAndConvert.Graphs
       int num = 0;
       checked
       {
-        bool flag = mute;
-        Log(string.Format("mute: {0}", flag.ToString()));
+        Log(string.Format("mute: {0}", mute.ToString()));
         if (mute) {
           // -10000 is the mute level passed to the renderer. Unmuting sends 0, so the earlier
           // volume is not restored.
@@ -939,8 +938,7 @@ namespace CaptureAndConvert.Graphs
       LnLog("SetAudioRendererVolume...");
       checked
       {
-        int num = volume;
-        Log(string.Format("volume: {0}", num.ToString()));
+        Log(string.Format("volume: {0}", volume.ToString()));
         this.pDShowFactory.SetAudioRendererVolume(volume);
         LogLn("SetAudioRendererVolume done.");
       }

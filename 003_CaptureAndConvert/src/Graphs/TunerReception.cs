@@ -98,8 +98,7 @@ namespace CaptureAndConvert.Graphs
     public override string ToString()
     {
       string[] array = new string[5];
-      int num = frequency;
-      array[0] = num.ToString();
+      array[0] = frequency.ToString();
       string lockedText;
       if (locked)
       {
@@ -120,10 +119,8 @@ namespace CaptureAndConvert.Graphs
         presentedText = "0";
       }
       array[2] = presentedText;
-      num = strength;
-      array[3] = num.ToString();
-      num = quality;
-      array[4] = num.ToString();
+      array[3] = strength.ToString();
+      array[4] = quality.ToString();
       // The format uses indexes 1 to 4 only, so the frequency is never printed: a locked, present
       // signal with strength 80 and quality 70 gives "1,1,80,70".
       return string.Format("{1},{2},{3},{4}", array);
