@@ -680,20 +680,20 @@ namespace CaptureAndConvert.Graphs
     public virtual void SetPreviewMute([MarshalAs(UnmanagedType.U1)] bool mute)
     {
       LnLog("SetPreviewMute...");
-      int num = 0;
+      int volume = 0;
       checked
       {
         Log(string.Format("mute: {0}", mute.ToString()));
         if (mute) {
           // -10000 is the mute level passed to the renderer. Unmuting sends 0, so the earlier
           // volume is not restored.
-          num = -10000;
+          volume = -10000;
           this.isPreviewSoundMuted = true;
         }
         else {
           this.isPreviewSoundMuted = false;
         }
-        this.SetAudioRendererVolume(num);
+        this.SetAudioRendererVolume(volume);
         LogLn("SetPreviewMute done.");
       }
     }
@@ -968,10 +968,10 @@ namespace CaptureAndConvert.Graphs
     /// </summary>
     protected virtual void StopGraph()
     {
-      int num = this.pDShowFactory.StopGraph();
+      int hr = this.pDShowFactory.StopGraph();
       // A negative HRESULT is a failure; zero and positive success codes are ignored.
-      if (num < 0) {
-        this.HandleRecorderException(num, "Could not stop the graph.");
+      if (hr < 0) {
+        this.HandleRecorderException(hr, "Could not stop the graph.");
       }
     }
 
@@ -980,18 +980,18 @@ namespace CaptureAndConvert.Graphs
     /// </summary>
     protected virtual void StartGraph()
     {
-      int num = this.pDShowFactory.StartGraph();
-      if (num < 0)
+      int hr = this.pDShowFactory.StartGraph();
+      if (hr < 0)
       {
         // These three HRESULTs get a message telling the user to restart the computer; any other
         // failure gets a general message.
-        if (num == -2147024726 || num == -2147024865 || num == -2147023446)
+        if (hr == -2147024726 || hr == -2147024865 || hr == -2147023446)
         {
-          this.HandleRecorderException(num, "The capture card is locked. Please restart your computer.");
+          this.HandleRecorderException(hr, "The capture card is locked. Please restart your computer.");
         }
         else
         {
-          this.HandleRecorderException(num, "Encountered an exception whilst starting to run graph.");
+          this.HandleRecorderException(hr, "Encountered an exception whilst starting to run graph.");
         }
       }
     }

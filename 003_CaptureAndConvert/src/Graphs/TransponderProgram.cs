@@ -47,19 +47,19 @@ namespace CaptureAndConvert.Graphs
         /// </summary>
         public Transponder Find(int frequency)
         {
-            var num = 0;
-            if (num < transponderListInternal.Count)
+            var index = 0;
+            if (index < transponderListInternal.Count)
             {
                 // The loop never indexes past the end, because the counter is checked against
                 // Count before each further read.
-                while (transponderListInternal[num].Frequency != frequency)
+                while (transponderListInternal[index].Frequency != frequency)
                 {
-                    if (++num >= transponderListInternal.Count)
+                    if (++index >= transponderListInternal.Count)
                     {
                         return null;
                     }
                 }
-                return transponderListInternal[num];
+                return transponderListInternal[index];
             }
             return null;
         }

@@ -792,10 +792,10 @@ namespace CaptureAndConvert.VelreZa
       get
       {
         // With no graph the volume reports as silent.
-        int num = -10000;
+        int volume = -10000;
         if (this.playbackGraph != null)
-          num = this.playbackGraph.AudioVolume;
-        return num;
+          volume = this.playbackGraph.AudioVolume;
+        return volume;
       }
       set
       {
