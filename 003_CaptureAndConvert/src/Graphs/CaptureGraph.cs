@@ -985,7 +985,7 @@ namespace CaptureAndConvert.Graphs
       {
         // These three HRESULTs get a message telling the user to restart the computer; any other
         // failure gets a general message.
-        if (hr == -2147024726 || hr == -2147024865 || hr == -2147023446)
+        if (hr == Constants.Err_RequestedResourceInUse || hr == Constants.Err_DeviceNotFunctioning || hr == Constants.Err_InsufficientSystemResources)
         {
           this.HandleRecorderException(hr, "The capture card is locked. Please restart your computer.");
         }
