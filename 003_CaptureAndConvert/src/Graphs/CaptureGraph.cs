@@ -687,7 +687,7 @@ namespace CaptureAndConvert.Graphs
         if (mute) {
           // -10000 is the mute level passed to the renderer. Unmuting sends 0, so the earlier
           // volume is not restored.
-          volume = -10000;
+          volume = Constants.MINIMUM_AUDIO_VOLUME;
           this.isPreviewSoundMuted = true;
         }
         else {

@@ -783,7 +783,7 @@ namespace CaptureAndConvert.VelreZa
           return;
         // Volume is in hundredths of a decibel: -10000 is silence and 0 is full level. Unmuting
         // returns to 0, not to the volume set earlier.
-        this.playbackGraph.AudioVolume = !value ? 0 :-10000;
+        this.playbackGraph.AudioVolume = !value ? 0 :Constants.MINIMUM_AUDIO_VOLUME;
       }
     }
 
@@ -792,7 +792,7 @@ namespace CaptureAndConvert.VelreZa
       get
       {
         // With no graph the volume reports as silent.
-        int volume = -10000;
+        int volume = Constants.MINIMUM_AUDIO_VOLUME;
         if (this.playbackGraph != null)
           volume = this.playbackGraph.AudioVolume;
         return volume;
