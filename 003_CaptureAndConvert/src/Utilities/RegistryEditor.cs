@@ -653,12 +653,12 @@ namespace CaptureAndConvert.Utilities
             string tempDispStr = null;
             char[] tempChar = null;
             string[] versModified;
-            string ma = null;
-            string mi = null;
-            string di = null;
-            string ds = null;
-            string hi = null;
-            string fit;
+            string major = null;
+            string version = null;
+            string minor = null;
+            string versionNumber = null;
+            string latestVersionNumber = null;
+            string latestVersion;
             string V4322;
             string V50727;
 
@@ -703,9 +703,9 @@ namespace CaptureAndConvert.Utilities
 
                     if ((iTemp != -1) && (iTemp1 != -1))
                     {
-                        ma = Convert.ToString(iTemp);
-                        di = Convert.ToString(iTemp1);
-                        availableVersions.Add("v" + ma + "." + di);
+                        major = Convert.ToString(iTemp);
+                        minor = Convert.ToString(iTemp1);
+                        availableVersions.Add("v" + major + "." + minor);
                     }
                 }
                 // With exactly one version there is no build lookup, so the two-part name is
@@ -719,30 +719,30 @@ namespace CaptureAndConvert.Utilities
                 // user multiple versions, get the latest
                 else if (availableVersions.Count > 1)
                 {
-                    fit = availableVersions[0] as string;
-                    hi = fit.Substring(1);
+                    latestVersion = availableVersions[0] as string;
+                    latestVersionNumber = latestVersion.Substring(1);
                     for (int j = 1; j < availableVersions.Count; j = j + 1)
                     {
-                        mi = availableVersions[j] as string;
-                        ds = mi.Substring(1);
+                        version = availableVersions[j] as string;
+                        versionNumber = version.Substring(1);
                         // The latest version is kept by comparing the text after the leading "v".
                         // For example, "1.1" against "2.0" selects "v2.0".
-                        if (DirectShowUtils.Instance().CompareFileVersion(hi, ds) < 0)
+                        if (DirectShowUtils.Instance().CompareFileVersion(latestVersionNumber, versionNumber) < 0)
                         {
-                            fit = mi;
-                            hi = mi.Substring(1);
+                            latestVersion = version;
+                            latestVersionNumber = version.Substring(1);
                         }
                     }
 
                     // The chosen version's policy key lists build numbers as value names. The
                     // presence of the known build name turns "v2.0" into "v2.0.50727".
-                    temp = @"Software\Microsoft\.NetFramework\policy\" + fit;
+                    temp = @"Software\Microsoft\.NetFramework\policy\" + latestVersion;
                     tempKey = Registry.LocalMachine.OpenSubKey(temp);
                     if (tempKey != null)
                     {
                         try
                         {
-                            if (fit.Equals("v1.1"))
+                            if (latestVersion.Equals("v1.1"))
                             {
                                 V4322 = tempKey.GetValue("4322") as string;
                                 if (V4322 != null)
@@ -751,7 +751,7 @@ namespace CaptureAndConvert.Utilities
                                     return retVal;
                                 }
                             }
-                            else if (fit.Equals("v2.0"))
+                            else if (latestVersion.Equals("v2.0"))
                             {
                                 V50727 = tempKey.GetValue("50727") as string;
                                 if (V50727 != null)
@@ -774,7 +774,7 @@ namespace CaptureAndConvert.Utilities
                             }
                         }
                     }
-                    retVal = fit;
+                    retVal = latestVersion;
                     return retVal;
                 }
                 else
