@@ -1809,9 +1809,9 @@ namespace CaptureAndConvert.Graphs
                 // result is passed back through the MyInt argument.
                 Thread.Sleep(5000);
 
-                FileInfo kvf = new FileInfo(captureFilename);
+                FileInfo fileInfo = new FileInfo(captureFilename);
                 MyInt pInt = initialFileSize as MyInt;
-                pInt.Value = kvf.Length;
+                pInt.Value = fileInfo.Length;
                 long tmpInt64 = pInt.Value;
                 Log(string.Format("Detected initial file size: {0}", tmpInt64.ToString()));
                 LogLn("DetectInitialFileSize done.");

@@ -240,12 +240,12 @@ namespace CaptureAndConvert.Graphs
 
       protected void HandleRecorderException(int hr, string errMsg)
       {
-         RecorderException mHE = new RecorderException(hr, errMsg);
-         string mystring = String.Format("\r\n{0}", mHE.ToString());
+         RecorderException re = new RecorderException(hr, errMsg);
+         string mystring = String.Format("\r\n{0}", re.ToString());
          Logger.Log(String.Format("{0} {1}", LogPrefix(), mystring));
          // Always throws after logging, so callers may treat it as a point the code does not
          // return from.
-         throw mHE;
+         throw re;
       }
 
       protected void SplitSourceFilename()
