@@ -383,8 +383,7 @@ namespace CaptureAndConvert.Graphs
                             break;
                         }
                     }
-                    bool tmpBool = foundRedundantEPG;
-                    Log(string.Format("foundRedundantEPG: {0}", tmpBool.ToString()));
+                    Log(string.Format("foundRedundantEPG: {0}", foundRedundantEPG.ToString()));
                     if (false == foundRedundantEPG)
                         tmpEpgEvents.EPGList.Add(tmpEPGList[index]);
                 }
@@ -688,8 +687,7 @@ namespace CaptureAndConvert.Graphs
                                 break;
                             }
                         }
-                        bool tmpBool = foundEPGgWithSameID;
-                        LnLog(string.Format("foundEPGgWithSameID in cache: {0}", tmpBool.ToString()));
+                        LnLog(string.Format("foundEPGgWithSameID in cache: {0}", foundEPGgWithSameID.ToString()));
                         // An event with no CRID match but a known event ID is dropped. The cached
                         // entry is not updated.
                         if (foundEPGgWithSameID == true)
@@ -708,8 +706,7 @@ namespace CaptureAndConvert.Graphs
                                 break;
                             }
                         }
-                        tmpBool = foundOverlapedEPG;
-                        LnLog(string.Format("foundOverlapedEPG: {0}", tmpBool.ToString()));
+                        LnLog(string.Format("foundOverlapedEPG: {0}", foundOverlapedEPG.ToString()));
                         // A new event that overlaps any cached event in time is dropped, so the
                         // cache never gains overlapping new entries through this path.
                         if (foundOverlapedEPG == true)
@@ -844,8 +841,7 @@ namespace CaptureAndConvert.Graphs
                                     break;
                                 }
                             }
-                            bool tmpBool = foundSameEPG;
-                            Log(string.Format("foundSameEPG: {0}", tmpBool.ToString()));
+                            Log(string.Format("foundSameEPG: {0}", foundSameEPG.ToString()));
 
                             if (foundSameEPG == false)
                             {
@@ -878,15 +874,13 @@ namespace CaptureAndConvert.Graphs
                                 int indexPreceding = cachedEventIndex - 1;
                                 if (indexPreceding >= 0)
                                     isPrecedingEPGTimeConsecutive = epgEventCache.EPGList[indexPreceding].IsConsecutive(cachedEvent);
-                                bool tmpBool = isPrecedingEPGTimeConsecutive;
-                                Log(string.Format("isPrecedingEPGTimeConsecutive: {0}", tmpBool.ToString()));
+                                Log(string.Format("isPrecedingEPGTimeConsecutive: {0}", isPrecedingEPGTimeConsecutive.ToString()));
 
                                 bool isLaterEPGTimeConsecutive = false;
                                 int indexLater = cachedEventIndex + 1;
                                 if (indexLater < epgEventCache.EPGList.Count)
                                     isLaterEPGTimeConsecutive = epgEventCache.EPGList[indexLater].IsConsecutive(cachedEvent);
-                                tmpBool = isLaterEPGTimeConsecutive;
-                                Log(string.Format("isLaterEPGTimeConsecutive: {0}", tmpBool.ToString()));
+                                Log(string.Format("isLaterEPGTimeConsecutive: {0}", isLaterEPGTimeConsecutive.ToString()));
 
                                 DateTime now = DateTime.Now;
                                 DateTime sysStopTime = new DateTime(cachedEvent.StopTimeStampLocal);
@@ -914,8 +908,7 @@ namespace CaptureAndConvert.Graphs
                                 epgEventCache.EPGList[cachedEventIndex].IsMerged = pfEvent.IsMerged;
                                 Log(string.Format("New:{0}", epgEventCache.EPGList[cachedEventIndex].ToStringShort()));
 
-                                tmpBool = pfEvent.IsMerged;
-                                Log(string.Format("pfEvent->IsMerged: {0}", tmpBool.ToString()));
+                                Log(string.Format("pfEvent->IsMerged: {0}", pfEvent.IsMerged.ToString()));
                                 try
                                 {
                                     // After a merge, the next cached entry with the same CRID that
@@ -1394,17 +1387,14 @@ namespace CaptureAndConvert.Graphs
                 // The number of frequencies scanned comes from DShowUtility and is taken as no
                 // larger than the list size, because pFrequencyList[i] is indexed up to it.
                 int totalFrequencies = pDShowFactory.DShowUtility.GetNumberOfChannelToScan(pFrequencyList.Count);
-                long tmpInt64 = totalFrequencies;
-                Log(string.Format("totalFrequencies: {0}", tmpInt64.ToString()));
+                Log(string.Format("totalFrequencies: {0}", totalFrequencies.ToString()));
 
                 // if scanning fails on a frequency, retry with the frequency offset added and subtracted
                 int incrementFrequency = GetFrequencyOffsetValue();
 
                 for (i = 0; i < totalFrequencies; i++)
                 {
-                    long tmpInt1 = currentPercentageDone;
-                    long tmpInt2 = i;
-                    LnLog(string.Format("DVB scan: {0}, {1}% done.", tmpInt2.ToString(), tmpInt1.ToString()));
+                    LnLog(string.Format("DVB scan: {0}, {1}% done.", i.ToString(), currentPercentageDone.ToString()));
                     Thread.Sleep(200);
                     currentBackwardChannelIndex++;
                     int frequency = pFrequencyList[i].Frequency;
@@ -1427,8 +1417,7 @@ namespace CaptureAndConvert.Graphs
                         }
 
                         scanFailureNumber++;
-                        long tmpInt = scanFailureNumber;
-                        Log(string.Format("Error locking channel. scanFailureNumber: {0}", tmpInt.ToString()));
+                        Log(string.Format("Error locking channel. scanFailureNumber: {0}", scanFailureNumber.ToString()));
                         if (incrementFrequency > 0)
                         {
                             Log(string.Format("# Nothing found on {0} KHz.", pFrequencyList[i].Frequency));
@@ -1582,8 +1571,7 @@ namespace CaptureAndConvert.Graphs
             int txFoundCount = pDvbChannel.DvbNetworks.Count;
             Log(string.Format("Found DVB network: {0}", txFoundCount.ToString()));
             int totalChannel = pDvbChannel.TotalSubChannelsVisible;
-            int totalChannelCopy = totalChannel;
-            Log(string.Format("Total visible DVB service: {0}", totalChannelCopy.ToString()));
+            Log(string.Format("Total visible DVB service: {0}", totalChannel.ToString()));
 
             int hdDetectionCounter = 0;
             for (int ii = 0; ii < pDvbChannel.DvbNetworks.Count; ii++)
@@ -1633,9 +1621,8 @@ namespace CaptureAndConvert.Graphs
                     // UK split (0.8, 0.2), after 5 of 10 visible services it is (0.5 * 0.2 + 0.8)
                     // * 100 = 90. The counter also advances for services that are already HD, so
                     // the bar reaches 100 after the last visible service.
-                    int percentDone = (int)(((double)hdDetectionCounter / (double)totalChannelCopy * scanRatio + scanPerDone) * 100);
-                    int tmpInt = percentDone;
-                    Log(string.Format("DVB scan progress: {0}", tmpInt.ToString()));
+                    int percentDone = (int)(((double)hdDetectionCounter / (double)totalChannel * scanRatio + scanPerDone) * 100);
+                    Log(string.Format("DVB scan progress: {0}", percentDone.ToString()));
                     this.OnEvent(CaptureGraph.DIGITALTV_SCANNING_PROGRESS, percentDone, this.numScannedChannel);
                 }
             }
@@ -1719,8 +1706,7 @@ namespace CaptureAndConvert.Graphs
         {
             LnLog("WaitForChannelScanToFinish (blocked)...");
             int dwMilliseconds = GetDVBScanTimeOutValue();
-            int tmpInt = dwMilliseconds;
-            Log(string.Format("wait time out value: {0}", tmpInt.ToString()));
+            Log(string.Format("wait time out value: {0}", dwMilliseconds.ToString()));
             // When the wait times out, the method returns false and the event is never set. A
             // GetDVBScanTimeOutValue of 0 makes this a non-blocking check.
             if (false == pScanNextTvChannelEvent.WaitOne(dwMilliseconds, false))
@@ -1812,8 +1798,7 @@ namespace CaptureAndConvert.Graphs
                 FileInfo fileInfo = new FileInfo(captureFilename);
                 MyInt pInt = initialFileSize as MyInt;
                 pInt.Value = fileInfo.Length;
-                long tmpInt64 = pInt.Value;
-                Log(string.Format("Detected initial file size: {0}", tmpInt64.ToString()));
+                Log(string.Format("Detected initial file size: {0}", pInt.Value.ToString()));
                 LogLn("DetectInitialFileSize done.");
             }
             catch (Exception e)
