@@ -1013,8 +1013,7 @@ namespace CaptureAndConvert.Graphs
             threadStopGraph.Start();
             if (!threadStopGraph.Join(millisecondsTimeout))
             {
-                int ms = millisecondsTimeout;
-                Log(String.Format("StopGraph did not response in {0} milliseconds.", ms.ToString()));
+                Log(String.Format("StopGraph did not response in {0} milliseconds.", millisecondsTimeout.ToString()));
             }
         }
 

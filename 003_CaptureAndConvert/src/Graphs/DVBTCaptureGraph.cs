@@ -755,9 +755,7 @@ namespace CaptureAndConvert.Graphs
                 {
                     // Report the progress.  The process of building channel list is about
                     // 70% of the entire channel scan process.
-                    int newProgressValue = progressValue;
-                    int newfrequencyIndex = frequencyIndex;
-                    LnLog(String.Format("DVB-T scan: {0}, {1}% done.", newfrequencyIndex, newProgressValue));
+                    LnLog(String.Format("DVB-T scan: {0}, {1}% done.", frequencyIndex, progressValue));
 
                     Thread.Sleep(200);
                     virtualChannelNumber++;
@@ -801,14 +799,11 @@ namespace CaptureAndConvert.Graphs
                     if (lockResult == false)
                     {
                         numberOfConsecutiveFrequencyScanFailues++;
-                        int j = transponderList[frequencyIndex].Frequency;
-                        LnLog(String.Format("Nothing found on frequency {0}", j));
+                        LnLog(String.Format("Nothing found on frequency {0}", transponderList[frequencyIndex].Frequency));
 
-                        int i = numberOfConsecutiveFrequencyScanFailues;
-                        Log(String.Format("numberOfFrequencyScanFailuers: {0}", i));
+                        Log(String.Format("numberOfFrequencyScanFailuers: {0}", numberOfConsecutiveFrequencyScanFailues));
 
-                        int numScannedFreqs = numScannedFrequencies;
-                        Log(String.Format("numScannedFrequencies: {0}", numScannedFreqs));
+                        Log(String.Format("numScannedFrequencies: {0}", numScannedFrequencies));
 
                         string is_ADB_Tuner = (captureDevice.Name == CV_TUNER.BGT_3620) ? "true" : "false";
                         Log(String.Format("is bgt3600 tuner: {0}", is_ADB_Tuner));
