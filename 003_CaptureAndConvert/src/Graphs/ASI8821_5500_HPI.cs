@@ -444,11 +444,11 @@ namespace CaptureAndConvert.Graphs
         /// Returns the name of an HPI control type and logs it; the unused codes and any unknown
         /// value give an empty string.
         /// </summary>
-        protected string GetNodeControlDescription(ushort nodeTypte)
+        protected string GetNodeControlDescription(ushort nodeType)
         {
             string name = "";
 
-            switch ((HPICONTROLSTATUS)nodeTypte)
+            switch ((HPICONTROLSTATUS)nodeType)
             {
                 case HPICONTROLSTATUS.HPI_CONTROL_GENERIC:
                     name = "HPI_CONTROL_GENERIC";
@@ -564,11 +564,11 @@ namespace CaptureAndConvert.Graphs
         /// Returns the name of an HPI destination node type and logs it; an unknown value gives an
         /// empty string.
         /// </summary>
-        protected string GetNodeDestDescription(ushort nodeTypte)
+        protected string GetNodeDestDescription(ushort nodeType)
         {
             string name = "";
 
-            switch ((HPIDESTNODESTATUS)nodeTypte)
+            switch ((HPIDESTNODESTATUS)nodeType)
             {
                 case HPIDESTNODESTATUS.HPI_DESTNODE_NONE:
                     name = "HPI_DESTNODE_NONE";
@@ -619,11 +619,11 @@ namespace CaptureAndConvert.Graphs
         /// Returns the name of an HPI source node type and logs it; an unknown value gives an empty
         /// string.
         /// </summary>
-        protected string GetNodeSrcDescription(ushort nodeTypte)
+        protected string GetNodeSrcDescription(ushort nodeType)
         {
             string name = "";
 
-            switch ((HPISOURCENODESTATUS)nodeTypte)
+            switch ((HPISOURCENODESTATUS)nodeType)
             {
                 case HPISOURCENODESTATUS.HPI_SOURCENODE_NONE:
                     name = "HPI_SOURCENODE_NONE";

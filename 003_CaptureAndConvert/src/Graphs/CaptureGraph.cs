@@ -1136,9 +1136,9 @@ namespace CaptureAndConvert.Graphs
       }
     }
 
-    protected void AddSBESource(string fulltPathToFile, [MarshalAs(UnmanagedType.U1)] bool timeshifting, byte tunerFriendlyID)
+    protected void AddSBESource(string fullPathToFile, [MarshalAs(UnmanagedType.U1)] bool timeshifting, byte tunerFriendlyID)
     {
-      this.pDShowFactory.AddSBESource(fulltPathToFile, timeshifting, tunerFriendlyID);
+      this.pDShowFactory.AddSBESource(fullPathToFile, timeshifting, tunerFriendlyID);
     }
 
     protected void AddSBESinkFilter(byte tunerFriendlyID)

@@ -598,11 +598,11 @@ namespace CaptureAndConvert.Graphs
                 if (updatedEPGList.Count == 2)
                 {
                     EPG epg = updatedEPGList[0];
-                    EPG nextePg = updatedEPGList[1];
-                    if (epg.EqualsCRID(nextePg) == true && epg.StopTimeStampUTC == nextePg.StartTimeStampUTC)
+                    EPG nextEpg = updatedEPGList[1];
+                    if (epg.EqualsCRID(nextEpg) == true && epg.StopTimeStampUTC == nextEpg.StartTimeStampUTC)
                     {
-                        Log(string.Format("Detected special EPG to merger!\r\npf1:{0}\r\npf2:{1}", epg.ToString(), nextePg.ToString()));
-                        epg.StopTimeStampUTC = nextePg.StopTimeStampUTC;
+                        Log(string.Format("Detected special EPG to merger!\r\npf1:{0}\r\npf2:{1}", epg.ToString(), nextEpg.ToString()));
+                        epg.StopTimeStampUTC = nextEpg.StopTimeStampUTC;
                         epg.IsMerged = true;
                         updatedEPGList[0] = epg;
                         updatedEPGList.RemoveAt(1);

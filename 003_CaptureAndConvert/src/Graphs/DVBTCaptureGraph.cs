@@ -713,7 +713,7 @@ namespace CaptureAndConvert.Graphs
             int totalFrequencies;
             ushort virtualChannelNumber;
             bool lockResult;
-            int numberOfConsecutiveFrequencyScanFailues = 0;
+            int numberOfConsecutiveFrequencyScanFailures = 0;
             int currentFreqOffset = 0;
             int originalFreq = 0;
             AutoResetEvent evtScanNextTvChannel = null;
@@ -798,10 +798,10 @@ namespace CaptureAndConvert.Graphs
 
                     if (lockResult == false)
                     {
-                        numberOfConsecutiveFrequencyScanFailues++;
+                        numberOfConsecutiveFrequencyScanFailures++;
                         LnLog(String.Format("Nothing found on frequency {0}", transponderList[frequencyIndex].Frequency));
 
-                        Log(String.Format("numberOfFrequencyScanFailuers: {0}", numberOfConsecutiveFrequencyScanFailues));
+                        Log(String.Format("numberOfFrequencyScanFailuers: {0}", numberOfConsecutiveFrequencyScanFailures));
 
                         Log(String.Format("numScannedFrequencies: {0}", numScannedFrequencies));
 
@@ -812,7 +812,7 @@ namespace CaptureAndConvert.Graphs
                         // failures, and at most 4 frequencies scanned so far; otherwise the
                         // failure counter resets and the scan moves on.
                         if ((captureDevice.Name == CV_TUNER.BGT_3620)
-                            && (numberOfConsecutiveFrequencyScanFailues<3)
+                            && (numberOfConsecutiveFrequencyScanFailures<3)
                             && (numScannedFrequencies<=4))
                         {
                             //scan current frequency again
@@ -824,14 +824,14 @@ namespace CaptureAndConvert.Graphs
                         }
                         else
                         {
-                            numberOfConsecutiveFrequencyScanFailues = 0;
+                            numberOfConsecutiveFrequencyScanFailures = 0;
                         }
                         // Adjust virtualChannelNumber to the previous value.
                         virtualChannelNumber--;
                     }
                     else
                     {
-                        numberOfConsecutiveFrequencyScanFailues = 0;
+                        numberOfConsecutiveFrequencyScanFailures = 0;
                     }
 
 

@@ -44,7 +44,7 @@ namespace ElvaRia.Player
         private DateTime rewindTimerStopTime;
         private long startPos;
         private long totalDuration;
-        private long seekingIcrement;
+        private long seekingIncrement;
         private int playbackWindow;
         private int numberOfTotalClips;
         private int numberOfLoadedClips;
@@ -895,7 +895,7 @@ namespace ElvaRia.Player
 
 				// Example: startPos 900, increment 200 and total 1000 give 1100, which is clamped
 				// to 1000. The timer is then stopped, and SeekSourceGraphs reports the end.
-				curPos = curPos + seekingIcrement;
+				curPos = curPos + seekingIncrement;
 
                 long tPos = totalDuration;
 				if (curPos >= tPos)
@@ -984,7 +984,7 @@ namespace ElvaRia.Player
 
 		        // Positions at or below zero are clamped to 0 and stop the rewind timer.
 		        // SeekSourceGraphs then reports the start of the video.
-		        curPos = curPos - seekingIcrement;
+		        curPos = curPos - seekingIncrement;
 		        if (curPos <= 0)
 		        {
 			        curPos = 0;
