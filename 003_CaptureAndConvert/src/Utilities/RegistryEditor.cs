@@ -1233,7 +1233,7 @@ namespace CaptureAndConvert.Utilities
         /// Stores a value under the Intel H264 encoder key for the current user, creating each
         /// missing level of the path first.
         /// </summary>
-        public void WtiteIntelAVCEncoderOutputFPS(string regKey, int regValue)
+        public void WriteIntelAVCEncoderOutputFPS(string regKey, int regValue)
         {
             RegistryKey H264RegKey = null;
             string intelAVCEncoderRegSubKey, intelSDKFilterRegSubKey, intelRegSubKey, currentUserReg, key2, key3, subKeyName, subKeyName2, subKeyName3;
@@ -2065,7 +2065,7 @@ namespace CaptureAndConvert.Utilities
         /// Returns the global buffering time, limited to 1 to 60. Anything outside that range gives
         /// the caller's default.
         /// </summary>
-        public int Read247LiveAudioStremingBufferingTime(int defaultBufferTime)
+        public int Read247LiveAudioStreamingBufferingTime(int defaultBufferTime)
         {
             string str = null;
             Exception exp = null;

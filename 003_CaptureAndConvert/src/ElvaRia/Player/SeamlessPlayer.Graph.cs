@@ -133,7 +133,7 @@ namespace ElvaRia.Player
         /// <summary>
         /// Releases the render graph.
         /// </summary>
-        private void DisposeRenerGraph()
+        private void DisposeRenderGraph()
         {
             renderGraphController = null;
             renderGraphBuilder = null;

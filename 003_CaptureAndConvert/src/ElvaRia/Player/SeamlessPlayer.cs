@@ -241,7 +241,7 @@ namespace ElvaRia.Player
                 }
 
                 DisconnectGraphBridge();
-                DisposeRenerGraph();
+                DisposeRenderGraph();
             }
             // disposed is set even on a second call, and the second call does nothing.
             this.disposed = true;
