@@ -1160,7 +1160,7 @@ namespace CaptureAndConvert
     public static string XML_EPG_ELEM_STOPTIMESTAMP = "stop_timestamp";
     public static string XML_EPG_ELEM_STARTTIME = "start_time";
     public static string XML_EPG_ELEM_STOPTIME = "stop_time";
-    public static string XML_EPG_ELEM_DEFAULT_AUTHORITH = "";
+    public static string XML_EPG_ELEM_DEFAULT_AUTHORITY = "";
     #endregion
 
     #region 247Config.xml
@@ -1300,15 +1300,15 @@ namespace CaptureAndConvert
     /// 10,000,000 / 29.97 fps = 333,667 ticks per frame. For PAL above, 10,000,000 / 25 = 400,000.
     /// </summary>
     public const long DEFAULT_NTSC_AVGTIMEPERSECOND = 333667; //30 fps
-    public const uint DEFAULT_VIDEO_SMOTHNESS = 50;
-    public const uint MIMIMUM_VIDEO_SMOTHNESS = 0;
-    public const uint MAXIMUM_VIDEO_SMOTHNESS = 100;
+    public const uint DEFAULT_VIDEO_SMOOTHNESS = 50;
+    public const uint MINIMUM_VIDEO_SMOOTHNESS = 0;
+    public const uint MAXIMUM_VIDEO_SMOOTHNESS = 100;
     /// <summary>
     /// 80,000,000 * 100 ns = 8 s between key frames. The minimum below is 30,000,000 = 3 s.
     /// </summary>
     public const long DEFAULT_MAX_KEY_FRAME_SPACING = 80000000;
       //8 sec which means every 8 sec there would be a key frame. 
-    public const long MIMIMUM_KEY_FRAME_SPACING = 30000000; // 3.0 sec
+    public const long MINIMUM_KEY_FRAME_SPACING = 30000000; // 3.0 sec
 
     public const uint DEFAULT_HD_WIDTH_WMV_LEGACY = 720;
     public const uint DEFAULT_HD_HEIGHT_WMV_LEGACY = 576;
@@ -1395,7 +1395,7 @@ namespace CaptureAndConvert
 
     public const uint AUDIO_MAX_BUFFER_CV_HOME = 5000;
 
-    public const uint DEFAULT_VIDEO_SMOTHNESS_CV_HOME = 60;
+    public const uint DEFAULT_VIDEO_SMOOTHNESS_CV_HOME = 60;
     /// <summary>
     /// Bits per second, about 48 kbit/s.
     /// </summary>
@@ -1423,7 +1423,7 @@ namespace CaptureAndConvert
     /// 40,000,000 * 100 ns = 4 s between key frames, half the general default.
     /// </summary>
     public const uint CV_LIB_MAX_KEY_FRAME_SPACING = 40000000;
-    public const uint CV_LIB_VIDEO_SMOTHNESS = 50;
+    public const uint CV_LIB_VIDEO_SMOOTHNESS = 50;
 
     public const uint CV_LIB_VIDEO_MAX_BUFFER = 5000;
     public const uint CV_LIB_VIDEO_VBR_HD_AVERAGE_BITRATE = 2000000;
@@ -1463,7 +1463,7 @@ namespace CaptureAndConvert
 
     public const uint CV_LIVE_VIDEO_MAX_BUFFER = 5000;
 
-    public const uint CV_LIVE_DEFAULT_VIDEO_SMOTHNESS = 80;
+    public const uint CV_LIVE_DEFAULT_VIDEO_SMOOTHNESS = 80;
 
     public const uint CV_LIVE_VIDEO_CBR_BITRATE_DVBT = 1500000;
     public const uint CV_LIVE_VIDEO_CBR_BITRATE_CAPTURE_FILTER = 1000000;
@@ -1957,7 +1957,7 @@ namespace CaptureAndConvert
     public static string wmvEncMediaObjectName = "WMVideo9 Encoder DMO";
     public static string wmaEncMediaObjectName = "WMAudio Encoder DMO";
     public static string wmaCodecDmoName = "WMAudio Decoder DMO";
-    public static string officialTIsPlitterFileName = "TIsplitter.ax";
+    public static string officialTISplitterFileName = "TIsplitter.ax";
     #endregion
   }
 }

@@ -31,7 +31,7 @@ namespace CaptureAndConvert.Graphs
                                                 Constants.dShowRuntimeFileName2,
 	                                            Constants.dShowEditingFileName,
 	                                            Constants.mpeg2DemuxerAXFileName,
-	                                            Constants.officialTIsPlitterFileName
+	                                            Constants.officialTISplitterFileName
                                             };
         /// <summary>
         /// Filter names matched one to one, by index, with NeededFilterCategories, so both arrays
