@@ -35,9 +35,9 @@ namespace CaptureAndConvert
     /// A RecorderException carrying the HRESULT, for an AVC-to-WMV component version that is not
     /// supported.
     /// </summary>
-    public class UnsupportedAVC2WMVCersionException : RecorderException
+    public class UnsupportedAVC2WMVVersionException : RecorderException
     {
-        public UnsupportedAVC2WMVCersionException(int hr, string message) :
+        public UnsupportedAVC2WMVVersionException(int hr, string message) :
             base(hr, message)
         {
 
