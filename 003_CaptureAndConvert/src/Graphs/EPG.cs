@@ -92,10 +92,10 @@ namespace CaptureAndConvert.Graphs
 		}
 
 		[return: MarshalAs(UnmanagedType.U1)]
-		public bool IsEPGWithinCurrentTunerRecordingTimeFrame(DateTime tunerRecordingStartTime, DateTime tunerRecordignStopTime)
+		public bool IsEPGWithinCurrentTunerRecordingTimeFrame(DateTime tunerRecordingStartTime, DateTime tunerRecordingStopTime)
 		{
 			bool isEPGWithinCurrentTunerRecordingTimeFrame = ((tunerRecordingStartTime.Ticks <= this.startTimeStampLocal) &&
-															  (this.stopTimeStampLocal <= tunerRecordignStopTime.Ticks)) ? true : false;
+															  (this.stopTimeStampLocal <= tunerRecordingStopTime.Ticks)) ? true : false;
 			return (isEPGWithinCurrentTunerRecordingTimeFrame);
 		}
 
