@@ -197,14 +197,14 @@ namespace CaptureAndConvert
             // The order of these calls sets the order of tuner IDs, because each detected card
             // takes the next ID. Reordering them changes the friendly IDs and the precedent counts
             // stored in the registry.
-            DetectHVRTunerCards(CV_TUNER.TBS_6205, (Byte)0, (Byte)0);
-            DetectHVRTunerCards(CV_TUNER.TBS_6285, (Byte)0, (Byte)0);
-            DetectHVRTunerCards(CV_TUNER.WINTV_HVR_1700, (Byte)0, (Byte)0);
-            DetectHVRTunerCards(CV_TUNER.WINTV_HVR_1975, (Byte)0, (Byte)0);
-            DetectHVRTunerCards(CV_TUNER.WINTV_HVR_2200, (Byte)0, (Byte)0);
-            DetectHVRTunerCards(CV_TUNER.BGT_3620, (Byte)0, (Byte)0);
-            DetectHVRTunerCards(CV_TUNER.WINTV_Colossus, (Byte)0, (Byte)0);
-            DetectHVRTunerCards(CV_TUNER.WINTV_Colossus2, (Byte)0, (Byte)0);
+            DetectHVRTunerCards(CV_TUNER.TBS_6205, 0, 0);
+            DetectHVRTunerCards(CV_TUNER.TBS_6285, 0, 0);
+            DetectHVRTunerCards(CV_TUNER.WINTV_HVR_1700, 0, 0);
+            DetectHVRTunerCards(CV_TUNER.WINTV_HVR_1975, 0, 0);
+            DetectHVRTunerCards(CV_TUNER.WINTV_HVR_2200, 0, 0);
+            DetectHVRTunerCards(CV_TUNER.BGT_3620, 0, 0);
+            DetectHVRTunerCards(CV_TUNER.WINTV_Colossus, 0, 0);
+            DetectHVRTunerCards(CV_TUNER.WINTV_Colossus2, 0, 0);
 
             Logger.LogLn("FindAllTunersInternalDVR done.");
         }
@@ -217,20 +217,20 @@ namespace CaptureAndConvert
             this.nextTunerId = 0;
             // OBLETRA scans a different list of cards, in a different order, from the DVR service.
             // The order matters for the same reason as in the DVR list.
-            DetectHVRTunerCards(CV_TUNER.WINTV_QUAD_HD, (Byte)0, (Byte)0);
-            DetectHVRTunerCards(CV_TUNER.TBS_6205, (Byte)0, (Byte)0);
-            DetectHVRTunerCards(CV_TUNER.WINTV_HVR_2200, (Byte)0, (Byte)0);
-            DetectHVRTunerCards(CV_TUNER.BGT_3620, (Byte)0, (Byte)0);
-            DetectHVRTunerCards(CV_TUNER.WINTV_NOVA_TD_500, (Byte)0, (Byte)0);
-            DetectHVRTunerCards(CV_TUNER.WINTV_NOVA_T_500, (Byte)0, (Byte)0);
-            DetectHVRTunerCards(CV_TUNER.TBS_6285, (Byte)0, (Byte)0);
-            DetectHVRTunerCards(CV_TUNER.WINTV_Colossus, (Byte)0, (Byte)0);
-            DetectHVRTunerCards(CV_TUNER.WINTV_Colossus2, (Byte)0, (Byte)0);
+            DetectHVRTunerCards(CV_TUNER.WINTV_QUAD_HD, 0, 0);
+            DetectHVRTunerCards(CV_TUNER.TBS_6205, 0, 0);
+            DetectHVRTunerCards(CV_TUNER.WINTV_HVR_2200, 0, 0);
+            DetectHVRTunerCards(CV_TUNER.BGT_3620, 0, 0);
+            DetectHVRTunerCards(CV_TUNER.WINTV_NOVA_TD_500, 0, 0);
+            DetectHVRTunerCards(CV_TUNER.WINTV_NOVA_T_500, 0, 0);
+            DetectHVRTunerCards(CV_TUNER.TBS_6285, 0, 0);
+            DetectHVRTunerCards(CV_TUNER.WINTV_Colossus, 0, 0);
+            DetectHVRTunerCards(CV_TUNER.WINTV_Colossus2, 0, 0);
 
             // Audio capture cards are numbered in the same sequence as tuners, after all the tuner
             // cards.
-            DetectHVRTunerCards(CV_TUNER.AUDIO_SCIENCE_ASI8821, (Byte)0, (Byte)0);
-            DetectHVRTunerCards(CV_TUNER.TBS_6904, (Byte)0, (Byte)0);
+            DetectHVRTunerCards(CV_TUNER.AUDIO_SCIENCE_ASI8821, 0, 0);
+            DetectHVRTunerCards(CV_TUNER.TBS_6904, 0, 0);
 
             Logger.LogLn("FindAllTunersInternalOBLETRA done.");
         }
@@ -242,7 +242,7 @@ namespace CaptureAndConvert
             // Search for the tuner
             this.nextTunerId = 0;
             // CVLive supports a single card model, so the scan covers only the HVR-2200.
-            DetectHVRTunerCards(CV_TUNER.WINTV_HVR_2200, (Byte)0, (Byte)0);
+            DetectHVRTunerCards(CV_TUNER.WINTV_HVR_2200, 0, 0);
 
             Logger.LogLn("FindAllTunersInternalCVLive done.");
         }
@@ -258,7 +258,7 @@ namespace CaptureAndConvert
             }
 
             // Search for the tuner
-            this.DetectHVRTunerCards(tunerName, tunerFriendlyID, (Byte)0, numberOfPrecedentDiffTuners);
+            this.DetectHVRTunerCards(tunerName, tunerFriendlyID, 0, numberOfPrecedentDiffTuners);
 
             Logger.LogLn("FindATunerInternalALROTIA DONE.");
         }
@@ -273,7 +273,7 @@ namespace CaptureAndConvert
             }
 
             // Search for the tuner
-            this.DetectHVRTunerCards(tunerName, tunerFriendlyID, (Byte)0, numberOfPrecedentDiffTuners);
+            this.DetectHVRTunerCards(tunerName, tunerFriendlyID, 0, numberOfPrecedentDiffTuners);
 
             Logger.LogLn("FindATunerInternalOBLETRA DONE.");
         }
@@ -300,7 +300,7 @@ namespace CaptureAndConvert
                 CV_TUNER.WINTV_HVR_2200,
                 (Byte)(actualTunerID + 1),
                 tunerFriendlyID,
-                (Byte)0);
+                0);
 
             Logger.LogLn("FindATunerInternalCVLive DONE");
         }
@@ -349,7 +349,7 @@ namespace CaptureAndConvert
 
         private void DetectHVRTunerCards(CV_TUNER tunerName, byte tunerFriendlyID, byte liveStreamID)
         {
-            this.DetectHVRTunerCards(tunerName, tunerFriendlyID, liveStreamID, (Byte)0);
+            this.DetectHVRTunerCards(tunerName, tunerFriendlyID, liveStreamID, 0);
         }
 
         /// <summary>
@@ -540,7 +540,7 @@ namespace CaptureAndConvert
                     case 1:
                         {
                             UInt32 expectedPCISlotNumber = this.GetExpectedTuner12PCISlotNumber(isNewLiveMachine);
-                            DeviceInfo device = (DeviceInfo)tunerDeviceInfoList[0];
+                            DeviceInfo device = tunerDeviceInfoList[0];
                             Logger.Log($"Expected PCI number is {expectedPCISlotNumber.ToString()}");
                             if (device.PciSlotNumber == expectedPCISlotNumber)
                             {
@@ -567,7 +567,7 @@ namespace CaptureAndConvert
                     case 3:
                         {
                             UInt32 expectedPCISlotNumber = this.GetExpectedTuner34PCISlotNumber(isNewLiveMachine);
-                            DeviceInfo device = (DeviceInfo)tunerDeviceInfoList[1];
+                            DeviceInfo device = tunerDeviceInfoList[1];
                             Logger.Log($"Expected PCI number is {expectedPCISlotNumber.ToString()}");
                             if (device.PciSlotNumber == expectedPCISlotNumber)
                             {
@@ -592,7 +592,7 @@ namespace CaptureAndConvert
                     case 5:
                         {
                             UInt32 expectedPCISlotNumber = this.GetExpectedTuner56PCISlotNumber(isNewLiveMachine);
-                            DeviceInfo device = (DeviceInfo)tunerDeviceInfoList[2];
+                            DeviceInfo device = tunerDeviceInfoList[2];
                             Logger.Log($"Expected PCI number is {expectedPCISlotNumber.ToString()}");
                             if (device.PciSlotNumber == expectedPCISlotNumber)
                             {
@@ -654,7 +654,7 @@ namespace CaptureAndConvert
                     Logger.Log($"Number of installed tuner devices: {deviceList.Count.ToString()}");
                     for (Int32 i = 0; i < this.tunerDeviceInfoList.Count; i++)
                     {
-                        DeviceInfo currentDevice = (DeviceInfo)tunerDeviceInfoList[i];
+                        DeviceInfo currentDevice = tunerDeviceInfoList[i];
                         if (currentDevice != null)
                         {
                             Logger.Log($"Current tuner device id: {currentDevice.DeviceID}");
@@ -840,7 +840,7 @@ namespace CaptureAndConvert
 
             // Each quad card has four tuners, so the card count is the device count divided by 4,
             // rounded up. For example, 8 devices give 2 cards, and 9 devices give 3.
-            int totalTuners = (int)Math.Ceiling((double)numDevices * 0.25);
+            int totalTuners = (int)Math.Ceiling(numDevices * 0.25);
 
             // The result lies in 1..totalTuners, because a remainder of 0 is returned as
             // totalTuners. With 8 devices, k=3 gives 1 and k=4 gives 2.
