@@ -285,7 +285,7 @@ namespace CaptureAndConvert.Graphs
                 {
                     this.LnLog(String.Format("audio service[{0}]: Scan DAB service...", i));
 
-                    wError = Module1.HPI_Tuner_SetDabAudioService(this.hSubSys, hTuner, (uint)i);
+                    wError = Module1.HPI_Tuner_SetDabAudioService(this.hSubSys, hTuner, i);
                     if (wError > 0)
                     {
                         this.LogError(wError, "HPI_Tuner_SetDabAudioService failed!");
@@ -298,7 +298,7 @@ namespace CaptureAndConvert.Graphs
                     // read.
                     Thread.Sleep(1000);
 
-                    string name = this.GetAudioServiceName(hTuner, (uint)i);
+                    string name = this.GetAudioServiceName(hTuner, i);
                     if (null == name)
                     {
                         continue;

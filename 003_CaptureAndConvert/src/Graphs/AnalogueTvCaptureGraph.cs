@@ -408,7 +408,7 @@ namespace CaptureAndConvert.Graphs
 			// The percentage is rounded to the nearest integer, e.g. 37 of 120 frequencies gives
 			// 30.83, reported as 31. If totalFreq is 0, the division gives NaN or Infinity and
 			// Convert.ToInt16 throws.
-			percent = Convert.ToInt16((double)scannedFreq / (double)totalFreq * 100.0);
+			percent = Convert.ToInt16((double)scannedFreq / totalFreq * 100.0);
 			
 			if( isDigitalTvScan )	// digital TV scanning
 				// Notify form of the digital tv scanning progress, wParam = percent

@@ -276,7 +276,7 @@ namespace CaptureAndConvert.Graphs
                     return false;
                 }
 
-                bool scanFinished = pDvbSIParser.GetEPG_EIT((ushort)ds.ServiceID);
+                bool scanFinished = pDvbSIParser.GetEPG_EIT(ds.ServiceID);
                 // A scan that was cut short is still used when it produced some events. It is
                 // rejected only when it is both incomplete and empty.
                 if (scanFinished == false &&
@@ -1520,7 +1520,7 @@ namespace CaptureAndConvert.Graphs
                     noScannedContentSaved = true;
                 }
 
-                this.OnEvent(CaptureGraph.DIGITALTV_SCANNING_PROGRESS, (int)100, numScannedChannel);
+                this.OnEvent(CaptureGraph.DIGITALTV_SCANNING_PROGRESS, 100, numScannedChannel);
                 LogLn("OnScanAllTVChannels(): DVB TV scanning is completed.");
             }
             catch (ThreadAbortException) { }
@@ -1621,7 +1621,7 @@ namespace CaptureAndConvert.Graphs
                     // UK split (0.8, 0.2), after 5 of 10 visible services it is (0.5 * 0.2 + 0.8)
                     // * 100 = 90. The counter also advances for services that are already HD, so
                     // the bar reaches 100 after the last visible service.
-                    int percentDone = (int)(((double)hdDetectionCounter / (double)totalChannel * scanRatio + scanPerDone) * 100);
+                    int percentDone = (int)(((double)hdDetectionCounter / totalChannel * scanRatio + scanPerDone) * 100);
                     Log(string.Format("DVB scan progress: {0}", percentDone.ToString()));
                     this.OnEvent(CaptureGraph.DIGITALTV_SCANNING_PROGRESS, percentDone, this.numScannedChannel);
                 }

@@ -839,7 +839,7 @@ namespace CaptureAndConvert.Graphs
                     frequencyIndex++;
                     // Building the channel list counts for 70% of the progress bar; e.g. 5 of 10
                     // frequencies done gives 35.
-                    progressValue = System.Convert.ToInt16((double)frequencyIndex / (double)totalFrequencies * 70);
+                    progressValue = System.Convert.ToInt16((double)frequencyIndex / totalFrequencies * 70);
                     this.OnEvent(DIGITALTV_SCANNING_PROGRESS, progressValue, this.numScannedChannel);
                 }
 

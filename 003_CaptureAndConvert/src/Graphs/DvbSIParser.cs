@@ -60,7 +60,7 @@ namespace CaptureAndConvert.Graphs
         /// </summary>
         public bool GetEPG_NowNext(DvbService ds, bool isDefaultAuthorityManual)
         {
-            return factory.ReadSITable(0x4E, (ushort)ds.ServiceID) != null;
+            return factory.ReadSITable(0x4E, ds.ServiceID) != null;
         }
 
         /// <summary>

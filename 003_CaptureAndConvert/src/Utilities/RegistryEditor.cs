@@ -2009,7 +2009,7 @@ namespace CaptureAndConvert.Utilities
                     UInt16 tempDefaultVal = defaultPort;
                     // A missing value is replaced with the default port. Later reads then return
                     // the stored value.
-                    this.Write((byte)tunerFriendlyID, Constants.REG_LIVE_STREAMING_PORT, tempDefaultVal.ToString());
+                    this.Write(tunerFriendlyID, Constants.REG_LIVE_STREAMING_PORT, tempDefaultVal.ToString());
                 }
                 UInt16 tempRetVal = retVal;
                 Log(string.Format("{0} value: {1}", Constants.REG_LIVE_STREAMING_PORT, tempRetVal.ToString()));

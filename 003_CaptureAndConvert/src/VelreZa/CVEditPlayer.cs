@@ -53,7 +53,7 @@ namespace CaptureAndConvert.VelreZa
       this.playbackRate = 1.0;
       this.usePitchShift = false;
       this.indexPath = null;
-      this.bufferingPercentage = (uint)0;
+      this.bufferingPercentage = 0;
       DirectShowUtils.Instance().Init(appSrc);
       // Read once here from the registry, so changing the preset later has no effect on this
       // instance.
@@ -260,7 +260,7 @@ namespace CaptureAndConvert.VelreZa
           IntPtr owner = new IntPtr(this.owner);
           this.playbackGraph.PreviewWindow = owner;
 
-          Exception ex = (Exception) null;
+          Exception ex = null;
           try
           {
             this.playbackGraph.Build();
@@ -610,7 +610,7 @@ namespace CaptureAndConvert.VelreZa
       get
       {
         // Reset first so a missing graph reports 0 rather than a stale value.
-        this.bufferingPercentage = (uint) 0;
+        this.bufferingPercentage = 0;
         PlaybackGraph playbackGraph = this.playbackGraph;
         if (playbackGraph != null)
         {
