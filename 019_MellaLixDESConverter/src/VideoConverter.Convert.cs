@@ -79,7 +79,7 @@ namespace MellaLix.DESConverter
 				this.totalClipDuration += clip.GetClipDuration();
 			}
 			this.renderGraph.AddFilter(VIDEO_GROUP);
-			if (((ClipEntry)this.clipEntries[0]).ContainsAudioStream())
+			if (this.clipEntries[0].ContainsAudioStream())
 				this.renderGraph.AddFilter(AUDIO_GROUP);
 		}
 

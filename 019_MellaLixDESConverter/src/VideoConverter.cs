@@ -186,7 +186,7 @@ namespace MellaLix.DESConverter
 				string[] sources = new string[this.clipEntries.Length];
 				for(int i = 0; i < this.clipEntries.Length; i++)
 				{
-					sources[i] = ((ClipEntry)(this.clipEntries[i])).GetClipName();
+					sources[i] = this.clipEntries[i].GetClipName();
 				}
 				return sources;
 			}
