@@ -651,7 +651,7 @@ namespace CaptureAndConvert
             // whose constructors do not take it.
             if (convertGraph != null)
             {
-                Logger.LnLog("Created " + (convertGraph as ConvertGraph).GetType().ToString());
+                Logger.LnLog("Created " + convertGraph.GetType().ToString());
                 convertGraph.UsingFrames = useFrames;
             }
 
@@ -1067,7 +1067,7 @@ namespace CaptureAndConvert
                 DirectShowUtils.HandleRecorderException(E_FAIL, string.Format(Messages.UnsupportedConvertGraphType, convertGraphType.ToString()));      
             }
 
-            (convertGraph as Graph).Dispose();
+            convertGraph.Dispose();
 
             // Continue
             Logger.Log("All conversion filters are validated.\r\n");
