@@ -18,6 +18,7 @@ Public Class CV247ComboBox
             Dim r As New Rectangle(0, 0, Me.Width, Me.Height)
 
             ControlPaint.DrawBorder(g, r, _borderColor, _borderStyle)
+            g.Dispose()
         End If
     End Sub
 
