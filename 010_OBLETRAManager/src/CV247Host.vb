@@ -295,7 +295,7 @@ Public Class CV247Host : Implements IDisposable
                 End If
             Next
 
-            For index As Integer = 0 To ValidCaptureDirList.Count - 1
+            For index As Integer = LocalCaptureFileMutexList.Count To ValidCaptureDirList.Count - 1
                 LocalCaptureFileMutexList.Add(New System.Threading.Mutex(False, CalbeVex.Instance.GetGlobalMutexName("RecordedVideoXmlLock" & Me.HostIP & "_" & (index + 1).ToString())))
             Next
         End If
@@ -638,12 +638,14 @@ Public Class CV247Host : Implements IDisposable
             xmlWriter.Formatting = System.Xml.Formatting.Indented
             doc.WriteContentTo(xmlWriter)
             xmlWriter.Flush()
-        Catch
+            Log(capturedXmlFilename & " is validated")
+        Catch ex As Exception
+            Log("Encountered an exception in ValidateCaptureXmlFile" & vbCrLf & ex.ToString())
+            Throw
         Finally
             If Not IsNothing(xmlWriter) Then
                 xmlWriter.Close()
             End If
-            Log(capturedXmlFilename & " is validated")
         End Try
     End Sub
 
@@ -728,6 +730,12 @@ Public Class CV247Host : Implements IDisposable
         If Not disposedValue Then
             ' The log file is closed only on the first call; later calls do nothing.
             Utilities.Logger.CloseLogFileAndRemoveFromTraceListener(LogWriter)
+            If disposing AndAlso Not IsNothing(LocalCaptureFileMutexList) Then
+                For Each m In LocalCaptureFileMutexList
+                    m.Close()
+                Next
+                LocalCaptureFileMutexList.Clear()
+            End If
         End If
         disposedValue = True
     End Sub
