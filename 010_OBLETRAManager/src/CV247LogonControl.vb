@@ -135,7 +135,7 @@ Public Partial Class CV247LogonControl
                 End If
             End If
 
-            Dim xml As String = "<?xml version=""1.0"" encoding=""utf-8""?><principals last=""{0}""></principals>"
+            Dim xml As String = "<?xml version=""1.0"" encoding=""utf-8""?><principals last=""{0}""><principal server=""{1}"" id=""{0}"" /></principals>"
             xml = String.Format(xml, defaultServer.ToLower(), defaultServer)
             _principals.LoadXml(xml)
             _principals.Save(Me.PrincipalsFileName)
@@ -195,10 +195,14 @@ Public Partial Class CV247LogonControl
         If (Me.saveLoginCheckBox.Checked) Then
             pelement.SetAttribute("user", Me.User)
             pelement.SetAttribute("password", Me.Encrpt(Me.Password))
+        Else
+            pelement.RemoveAttribute("user")
+            pelement.RemoveAttribute("password")
         End If
 
         pelement.SetAttribute("authentication", CStr(True))
         _principals.DocumentElement.SetAttribute("last", Me.Server.ToLower())
+        _principals.Save(Me.PrincipalsFileName)
     End Sub
 
     Public Overloads Overrides Function Equals(obj As Object) As Boolean
