@@ -118,6 +118,8 @@ Partial Public Class CV247LogonForm
         principal.SetAttribute("user", User)
         If savePasswordCheckBox.Checked Then
             principal.SetAttribute("password", Encrpt(Password))
+        Else
+            principal.RemoveAttribute("password")
         End If
         principal.SetAttribute("authentication", RequestAuthentication)
         _principals.DocumentElement.SetAttribute("last", Server.ToLower())
