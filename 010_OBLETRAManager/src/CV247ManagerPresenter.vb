@@ -24,9 +24,9 @@ End Enum
     End Sub
     Public Sub ShowInterface(ByVal newUserControl As UserControl)
         _openUserControl = newUserControl
-        ' Removing first keeps the handler attached once, however many screens are shown.
-        RemoveHandler _userControl.Disposed, AddressOf UserControl_DisposedHandler
-        AddHandler _userControl.Disposed, AddressOf UserControl_DisposedHandler
+        ' Removing first keeps the handler attached once to each screen.
+        RemoveHandler newUserControl.Disposed, AddressOf UserControl_DisposedHandler
+        AddHandler newUserControl.Disposed, AddressOf UserControl_DisposedHandler
         newUserControl.Name = "myChild"
         newUserControl.Left = 0
         newUserControl.Top = 0
