@@ -229,9 +229,11 @@ Public Class DvbtTeletextDecoder
       writer = New IO.StreamWriter(targetSrtFileName)
       writer.AutoFlush = True
       reader = New IO.StreamReader(_srcSrtFileName)
-      ' Seeking the base stream works here because the reader has buffered nothing yet, so the
-      ' first ReadLine starts at startReadPos.
-      reader.BaseStream.Seek(startReadPos, IO.SeekOrigin.Begin)
+      ' The lines before the start time line are skipped, so the first ReadLine in the loop
+      ' returns startSrtLine.
+      For skipCount As Long = 1 To startReadPos
+        reader.ReadLine()
+      Next
       Do
         trackPause = True  ' Set to default value
         If Not skipReadLine Then ' this section deals with sudden loss of line number in the source srt file
@@ -261,6 +263,12 @@ Public Class DvbtTeletextDecoder
           ' and then do a read-ahead of the last sequence (textual presentation)
           Dim targetStartTimeStamp As Long = 0, targetStopTimeStamp As Long = 0
           ParseSrtTimeLine(srcline, targetStartTimeStamp, targetStopTimeStamp)
+          If targetStartTimeStamp >= stopTimeStamp Then
+            ' This cue starts after the chapter end, so only the cues already collected are written.
+            writer.Write(sbSection.ToString)
+            sbSection.Remove(0, sbSection.Length)
+            Exit Do
+          End If
           targetStartTimeStamp -= offset  ' adjust the start control time stamp 
           If targetStartTimeStamp < 0 Then ' this should not be needed unless the control_start_TimeStamp is behind the offset time
             targetStartTimeStamp = 0 ' reset the start time stamp to zero
@@ -449,7 +457,7 @@ Public Class DvbtTeletextDecoder
 
         ' The byte position counts characters plus two for CR LF, so it equals the file offset
         ' only when every line ends in CR LF and every character takes one byte.
-        ' GenerateANewSrtFile seeks straight to this value.
+        ' GenerateANewSrtFile does not use this value; it skips startReadPos lines instead.
         posTracker += line.Length + 2  ' always update which is an increment on the previous value
         lineNumber += 1
 
@@ -468,9 +476,9 @@ Public Class DvbtTeletextDecoder
               ' the catch returns False.
               firstSrtLineNumber = CLng(previousLine)
               trackChapterStart = False
-              ' startReadPos is where the time line begins, not its entry number, so the first
-              ' line read back in GenerateANewSrtFile equals startSrtLine.
-              startReadPos = posTracker - (line.Length + 2)
+              ' startReadPos counts the lines before the time line, not its entry number, so the
+              ' first line read back in GenerateANewSrtFile equals startSrtLine.
+              startReadPos = lineNumber - 1
               Log("[" + CType(_srtFileIndex, String) + "] Start reading position in source srt file: " + CType(startReadPos, String))
               Log(vbCrLf + "[" + CType(_srtFileIndex, String) + "] Searching for stopTimeStamp: (" + stopTimeString + ") in " + _srcSrtFileName + "...")
             ElseIf scanStartTimeStamp < startTimeStamp And startTimeStamp < scanStopTimeStamp Then ' find a partial match
@@ -478,7 +486,7 @@ Public Class DvbtTeletextDecoder
               Log("[" + CType(_srtFileIndex, String) + "] Target start time stamp is in the middle of [srt_start_time(" + CType(scanStartTimeStamp, String) + "), srt_stop_time(" + CType(scanStopTimeStamp, String) + ")]: " + line)
               startSrtLine = line
               firstSrtLineNumber = CLng(previousLine)
-              startReadPos = posTracker - (line.Length + 2)
+              startReadPos = lineNumber - 1
               Log("[" + CType(_srtFileIndex, String) + "] Start reading position in source srt file: " + CType(startReadPos, String))
               trackChapterStart = False
               ' after the offset is applied everything comes after this entry is to included in the detail section
@@ -490,7 +498,7 @@ Public Class DvbtTeletextDecoder
               offset = startTimeStamp
               startSrtLine = line
               firstSrtLineNumber = CLng(previousLine)
-              startReadPos = posTracker - (line.Length + 2)
+              startReadPos = lineNumber - 1
               Log("[" + CType(_srtFileIndex, String) + "] Start reading position in source srt file: " + CType(startReadPos, String))
               trackChapterStart = False
               If stopTimeStamp < scanStartTimeStamp Then ' both start and stop time stamp are earlier than srt_start_time, no subtitle entry found
@@ -678,7 +686,7 @@ Public Class DvbtTeletextDecoder
     ' if we really need to apply offset to splice points, we need this part
     lenNonZeroPart = nonZeroLastIndex - nonZeroFirstIndex
     Dim newsp As Long()
-    If lenNonZeroPart > 0 Then
+    If lenNonZeroPart > 0 AndAlso Not IsNothing(_splicePointOffsets) Then
       Log(vbCrLf + "Applying offset to each splice point")
       ' Copies the cut points from the end of the first ticked chapter to the start of the last
       ' one. For ticks at chapters 1 and 3, lenNonZeroPart is 2 and the points at 1 and 2 receive
