@@ -51,6 +51,7 @@ Public Class FootpedalSettings
             If DialogResult = Windows.Forms.DialogResult.Cancel Then
                 Exit Sub
             End If
+            FootPedalLeftRightSwap = rbLeftPedalFwd.Checked
             ' The reader returns ticks at 10,000,000 per second, so dividing converts back to
             ' seconds. For example, 2.5 becomes 25,000,000 ticks and then 2.5 again.
             My.Settings.QuickJumpPeriod = CType(ReadFootpedalQuickJumpPeriod() / 10000000, Double) '  TicksPerSecond
@@ -70,8 +71,8 @@ Public Class FootpedalSettings
     End Sub
 
     Private Sub rbRightPedalFwd_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles rbRightPedalFwd.MouseDown
-        ' Only a mouse press updates the flag. Selecting a button with the keyboard leaves it
-        ' unchanged.
+        ' A mouse press updates the flag at once. A keyboard selection is read from the checked
+        ' button when the form closes.
         FootPedalLeftRightSwap = False
     End Sub
 
