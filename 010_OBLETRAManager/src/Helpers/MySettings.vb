@@ -31,7 +31,7 @@ Public Class MySettings
 
     Public Shared Sub RestartService(ByVal ServiceName As String)
 
-        Dim sc As New ServiceController(ServiceName)
+        Using sc As New ServiceController(ServiceName)
         If sc Is Nothing Then Exit Sub
 
         ' Only running or start-pending services are restarted; any other state is left alone.
@@ -45,6 +45,7 @@ Public Class MySettings
         ' Waits at most 30 seconds for the stop before starting again.
         sc.WaitForStatus(ServiceControllerStatus.Stopped, New TimeSpan(0, 0, 30))
         sc.Start()
+        End Using
 
     End Sub
 
