@@ -105,17 +105,16 @@ Partial Public Class MainForm
             If Me.transcodeQueueForShowsPanel.Visible Then
                 tblRow = GetRowFromTranscodeQueueForShowsTable(DirectCast(tcqTblRow.Tag, TCQTag).ID)
                 If Not IsNothing(tblRow) Then
-                    ' The status text checked here differs per table: "SubtitleDecoding" in the
-                    ' shows table, "Rip Subtitle" in the a-show table. The progress value is
-                    ' dropped unless the cell text matches that literal exactly.
-                    If tblRow.Cells(3).Text = "SubtitleDecoding" Then
+                    ' Both tables check the same subtitle ripping status text. The progress value
+                    ' is dropped unless the cell text matches it exactly.
+                    If tblRow.Cells(3).Text = GetVideoStatusStr(VideoEditingStatus.RippingSubtitle) Then
                         tblRow.Cells(4).Data = barValue
                     End If
                 End If
             Else
                 tblRow = GetRowFromTranscodeQueueForAShowTable(DirectCast(tcqTblRow.Tag, TCQTag).ID)
                 If Not IsNothing(tblRow) Then
-                    If tblRow.Cells(3).Text = "Rip Subtitle" Then
+                    If tblRow.Cells(3).Text = GetVideoStatusStr(VideoEditingStatus.RippingSubtitle) Then
                         tblRow.Cells(4).Data = barValue
                     End If
                 End If
@@ -701,7 +700,8 @@ Partial Public Class MainForm
         Try
             RemoveRowFromTranscodeQueueForShowsList(tcTag.ID)
 
-            tcTag.ErrorMsg.Equals(String.Empty)
+            If tcTag.ErrorMsg.Equals(String.Empty) Then _
+                tcTag.ErrorMsg = "Encountered an error whilst importing subtitle."
 
 
             WriteTranscodeStatus(tcTag, VideoEditingStatus.ImportingSubtitleError)
