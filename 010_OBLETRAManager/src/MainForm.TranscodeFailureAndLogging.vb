@@ -77,16 +77,21 @@ Partial Public Class MainForm
             'SyncLock
             SyncLock convertQueueList.SyncRoot
                 ' Stops at the first row whose status is Transcoding; if no row has that status,
-                ' vidX is left on the last row enumerated.
+                ' the method exits without changing any row.
+                Dim found As Boolean = False
                 Dim enum1 As IEnumerator = convertQueueList.GetEnumerator()
                 While enum1.MoveNext
                     vidX = enum1.Current
                     Dim tmpTcTag As TCQTag = vidX.Tag
                     If tmpTcTag.VideoEditStatus = VideoEditingStatus.Transcoding Then
                         'found
+                        found = True
                         Exit While
                     End If
                 End While
+                If Not found Then
+                    Exit Sub
+                End If
             End SyncLock
 
             'Retrieve the detail as an instance of TCQTag from the row's Tag property
@@ -153,6 +158,7 @@ Partial Public Class MainForm
         Dim fileName As String
         Dim aTXtWriter As XmlTextWriter = Nothing
         Dim lock As Mutex
+        Dim lockTaken As Boolean = False
         Try
             ' TunerFriendlyID is 1-based and the mutex list is 0-based, so tuner 1 uses
             ' LocalCaptureFileMutexList(0).
@@ -160,10 +166,16 @@ Partial Public Class MainForm
 
             Try
                 ' Waits at most 6000 ms for the per-tuner lock that guards this XML file.
-                lock.WaitOne(6000, False)
+                lockTaken = lock.WaitOne(6000, False)
+            Catch ex As AbandonedMutexException
+                lockTaken = True
+                LogException(ex)
             Catch ex As Exception
                 LogException(ex)
             End Try
+            If Not lockTaken Then
+                Throw New ApplicationException("Could not obtain the capture file lock for tuner " & equeueTag.TunerFriendlyID)
+            End If
             fileName = equeueTag.OBLETRA.GetLocal247CaptureXmlFileName(equeueTag.TunerFriendlyID)
             Dim ProgramsNode As XElement = XElement.Load(fileName)
             Dim editNode As XElement = Nothing
@@ -173,9 +185,9 @@ Partial Public Class MainForm
             If ProgramsNode.Elements().Where(Function(x) x.Name.LocalName.Equals("Program")).Count > 0 Then
                 ' FileName is matched on the bare file name with its directory removed, and the
                 ' edit ID is matched as a number.
-                editNode = ProgramsNode.XPathSelectElement(String.Format("Program[@FileName='{0}']/Edit[@ID={1}]", Path.GetFileName(tcTag.EqTag.FileName), tcTag.ID))
+                editNode = ProgramsNode.XPathSelectElement(String.Format("Program[@FileName={0}]/Edit[@ID={1}]", XPathLiteral(Path.GetFileName(tcTag.EqTag.FileName)), tcTag.ID))
             Else
-                editNode = ProgramsNode.XPathSelectElement(String.Format("QItem[@FileName='{0}']/Edit[@ID={1}]", Path.GetFileName(tcTag.EqTag.FileName), tcTag.ID))
+                editNode = ProgramsNode.XPathSelectElement(String.Format("QItem[@FileName={0}]/Edit[@ID={1}]", XPathLiteral(Path.GetFileName(tcTag.EqTag.FileName)), tcTag.ID))
             End If
 
             ' The enum is stored as its integer value; SetElementValue creates the EditStatus
@@ -191,7 +203,7 @@ Partial Public Class MainForm
             If Not IsNothing(aTXtWriter) Then
                 aTXtWriter.Close()
             End If
-            If Not IsNothing(lock) Then
+            If lockTaken Then
                 lock.ReleaseMutex()
             End If
         End Try
@@ -208,14 +220,21 @@ Partial Public Class MainForm
 
         Dim aTXtWriter As XmlTextWriter = Nothing
         Dim lock As Mutex
+        Dim lockTaken As Boolean = False
         Try
             lock = equeueTag.OBLETRA.LocalCaptureFileMutexList(equeueTag.TunerFriendlyID - 1)
 
             Try
-                lock.WaitOne(6000, False)
+                lockTaken = lock.WaitOne(6000, False)
+            Catch ex As AbandonedMutexException
+                lockTaken = True
+                LogException(ex)
             Catch ex As Exception
                 LogException(ex)
             End Try
+            If Not lockTaken Then
+                Throw New ApplicationException("Could not obtain the capture file lock for tuner " & equeueTag.TunerFriendlyID)
+            End If
             fileName = equeueTag.OBLETRA.GetLocal247CaptureXmlFileName(equeueTag.TunerFriendlyID)
             Dim ProgramsNode As XElement = XElement.Load(fileName)
             Dim editNode As XElement = Nothing
@@ -236,7 +255,7 @@ Partial Public Class MainForm
             If Not IsNothing(aTXtWriter) Then
                 aTXtWriter.Close()
             End If
-            If Not IsNothing(lock) Then
+            If lockTaken Then
                 lock.ReleaseMutex()
             End If
         End Try
@@ -547,9 +566,8 @@ Partial Public Class MainForm
                 forceOverwriting = True
                 Log("Could not retrieve version number of existing file: " & destFilePath & ", need to extract the file from resources...")
             Else
-                ' CompareFileVersion yields 0 when it fails (different part counts, unparsable or
-                ' oversized parts), and 0 counts as equal here, so the existing file is kept and
-                ' nothing is extracted.
+                ' CompareFileVersion yields -1 when it fails (different part counts, unparsable or
+                ' oversized parts), so the file is then extracted again.
                 If CompareFileVersion(detectedFileVersion, extractedFileVersion, ".") >= 0 Then
                     Log("Existing file [" & detectedFileVersion & "] is equal to or newer than the one to extract [" & extractedFileVersion & "]." & vbCrLf)
                     Exit Sub
@@ -662,11 +680,10 @@ Partial Public Class MainForm
 
             For index As Integer = 0 To detectedVersionNumbers.Length - 1
                 Try
-                    ' Each part is parsed as Int32 and then narrowed to Int16, so only parts up to
-                    ' 32767 compare; a larger part raises OverflowException, which is logged, and
-                    ' the function then returns 0.
-                    Dim detectedPart As Int16 = Convert.ToInt32(detectedVersionNumbers(index))
-                    Dim expectedPart As Int16 = Convert.ToInt32(expectedVersionNumbers(index))
+                    ' Each part is parsed as Int32; a part that cannot be parsed raises an
+                    ' exception, which is logged, and the function then returns -1.
+                    Dim detectedPart As Int32 = Convert.ToInt32(detectedVersionNumbers(index))
+                    Dim expectedPart As Int32 = Convert.ToInt32(expectedVersionNumbers(index))
 
                     If detectedPart > expectedPart Then
                         Return 1
@@ -686,6 +703,7 @@ Partial Public Class MainForm
             Next
         Catch ex As Exception
             Log("Encountered an exception in CompareFileVersion" & vbCrLf & ex.ToString())
+            Return -1
         End Try
     End Function
     'get the version number of the DLL or AX file
@@ -699,6 +717,16 @@ Partial Public Class MainForm
         Catch ex As Exception
             Return String.Empty
         End Try
+    End Function
+
+    'Quote a value as an XPath string literal
+    Private Function XPathLiteral(ByVal value As String) As String
+        If Not value.Contains("'") Then
+            Return "'" & value & "'"
+        ElseIf Not value.Contains("""") Then
+            Return """" & value & """"
+        End If
+        Return "concat('" & value.Replace("'", "',""'"",'") & "')"
     End Function
 
 #Region "IServiceProvider Members"
