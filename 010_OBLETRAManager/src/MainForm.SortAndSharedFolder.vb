@@ -493,7 +493,7 @@ Partial Class MainForm
                 stitcher = New ElvaRia.VideoStitcher.VideoStitcher()
             Catch ex As FFMpegProcessLoadException
                 ' If the stitcher cannot load its process, the user is told and False is returned.
-                ' Finally still deletes the source chapters.
+                ' The source chapters are kept.
                 MessageBox.Show(DirectCast(Me, IWin32Window), ex.Message, Me.Text, MessageBoxButtons.OK, MessageBoxIcon.[Error])
                 Return success
             End Try
@@ -545,9 +545,11 @@ Partial Class MainForm
             If transportChapterFilePaths IsNot Nothing Then
                 CleanupFiles(transportChapterFilePaths)
             End If
-            ' This runs in Finally, so the source chapter files are deleted even when the merge
-            ' fails or returns early. The .ts files are removed first.
-            CleanupFiles(chapterFilePaths)
+            ' The source chapter files are deleted only when the merge succeeded. The .ts files
+            ' are removed first.
+            If success Then
+                CleanupFiles(chapterFilePaths)
+            End If
         End Try
         Return success
     End Function
@@ -596,10 +598,15 @@ Partial Class MainForm
                 Dim fileName = String.Format("{0}.srt", tcTag.OutputFileNamePrefix)
                 Dim filePath As String = GenerateFullPath(targetDir, fileName)
                 success = MergeSubtitles(sourceSrtInfo, filePath)
-                ' One merged file is reported even if MergeSubtitles returns False.
-                numberOfSrtImported = 1
+                ' One merged file is reported only if MergeSubtitles succeeds.
+                If success Then
+                    numberOfSrtImported = 1
+                End If
             Else
                 For i = 0 To sourceSrtInfo.Count - 1
+                    If Not sourceSrtInfo.ElementAtOrDefault(i).SrtAvailable OrElse Not System.IO.File.Exists(sourceSrtInfo.ElementAtOrDefault(i).SrtFilePath) Then
+                        Continue For
+                    End If
                     ' Two-digit numbering gives "Show.01.srt", "Show.02.srt", while a tenth entry
                     ' gives "Show.10.srt". A single entry becomes "Show.srt".
                     Dim fileName = String.Format("{0}.{1:D2}.srt", tcTag.OutputFileNamePrefix, i + 1)
