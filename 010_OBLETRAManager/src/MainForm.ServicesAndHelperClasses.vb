@@ -276,7 +276,13 @@ Partial Public Class MainForm
     End Function
 
     Private Function IsMultiple247Connected() As Boolean
-        Return CV247HostList.Count > 1
+        Dim connectedCount As Integer = 0
+        For Each host As Object In CV247HostList
+            If host IsNot Nothing Then
+                connectedCount += 1
+            End If
+        Next
+        Return connectedCount > 1
     End Function
 
     Protected Sub UpdateDVRLoadScreenMsg(ByVal msg As String, Optional ByVal onScreen As Integer = 2000, Optional ByVal msg2nd As String = "Please wait...")
