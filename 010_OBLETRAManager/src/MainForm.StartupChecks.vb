@@ -228,7 +228,7 @@ Partial Public Class MainForm
     Private Function GetCurrentConversionProgress(ByRef selSections As ArrayList, ByRef ttlDuration As Long, ByRef ttlPercentage As Integer) As Integer
         Try
             Dim selDuration As Long = GetSelectedVideoDuration(selSections)
-            Return GetCurrentConversionProgress(selSections, selDuration, ttlDuration, ttlPercentage)
+            Return GetCurrentConversionProgress(selSections, selDuration, ttlDuration, ttlPercentage / 100.0)
         Catch ex As Exception
             Log("Encountered an exception in GetCurrentConversionProgress" & vbCrLf & ex.ToString())
         End Try
@@ -283,6 +283,7 @@ Partial Public Class MainForm
                 request.Timeout = 10000
             Catch ex As ThreadAbortException
             Catch ex As ConfigurationErrorsException
+                Throw New ApplicationException("Could not create a HTTP request." & vbCrLf & vbCrLf & ex.Message, ex)
             Catch ex As Exception
                 Throw New ApplicationException("Could not create a HTTP request." & vbCrLf & vbCrLf & ex.Message, ex)
             End Try
