@@ -176,7 +176,7 @@ Partial Public Class MainForm
               ' Envt.DefaultTransCodeMode applies when the TransCodeMode element is missing or
               ' empty.
               If Not String.IsNullOrEmpty(CStr(svrShow.<TransCodeMode>.Value)) Then
-                cqTag.TransCodeMode = CType(CInt(svrShow.@TransCodeMode), TCQTransCodeMode)
+                cqTag.TransCodeMode = CType(CInt(svrShow.<TransCodeMode>.Value), TCQTransCodeMode)
               Else
                 cqTag.TransCodeMode = Envt.DefaultTransCodeMode
               End If
@@ -196,13 +196,13 @@ Partial Public Class MainForm
               row.Cells.Add(New Cell(""))
               row.Cells.Add(New Cell(svrShow.@Title))
               row.Cells.Add(New Cell(CStr(svrShow.<CustomerName>.Value)))
-              row.Cells.Add(New Cell(GetVideoStatusStr(CType(svrShow.@EditStatus, VideoEditingStatus))))
+              row.Cells.Add(New Cell(GetVideoStatusStr(CType(CInt(svrShow.<EditStatus>.Value), VideoEditingStatus))))
               row.Cells.Add(New Cell(0))
               row.Cells.Add(New Cell(GetActionStr(Actions.AddToLibrary)))
-              If IsErrorStatus(CType(svrShow.@EditStatus, VideoEditingStatus)) Then
+              If IsErrorStatus(CType(CInt(svrShow.<EditStatus>.Value), VideoEditingStatus)) Then
                 Dim errStatusCell As New Cell("")
                 AddIconToXPTblCell(errStatusCell, transcodeErrorIcon, New CellPadding(2, 0, 0, 0))
-                errStatusCell.ToolTipText = CStr(svrShow.@<Error>)
+                errStatusCell.ToolTipText = CStr(svrShow.<Error>.Value)
                 row.Cells.Add(errStatusCell)
               End If
 
@@ -280,21 +280,27 @@ Partial Public Class MainForm
               + "3. The 24-7 device is offline." + vbNewLine _
               + "4. A hard drive may have stopped working on the 24-7 device." + vbNewLine _
               + "5. An invalid registry: 'Name' value was presented on the ElvaRia 24-7 Manager machine." _
-              , MsgBoxStyle.Critical + MsgBoxStyle.Question + MsgBoxStyle.SystemModal, Me.Text)
+              , MsgBoxStyle.Critical + MsgBoxStyle.SystemModal, Me.Text)
         Exit Sub
       End If
 
       Dim myMutex As Mutex
+      Dim ownsMutex As Boolean = False
       Try
         ' Each tuner has one mutex, indexed from 0, for its local capture file.
         myMutex = sc.Host.LocalCaptureFileMutexList.Item(sc.TunerFriendlyID - 1)
         Try
           ' WaitOne throws AbandonedMutexException when the previous owner ended without
           ' releasing. The exception is logged and reading continues.
-          myMutex.WaitOne(6000, False)
+          ownsMutex = myMutex.WaitOne(6000, False)
         Catch exMutex As Exception
           LogException(exMutex)
+          ownsMutex = TypeOf exMutex Is AbandonedMutexException
         End Try
+        If Not ownsMutex Then
+          Log("Could not obtain the capture file lock for " + CStr(local247CaptureXmlFileName))
+          Exit Sub
+        End If
 
         Dim capturedFileXDoc As New XmlDocument
         capturedFileXDoc.Load(local247CaptureXmlFileName)
@@ -374,7 +380,7 @@ Partial Public Class MainForm
         Log(ex.ToString)
         Exit Sub
       Finally
-        If Not IsNothing(myMutex) Then
+        If Not IsNothing(myMutex) AndAlso ownsMutex Then
           myMutex.ReleaseMutex()
         End If
       End Try
