@@ -132,28 +132,6 @@ Partial Public Class MainForm
                             ' update chapter db table, set subtitleavailable true.
                             Dim chapterID As String = CType(importedVideoChapterIDList.Item(i), String)
 
-                            ' This runs before the copy below, so a copy failure that returns
-                            ' False leaves this chapter already flagged.
-                            Dim updateStmt As String = "UPDATE CV_VideoChapters SET SubtitleAvailable = " & 1 & " WHERE ID = ?;"
-
-                            Dim cmdUpdateChapter As New OleDb.OleDbCommand(updateStmt)
-                            ' A non-numeric chapter ID throws here and is reported by the outer
-                            ' Catch of this block.
-                            cmdUpdateChapter.Parameters.AddWithValue("@ID", CInt(chapterID))
-
-                            If dBase.DBConnectionState = ConnectionState.Closed Then
-                                dBase.OpenDB()
-                            End If
-
-                            cmdUpdateChapter.Connection = dBase.DBConnection
-
-                            cmdUpdateChapter.CommandTimeout = 20
-                            cmdUpdateChapter.ExecuteNonQuery()
-
-                            ' The connection is closed after each update. The state check above
-                            ' reopens it for the next chapter.
-                            dBase.CloseDB()
-
                             'move file into library server
                             Dim dstPath As String = Path.Combine(Envt.SubtitlePath, chapterID & fileExt)
 
@@ -221,6 +199,28 @@ Partial Public Class MainForm
                                     & ControlChars.Cr & "Please restart " & Text & " and try again." & ControlChars.Cr & ControlChars.Cr & "For more information please visit the Vidora Support website" & ControlChars.NewLine & ControlChars.NewLine & ex.Message
                                 Return False
                             End Try
+
+                            ' This runs after the copy above, so a copy failure that returns
+                            ' False leaves this chapter unflagged.
+                            Dim updateStmt As String = "UPDATE CV_VideoChapters SET SubtitleAvailable = " & 1 & " WHERE ID = ?;"
+
+                            Dim cmdUpdateChapter As New OleDb.OleDbCommand(updateStmt)
+                            ' A non-numeric chapter ID throws here and is reported by the outer
+                            ' Catch of this block.
+                            cmdUpdateChapter.Parameters.AddWithValue("@ID", CInt(chapterID))
+
+                            If dBase.DBConnectionState = ConnectionState.Closed Then
+                                dBase.OpenDB()
+                            End If
+
+                            cmdUpdateChapter.Connection = dBase.DBConnection
+
+                            cmdUpdateChapter.CommandTimeout = 20
+                            cmdUpdateChapter.ExecuteNonQuery()
+
+                            ' The connection is closed after each update. The state check above
+                            ' reopens it for the next chapter.
+                            dBase.CloseDB()
                         End If
 
                     Else
@@ -349,9 +349,9 @@ Partial Public Class MainForm
                     Dim currRow As Row = CType(rowEnumerator.Current, Row)
                     Dim thisTag As TCQTag = CType(currRow.Tag, TCQTag)
                     If IsRunningStatus(thisTag.VideoEditStatus) Then
-                        ' Only the first row with a running status is compared. Later rows are not
-                        ' examined, and if no row is running the result stays False.
-                        Return thisTag.EqTag.FileName.Equals(vdoTag.FileName)
+                        ' Every row with a running status is compared. If no running row matches,
+                        ' the result stays False.
+                        If thisTag.EqTag.FileName.Equals(vdoTag.FileName) Then Return True
                     End If
                 Loop
             End SyncLock
@@ -503,8 +503,9 @@ Partial Public Class MainForm
             Return sf
 
         Catch ex As Exception
-            ' A partly built finder is disposed and Nothing is returned. The exception is not
+            ' A partly built finder is disposed and Nothing is returned. The exception is
             ' logged.
+            Log("Encountered an exception in OpenShowFinder" & ControlChars.NewLine & ex.ToString)
             If Not IsNothing(sf) Then sf.Dispose()
             Return Nothing
         End Try
