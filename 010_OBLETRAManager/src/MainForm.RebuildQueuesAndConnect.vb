@@ -24,6 +24,7 @@ Partial Public Class MainForm
     Private Sub RebuildTranscodeQueueForAShowTable(ByVal selectedEditQueueRowTag As EQTag)
         Dim errInfo As String
         Dim captureFileMutex As Mutex
+        Dim mutexOwned As Boolean = False
         Try
             'Clear transcodeQueueForAShow table so that every time there is only one RTC tag for an editing queue
             If IsNothing(selectedEditQueueRowTag) Then
@@ -37,10 +38,17 @@ Partial Public Class MainForm
             captureFileMutex = selectedEditQueueRowTag.OBLETRA.LocalCaptureFileMutexList(selectedEditQueueRowTag.TunerFriendlyID - 1)
             Try
                 ' Waits at most six seconds for the capture file of this tuner.
-                captureFileMutex.WaitOne(6000, False)
+                mutexOwned = captureFileMutex.WaitOne(6000, False)
+            Catch ex As AbandonedMutexException
+                mutexOwned = True
+                LogException(ex)
             Catch ex As Exception
                 LogException(ex)
             End Try
+            If Not mutexOwned Then
+                Log("Could not lock the capture file " + errInfo)
+                Return
+            End If
 
             Dim xmlDoc As New Xml.XmlDocument
             xmlDoc.Load(errInfo)
@@ -101,14 +109,14 @@ Partial Public Class MainForm
                                 Dim enumerator16 As System.Collections.IEnumerator = node4.ChildNodes.GetEnumerator
                                 Dim node5 As Xml.XmlNode
 
-                                Dim splitPoints As String
-                                Dim desiredChapters As String
-                                Dim productYear As String
-                                Dim rating As String
-                                Dim description As String
-                                Dim customerName As String
-                                Dim editStatus As String
-                                Dim exceptions As String
+                                Dim splitPoints As String = Nothing
+                                Dim desiredChapters As String = Nothing
+                                Dim productYear As String = Nothing
+                                Dim rating As String = Nothing
+                                Dim description As String = Nothing
+                                Dim customerName As String = Nothing
+                                Dim editStatus As String = Nothing
+                                Dim exceptions As String = Nothing
                                 Dim importFiles As String = Nothing
                                 Dim showSubmitIcon As Short = 0
                                 Dim chapterNames() As String = Nothing
@@ -232,7 +240,7 @@ Partial Public Class MainForm
         Finally
             ' On the early return for an empty tag, no mutex was taken yet, so nothing is released
             ' here.
-            If Not IsNothing(captureFileMutex) Then
+            If Not IsNothing(captureFileMutex) AndAlso mutexOwned Then
                 captureFileMutex.ReleaseMutex()
             End If
         End Try
@@ -397,6 +405,7 @@ Partial Public Class MainForm
         If Not userCancelled Then
             PersistPrincipalsFile(logonForm.CV247LogonControList)
         End If
+        logonForm.Dispose()
     End Sub
 
     Private Sub PersistPrincipalsFile(ByVal logonControlList As List(Of CV247LogonControl))
@@ -585,7 +594,7 @@ Partial Public Class MainForm
                 End If
             End If
         Catch ex As Exception
-
+            dirName = System.AppDomain.CurrentDomain.BaseDirectory
         End Try
 
         Return dirName
