@@ -391,7 +391,7 @@ Partial Public Class MainForm
 
             ' Subtitle splicing is skipped for DABT devices
             If selectedTag.EqTag.OBLETRA.IsDABTDevice = True Then
-                UpdateTranscodeRowStatusToAudioExported(selectedTag, True)
+                If returnStatus Then UpdateTranscodeRowStatusToAudioExported(selectedTag, True)
                 Exit Sub
             End If
 
@@ -486,8 +486,8 @@ Partial Public Class MainForm
                 ' Every chapter is enqueued in order, with SrtAvailable False when its file is
                 ' missing, so queue positions follow chapter order for SaveSubtitles.
                 For Each vFileName As String In importedVideoFileList
+                    Dim chapterSRTinfo As New ChapterSrtInfo
                     Try
-                        Dim chapterSRTinfo As New ChapterSrtInfo
 
                         'Set chapter duration (if known)
                         If chapterDurations IsNot Nothing AndAlso chapterDurations.ContainsKey(vFileName) Then
@@ -503,17 +503,18 @@ Partial Public Class MainForm
                         If File.Exists(srtFileName) Then
                             Log("Found subtitle file: " + srtFileName)
                             Dim srFileChapter As New StreamReader(srtFileName)
+                            Try
+                                'Leave placeholder file if no content
+                                If srFileChapter.BaseStream.Length > 0 Then
+                                    LiveCaptionService.SyncAndCompress(srtFileName).Write(encodedSRTFileName, True)
 
-                            'Leave placeholder file if no content
-                            If srFileChapter.BaseStream.Length > 0 Then
-                                LiveCaptionService.SyncAndCompress(srtFileName).Write(encodedSRTFileName, True)
-
-                                tmpSRTFileNames.Add(encodedSRTFileName)
-                            End If
-
-                            ' The reader must be closed before the File.Delete below; while it
-                            ' holds the file open the delete fails.
-                            srFileChapter.Close()
+                                    tmpSRTFileNames.Add(encodedSRTFileName)
+                                End If
+                            Finally
+                                ' The reader must be closed before the File.Delete below; while it
+                                ' holds the file open the delete fails.
+                                srFileChapter.Close()
+                            End Try
 
                             'capture chapter subtitle file info
                             chapterSRTinfo.SrtAvailable = True
@@ -535,6 +536,8 @@ Partial Public Class MainForm
                         translatableSrts.Enqueue(chapterSRTinfo)
                     Catch ex As Exception
                         LogException(ex)
+                        chapterSRTinfo.SrtAvailable = False
+                        translatableSrts.Enqueue(chapterSRTinfo)
                     End Try
                 Next
 
