@@ -36,9 +36,9 @@ Partial Public Class ShowFinder
     Private Function IsFootPedalPressed() As Boolean
         If Not fpc.IsFootPedalDetected(False) Then Return False
         Dim pedal As Footpedal = Footpedals.Pedals(0)
-        If Not IsNothing(pedal) AndAlso pedal.StartStopPressed OrElse _
+        If Not IsNothing(pedal) AndAlso (pedal.StartStopPressed OrElse _
         pedal.RewindPressed OrElse _
-        pedal.FastForwardPressed Then
+        pedal.FastForwardPressed) Then
             Return True
         Else
             Return False
