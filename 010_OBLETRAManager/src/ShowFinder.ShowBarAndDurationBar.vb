@@ -198,7 +198,7 @@ Partial Public Class ShowFinder
                 If Not IsNothing(lbl) Then
                     ' A label is picked when it lies within the dragged x span, in either drag
                     ' direction.
-                    If (lbl.Left >= ziX1 AndAlso (lbl.Left + lbl.Width) <= ziX2) OrElse (lbl.Left >= ziX2 AndAlso (lbl.Left + lbl.Width) < ziX1) Then
+                    If (lbl.Left >= ziX1 AndAlso (lbl.Left + lbl.Width) <= ziX2) OrElse (lbl.Left >= ziX2 AndAlso (lbl.Left + lbl.Width) <= ziX1) Then
                         lbl.BackColor = Drawing.Color.Black
                         selectedSplicePointLabels.Add(lbl)
                     End If
@@ -703,7 +703,7 @@ Partial Public Class ShowFinder
 
             ' The form closes, and _okBtnClicked is set, only when the main window accepts the
             ' data. A False result keeps the form open for correction.
-            If (frmParent.CopySplicePoints(Me, arrSplicePointRefTimes, arrDesiredChapters, cmbTitle.Text.Trim(), txtProductionYear.Text, cmbRating.SelectedItem.ToString(), txtDescription.Text.Trim(), txtSource.Text.Trim(), showID, _customerName, chapters, renamedChapter, virtualChapters)) Then
+            If (frmParent.CopySplicePoints(Me, arrSplicePointRefTimes, arrDesiredChapters, cmbTitle.Text.Trim(), txtProductionYear.Text, strRating, txtDescription.Text.Trim(), txtSource.Text.Trim(), showID, _customerName, chapters, renamedChapter, virtualChapters)) Then
                 _okBtnClicked = True
                 Me.Close()
             Else
