@@ -345,15 +345,15 @@ Partial Public Class ShowFinder
     End Sub
 
     Private Sub shortStrokeTimer_Elapsed(ByVal sender As Object, ByVal e As System.Timers.ElapsedEventArgs) Handles shortStrokeTimer.Elapsed
+        If Interlocked.CompareExchange(Me.syncPointShortStrokeCounting, 1, 0) <> 0 Then
+            Log("shortstroke timer: reentrancy!!!")
+            Return
+
+        End If
+
         Try
             ' A tick raised just before Stop can still arrive. Disabled ticks are dropped here.
             If shortStrokeTimer.Enabled = False Then Return
-
-            If Interlocked.CompareExchange(Me.syncPointShortStrokeCounting, 1, 0) <> 0 Then
-                Log("shortstroke timer: reentrancy!!!")
-                Return
-
-            End If
 
             shortStrokeCounter += 1
 
