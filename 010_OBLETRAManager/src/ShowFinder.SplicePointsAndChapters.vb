@@ -142,7 +142,7 @@ Partial Public Class ShowFinder
 
                 StopOrangebarTimer()
                 Dim hasPlayerBeenPausedPreviously As Boolean = False
-                If player.State = PlayerState.Closed Then
+                If player.State = PlayerState.Playing Then
                     player.Pause()
                 Else
                     hasPlayerBeenPausedPreviously = True
@@ -392,7 +392,7 @@ Partial Public Class ShowFinder
                 If item.Top = 467 Then
                     ' Inverse of the pixel mapping. Example: start 0, end 1,000,000,000, Left 278
                     ' gives 1,000,000,000 * 258 / 516 = 500,000,000 ticks.
-                    temp.Add(CLng(((Me.orangeBarEndPos - Me.orangeBarStartPos) * (item.Left - 20)) / 516))
+                    temp.Add(Me.orangeBarStartPos + CLng(((Me.orangeBarEndPos - Me.orangeBarStartPos) * (item.Left - 20)) / 516))
                 End If
             Next
             If Me.orangeBarEndPos <> Me.VideoDuration Then
