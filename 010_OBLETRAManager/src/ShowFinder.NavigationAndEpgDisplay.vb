@@ -613,10 +613,11 @@ Partial Public Class ShowFinder
                         Exit For
                     End If
                 Catch ex As Exception
-
+                    Log("Method: UpdateShowTitle" & vbCrLf & ex.ToString)
                 End Try
             Next
         Catch ex As Exception
+            Log("Method: UpdateShowTitle" & vbCrLf & ex.ToString)
         End Try
     End Sub
     '******************************************************** 
