@@ -142,7 +142,7 @@ Partial Public Class ShowFinder
                         UpdateRightDisplayControl()
                         SetEndPointByCurrentPosition(True)
 
-                        leftSplicePointIndex = 1
+                        leftSplicePointIndex = Int32.MinValue
                         Exit For
                     Else
                         If m_TCQTag.DesiredChapterList.Item(i) = True Then
@@ -193,7 +193,7 @@ Partial Public Class ShowFinder
                             SetStartPointByCurrentPosition()
                             UpdateLeftDisplayControl()
                         Else
-                            If m_TCQTag.SplicePointList.Count > j Then
+                            If m_TCQTag.SplicePointList.Count >= j Then
                                 UpdateCVPlayerCurrentPosition(m_TCQTag.SplicePointList(j - 1), VideoEditButtons.OrangeBarLeftButton, False)
                                 ' The left button uses 14 + 504 * position / duration. At a
                                 ' quarter of the duration this is 14 + 126 = 140.
@@ -481,7 +481,7 @@ Partial Public Class ShowFinder
         Dim tmpResult As String = lpText.Trim
 
         'delete control chars
-        Dim firstChar As Char = tmpResult.ToCharArray()(0)
+        Dim firstChar As Char = If(tmpResult.Length > 0, tmpResult(0), " "c)
         If Char.IsControl(firstChar) Then
             tmpResult = tmpResult.Trim(firstChar)
         End If
@@ -645,7 +645,7 @@ Partial Public Class ShowFinder
     End Function
 
     Private Sub showBarLeftPictureBox_DoubleClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles showBarLeftPictureBox.DoubleClick
-        If IsNothing(selectedChapters) Then Return
+        If IsNothing(selectedChapters) OrElse selectedChapters.Count = 0 Then Return
 
         Dim selectedSection As PictureBox = selectedChapters.Item(0)
 
@@ -658,7 +658,7 @@ Partial Public Class ShowFinder
     End Sub
 
     Private Sub showBarRightPictureBox_DoubleClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles showBarRightPictureBox.DoubleClick
-        If IsNothing(selectedChapters) Then Return
+        If IsNothing(selectedChapters) OrElse selectedChapters.Count = 0 Then Return
 
         Dim selectedSection As PictureBox = selectedChapters.Item(selectedChapters.Count - 1)
 
@@ -690,7 +690,7 @@ Partial Public Class ShowFinder
 
     Private Sub AutoInsertTextBoxTextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles autoInsertMinutesTextBox.TextChanged, autoInsertSecondsTextBox.TextChanged
         Dim rx As New Text.RegularExpressions.Regex("\d+")
-        If rx.IsMatch(autoInsertMinutesTextBox.Text) AndAlso rx.IsMatch(autoInsertSecondsTextBox.Text) Then
+        If rx.IsMatch(autoInsertMinutesTextBox.Text) AndAlso rx.IsMatch(autoInsertSecondsTextBox.Text) AndAlso TextBetween(autoInsertMinutesTextBox.Text, 0, Integer.MaxValue) AndAlso TextBetween(autoInsertSecondsTextBox.Text, 0, Integer.MaxValue) Then
             Dim minutes As Integer = Integer.Parse(autoInsertMinutesTextBox.Text)
             Dim seconds As Integer = Integer.Parse(autoInsertSecondsTextBox.Text)
 
