@@ -305,10 +305,14 @@ Partial Public Class ShowFinder
             End If
 
             If ApplyEnabled Then
-                ' Integer.Parse throws for empty or non-numeric text. The Finally still ends the
-                ' update.
-                Dim autoSegmentDuration = TimeSpan.FromMinutes(Integer.Parse(autoInsertMinutesTextBox.Text))
-                autoSegmentDuration = autoSegmentDuration.Add(TimeSpan.FromSeconds(Integer.Parse(autoInsertSecondsTextBox.Text)))
+                ' Empty or non-numeric text segments nothing. The Finally still ends the update.
+                Dim minutes As Integer
+                Dim seconds As Integer
+                If Not Integer.TryParse(autoInsertMinutesTextBox.Text, minutes) OrElse Not Integer.TryParse(autoInsertSecondsTextBox.Text, seconds) Then
+                    Return
+                End If
+                Dim autoSegmentDuration = TimeSpan.FromMinutes(minutes)
+                autoSegmentDuration = autoSegmentDuration.Add(TimeSpan.FromSeconds(seconds))
                 ' Auto segment from the button always splits the first chapter.
                 AutoSegmentChapter(Controller.Media.Chapters(0), autoSegmentDuration)
             End If
@@ -804,7 +808,7 @@ Partial Public Class ShowFinder
                 NavigateOn(editButton, ReadFootpedalQuickJumpPeriod)
                 StartPlayWhileNavigate()
             ElseIf fpc.IsFootPedalRW(Me.mFootPedalStatus) Then
-                NavigateOn(editButton, ReadFootpedalQuickJumpPeriod)
+                NavigateOn(editButton, -ReadFootpedalQuickJumpPeriod())
                 StartPlayWhileNavigate()
             End If
 
