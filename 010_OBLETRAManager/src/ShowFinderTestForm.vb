@@ -39,6 +39,7 @@ Public Class ShowFinderTestForm
                 End If
             End If
         Catch ex As Exception
+            logDirectory = AppDomain.CurrentDomain.BaseDirectory
         End Try
         Return logDirectory
     End Function
