@@ -447,7 +447,7 @@ Public Class SmoothStreamingPlayer
                         End If
                     End If
                 Case Keys.Down
-                    If CalbeVex.Instance.ParseDate(ReadTimeConsoleString(), False) <= RecordingStartTime Then
+                    If CalbeVex.Instance.ParseDate(ReadTimeConsoleString(), False).AddSeconds(-1) <= RecordingStartTime Then
                         UpdateTimeConsoleString(RecordingStartTime)
                         NumericUpDownSS.Value += 1
                         Return
@@ -932,6 +932,7 @@ Public Class SmoothStreamingPlayer
         End Try
     End Sub
     Private Sub shortStrokeTimer_MyTimerElapsed(ByVal sender As Object, ByVal e As TimeElapsedEventArgs) Handles shortStrokeTimer.MyTimerElapsed
+        Dim claimed As Boolean = False
         Try
             ' An event queued before Stop can still arrive; it is ignored once the timer is
             ' disabled.
@@ -944,6 +945,7 @@ Public Class SmoothStreamingPlayer
                 Log("shortstroke timer: reentrancy!!!")
                 Return
             End If
+            claimed = True
             shortStrokeCounter += 1
             ' On the eighth elapsed event with the button still held, the single jump made on
             ' press turns into continuous navigation.
@@ -954,7 +956,9 @@ Public Class SmoothStreamingPlayer
         Catch ex As Exception
             LogException(ex)
         Finally
-            syncPointShortStrokeCounting = 0
+            If claimed Then
+                syncPointShortStrokeCounting = 0
+            End If
         End Try
     End Sub
     Private Sub StartShortStrokeCountingTimer(Optional ByVal dueTime As Long = 0)
@@ -1571,7 +1575,7 @@ Public Class SmoothStreamingPlayer
             If Not String.IsNullOrEmpty(CV247IPHost) AndAlso CV247IPHost.IndexOfAny(New Char() {" "c, ControlChars.Tab, """"c, "/"c}) >= 0 Then
                 Return
             End If
-            Dim p As New Process
+            Using p As New Process
             p.StartInfo.UseShellExecute = False
             p.StartInfo.RedirectStandardOutput = True
             p.StartInfo.FileName = "net"
@@ -1591,6 +1595,7 @@ Public Class SmoothStreamingPlayer
                 ClockDiff = DateTime.Parse(cvServerTime) - DateAndTime.Now()
                 Log("ClockDiff: " & ClockDiff.ToString)
             End If
+            End Using
         Catch ex As Exception
             LogException(ex)
         End Try
