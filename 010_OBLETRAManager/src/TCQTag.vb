@@ -226,11 +226,13 @@ Public Class TCQTag
 
         _desiredChapterList = New List(Of Boolean)
         Array.Clear(sp, 0, sp.Length)
-        ' Empty pieces are not skipped here, so an empty desiredChapterStr fails the Boolean
-        ' conversion. "True" and "False", as written by ConcatDesiredChapters, parse back.
+        ' Empty pieces are skipped, so an empty desiredChapterStr gives an empty list.
+        ' "True" and "False", as written by ConcatDesiredChapters, parse back.
         sp = desiredChapterStr.Split("-"c)
         For Each s As String In sp
-            DesiredChapterList.Add(CType(s, Boolean))
+            If Not s.Equals("") Then
+                DesiredChapterList.Add(CType(s, Boolean))
+            End If
         Next
 
         _showSubmitIconStatus = showSubmitIconStatus
