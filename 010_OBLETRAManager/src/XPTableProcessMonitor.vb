@@ -59,7 +59,7 @@ Public Class XPTableProcessMonitor
             ' Percentage of the range, rounded when stored. For example, 37 on 0..200 gives 18.5,
             ' which becomes 18. Maximum must differ from Minimum, or the conversion to Integer
             ' overflows.
-            Dim progress As Integer = (value / (Maximum - Minimum)) * 100
+            Dim progress As Integer = ((value - Minimum) / (Maximum - Minimum)) * 100
             _owner.curVideoConversionProgress = progress
             ' The row belongs to the UI thread; Invoke blocks until the update has run there.
             If (_owner.InvokeRequired) Then
