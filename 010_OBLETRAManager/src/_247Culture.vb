@@ -93,8 +93,10 @@ Public Class _247Culture
 
         ' Culture drives number and date formatting and UI culture drives resource lookup. Both
         ' apply to the calling thread only, so other threads keep their own.
-        Thread.CurrentThread.CurrentCulture = _cultureInfo
-        Thread.CurrentThread.CurrentUICulture = _cultureInfo
+        If _cultureInfo IsNot Nothing Then
+            Thread.CurrentThread.CurrentCulture = _cultureInfo
+            Thread.CurrentThread.CurrentUICulture = _cultureInfo
+        End If
 
 
         If Envt.Standalone = False Then
