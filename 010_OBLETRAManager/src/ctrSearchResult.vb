@@ -263,7 +263,7 @@ Public Class ctrSearchResult
                 "Channel:".PadRight(intColWidth) & Me.strChannel & vbCrLf & _
                 "BroadcastStartTime:".PadRight(intColWidth) & Me.strBroadcastStartTime & vbCrLf & _
                 "BroadcastStopTime:".PadRight(intColWidth) & Me.strBroadcastStopTime & vbCrLf & _
-                "BroadcastDate:".PadRight(intColWidth) & Me.dtBroadcastDate.ToShortDateString & vbCrLf & _
+                "BroadcastDate:".PadRight(intColWidth) & Me.BroadcastDate & vbCrLf & _
                 "SubtitleTime:".PadRight(intColWidth) & Me.strSubtitleTime.ToString & vbCrLf & _
                 "SearchTerm:".PadRight(intColWidth) & Me.strSearchTerm
     End Function
