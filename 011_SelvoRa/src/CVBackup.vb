@@ -51,13 +51,14 @@ Public Class CVBackup
                     '5 second timeout on wait for mutex
                     acquired = backupMutex.WaitOne(ACQUIRE_MUTEX_TIMEOUT, False)
                 Catch acEx As AbandonedMutexException
+                    backupMutex.ReleaseMutex()
                     LoggerManager(Of CvLogger).RecordMessage( _
                        acEx, _
                       Nothing, _
                       "{CBFE79D1-7E97-43EA-8691-0CB640749784}")
                 Finally
                     ' The mutex is released straight after probing so the check does not block a
-                    ' later BeginBackup. It is released only when WaitOne returned True, because
+                    ' later BeginBackup. Here it is released only when WaitOne returned True, because
                     ' releasing a mutex this thread does not own throws.
                     If acquired Then backupMutex.ReleaseMutex()
                 End Try
@@ -100,6 +101,9 @@ Public Class CVBackup
             globalMutex.SetAccessControl(mutexSecurity)
         Catch ex As PlatformNotSupportedException
             ' Mutex security exists on Windows only; elsewhere the mutex stays as created.
+        Catch
+            globalMutex.Close()
+            Throw
         End Try
 
         Return globalMutex
@@ -262,6 +266,7 @@ Public Class CVBackup
         ProgressDisplayer.SetSpaceRequiredInGB(totaldiskspace)
 
         copyerr.Clear()
+        ErrorMessage = String.Empty
 
         config = New CvBackupConfiguration
     End Sub
@@ -361,6 +366,7 @@ Public Class CVBackup
                         End If
 
                     Catch acEx As AbandonedMutexException
+                        acquired = True
                         ' An abandoned mutex means the previous owner ended without releasing it.
                         ' The backup goes on after this is logged.
                         LoggerManager(Of CvLogger).RecordMessage( _
@@ -828,23 +834,22 @@ Public Class CVBackup
 
             If Not Directory.Exists(config.TargetDirPath & "\Cache\") Then
                 Directory.CreateDirectory(config.TargetDirPath & "\Cache\")
+            End If
 
-                If Not Directory.Exists(config.TargetDirPath & "\Cache\Home\") Then
-                    Directory.CreateDirectory(config.TargetDirPath & "\Cache\Home\")
+            If Not Directory.Exists(config.TargetDirPath & "\Cache\Home\") Then
+                Directory.CreateDirectory(config.TargetDirPath & "\Cache\Home\")
+            End If
 
-                    If Not Directory.Exists(config.TargetDirPath & "\Cache\Home\CoverImages\") Then
-                        Directory.CreateDirectory(config.TargetDirPath & "\Cache\Home\CoverImages\")
-                    End If
+            If Not Directory.Exists(config.TargetDirPath & "\Cache\Home\CoverImages\") Then
+                Directory.CreateDirectory(config.TargetDirPath & "\Cache\Home\CoverImages\")
+            End If
 
-                    If Not Directory.Exists(config.TargetDirPath & "\Cache\Home\Media\") Then
-                        Directory.CreateDirectory(config.TargetDirPath & "\Cache\Home\Media\")
-                    End If
+            If Not Directory.Exists(config.TargetDirPath & "\Cache\Home\Media\") Then
+                Directory.CreateDirectory(config.TargetDirPath & "\Cache\Home\Media\")
+            End If
 
-                    If Not Directory.Exists(config.TargetDirPath & "\Cache\Home\Thumbnails\") Then
-                        Directory.CreateDirectory(config.TargetDirPath & "\Cache\Home\Thumbnails\")
-                    End If
-
-                End If
+            If Not Directory.Exists(config.TargetDirPath & "\Cache\Home\Thumbnails\") Then
+                Directory.CreateDirectory(config.TargetDirPath & "\Cache\Home\Thumbnails\")
             End If
 
         Else
