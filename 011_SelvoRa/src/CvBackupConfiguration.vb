@@ -136,7 +136,7 @@ Public Class CvBackupConfiguration
                         sw.WriteLine("ScheduleFrequency=" & ScheduleFrequency)
                         sw.WriteLine("ScheduleTime=" & ScheduleTimeString)
                         If LastCompleteTime <> Nothing Then
-                            sw.WriteLine("BackupLastCompleted=" & DateTime.Now.ToString())
+                            sw.WriteLine("BackupLastCompleted=" & LastCompleteTime.ToString())
                         End If
                     End Using
                 Catch ex As Exception
