@@ -72,8 +72,9 @@ Public Class Database
     ''' missing file or a failed open or query.
     ''' </summary>
     Public Function isDatabaseEmpty() As Boolean
+        Dim cn As OleDbConnection = Nothing
         Try
-            Dim cn As OleDbConnection = GetConnection()
+            cn = GetConnection()
             Dim found As Boolean = True
             Dim countQuery As String = "SELECT count(*) AS totalChapters FROM CV_VideoChapters;"
             Dim cmd As OleDbCommand
@@ -104,6 +105,7 @@ Public Class Database
             Return found
 
         Catch ex As Exception
+            If cn IsNot Nothing Then cn.Dispose()
             Return True
         End Try
     End Function
@@ -115,8 +117,11 @@ Public Class Database
         cmd.CommandTimeout = 30
         Dim DA As New OleDbDataAdapter()
         DA.SelectCommand = cmd
-        DA.Fill(DS, table)
-        CloseDB()
+        Try
+            DA.Fill(DS, table)
+        Finally
+            CloseDB()
+        End Try
         Return DS
     End Function
 
