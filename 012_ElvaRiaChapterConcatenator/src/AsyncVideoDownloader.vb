@@ -41,6 +41,8 @@ Public Class AsyncVideoDownloader
         Try
 
             _downloadDestPath = destPath
+            RemoveHandler _progressForm.EventUserAbortMerge, AddressOf OnUserAbortMerging
+            AddHandler _progressForm.EventUserAbortMerge, AddressOf OnUserAbortMerging
             ' Each start gets a fresh list, so paths from an earlier run are never reported again.
             _loadedFilePaths = New List(Of String)
             _downloadingThread = ThreadFactory.CreateThread(New System.Threading.ParameterizedThreadStart(AddressOf DownloadVideo))
@@ -57,12 +59,18 @@ Public Class AsyncVideoDownloader
         Try
             ' The active downloader is stopped and disposed before the thread is aborted. Between
             ' files it is Nothing and only the thread abort applies.
-            If Not IsNothing(downloader) Then
-                downloader.Abort()
-                downloader.Dispose()
+            Dim activeDownloader As VideoDownloader = downloader
+            Dim activeThread As Threading.Thread = _downloadingThread
+            If Not IsNothing(activeDownloader) Then
+                Try
+                    activeDownloader.Abort()
+                    activeDownloader.Dispose()
+                Catch ex As Exception
+                    Log.LoggerManager(Of GeneralLogger).RecordMessage(ex, "An error occurred while user attempts to abort the merging process.", "{B2254C59-0F4F-4C4D-941A-9468B76547E0}")
+                End Try
             End If
-            If Not IsNothing(_downloadingThread) Then
-                _downloadingThread.Abort()
+            If Not IsNothing(activeThread) Then
+                activeThread.Abort()
             End If
         Catch ex As Exception
             Log.LoggerManager(Of GeneralLogger).RecordMessage(ex, "An error occurred while user attempts to abort the merging process.", "{B2254C59-0F4F-4C4D-941A-9468B76547E0}")
@@ -176,6 +184,9 @@ Public Class AsyncVideoDownloader
         Finally
             ' Cleared on every exit path, so a later abort request finds no thread to abort.
             _downloadingThread = Nothing
+            If Not _progressForm Is Nothing Then
+                RemoveHandler _progressForm.EventUserAbortMerge, AddressOf OnUserAbortMerging
+            End If
         End Try
     End Sub
 
