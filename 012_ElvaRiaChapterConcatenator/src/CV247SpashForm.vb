@@ -130,7 +130,9 @@ Public Class CV247SpashForm
         ' area.
         rc.Width -= 1
         rc.Height -= 1
-        e.Graphics.DrawRectangle(New Pen(Color.FromArgb(CType(CType(215, Byte), Integer), CType(CType(215, Byte), Integer), CType(CType(215, Byte), Integer))), rc)
+        Using borderPen As New Pen(Color.FromArgb(CType(CType(215, Byte), Integer), CType(CType(215, Byte), Integer), CType(CType(215, Byte), Integer)))
+            e.Graphics.DrawRectangle(borderPen, rc)
+        End Using
     End Sub
 
 #End Region
