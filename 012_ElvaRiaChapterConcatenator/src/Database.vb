@@ -127,6 +127,9 @@ Public Class Database
     Public Function GetDataOC(ByVal sql As String, ByVal tableName As String) As DataSet
         Dim ds As New DataSet
         Using dbConn As OleDbConnection = Me.GetConnection()
+            If dbConn Is Nothing Then
+                Return ds
+            End If
             ' Fill opens a closed connection itself and closes it again afterwards.
             Database.FillDataSet(sql, tableName, ds, dbConn)
         End Using
