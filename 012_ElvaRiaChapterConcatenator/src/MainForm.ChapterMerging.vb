@@ -387,9 +387,8 @@ Partial Public Class MainForm
                         End If
                     Catch ex As Exception
 
-                        fileNames = Nothing
                         FenviNor.Log.LoggerManager(Of GeneralLogger).RecordMessage(ex, String.Format("The affected chapter file: {0}", sourceFilePath), "{B8DE6BCA-626B-497C-BAC9-1F17A372704E}")
-                        Exit For
+                        Return Nothing
                     End Try
 
                     If File.Exists(desFilePath) Then
@@ -401,9 +400,8 @@ Partial Public Class MainForm
 
                         fileNames.Add(desFilePath)
                     Else
-                        fileNames = Nothing
                         FenviNor.Log.LoggerManager(Of GeneralLogger).RecordMessage(Nothing, String.Format("Unable to copy the file from {0} to {1}. Please ensure sufficient file access permission is granted for the current user.", sourceFilePath, desFilePath), "{C048E7CB-4AD0-437C-8BB8-95283CF72316}")
-                        Exit For
+                        Return Nothing
                     End If
                 Next
                 isSuccessful = True
