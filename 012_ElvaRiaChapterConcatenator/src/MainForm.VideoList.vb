@@ -266,7 +266,7 @@ Partial Public Class MainForm
             ' order decides where it lands. An empty list makes First() throw, which goes to the
             ' outer Catch: it is logged and nothing is added.
             num = selectedChaptersForMerging.First().Number
-            permission = clkPkg.PermissionValue
+            permission = If(oldVideoClkPkg IsNot Nothing, oldVideoClkPkg.PermissionValue, clkPkg.PermissionValue)
             ' The checksum is taken from the source file before it is copied and encrypted.
             md5checkSum = cvCalculator.MD5CalcFile(mergedVideo.FullFilePath)
             ' The record is added before the file is copied because the new record id names the
@@ -310,6 +310,7 @@ Partial Public Class MainForm
                     ' set is re-added, whatever its other bits are.
                     Dim oldVideoChapters = From itm As FenviNor.ClkPackage.Chapter In oldVideoClkPkg.Chapters
                                      Where itm.FileStatus And FenviNor.ClkPackage.FileStates.Source
+                                     Where Not selectedChaptersForMerging.Any(Function(c) c.Number = itm.Number)
                                      Select itm
 
                     If oldVideoChapters IsNot Nothing Then
@@ -471,7 +472,7 @@ Partial Public Class MainForm
 
         Dim subtitleAvailable As Boolean = False
         If selectedChapters IsNot Nothing Then
-            Dim cvFileCopier As New FenviNor.CvFileCopier()
+            Using cvFileCopier As New FenviNor.CvFileCopier()
             Dim appDataPath As String = Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData)
             ' Subtitles are copied here under their own file names. Two chapters whose subtitle
             ' files share a name overwrite each other.
@@ -518,6 +519,7 @@ Partial Public Class MainForm
                     End If
                 End If
             Next
+            End Using
 
         End If
 
