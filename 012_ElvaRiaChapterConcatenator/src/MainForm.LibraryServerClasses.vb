@@ -180,7 +180,7 @@ Friend Class LibraryServerVersionVerifier
                 objVersionFromServer = getVersionCmd.ExecuteScalar()
                 ' ExecuteScalar returns Nothing when no row matches, and the method then returns
                 ' Nothing.
-                If objVersionFromServer IsNot Nothing Then
+                If objVersionFromServer IsNot Nothing AndAlso Not TypeOf objVersionFromServer Is DBNull Then
                     ' Surrounding whitespace in the stored value is removed so it parses as a
                     ' version.
                     strCurrentServerVersion = CType(objVersionFromServer, String).Trim()
