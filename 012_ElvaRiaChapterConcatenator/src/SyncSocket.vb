@@ -162,7 +162,7 @@ Public Class SyncSocket
 
                 bytesRec = client.Receive(Buffer)
                 Buffer = Decrypt(Buffer, bytesRec)
-                InComming = System.Text.Encoding.ASCII.GetString(Buffer)
+                InComming = System.Text.Encoding.ASCII.GetString(Buffer, 0, bytesRec)
 
                 Buffer = Nothing
                 CloseConnection(client)
@@ -536,6 +536,7 @@ Public Class SyncSocket
                 Buffer = Nothing
                 CloseConnection(client)
             Catch ex As Exception
+                FenviNor.Log.LoggerManager(Of GeneralLogger).RecordMessage(ex, Nothing, "{6E1B7C42-3F9A-4D85-B0C7-2A94E1D3F86B}")
                 CloseConnection(client)
             End Try
         End If
@@ -787,6 +788,7 @@ Public Class SyncSocket
         End If
 
         Dim fs As FileStream = New FileStream(filename, FileMode.CreateNew, FileAccess.Write)
+        Try
         Dim writer As BinaryWriter = New BinaryWriter(fs)
         Dim br As BinaryReader
         Dim ms As MemoryStream = New MemoryStream
@@ -800,8 +802,10 @@ Public Class SyncSocket
         ms.Seek(0, SeekOrigin.Begin)
         writer.Write(Decrypt(br.ReadBytes(CInt(ms.Length)), CInt(ms.Length)))
 
-        CloseStream(fs)
         CloseStream(ms)
+        Finally
+            CloseStream(fs)
+        End Try
 
         data = Nothing
         CloseConnection(client)
