@@ -46,7 +46,7 @@ Partial  Public Class AVISplitter
                 ' this chapter.
                 outputFileTextBox = location & "\" & System.IO.Path.GetFileNameWithoutExtension(filename) & "Chapter" & ChapterCount & "-" & rand & ".avi"
                 If owner.ListViewChapterSplitTimes.Items(ChapterCount - 1).Checked = True Then
-                    SplitMovieAt(CDbl(times(ChapterCount - 1).ToString) / 400000, CDbl(times(ChapterCount).ToString) / 400000, FileCount, TotalSteps)
+                    SplitMovieAt(CDbl(times(ChapterCount - 1).ToString) * timePerFrame / 10000000, CDbl(times(ChapterCount).ToString) * timePerFrame / 10000000, FileCount, TotalSteps)
                 End If
                 ' Reported even for unticked chapters; with 16 steps, the second chapter
                 ' (FileCount 4) gives 8 / 16 * 100 = 50.
@@ -117,8 +117,8 @@ Partial  Public Class AVISplitter
     End Function
 
     ''' <summary>
-    ''' Writes the part of the AVI between two positions (the caller's times / 400000, i.e. video
-    ''' frame numbers at 25 frames a second) to outputFileTextBox. The cut is made at
+    ''' Writes the part of the AVI between two positions (the caller's 100-ns times at its frame
+    ''' rate, i.e. video frame numbers) to outputFileTextBox. The cut is made at
     ''' the key frames nearest to them, so the part plays from its first frame; the index, the
     ''' movi list size and the stream lengths are rewritten for the part (CreateAVI).
     ''' </summary>
