@@ -19,6 +19,7 @@ Public Class AddVideoFromDrDivX
     Dim hasDrDivXInstalled As Boolean
     Dim drDivXexeLocation As String
     Dim hasDigitalBeenDrDivXed As Boolean = False
+    Dim videoImported As Boolean = False
 
     Public Sub New(ByRef baseForm As Object, ByVal category As TreeNode, ByVal chapterFileNames() As String)
         MyBase.New()
@@ -57,6 +58,7 @@ Public Class AddVideoFromDrDivX
 
     Private Sub addDigitalVideoStep3NextButton_Click(ByVal sender As Object, ByVal e As System.EventArgs)
         AddMovieFromDigital()
+        If Not videoImported Then Exit Sub
         Me.Hide()
         Application.DoEvents()
         base.AddTheseChapters(chapterFileNames, deleteFilesOnImportation)
@@ -139,7 +141,7 @@ Public Class AddVideoFromDrDivX
             Try
                 p = System.Diagnostics.Process.Start("Dr.DivX.exe", """" & inputSource & """")
             Catch ex As Exception
-
+                MsgBox("Dr. DivX could not be started. Error: " & ex.Message, MsgBoxStyle.Exclamation, "ElvaRia")
             End Try
 
             Me.Cursor = Cursors.Default
@@ -147,6 +149,8 @@ Public Class AddVideoFromDrDivX
     End Sub
 
     Private Sub AddMovieFromDigital()
+        Dim cnt As OleDbConnection = Nothing
+        videoImported = False
         Try
             Dim sSQL As String = ""
 
@@ -154,18 +158,21 @@ Public Class AddVideoFromDrDivX
             sSQL = "INSERT INTO CV_Videos (VideoTitle, CoverImageFile, ObjectTypeID) VALUES ('-1','-1', 1);"
 
             Dim db As Database = New Database
-            Dim cnt As OleDbConnection = db.GetConnection
+            cnt = db.GetConnection
 
             Dim objCmd As OleDbCommand = New OleDbCommand(sSQL, cnt)
             'open the connection, run the command and close the connection
             objCmd.Connection.Open()
             objCmd.ExecuteNonQuery()
+            objCmd.CommandText = "SELECT @@IDENTITY;"
+            Dim newID As Integer = CInt(objCmd.ExecuteScalar())
             objCmd.Connection.Close()
 
             'get ID from that record
-            sSQL = "SELECT ID FROM CV_Videos WHERE  VideoTitle = '-1' AND CoverImageFile = '-1';"
+            sSQL = "SELECT ID FROM CV_Videos WHERE ID = ?;"
 
             Dim dCmd As OleDbCommand = New OleDbCommand(sSQL, cnt)
+            dCmd.Parameters.AddWithValue("@ID", newID)
             dCmd.CommandTimeout = 30
             Dim dAdapter As OleDbDataAdapter = New OleDbDataAdapter
             dAdapter.SelectCommand = dCmd
@@ -216,9 +223,12 @@ Public Class AddVideoFromDrDivX
 
             'Add to the treeview
             base.AddNewVideoToTreeView(parentTreeNode, videoID, videoTitleTextBoxDigital.Text)
+            videoImported = True
             Me.Close()
         Catch ex As Exception
             MsgBox(ex.Message.ToString, MsgBoxStyle.Exclamation, "ElvaRia Publisher")
+        Finally
+            If cnt IsNot Nothing Then cnt.Close()
         End Try
     End Sub
 
@@ -290,6 +300,7 @@ Public Class AddVideoFromDrDivX
     Private Sub okButton_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles OKButton.Click
 
         AddMovieFromDigital()
+        If Not videoImported Then Exit Sub
 
         Me.Hide()
         Application.DoEvents()
