@@ -47,6 +47,8 @@ Public Class DataExporterOptionsForm
             DatafeedTextPath = CStr(myKey.GetValue("FeedXMLPath", IO.Path.GetDirectoryName(LibraryMain.LibraryDatabasePath)))
         End If
 
+        myKey.Close()
+
         ' Needed because CheckedChanged doesn't fire when Checked stays False.
         DatafeedTextBox.Enabled = DatafeedCheckbox.Checked
         XmlBrowseButton.Enabled = DatafeedCheckbox.Checked
@@ -80,6 +82,7 @@ Public Class DataExporterOptionsForm
             Else
                 myKey.SetValue("FeedXML", "0")
             End If
+            myKey.Close()
 
             If changesMade Then
                 ' 48 is MsgBoxStyle.Exclamation.
