@@ -127,7 +127,7 @@ Friend Class DataManagementController
         Dim xmlDoc As XmlDocument = New XmlDocument()
         Dim decl As XmlDeclaration = xmlDoc.CreateXmlDeclaration("1.0", "utf-8", "yes")
         xmlDoc.AppendChild(decl)
-        Dim xmlElem As XmlElement = xmlDoc.CreateElement("MissingContent")
+        Dim xmlElem As XmlElement = xmlDoc.CreateElement("MissingContent", XML_NAMESPACE)
         xmlElem.SetAttribute("xmlns", XML_NAMESPACE)
         xmlDoc.AppendChild(xmlElem)
         Return xmlDoc
