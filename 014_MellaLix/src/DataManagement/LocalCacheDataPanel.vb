@@ -217,6 +217,7 @@ Friend Class LocalCacheDataPanel
 
             Me.GetService(Of LocalCacheRelocationController).StartRelocating(LibraryInfo.LocalCacheDirPath, newDirPath)
         Catch ex As Exception
+            Me.UpdateControls(ProcessStages.Idel)
             Me.ShowErrorMessage(ex)
         End Try
     End Sub
