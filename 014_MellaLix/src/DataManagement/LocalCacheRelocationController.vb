@@ -178,17 +178,20 @@ Namespace DataManagement
             Finally
                 ' The lock is released and the stop flag cleared on completion, failure and
                 ' cancellation alike.
-                ThreadSafeAccessor.ReturnAccess(Me.runningLock)
                 Me.stopping = False
+                ThreadSafeAccessor.ReturnAccess(Me.runningLock)
             End Try
         End Sub
 
         Private Sub VerifyRegistryAccess(para As RelocationParameter)
             Dim rp As New System.Security.Permissions.RegistryPermission(
                 System.Security.Permissions.RegistryPermissionAccess.AllAccess, "SOFTWARE\ElvaRia\ElvaRia Library")
-            ' Demand throws when full access to the library key is missing, which aborts the run
-            ' before any file is moved.
+            ' Demand checks code-access rights; opening the key for writing throws when the account
+            ' lacks write access, which aborts the run before any file is moved.
             rp.Demand()
+            Using ckey As Microsoft.Win32.RegistryKey =
+                Microsoft.Win32.Registry.LocalMachine.CreateSubKey("SOFTWARE\ElvaRia\ElvaRia Library")
+            End Using
         End Sub
         Private Sub RetrieveLibraryData(para As RelocationParameter)
 
