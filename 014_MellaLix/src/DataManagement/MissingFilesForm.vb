@@ -59,7 +59,7 @@ Friend Class MissingFilesForm
                 ' Files that have reappeared since the list was built are not shown.
                 If Not File.Exists(LibraryMain.DataPath & "\" & _
                         filesPath & missingFileName) Then
-                    If File.Exists(backupFilesPath & missingFileName) Then
+                    If backupFilesPath IsNot Nothing AndAlso File.Exists(backupFilesPath & missingFileName) Then
                         listItem = missingFilesListView.Items.Add(missingFileName)
                         listItem.SubItems.Add("Backup available")
                         ' Restore is enabled only when at least one listed file has a backup copy.
@@ -117,6 +117,12 @@ Friend Class MissingFilesForm
 
         Dim fileItem As System.Windows.Forms.ListViewItem
 
+        ' The restore works with the form's controls, so it runs on the UI thread.
+        If Me.InvokeRequired Then
+            Me.BeginInvoke(New MethodInvoker(AddressOf RestoreFiles))
+            Exit Sub
+        End If
+
         Me.Cursor = Cursors.WaitCursor
 
         For Each fileItem In missingFilesListView.Items
@@ -148,8 +154,11 @@ Friend Class MissingFilesForm
                     End If
                 Catch ex As Exception
                     If MsgBox("Could not copy file " & fileItem.Text & "." & vbCrLf & vbCrLf & "Continue restore?", _
-                            MsgBoxStyle.YesNo Or MsgBoxStyle.Critical Or MsgBoxStyle.Question, "ElvaRia") = MsgBoxResult.No Then
+                            MsgBoxStyle.YesNo Or MsgBoxStyle.Question, "ElvaRia") = MsgBoxResult.No Then
                         Me.Cursor = Cursors.Default
+                        restoring = False
+                        missingFilesListView.Cursor = Cursors.Default
+                        restoreButton.Enabled = True
                         Exit Sub
                     End If
                 End Try
