@@ -228,6 +228,8 @@ Class RelocationController
       .Cancelled = False
     }
 
+    OnProcedureAborting(e)
+
     ' Relocation is committed by now, with registry, share and runtime pointing at the new folder.
     ' A failed check here must only report, not abort.
     If Not e.Cancelled Then
