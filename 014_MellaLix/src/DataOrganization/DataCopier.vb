@@ -144,7 +144,8 @@ Friend Class DataCopier
         Dim copyListWithIndex As New Dictionary(Of Object, FenviNor.CvCategory)
 
         For Each pair As DataStatePair In CopyList
-            If TypeOf pair.Source Is FenviNor.CvCategory Then
+            If TypeOf pair.Source Is FenviNor.CvCategory AndAlso _
+               Not copyListWithIndex.ContainsKey(pair.Source) Then
                 Dim sourceCategory As FenviNor.CvCategory = pair.Source
                 CopyCategory(sourceCategory, pair.Destination, copyListWithIndex)
             End If
@@ -161,7 +162,7 @@ Friend Class DataCopier
 
         Dim result As New List(Of DataStatePair)
 
-        ' New categories were stored as keys too. Only CvdvRecord keys are kept, so categories
+        ' Source categories were stored as keys too. Only CvdvRecord keys are kept, so categories
         ' never reach the record loop in Run.
         For Each pair As KeyValuePair(Of Object, FenviNor.CvCategory) In copyListWithIndex
             If TypeOf pair.Key Is CvdvRecord Then
@@ -186,8 +187,8 @@ Friend Class DataCopier
         Dim evtArgs As New DataStateChangedEventArgs With {.Data = newCat, .Source = sourceCategory, .Destination = destinationCategory}
         ' The DataCopied event is raised whether or not a copy list is given.
         If Not (copyListWithIndex Is Nothing) AndAlso _
-           Not copyListWithIndex.ContainsKey(newCat) Then
-            copyListWithIndex.Add(newCat, destinationCategory)
+           Not copyListWithIndex.ContainsKey(sourceCategory) Then
+            copyListWithIndex.Add(sourceCategory, destinationCategory)
         End If
         OnDataCopied(evtArgs)
 
