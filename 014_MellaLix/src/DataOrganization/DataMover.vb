@@ -182,6 +182,9 @@ Namespace DataOrganization
                     If stateItem.Destination Is Nothing Then
                         Throw New Exception(String.Format("Cannot find destination category.{0}{0}Source: {1}", vbCrLf, Upload.Components.Controller.Database.CategorySyncManager.GetCategoryPath(category)))
                     End If
+                    If MergeCategories AndAlso stateItem.Destination.ID = 0 Then
+                        Throw New Exception(String.Format("Cannot move records to root category.{0}{0}Source: {1}", vbCrLf, Upload.Components.Controller.Database.CategorySyncManager.GetCategoryPath(category)))
+                    End If
                     If CategoryHasChild(category, stateItem.Destination) Then
                         Throw New Exception(String.Format("Cannot move category to its child.{0}{0}Source: {1}{0}Destination: {2}", vbCrLf, Upload.Components.Controller.Database.CategorySyncManager.GetCategoryPath(category.Parent), Upload.Components.Controller.Database.CategorySyncManager.GetCategoryPath(stateItem.Destination)))
                     End If
@@ -315,6 +318,7 @@ Namespace DataOrganization
             Dim originalCategory As CvCategory = record.Category
             If record.Category.ID = destinationCategory.ID Then
                 displayer.Message = String.Format("Don't need to move. Categories are the same {0}...", record.Title)
+                dbConn.UpdateRecordPermission(record, destinationCategory)
                 Exit Sub
             End If
 
