@@ -472,6 +472,7 @@ Partial Class OrganizeContentForm
 
         ' Remove the popup context menu if necessary
         If Not handled Then
+            If Me.tvSourceContent.ContextMenu IsNot Nothing Then Me.tvSourceContent.ContextMenu.Dispose()
             Me.tvSourceContent.ContextMenu = Nothing
         End If
     End Sub
@@ -507,6 +508,7 @@ Partial Class OrganizeContentForm
 
         ' Remove the popup context menu if necessary
         If Not handled Then
+            If Me.tvDestCategory.ContextMenu IsNot Nothing Then Me.tvDestCategory.ContextMenu.Dispose()
             Me.tvDestCategory.ContextMenu = Nothing
         End If
     End Sub
@@ -532,7 +534,9 @@ Partial Class OrganizeContentForm
         TypeOf selectedNode.Tag Is CvCategory Then
             Dim cntmnu As ContextMenu = Me.CreateContextMenuForCategory
             If cntmnu IsNot Nothing Then
+                Dim oldMenu As ContextMenu = treeview.ContextMenu
                 treeview.ContextMenu = cntmnu
+                If oldMenu IsNot Nothing Then oldMenu.Dispose()
                 handled = True
             End If
         End If
@@ -845,8 +849,9 @@ Partial Class OrganizeContentForm
                 progressForm.ShowDialog(Me)
             End Using
         Catch ex As Exception
-            ' Load failures are only written to the console.
+            ' Load failures are written to the console and shown to the user.
             Console.WriteLine(ex.ToString)
+            CvUiUtil.ShowMessage(Me, String.Format("{0}{1}{1}{2}", "Error occured while loading ElvaRia data.", vbCrLf, ex.Message), Me.Text, MessageBoxButtons.OK, MessageBoxIcon.Warning, MessageBoxDefaultButton.Button1)
         End Try
     End Sub
     Private Sub hdlCtrlDataLoader_ProcedureStarted(sender As Object, e As EventArgs)
