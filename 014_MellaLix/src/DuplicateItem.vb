@@ -131,7 +131,11 @@ Friend Class DuplicateItem
             btnOK.Enabled = True
             btnCancel.Enabled = True
         Catch oEx As Exception
-
+            Log.LoggerManager(Of GeneralLogger).RecordMessage(oEx, Nothing, "{3F6B2C1D-8A4E-4B7F-9C2D-5E1A7B3C9D04}")
+            Me.Cursor = Cursors.Default
+            btnOK.Enabled = True
+            btnCancel.Enabled = True
+            MsgBox("ElvaRia Publisher was not able to duplicate this object.", MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, "ElvaRia Publisher")
         End Try
     End Sub
 
@@ -294,6 +298,10 @@ Friend Class DuplicateItem
         Dim myDB As Database = Nothing
 
         Dim selectedNode As TreeNode = folderTreeView.SelectedNode
+        If selectedNode Is Nothing Then
+            MsgBox("Please select a folder to move the selected item into", MsgBoxStyle.OkOnly Or MsgBoxStyle.Information, "ElvaRia Publisher")
+            Exit Sub
+        End If
         ' CreateTreeNode always stores an Integer tag. Any other tag closes the dialog without
         ' copying.
         If (selectedNode.Tag Is Nothing OrElse (TypeOf selectedNode.Tag Is Integer) = False) Then
@@ -326,7 +334,11 @@ Friend Class DuplicateItem
                         End If
 
                         Using dbCmd As New System.Data.OleDb.OleDbCommand(permString, dbConnection)
-                            permissionValue = CInt(dbCmd.ExecuteScalar())
+                            Dim permResult As Object = dbCmd.ExecuteScalar()
+                            If permResult Is Nothing OrElse System.DBNull.Value.Equals(permResult) Then
+                                Throw New InvalidOperationException("The target folder has no permission value.")
+                            End If
+                            permissionValue = CInt(permResult)
                         End Using
 
                         If dbConnection Is Nothing = False Then
@@ -335,10 +347,12 @@ Friend Class DuplicateItem
 
                     End Using
                 Catch myException As Exception
-                    ' If this read fails, the message shows and duplication still proceeds with
-                    ' permissionValue 0.
+                    ' If this read fails, the message shows and the dialog closes without
+                    ' duplicating.
                     Log.LoggerManager(Of GeneralLogger).RecordMessage(myException, Nothing, "{785D419E-44FD-4881-B4E1-3385AE934A3E}")
                     MsgBox("ElvaRia Publisher was not able to copy this item to the selected folder.", MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, Me.Text)
+                    Me.Close()
+                    Exit Sub
                 End Try
 
                 ' Any other typeID on a folder selection falls through without closing the dialog.
@@ -689,7 +703,7 @@ Friend Class DuplicateItem
                         Catch threadException As Threading.ThreadAbortException
                             Throw threadException
                         Catch ex As Exception
-
+                            Log.LoggerManager(Of GeneralLogger).RecordMessage(ex, Nothing, "{B7D41E29-6C3A-4F85-A1E0-2D9F8C6B5A13}")
                         End Try
 
                         '##################################################################
@@ -709,8 +723,11 @@ Friend Class DuplicateItem
                         query = "UPDATE CV_Videos SET PermissionValue =" & permissionValue & " WHERE ID =" & newVideoID & ";"
                         myDB.ExecuteQueryOC(query)
 
-                        ' Chapters are always copied from CV_VideoChapters. This picks the child
-                        ' table for the permission update by typeID.
+                        ' Chapters are always copied from CV_VideoChapters, so their permission is
+                        ' set there first. This picks the child table for the permission update by typeID.
+                        query = "UPDATE CV_VideoChapters SET PermissionValue =" & permissionValue & " WHERE VideoID =" & newVideoID & ";"
+                        myDB.ExecuteQueryOC(query)
+
                         Select Case typeID
 
                             Case 1
@@ -736,7 +753,10 @@ Friend Class DuplicateItem
                         Dim newObjectID As Integer = CInt(newVideoID)
 
                         ' Duplicate the tags by REFERENCE
-                        Me.GetService(Of DirectLibraryDataSource)().CopyRecordTags(originalObjectID, newObjectID)
+                        Dim tagService As DirectLibraryDataSource = Me.GetService(Of DirectLibraryDataSource)()
+                        If tagService IsNot Nothing Then
+                            tagService.CopyRecordTags(originalObjectID, newObjectID)
+                        End If
 
                         ' 100% progress
                         duplicationProgressBar.Value = 100
