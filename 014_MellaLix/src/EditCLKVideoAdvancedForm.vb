@@ -878,9 +878,10 @@ Friend Class EditCLKVideoAdvancedForm
 
             m_EditedClk.Series = txtSeries.Text
 
-            ' Every field is written whether or not its control was shown. A hidden text box
+            ' Duration, publisher, broadcast date and exportable are written only when shown.
+            ' Other fields are written whether or not their control was shown. A hidden text box
             ' was never filled on load, so its text, usually empty, is what gets stored.
-            m_EditedClk.Duration = txtDuration.Text
+            If showDuration Then m_EditedClk.Duration = txtDuration.Text
 
             m_EditedClk.Year = txtProdYear.Text
 
@@ -911,7 +912,7 @@ Friend Class EditCLKVideoAdvancedForm
 
             m_EditedClk.Producer = txtProducer.Text
 
-            m_EditedClk.Publisher = txtPublisher.Text
+            If _showPublisher Then m_EditedClk.Publisher = txtPublisher.Text
 
             m_EditedClk.Distributor = txtDistributor.Text
 
@@ -921,9 +922,9 @@ Friend Class EditCLKVideoAdvancedForm
             ' Both the text written on load and the calendar selection use the current
             ' culture's short date, so they parse back here. Blank or unparsable text stores
             ' no date.
-            If DateTime.TryParse(txtDateBroadcast.Text.Trim(), broadcastDate) Then
+            If _showBroadcastDate AndAlso DateTime.TryParse(txtDateBroadcast.Text.Trim(), broadcastDate) Then
                 m_EditedClk.BroadcastDate = broadcastDate
-            Else
+            ElseIf _showBroadcastDate Then
                 m_EditedClk.BroadcastDate = Nothing
             End If
 
@@ -942,9 +943,9 @@ Friend Class EditCLKVideoAdvancedForm
 
             m_EditedClk.ProtectedKey = txtProtectedKey.Text
 
-            If (chkExportable.Checked) Then
+            If (showExportable AndAlso chkExportable.Checked) Then
                 m_EditedClk.IsExportable = 1
-            Else
+            ElseIf showExportable Then
                 m_EditedClk.IsExportable = 0
             End If
 
@@ -1017,6 +1018,7 @@ Friend Class EditCLKVideoAdvancedForm
             End If
 
         Catch
+            txtSeries.Text = If(m_SourceClk.Series, String.Empty)
         End Try
 
     End Sub
@@ -1274,8 +1276,8 @@ Friend Class EditCLKVideoAdvancedForm
 
             Dim newImageNameFileNewFullPath As Object = Path.Combine(packageDirectory, newImagePath)
 
-            ' If that subfolder does not exist the copy throws, and the exception is logged
-            ' and False returned.
+            ' The subfolder is created first if it does not exist yet.
+            Directory.CreateDirectory(Path.GetDirectoryName(CType(newImageNameFileNewFullPath, String)))
             File.Copy(newImageFilePath, CType(newImageNameFileNewFullPath, String), True)
 
             ' CoverImage is set as a path relative to the package folder, and it is set before
