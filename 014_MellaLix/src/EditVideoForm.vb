@@ -229,7 +229,7 @@ Friend Class EditVideoForm
 
     Private Sub AddMovie()
         Dim addItem As String
-        Dim conn As OleDbConnection
+        Dim conn As OleDbConnection = Nothing
 
         Try
             ' A placeholder row with '-1' markers is inserted so the database assigns the ID. The
@@ -242,11 +242,11 @@ Friend Class EditVideoForm
             addItemCmd.Connection.Open()
             addItemCmd.ExecuteNonQuery()
             addItemCmd.Connection.Close()
-            ' Takes the first row that still carries both markers. The UPDATE below overwrites
-            ' them, so a saved row stops matching. If a step after the INSERT throws, the row
-            ' keeps its markers.
+            ' Takes the newest row that still carries both markers. The UPDATE below overwrites
+            ' them, so a saved row stops matching. If a step after the INSERT throws once the ID
+            ' is known, the catch below deletes the row.
             addItem = "SELECT ID FROM CV_Videos WHERE VideoTitle = '-1' AND " & _
-                        "CoverImageFile = '-1';"
+                        "CoverImageFile = '-1' ORDER BY ID DESC;"
             ' Selects the ID of the record that was just inserted
             Dim SelectVideoID As New OleDbCommand(addItem, conn)
             SelectVideoID.CommandTimeout = 30
@@ -272,6 +272,8 @@ Friend Class EditVideoForm
                 ' replaced.
                 File.Copy(fileobject, LibraryMain.DataPath + "CoverImages" + _
                     "\" + videoId & Path.GetExtension(fileobject), True)
+                File.SetAttributes(LibraryMain.DataPath + "CoverImages" + _
+                    "\" & videoId & Path.GetExtension(fileobject), FileAttributes.Normal)
             Else
                 saveimage = ""
             End If
@@ -377,6 +379,21 @@ Friend Class EditVideoForm
 
         Catch ex As Exception
 
+            If conn IsNot Nothing Then
+                conn.Close()
+                If videoId <> "-1" Then
+                    Try
+                        Dim delItemCmd As New OleDbCommand("DELETE FROM CV_Videos WHERE ID = ?;", conn)
+                        delItemCmd.Parameters.AddWithValue("@ID", CInt(videoId))
+                        delItemCmd.Connection.Open()
+                        delItemCmd.ExecuteNonQuery()
+                        conn.Close()
+                    Catch exDel As Exception
+                        conn.Close()
+                    End Try
+                    videoId = "-1"
+                End If
+            End If
             MsgBox(ex.Message.ToString, MsgBoxStyle.Exclamation, "ElvaRia Publisher")
 
         End Try
@@ -497,8 +514,11 @@ Friend Class EditVideoForm
 
             Dim addmovcmd As New OleDbCommand(addmov, conn)
             addmovcmd.Connection.Open()
-            addmovcmd.ExecuteNonQuery()
-            addmovcmd.Connection.Close()
+            Try
+                addmovcmd.ExecuteNonQuery()
+            Finally
+                addmovcmd.Connection.Close()
+            End Try
             conn.Close()
             videoTitle = videoTitleTextBox.Text
             videoAdded = True
