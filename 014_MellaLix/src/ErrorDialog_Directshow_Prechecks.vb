@@ -19,8 +19,9 @@ Public Class errorDialog_Directshow_Prechecks
         End If
 
         Try
-            Dim rkApp As RegistryKey = Registry.LocalMachine.OpenSubKey("Software\ElvaRia\ElvaRia Library", True)
-            rkApp.SetValue(paramName, paramValue)
+            Using rkApp As RegistryKey = Registry.LocalMachine.OpenSubKey("Software\ElvaRia\ElvaRia Library", True)
+                rkApp.SetValue(paramName, paramValue)
+            End Using
         Catch ex As Exception
         End Try
     End Sub
