@@ -77,6 +77,8 @@ Friend Class HostInfoPanel
                         ipList.Add(hostAddress.ToString())
                     End If
                 Next
+                cmbHostIpList.DataSource = Nothing
+                cmbHostIpList.DataSource = ipList
             End If
         Catch ex As Exception
             ' Errors are only written to the console.
