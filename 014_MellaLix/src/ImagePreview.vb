@@ -17,6 +17,7 @@ Public Class ImagePreview
         parentForm.Controls.Add(imagePanel)
 
         Dim imgPanelGraphics As Graphics = imagePanel.CreateGraphics()
+        imgPanelGraphics.Dispose()
     End Sub
 
     Private Sub ImagePreviewPanel_Paint(ByVal sender As Object, ByVal e As PaintEventArgs)
