@@ -89,7 +89,7 @@ Public Class ImagePreviewPanel
                 ip = New ImagePreview(Me, image)
             End If
         Catch ex As Exception
-
+            MessageBox.Show(ex.Message)
         End Try
 
 
@@ -103,6 +103,7 @@ Public Class ImagePreviewPanel
         Try
             If Not image Is Nothing Then
                 image.Dispose()
+                image = Nothing
             End If
         Catch ex As Exception
 
@@ -123,7 +124,7 @@ Public Class ImagePreviewPanel
     Private Sub ImagePreviewPanel_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
         If Not ip Is Nothing Then
             If Not ip.imagePanel Is Nothing Then
-                ip.imagePanel.CreateGraphics()
+                ip.imagePanel.CreateGraphics().Dispose()
             End If
         End If
     End Sub
@@ -158,7 +159,11 @@ Public Class ImagePreviewPanel
             ' The new angle is saved before the image is reloaded. Because ip is cleared first, a
             ' call made before any image is shown throws on the Nothing ip. That exception is
             ' swallowed, so nothing is saved.
-            SaveRotate(currentRotation, imageID)
+            Try
+                SaveRotate(currentRotation, imageID)
+            Catch ex As Exception
+                MessageBox.Show(ex.Message)
+            End Try
 
             ' The image is reloaded from the file and turned by the full angle. Repeated presses
             ' therefore never stack rotations on an already rotated bitmap.
@@ -183,7 +188,11 @@ Public Class ImagePreviewPanel
                 Case 270
                     currentRotation = 180
             End Select
-            SaveRotate(currentRotation, imageID)
+            Try
+                SaveRotate(currentRotation, imageID)
+            Catch ex As Exception
+                MessageBox.Show(ex.Message)
+            End Try
 
             displayPreviewImage(filename, currentRotation, imageID)
         Catch ex As Exception
@@ -201,11 +210,15 @@ Public Class ImagePreviewPanel
         Dim cmd As OleDbCommand = New OleDbCommand(sql, conn)
         cmd.Parameters.AddWithValue("@Rotate", RotationVal)
         cmd.Parameters.AddWithValue("@ID", imageID)
-        cmd.Connection.Open()
-        cmd.ExecuteNonQuery()
-        cmd.Connection.Close()
-        conn.Close()
-        conn = Nothing
+        Try
+            cmd.Connection.Open()
+            cmd.ExecuteNonQuery()
+        Finally
+            cmd.Connection.Close()
+            cmd.Dispose()
+            conn.Close()
+            conn = Nothing
+        End Try
     End Sub
 
     ''' <summary>
@@ -446,19 +459,15 @@ Public Class ImagePreviewPanel
         Dim a4Rectangle As RectangleF = New RectangleF(left, top, width, bounds)
         If Not customImage Is Nothing Then
 
-            ' The image is scaled only when it overflows, and the scaled axis is picked by the
-            ' image's shape. A 1200 x 800 image on A4 is drawn 627 wide and 800 * 627 / 1200 = 418
+            ' The image is scaled only when it overflows, by the smaller of the width and height
+            ' ratios. A 1200 x 800 image on A4 is drawn 627 wide and 800 * 627 / 1200 = 418
             ' high. A 600 x 2000 image is drawn 969 high and 600 * 969 / 2000 = 290.7 wide. The
             ' "/" operator divides in floating point, so the ratios are not truncated.
             If customImage.Width > width Or customImage.Height > bounds Then
                 Dim drawWidth, drawHeight As Single
-                If customImage.Width > customImage.Height Then
-                    drawWidth = width
-                    drawHeight = customImage.Height * (width / customImage.Width)
-                Else
-                    drawWidth = customImage.Width * (bounds / customImage.Height)
-                    drawHeight = bounds
-                End If
+                Dim scale As Double = Math.Min(width / customImage.Width, bounds / customImage.Height)
+                drawWidth = customImage.Width * scale
+                drawHeight = customImage.Height * scale
                 e.Graphics.DrawImage(customImage, left, top, drawWidth, drawHeight)
             Else
                 e.Graphics.DrawImage(customImage, left, top)
