@@ -12,6 +12,7 @@ Public Class IntegrityChecker
         Dim db As New Database
         Dim cn As OleDbConnection
         cn = db.GetConnection()
+        Try
         ' Order matters. VideoTableCheck runs first so ChapterstoVideoCheck and
         ' ResourcetoVideoCheck catch the chapters and resources of the videos it deletes in the
         ' same run. A failed check shows its code but does not stop the later checks. An exception
@@ -66,8 +67,10 @@ Public Class IntegrityChecker
             MsgBox("An error has occurred during an integrity check of ElvaRia database. Error: -1312" + vbCr + vbCr + _
             "Please contact your system administrator." + vbCr + vbCr + "For more information please visit: http://" + ElvaRia.Resources.LocalWebSite + "/support", MsgBoxStyle.Critical, "ElvaRia Publisher")
         End If
-        cn.Close()
-        cn.Dispose()
+        Finally
+            cn.Close()
+            cn.Dispose()
+        End Try
         Return True
     End Function
     ''' <summary>
@@ -218,7 +221,7 @@ Public Class IntegrityChecker
             Dim VideoChapterFileName As String = Path.GetFileNameWithoutExtension(VideoChapterFileFullName)
             Dim splitLine()
             splitLine = Split(VideoChapterFileName, " ")
-            Dim FileIDString As Integer
+            Dim FileIDString As Integer = 0
             Try
                 ' Unlike ResourceFilesCheck, a non-numeric first token leaves FileIDString at 0,
                 ' so the lookup uses ID 0.
@@ -288,6 +291,7 @@ Public Class IntegrityChecker
                     deleteResource.ExecuteNonQuery()
                     deleteResource.Connection.Close()
                 Catch ex As Exception
+                    cn.Close()
                     Return False
                 End Try
             End If
@@ -460,6 +464,7 @@ Public Class IntegrityChecker
                     deleteCat.ExecuteNonQuery()
                     deleteCat.Connection.Close()
                 Catch ex As Exception
+                    cn.Close()
                     Return False
                 End Try
             End If
