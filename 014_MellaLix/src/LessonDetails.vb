@@ -990,6 +990,8 @@ Public Class LessonDetails
                         query = "INSERT INTO CV_Lessons (Name, Owner, DateCreated, IPAddress, Message, [Password], CategoryID, PermissionValue) VALUES ('" & Replace(DataRow("Name").ToString, "'", "''") & "','" & Replace(DataRow("Owner").ToString, "'", "''") & "','" & Date.Today.Day & "/" & Date.Today.Month & "/" & Date.Today.Year & "','','" & Replace(DataRow("Message").ToString, "'", "''") & "','" & Replace(DataRow("Password").ToString, "'", "''") & "', " & categoryID & "," & permissionValue & ");"
                     Catch ex As Exception
                         Console.WriteLine(ex.Message + ex.StackTrace)
+                        ' Closing the connection also closes any reader still open on it.
+                        Myconnectionstring.Close()
                     End Try
 
                 End If
