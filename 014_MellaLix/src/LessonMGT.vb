@@ -1,4 +1,5 @@
 Imports System.Data.OleDb
+Imports System.Collections.Generic
 
 ''' <summary>
 ''' Edits the lesson folder tree. Node kind is read from ImageIndex throughout: 0 root, 1 lesson, 2
@@ -137,6 +138,11 @@ Public Class LessonMGT
             If node.ImageIndex = 0 Or node.ImageIndex = 2 Or node.ImageIndex = 3 Then
                 '' ADD LESSON TO A FOLDER...
                 Dim newLesson As New LessonDetails((CInt(Me.lessonsTreeView.SelectedNode.Tag.ToString())))
+                Dim folderTag As String = node.Tag.ToString()
+                Dim oldLessonTags As New List(Of String)
+                For Each child As TreeNode In node.Nodes
+                    If child.ImageIndex = 1 Then oldLessonTags.Add(child.Tag.ToString())
+                Next
 
                 ' THIS FORM WILL HANDLE THE DATABASE
                 newLesson.ShowDialog()
@@ -144,10 +150,16 @@ Public Class LessonMGT
                 DisplayLessons()
 
                 If newLesson.LessonDetailsChanged = True Then
-                    ' After the rebuild this picks the last child of the root. That is the
-                    ' root-level lesson last by Name, or the last folder when the root holds no
-                    ' lessons.
-                    Me.lessonsTreeView.SelectedNode = Me.lessonsTreeView.Nodes(0).LastNode
+                    ' After the rebuild this picks the lesson in the chosen folder whose tag was
+                    ' not there before the dialog.
+                    Dim folderNode As TreeNode = FindNode(Me.lessonsTreeView.Nodes, folderTag, False)
+                    If Not folderNode Is Nothing Then
+                        For Each child As TreeNode In folderNode.Nodes
+                            If child.ImageIndex = 1 AndAlso Not oldLessonTags.Contains(child.Tag.ToString()) Then
+                                Me.lessonsTreeView.SelectedNode = child
+                            End If
+                        Next
+                    End If
                 End If
             Else
                 MsgBox("Please select a folder to add the new lesson to.", MsgBoxStyle.Exclamation, Me.Text)
@@ -194,8 +206,8 @@ Public Class LessonMGT
                 Dim db As Database = New Database()
                 Dim cn As OleDbConnection = db.GetConnection()
 
-                ' This is the fallback statement. If the permission lookup throws, the empty Catch
-                ' leaves it in place and PermissionValue is not written.
+                ' This is the fallback statement. If the permission lookup throws, the Catch closes
+                ' the connection and leaves it in place, and PermissionValue is not written.
                 Dim sql As String = "INSERT INTO CV_LessonCategories (ParentID, CategoryTitle) VALUES (?, '');"
 
                 ' NEW CODE FOR PERMISSIONS
@@ -254,6 +266,7 @@ Public Class LessonMGT
                     sql = "INSERT INTO CV_LessonCategories (ParentID, CategoryTitle,PermissionValue) VALUES (?, ''," & intPermission & ");"
 
                 Catch ex As Exception
+                    cn.Close()
                 End Try
 
                 Dim myStatement As OleDbCommand
@@ -267,6 +280,11 @@ Public Class LessonMGT
                     myStatement.ExecuteNonQuery()
                 Catch ex As Exception
                     Console.WriteLine(ex.Message & ex.StackTrace)
+                    myStatement.Connection.Close()
+                    cn.Dispose()
+                    newFolder.Remove()
+                    MsgBox("ElvaRia was not able to create the new folder.", MsgBoxStyle.Exclamation, Me.Text)
+                    Exit Sub
                 End Try
 
                 myStatement.Connection.Close()
@@ -315,6 +333,7 @@ Public Class LessonMGT
         Try
             Me.EditLesson()
         Catch ex As Exception
+            MsgBox(ex.Message, MsgBoxStyle.Exclamation, Me.Text)
             Return
         End Try
     End Sub
@@ -343,7 +362,7 @@ Public Class LessonMGT
                 DisplayLessons()
 
                 If ourForm.LessonDetailsChanged = True Then
-                    Me.lessonsTreeView.SelectedNode = selectedNode
+                    Me.lessonsTreeView.SelectedNode = FindNode(Me.lessonsTreeView.Nodes, selectedNode.Tag.ToString(), True)
                 End If
 
                 Me.lessonsTreeView.Focus()
@@ -381,16 +400,22 @@ Public Class LessonMGT
                     ' exists in CV_Lessons.
                     myStatement = New OleDbCommand("DELETE FROM CV_LessonContent WHERE LessonID = ?;", cn)
                     myStatement.Parameters.AddWithValue("?", CInt(Me.lessonsTreeView.SelectedNode.Tag))
-                    myStatement.Connection.Open()
-                    myStatement.ExecuteNonQuery()
-                    myStatement.Connection.Close()
+                    Try
+                        myStatement.Connection.Open()
+                        myStatement.ExecuteNonQuery()
+                        myStatement.Connection.Close()
 
-                    Dim myStatement2 As OleDbCommand
-                    myStatement2 = New OleDbCommand("DELETE FROM CV_Lessons WHERE LessonID = ?;", cn)
-                    myStatement2.Parameters.AddWithValue("?", CInt(Me.lessonsTreeView.SelectedNode.Tag))
-                    myStatement2.Connection.Open()
-                    myStatement2.ExecuteNonQuery()
-                    myStatement2.Connection.Close()
+                        Dim myStatement2 As OleDbCommand
+                        myStatement2 = New OleDbCommand("DELETE FROM CV_Lessons WHERE LessonID = ?;", cn)
+                        myStatement2.Parameters.AddWithValue("?", CInt(Me.lessonsTreeView.SelectedNode.Tag))
+                        myStatement2.Connection.Open()
+                        myStatement2.ExecuteNonQuery()
+                        myStatement2.Connection.Close()
+                    Catch ex As Exception
+                        cn.Close()
+                        MsgBox("ElvaRia was not able to remove this lesson.", MsgBoxStyle.Exclamation, Me.Text)
+                        Exit Sub
+                    End Try
                     cn.Close()
                     ' Each node is removed only after its deletes ran. An exception from either
                     ' leaves the node in the tree.
@@ -770,6 +795,7 @@ Public Class LessonMGT
                                 myStatement.Connection.Open()
                                 Try
                                     myStatement.ExecuteNonQuery()
+                                    moved = True
                                 Catch ex As Exception
                                     MsgBox("ElvaRia was not able to move this lesson.", MsgBoxStyle.Exclamation, Me.Text)
                                     moved = False
@@ -778,7 +804,6 @@ Public Class LessonMGT
                                 cn.Close()
                                 cn.Dispose()
 
-                                moved = True
                             ElseIf (draggedNode.ImageIndex = 1) And (destinationNode.ImageIndex = 0) Then
                                 ' Move a lesson to the root
                                 Dim sqlStatement As String = "UPDATE CV_Lessons SET CategoryID = '0' WHERE LessonID = ?;"
@@ -790,6 +815,7 @@ Public Class LessonMGT
                                 myStatement.Connection.Open()
                                 Try
                                     myStatement.ExecuteNonQuery()
+                                    moved = True
                                 Catch ex As Exception
                                     MsgBox("ElvaRia was not able to move this lesson.", MsgBoxStyle.Exclamation, Me.Text)
                                     moved = False
@@ -798,7 +824,6 @@ Public Class LessonMGT
                                 cn.Close()
                                 cn.Dispose()
 
-                                moved = True
                             ElseIf (draggedNode.ImageIndex = 2) And (destinationNode.ImageIndex = 0) Then
                                 ' Move a category to the root
                                 Dim sqlStatement As String = "UPDATE CV_LessonCategories SET ParentID = '0' WHERE ID = ?;"
@@ -810,6 +835,7 @@ Public Class LessonMGT
                                 myStatement.Connection.Open()
                                 Try
                                     myStatement.ExecuteNonQuery()
+                                    moved = True
                                 Catch ex As Exception
                                     MsgBox("ElvaRia was not able to move this folder to the selected folder.", MsgBoxStyle.Exclamation, Me.Text)
                                     moved = False
@@ -818,7 +844,6 @@ Public Class LessonMGT
                                 cn.Close()
                                 cn.Dispose()
 
-                                moved = True
                             ElseIf (draggedNode.ImageIndex = 2) And (destinationNode.ImageIndex = 2) Then
                                 ' Move a category into a category
                                 Dim sqlStatement As String = "UPDATE CV_LessonCategories SET ParentID = ? WHERE ID = ?;"
@@ -831,6 +856,7 @@ Public Class LessonMGT
                                 myStatement.Connection.Open()
                                 Try
                                     myStatement.ExecuteNonQuery()
+                                    moved = True
                                 Catch ex As Exception
                                     MsgBox("ElvaRia was not able to move this folder to the selected folder.", MsgBoxStyle.Exclamation, Me.Text)
                                     moved = False
@@ -839,7 +865,6 @@ Public Class LessonMGT
                                 cn.Close()
                                 cn.Dispose()
 
-                                moved = True
                             End If
 
                             ' The node is moved in the tree only after the matching UPDATE has
@@ -878,6 +903,15 @@ Public Class LessonMGT
         End If
 
         Return ContainsNode(node1, node2.Parent)
+    End Function
+
+    Private Function FindNode(ByVal nodes As TreeNodeCollection, ByVal tag As String, ByVal isLesson As Boolean) As TreeNode
+        For Each n As TreeNode In nodes
+            If n.Tag.ToString() = tag AndAlso (n.ImageIndex = 1) = isLesson Then Return n
+            Dim found As TreeNode = FindNode(n.Nodes, tag, isLesson)
+            If Not found Is Nothing Then Return found
+        Next
+        Return Nothing
     End Function
 
     Private Sub lessonsTreeView_ItemDrag(ByVal sender As Object, ByVal e As System.Windows.Forms.ItemDragEventArgs) Handles lessonsTreeView.ItemDrag
