@@ -315,7 +315,7 @@ Friend Module LibraryDataSourceUpdateExtension
         Dim tagMapRows As IEnumerable(Of ElvaRiaVideo.CV_TagMapsRow) = From tagMapRow In datasource.RawData.CV_TagMaps _
                                  Where (tagMapRow.VideoID = recordId) _
                                  Select tagMapRow
-        For Each tagMapRow As ElvaRiaVideo.CV_TagMapsRow In tagMapRows
+        For Each tagMapRow As ElvaRiaVideo.CV_TagMapsRow In tagMapRows.ToList()
             tagMapRow.Delete()
         Next
         ' AcceptChanges acts on the whole CV_TagMaps table. Pending edits to any record's tag maps
