@@ -450,7 +450,11 @@ Partial Public Class LibraryMain
 
     Private Sub ExpandTreeViewObject(ByVal tag As Object, ByVal imageIndex As Object)
         libraryTreeView.BeginUpdate()
-        ExpandNode(libraryTreeView.TopNode, tag, imageIndex)
+        For Each rootNode As TreeNode In libraryTreeView.Nodes
+            If ExpandNode(rootNode, tag, imageIndex) Then
+                Exit For
+            End If
+        Next
         libraryTreeView.EndUpdate()
     End Sub
 
