@@ -339,7 +339,7 @@ Partial Public Class LibraryMain
                 Catch ex As System.Threading.ThreadAbortException
                     Throw ex
                 Catch ex As Exception
-
+                    Log.LoggerManager(Of GeneralLogger).RecordMessage(ex, "Unable to create the wireless or home link menu items", "{7B2E4C91-5D3A-4F60-9A1E-2C8B6D0F4E13}")
                 End Try
             End If
         End If
