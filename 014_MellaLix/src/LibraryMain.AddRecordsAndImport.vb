@@ -53,13 +53,17 @@ Partial Public Class LibraryMain
             libraryTreeView.SelectedNode = selectedNode.Parent
 
             Dim recordId = 0
+            Dim result As DialogResult
             Using form As New EditVideoAdvancedForm(selectedNode.Parent.Tag, Me)
                 form.SetEditFormAttributes(editAttribute)
-                form.ShowDialog(Me)
+                result = form.ShowDialog(Me)
                 recordId = form.Ident
             End Using
 
             libraryTreeView.Focus()
+            If result <> DialogResult.OK Then
+                Exit Sub
+            End If
 
             ' The new node's title and package type come from the stored record, not from the
             ' dialog.
