@@ -110,7 +110,7 @@ Partial Public Class LibraryMain
             Dim d As New FinishFileCopyDelegate(AddressOf Me.FinishFileCopyAsync)
             ' FinishFileCopyAsync adds the new node under the selected node, so the import's
             ' parent node is selected first.
-            Me.libraryTreeView.SelectedNode = e.ParentNode
+            Me.libraryTreeView.Invoke(New MethodInvoker(Sub() Me.libraryTreeView.SelectedNode = e.ParentNode))
             ' FinishFileCopyAsync touches the tree and the form, so it runs through Invoke on the
             ' thread that owns the tree view.
             Me.libraryTreeView.Invoke(d)
@@ -207,7 +207,7 @@ Partial Public Class LibraryMain
 
         Dim selectedNode = libraryTreeView.SelectedNode
 
-        If TypeOf (selectedNode.Tag) Is IFolder OrElse selectedNode.Tag Is RootFolder.Instance Then
+        If selectedNode Is Nothing OrElse TypeOf (selectedNode.Tag) Is IFolder OrElse selectedNode.Tag Is RootFolder.Instance Then
             Return
         End If
 
