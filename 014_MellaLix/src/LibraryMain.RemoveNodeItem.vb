@@ -74,7 +74,7 @@ Partial Public Class LibraryMain
 
     ' Icons 1 and 8 mark category folders. The top node is never deleted here, even with a
     ' folder icon; it falls through to the final Else, which only selects it again.
-    If (createNode.ImageIndex = 1 OrElse createNode.ImageIndex = 8) AndAlso createNode IsNot libraryTreeView.TopNode Then
+    If (createNode.ImageIndex = 1 OrElse createNode.ImageIndex = 8) AndAlso createNode IsNot libraryTreeView.Nodes(0) Then
       ' User wants to delete a Category Folder
       If createNode.GetNodeCount(True) = 0 Then
         Dim objConnection As OleDb.OleDbConnection = Nothing
@@ -686,10 +686,12 @@ Partial Public Class LibraryMain
           objConnection.Dispose()
           objConnection = Nothing
         Catch ex As Exception
+          MsgBox("ElvaRia Publisher could not delete file, Error : " & ex.Message, MsgBoxStyle.Exclamation, Me.Text)
         End Try
 
         ' A separate connection is made so the deletes run even when the file pass failed before
         ' its connection was set up.
+        Dim objDeleteConnection As OleDb.OleDbConnection = Nothing
         Try
           Dim strDeleteSQL, strDeleteSQLResources, strDeleteSQLChapters As String
           strDeleteSQL = "DELETE FROM CV_Videos WHERE ID = " & CInt(createNode.Tag) & ";"
@@ -697,6 +699,7 @@ Partial Public Class LibraryMain
           strDeleteSQLChapters = "DELETE FROM CV_AudioChapters WHERE AudioID = " & CInt(createNode.Tag) & ";"
           Dim dbObject As New Database
           Dim objConnection As OleDb.OleDbConnection = dbObject.GetConnection
+          objDeleteConnection = objConnection
           Dim objCommand As New OleDb.OleDbCommand(strDeleteSQL, objConnection)
 
           ' Each delete opens and closes the shared connection itself, because ExecuteNonQuery
@@ -721,6 +724,10 @@ Partial Public Class LibraryMain
           createNode.Remove()
         Catch ex As Exception
           MsgBox("ElvaRia Publisher could not delete audio object from database, Error : " & ex.Message, MsgBoxStyle.Exclamation, Me.Text)
+        Finally
+          If objDeleteConnection IsNot Nothing Then
+            objDeleteConnection.Close()
+          End If
         End Try
       End If
     ElseIf createNode.ImageIndex = 4 Then
@@ -789,6 +796,7 @@ Partial Public Class LibraryMain
           MsgBox("ElvaRia Publisher could not delete file, Error : " & ex.Message, MsgBoxStyle.Exclamation, Me.Text)
         End Try
 
+        Dim objDeleteConnection As OleDb.OleDbConnection = Nothing
         Try
           Dim strDeleteSQL, strDeleteSQLResources, strDeleteSQLChapters As String
           strDeleteSQL = "DELETE FROM CV_Videos WHERE ID = " & CInt(createNode.Tag) & ";"
@@ -796,6 +804,7 @@ Partial Public Class LibraryMain
           strDeleteSQLChapters = "DELETE FROM CV_ImageFiles WHERE ImageID = " & CInt(createNode.Tag) & ";"
           Dim dbObject As New Database
           Dim objConnection As OleDb.OleDbConnection = dbObject.GetConnection
+          objDeleteConnection = objConnection
           Dim objCommand As New OleDb.OleDbCommand(strDeleteSQL, objConnection)
 
           objCommand.Connection.Open()
@@ -817,6 +826,10 @@ Partial Public Class LibraryMain
           createNode.Remove()
         Catch ex As Exception
           MsgBox("ElvaRia Publisher could not delete file, Error : " & ex.Message, MsgBoxStyle.Exclamation, Me.Text)
+        Finally
+          If objDeleteConnection IsNot Nothing Then
+            objDeleteConnection.Close()
+          End If
         End Try
       End If
     ElseIf createNode.ImageIndex = 5 Then
@@ -880,8 +893,10 @@ Partial Public Class LibraryMain
           objConnection.Dispose()
           objConnection = Nothing
         Catch ex As Exception
+          MsgBox("ElvaRia Publisher could not delete file, Error : " & ex.Message, MsgBoxStyle.Exclamation, Me.Text)
         End Try
 
+        Dim objDeleteConnection As OleDb.OleDbConnection = Nothing
         Try
           Dim strDeleteSQL, strDeleteSQLResources, strDeleteSQLChapters As String
           strDeleteSQL = "DELETE FROM CV_Videos WHERE ID = " & CInt(createNode.Tag) & ";"
@@ -889,6 +904,7 @@ Partial Public Class LibraryMain
           strDeleteSQLChapters = "DELETE FROM CV_LearningObjectFiles WHERE LearningObjectID = " & CInt(createNode.Tag) & ";"
           Dim dbObject As New Database
           Dim objConnection As OleDb.OleDbConnection = dbObject.GetConnection
+          objDeleteConnection = objConnection
           Dim objCommand As New OleDb.OleDbCommand(strDeleteSQL, objConnection)
           objCommand.Connection.Open()
           objCommand.ExecuteNonQuery()
@@ -909,6 +925,10 @@ Partial Public Class LibraryMain
           createNode.Remove()
         Catch ex As Exception
           MsgBox("ElvaRia Publisher could not delete file, Error : " & ex.Message, MsgBoxStyle.Exclamation, Me.Text)
+        Finally
+          If objDeleteConnection IsNot Nothing Then
+            objDeleteConnection.Close()
+          End If
         End Try
       End If
     ElseIf createNode.ImageIndex = 6 Then
@@ -991,9 +1011,11 @@ Partial Public Class LibraryMain
           objConnection.Dispose()
           objConnection = Nothing
         Catch ex As Exception
+          MsgBox("ElvaRia Publisher could not delete file, Error : " & ex.Message, MsgBoxStyle.Exclamation, Me.Text)
         End Try
 
-        ' Failures in these deletes are not reported. The node then stays in the tree.
+        ' Failures in these deletes are reported. The node then stays in the tree.
+        Dim objDeleteConnection As OleDb.OleDbConnection = Nothing
         Try
           Dim strDeleteSQL, strDeleteSQLResources, strDeleteSQLChapters As String
           strDeleteSQL = "DELETE FROM CV_Videos WHERE ID = " & CInt(createNode.Tag) & ";"
@@ -1001,6 +1023,7 @@ Partial Public Class LibraryMain
           strDeleteSQLChapters = "DELETE FROM CV_PodcastEpisodes WHERE VideoID = " & CInt(createNode.Tag) & ";"
           Dim dbObject As New Database
           Dim objConnection As OleDb.OleDbConnection = dbObject.GetConnection
+          objDeleteConnection = objConnection
           Dim objCommand As New OleDb.OleDbCommand(strDeleteSQL, objConnection)
           objCommand.Connection.Open()
           objCommand.ExecuteNonQuery()
@@ -1020,7 +1043,11 @@ Partial Public Class LibraryMain
           objCommand3.Dispose()
           createNode.Remove()
         Catch ex As Exception
-
+          MsgBox("ElvaRia Publisher could not delete file, Error : " & ex.Message, MsgBoxStyle.Exclamation, Me.Text)
+        Finally
+          If objDeleteConnection IsNot Nothing Then
+            objDeleteConnection.Close()
+          End If
         End Try
       End If
     Else
