@@ -129,8 +129,11 @@ Partial Public Class LibraryMain
             cmdRemoveResources.ExecuteNonQuery()
             cmdRemoveResources.Connection.Close()
             cmdRemoveResources.Dispose()
+            RemoveLearningObjectByID = True
         Catch ex As Exception
             MsgBox("ElvaRia Publisher could not delete file, Error : " + ex.Message, MsgBoxStyle.Exclamation, Me.Text)
+        Finally
+            cn.Close()
         End Try
 
         ' Failures here are swallowed, so the database and file removal above still count even if
@@ -206,8 +209,11 @@ Partial Public Class LibraryMain
             cmdRemoveDataResource.ExecuteNonQuery()
             cmdRemoveDataResource.Connection.Close()
             cmdRemoveDataResource.Dispose()
+            RemovePodcastByID = True
         Catch ex As Exception
             MsgBox("ElvaRia Publisher could not delete file, Error : " + ex.Message, MsgBoxStyle.Exclamation, Me.Text)
+        Finally
+            cn.Close()
         End Try
 
         Try
