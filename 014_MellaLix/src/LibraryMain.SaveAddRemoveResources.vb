@@ -22,12 +22,12 @@ Partial Public Class LibraryMain
         ' C:\Lib\pack\res\a.pdf.
         If TypeOf _browsingObject Is ElvaRia.Components.CommonFolder.CLK Then
             Dim clkObject As ElvaRia.Components.CommonFolder.CLK = _browsingObject
-            ' For CLK entries the Tag holds the CLKFileItem itself; for library records it holds
-            ' the integer resource ID read in the Else branch.
-            Dim fileItem As ElvaRia.Components.CommonFolder.CLKFileItem = audioResourcesListView.SelectedItems(0).Tag
-            strFullPath = System.IO.Path.Combine(System.IO.Path.GetDirectoryName(clkObject.BaseUrl), fileItem.Path)
             Dim SaveFile As SaveFileDialog = Nothing
             Try
+                ' For CLK entries the Tag holds the CLKFileItem itself; for library records it holds
+                ' the integer resource ID read in the Else branch.
+                Dim fileItem As ElvaRia.Components.CommonFolder.CLKFileItem = audioResourcesListView.SelectedItems(0).Tag
+                strFullPath = System.IO.Path.Combine(System.IO.Path.GetDirectoryName(clkObject.BaseUrl), fileItem.Path)
                 Dim file_type As String = DetermineFileType(System.IO.Path.GetExtension(strFullPath))
                 ' An unknown type gets an empty label, so the filter reads " (.mp3)|*.mp3|All
                 ' Files (*.*)|*.*" rather than showing "Unknown File Type".
@@ -106,8 +106,8 @@ Partial Public Class LibraryMain
 
     ''' <summary>
     ''' Looks up one CV_Resources row by ID, asks where to save, and copies the stored file there.
-    ''' Failures in the dialog and copy steps are shown to the user, while anything earlier is only
-    ''' logged.
+    ''' Failures in the dialog and copy steps are shown to the user, while anything earlier is
+    ''' logged and then shown.
     ''' </summary>
     Private Sub SaveResource(ByVal ResourceID As Integer)
         Dim strQuery, strFullpath As String
@@ -130,8 +130,7 @@ Partial Public Class LibraryMain
 
             Dim resourceTable As DataTable = resourceSet.Tables("Resources")
             Dim resourceRow As DataRow
-            ' If no row matches, Item(0) throws and the outer Catch only logs it, so the user sees
-            ' no message.
+            ' If no row matches, Item(0) throws and the outer Catch logs it and shows a message.
             resourceRow = resourceTable.Rows.Item(0)
 
             Dim SaveFile As SaveFileDialog = Nothing
@@ -181,6 +180,7 @@ Partial Public Class LibraryMain
 
         Catch ex As Exception
             Log.LoggerManager(Of GeneralLogger).RecordMessage(ex, Nothing, "{5FFF1761-5750-4C2E-86B2-50B997CC0555}")
+            MsgBox(String.Format("ElvaRia Publisher encountered an error to save resource.{0}{1}Error: {2}", vbCrLf, vbCrLf, ex.Message), MsgBoxStyle.Exclamation, Text)
         Finally
             If (dbConnection IsNot Nothing) Then dbConnection.Close()
         End Try
@@ -307,9 +307,10 @@ Partial Public Class LibraryMain
                     resourceId = clkFile
                     resourceExt = System.IO.Path.GetExtension(System.IO.Path.Combine(System.IO.Path.GetDirectoryName(CType(libraryTreeView.SelectedNode.Tag, ElvaRia.Components.CommonFolder.CLK).BaseUrl), clkFile.Path))
                 Else
-                    ' AddVideoResource logs and returns Nothing on failure. The cast then yields
-                    ' Nothing, and reading Title throws into the -1520 message below.
+                    ' AddVideoResource logs and returns Nothing on failure. That case is reported
+                    ' through the -1520 message below.
                     Dim attachedFile = CType(AddVideoResource(openresource.FileName), ClkPackage.AttachedFile)
+                    If attachedFile Is Nothing Then Throw New InvalidOperationException("The selected file could not be added to the library record.")
                     strTitle = attachedFile.Title
                     resourceId = attachedFile.ID
                     resourceExt = attachedFile.Extension
@@ -408,8 +409,8 @@ Partial Public Class LibraryMain
             Dim resourceSize As Long = resourceFileInfo.Length
             Dim permissionValue = clkPkg.PermissionValue
             Dim resourceChecksum = calculator.MD5CalcFile(resourceFileInfo.FullName)
-            ' The database row is written before the file copy. If the copy below fails, the
-            ' method returns with that row in place and no list item added.
+            ' The database row is written before the file copy. If the copy below fails, that
+            ' row is removed again and the method returns with no list item added.
             Dim newResourceId As Integer = datasource.AddResource(libraryRecId, nextOrder, resourceTitle, resourceExt, resourceSize, permissionValue, resourceChecksum)
             nextOrder += 1
             Dim destFolder = System.IO.Path.Combine(DataPath, "Resources\")
@@ -425,6 +426,7 @@ Partial Public Class LibraryMain
                 File.SetAttributes(destFullPath, System.IO.FileAttributes.Normal)
             Catch ex As Exception
                 MsgBox(String.Format("There was an error whilst copying the selected resource to ElvaRia Publisher. Error: -1521{0}" & vbCrLf & "{1}", vbCr, CvUiUtil.GetIOExcpetionDesription(resourceFileInfo.FullName, destFullPath, ex, "video")), MsgBoxStyle.Exclamation, Me.Text)
+                datasource.RemoveResource(newResourceId)
                 Return
             End Try
             Dim resourceItem = AddResourceToListView(targetListView, newResourceId, resourceTitle, resourceExt)
