@@ -116,7 +116,7 @@ Partial Public Class LibraryMain
                 Try
                     datasource.UpdateVideoChapterTitle(chapterIdInVideoDB, label)
                 Catch ex As Exception
-
+                    e.CancelEdit = True
                 End Try
             End If
         End If
@@ -147,7 +147,7 @@ Partial Public Class LibraryMain
                 Try
                     datasource.UpdateAudioChapterTitle(chapterIdInAudioDB, label)
                 Catch ex As Exception
-
+                    e.CancelEdit = True
                 End Try
             End If
         End If
@@ -168,7 +168,7 @@ Partial Public Class LibraryMain
             Try
                 datasource.UpdateImageFileTitle(imageFileId, label)
             Catch ex As Exception
-
+                e.CancelEdit = True
             End Try
         End If
     End Sub
