@@ -82,7 +82,7 @@ Partial Public Class LibraryMain
                      Dim clk As CLK = CType(datasource.Tag, CLK)
                      Dim hitFlag As Boolean = False
                      For Each ch As CLKChapter In clk.Chapters
-                        If ch.Path = ch.Path Then
+                        If ch.Path = workingChapter.Path Then
                            hitFlag = True
                            Exit For
                         End If
@@ -225,9 +225,13 @@ ByVal datasource As ILibraryDataSource) As PodcastEpisode
 
             'detail exception on file access
          Catch ex As UnauthorizedAccessException
-            ' Access errors are only logged and execution carries on, so the player is still
-            ' pointed at the temp path.
+            ' Access errors are logged and reported, and the player is not pointed at the temp
+            ' path.
             Log.LoggerManager(Of GeneralLogger).RecordMessage(ex, Nothing, "{A1BF44AD-ABF2-4FDB-AFE7-4F40BAC1C5A2}")
+            MsgBox(String.Format("ElvaRia Publisher cannot access the audio file.{0}" & vbCrLf & _
+                                 "Error: {1}{2}{3}" & _
+                                 "Please contact your system administrator.", Chr(13), ex.Message, Chr(13), Chr(13)), MsgBoxStyle.Critical, Me.Text)
+            Exit Sub
          Catch ex As Exception
             MsgBox(String.Format("An error has occurred whilst trying to transfer data" & _
                                  " to the temporary directory. Error: -1080{0}" & vbCrLf & _
@@ -281,11 +285,11 @@ ByVal datasource As ILibraryDataSource) As PodcastEpisode
 
          ' Chapter paths are relative to the folder of the CLK's BaseUrl. For example,
          ' "D:\Lib\pack\main.clk" with "audio\c1.wma" gives "D:\Lib\pack\audio\c1.wma", copied to
-         ' "%TEMP%\ElvaRia\c1.wma".
+         ' a file in "%TEMP%\ElvaRia\" whose name ends in "c1.wma".
          audioFilePath = Path.Combine(Path.GetDirectoryName(workingCLK.BaseUrl), workingChapter.Path)
-         ' The temp name uses only the file name, so chapters with the same file name in different
-         ' CLKs share one temp file.
-         tempAudioPath = String.Format("{0}ElvaRia\{1}", Path.GetTempPath, Path.GetFileName(audioFilePath))
+         ' The temp name is prefixed with a hash of the full source path, so chapters with the
+         ' same file name in different CLKs use separate temp files.
+         tempAudioPath = String.Format("{0}ElvaRia\{1}_{2}", Path.GetTempPath, audioFilePath.GetHashCode().ToString("X8"), Path.GetFileName(audioFilePath))
          Try
             If Not File.Exists(tempAudioPath) Then
                File.Copy(audioFilePath, tempAudioPath)
@@ -295,6 +299,10 @@ ByVal datasource As ILibraryDataSource) As PodcastEpisode
             'detail exception on file access
          Catch ex As UnauthorizedAccessException
             Log.LoggerManager(Of GeneralLogger).RecordMessage(ex, Nothing, "{7A5186FE-3E70-4DD4-8DC4-23E6A881FE59}")
+            MsgBox(String.Format("ElvaRia Publisher cannot access the audio chapter file.{0}" & vbCrLf & _
+                                 "Error: {1}{2}{3}" & _
+                                 "Please contact your system administrator.", Chr(13), ex.Message, Chr(13), Chr(13)), MsgBoxStyle.Critical, Me.Text)
+            Exit Sub
          Catch ex As Exception
             MsgBox(String.Format("An error has occurred whilst transferring data to the" & _
                                  " temporary directory. Error: -1080{0}" & vbCrLf & _
@@ -331,10 +339,14 @@ ByVal datasource As ILibraryDataSource) As PodcastEpisode
          oledbcmd.CommandTimeout = 30
          Dim da As OleDbDataAdapter = New OleDbDataAdapter With {.SelectCommand = oledbcmd}
          Dim ds As DataSet = New DataSet
-         da.Fill(ds, "Videos")
-         Dim dr As DataRow = ds.Tables("Videos").Rows(0)
-         ds.Dispose() : da.Dispose() : oledbcmd.Connection.Close()
-         cn.Close()
+         Dim dr As DataRow = Nothing
+         Try
+            da.Fill(ds, "Videos")
+            dr = ds.Tables("Videos").Rows(0)
+         Finally
+            ds.Dispose() : da.Dispose() : oledbcmd.Connection.Close()
+            cn.Close()
+         End Try
 
          result = New Audio With { _
            .ID = audioID, _
@@ -449,9 +461,13 @@ ByVal datasource As ILibraryDataSource) As PodcastEpisode
          oledbcmd.CommandTimeout = 30
          Dim da As OleDbDataAdapter = New OleDbDataAdapter With {.SelectCommand = oledbcmd}
          Dim ds As DataSet = New DataSet
-         da.Fill(ds, "Images")
-         Dim dr As DataRow = ds.Tables("Images").Rows(0)
-         ds.Dispose() : da.Dispose() : oledbcmd.Connection.Close() : cn.Close()
+         Dim dr As DataRow = Nothing
+         Try
+            da.Fill(ds, "Images")
+            dr = ds.Tables("Images").Rows(0)
+         Finally
+            ds.Dispose() : da.Dispose() : oledbcmd.Connection.Close() : cn.Close()
+         End Try
          result = New Image With { _
                   .ID = CInt(dr("ID")), _
                   .Extension = CStr(dr("FileExtension")), _
