@@ -195,7 +195,9 @@ Partial Public Class LibraryMain
                         End If
                         ' The thumbnail is 50 pixels high with the width kept in proportion,
                         ' e.g. an 800x600 image gives 67x50.
-                        objBackupImg.GetThumbnailImage(50 * objBackupImg.Width / objBackupImg.Height, 50, Nothing, Nothing).Save(strSrcName)
+                        Using objThumbImg As Image = objBackupImg.GetThumbnailImage(50 * objBackupImg.Width / objBackupImg.Height, 50, Nothing, Nothing)
+                            objThumbImg.Save(strSrcName)
+                        End Using
                     Catch ex As Exception
                         '// Incompatible image format (eg. .ico) or file corrupted.
                     End Try
@@ -270,6 +272,8 @@ Partial Public Class LibraryMain
     ''' text must parse as an integer, or CInt throws into the handler at the end.
     ''' </summary>
     Public Sub AddTheseChapters(ByVal chapterFileNames() As String, ByVal removeFiles As Boolean)
+        Dim connectionObject As OleDbConnection = Nothing
+        Dim progressForm As VideoProgressBar = Nothing
         Try
             'Make sure form is on top
             Me.Focus()
@@ -277,7 +281,7 @@ Partial Public Class LibraryMain
             Dim elvaRiaDB As New Database
 
             ' acquire connection object
-            Dim connectionObject As OleDbConnection = elvaRiaDB.GetConnection
+            connectionObject = elvaRiaDB.GetConnection
 
             ' create command to extract current number
             Me.Cursor = Cursors.WaitCursor
@@ -290,7 +294,7 @@ Partial Public Class LibraryMain
             Dim intChapterNo As Integer = 0
 
             ' Progress starts at file 1 and is advanced at the top of each pass.
-            Dim progressForm As VideoProgressBar = New VideoProgressBar(chapterFileNames.Length, intChapterNo + 1)
+            progressForm = New VideoProgressBar(chapterFileNames.Length, intChapterNo + 1)
             progressForm.Show()
             progressForm.Refresh()
             progressForm.TopMost = True
@@ -473,6 +477,10 @@ Partial Public Class LibraryMain
         Catch ex As Exception
             MsgBox(String.Format("An error has occurred whilst adding a chapter to ElvaRia. Error: -1510{0}" & vbCrLf & "Error: {1}{2}" & vbCrLf & "Please restart ElvaRia Publisher and try again.{3}{4}" & vbCrLf & "For more information please visit {5}", _
                 vbCr, ex.Message, vbCr, vbCr, vbCr, ElvaRia.Resources.HelpSupport), MsgBoxStyle.Critical, Me.Text)
+        Finally
+            If progressForm IsNot Nothing Then progressForm.Close()
+            If connectionObject IsNot Nothing Then connectionObject.Dispose()
+            Me.Cursor = Cursors.Default
         End Try
     End Sub
 
