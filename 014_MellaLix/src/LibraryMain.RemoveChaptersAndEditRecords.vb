@@ -141,11 +141,12 @@ Partial Public Class LibraryMain
                         sqlCommand.Parameters.AddWithValue("@ContentID", CInt(item.Tag))
                         sqlCommand.Connection.Open()
 
-                        ' Errors here are ignored, so a chapter can leave the list while its
-                        ' lesson links remain.
+                        ' A failed delete here only shows a message, so a chapter can leave the
+                        ' list while its lesson links remain.
                         Try
                             sqlCommand.ExecuteNonQuery()
                         Catch ex As Exception
+                            MsgBox(String.Format("The lesson links for this video chapter could not be removed from ElvaRia.{0}" & vbCrLf & "Error: {1}", ControlChars.Cr, ex.Message), MsgBoxStyle.Exclamation, Text)
 
                         End Try
 
@@ -288,6 +289,7 @@ Partial Public Class LibraryMain
                             Try
                                 sqlCommand.ExecuteNonQuery()
                             Catch ex As Exception
+                                MsgBox(String.Format("The lesson links for this audio chapter could not be removed from ElvaRia.{0}" & vbCrLf & "Error: {1}", ControlChars.Cr, ex.Message), MsgBoxStyle.Exclamation, Text)
 
                             End Try
 
