@@ -625,7 +625,7 @@ Partial Public Class LibraryMain
         ' nothing.
         If System.IO.File.Exists(pathToManager) Then
             'The required Media Publisher Manager file exists
-            If txtSelectedRecordId.Text <> "" And Me.libraryTreeView.SelectedNode.ImageIndex = 0 Then
+            If txtSelectedRecordId.Text <> "" AndAlso Me.libraryTreeView.SelectedNode IsNot Nothing AndAlso Me.libraryTreeView.SelectedNode.ImageIndex = 0 Then
                 'The user must have selected an item
                 Try
                     ' The record id is passed as the only command-line argument.
