@@ -59,6 +59,7 @@ Partial Public Class LibraryMain
                     ' rename.
                     RefreshTreeNode(CInt(txtSelectedRecordId.Text), editAdvancedForm.Title, libraryTreeView.SelectedNode, 6)
                 End If
+                editAdvancedForm.Dispose()
             End If
             ' This runs on every click, including when no dialog opened.
             libraryTreeView.Focus()
@@ -94,6 +95,7 @@ Partial Public Class LibraryMain
                     RefreshImageDetails(id, directSource)
                     RefreshTreeNode(CInt(txtSelectedRecordId.Text), editAdvancedForm.Title, libraryTreeView.SelectedNode, 4)
                 End If
+                editAdvancedForm.Dispose()
             End If
             libraryTreeView.Focus()
         Catch ex As Exception
@@ -116,6 +118,7 @@ Partial Public Class LibraryMain
                     RefreshLearningObjectDetails(id, directSource)
                     RefreshTreeNode(CInt(txtSelectedRecordId.Text), editAdvancedForm.Title, libraryTreeView.SelectedNode, 5)
                 End If
+                editAdvancedForm.Dispose()
             End If
             libraryTreeView.Focus()
         Catch ex As Exception
@@ -216,8 +219,11 @@ Partial Public Class LibraryMain
             'Run the query to add the new category code into the Categories table...
             Dim cmdGroupCode As OleDbCommand = New OleDbCommand(strSQL, cnDatabase)
             cmdGroupCode.Connection.Open()
-            cmdGroupCode.ExecuteNonQuery()
-            cmdGroupCode.Connection.Close()
+            Try
+                cmdGroupCode.ExecuteNonQuery()
+            Finally
+                cmdGroupCode.Connection.Close()
+            End Try
 
             'Return the newly created category's CategoryID...
             strSQL = "SELECT * FROM CV_Categories WHERE CategoryTitle = '" & parentCategoryName & "' ORDER BY ID DESC;"
@@ -258,9 +264,9 @@ Partial Public Class LibraryMain
                     ' If the field is already set when a file is reached, that file is skipped
                     ' without a message.
                     If packageImporterAsync Is Nothing Then
-                        ' The extension test is case-sensitive, so a file ending in ".CLK"
-                        ' takes the rejection branch.
-                        If System.IO.Path.GetExtension(strSourceFilePath) = ".clk" Then
+                        ' The extension test ignores case, so a file ending in ".CLK" is
+                        ' accepted as well.
+                        If String.Equals(System.IO.Path.GetExtension(strSourceFilePath), ".clk", StringComparison.OrdinalIgnoreCase) Then
                             ' The paths were already taken into sourceFiles, so disposing the
                             ' dialog inside the loop leaves the remaining paths available.
                             ofd.Dispose()
@@ -277,6 +283,7 @@ Partial Public Class LibraryMain
                                 ' moves on to the next file.
                                 If Not packageImporterAsync.ValidateElvaRiaPackage(strSourceFilePath) Then
                                     packageImporterAsync = Nothing
+                                    Me.Cursor = Cursors.Default
                                     Exit Sub
                                 End If
                             Catch ex As ArgumentException
@@ -562,7 +569,7 @@ Partial Public Class LibraryMain
                 End If
             End If
         Catch ex As Exception
-            'do nothing
+            LoggerManager(Of GeneralLogger).RecordMessage(ex, "Error occurs while opening HD Plus link manager.", "{3B7E5C21-9A44-4F0D-8E61-2C5D7A90B1F3}")
         End Try
     End Sub
 
@@ -604,7 +611,7 @@ Partial Public Class LibraryMain
             wirelessLinkForm.MediaID = Convert.ToInt32(selectedNode.Tag)
             Me.ShowChildForm(wirelessLinkForm, False)
         Catch ex As Exception
-            'do nothing
+            LoggerManager(Of GeneralLogger).RecordMessage(ex, "Error occurs while displaying wireless link.", "{6D2F8A14-0C57-4E9B-B3A2-71E4F5C8D096}")
         End Try
     End Sub
 
@@ -626,7 +633,7 @@ Partial Public Class LibraryMain
         Catch aThreadEx As Threading.ThreadAbortException
             Throw aThreadEx
         Catch ex As Exception
-            'do nothing
+            LoggerManager(Of GeneralLogger).RecordMessage(ex, "Error occurs while opening wireless link manager.", "{A41C9E73-5B28-4D6F-9F05-E38B2D7C6A15}")
         End Try
     End Sub
 
