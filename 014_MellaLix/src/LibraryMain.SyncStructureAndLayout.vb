@@ -130,11 +130,13 @@ Partial Public Class LibraryMain
                 dataSource.LoadRecordContent(videoID, ObjectType.Video)
                 ' Refresh Video Details
                 RefreshVideoDetails(videoID, dataSource)
-                foldermenu.MenuItems.Add(New MenuItem("-"))
-                menuExtractObject = New MenuItem
-                menuExtractObject.Text = "&Extract Video from ElvaRia"
-                foldermenu.MenuItems.Add(menuExtractObject)
-                AddHandler menuExtractObject.Click, AddressOf ExtractVideoFromLibraryServer
+                If menuExtractObject Is Nothing OrElse Not foldermenu.MenuItems.Contains(menuExtractObject) Then
+                    foldermenu.MenuItems.Add(New MenuItem("-"))
+                    menuExtractObject = New MenuItem
+                    menuExtractObject.Text = "&Extract Video from ElvaRia"
+                    foldermenu.MenuItems.Add(menuExtractObject)
+                    AddHandler menuExtractObject.Click, AddressOf ExtractVideoFromLibraryServer
+                End If
             ElseIf selectedTreeNode.ImageIndex = ClbTvItemType.Audio Then
                 Dim audioID As Integer = CType(selectedTreeNode.Tag, Integer)
                 dataSource.LoadRecordContent(audioID, ObjectType.Audio)
@@ -181,9 +183,9 @@ Partial Public Class LibraryMain
         ' The subfolders are all under the current user's temp path. The root is deleted with
         ' False and the two subfolders with True.
         Dim temp_path As String = Path.GetTempPath()
-        FenviNor.CvTempFileController.DeleteDirectory(Path.Combine(temp_path, "ElvaRia\"), False, Nothing)
         FenviNor.CvTempFileController.DeleteDirectory(Path.Combine(temp_path, "ElvaRia\Files\"), True, Nothing)
         FenviNor.CvTempFileController.DeleteDirectory(Path.Combine(temp_path, "ElvaRia\LearningObjects\"), True, Nothing)
+        FenviNor.CvTempFileController.DeleteDirectory(Path.Combine(temp_path, "ElvaRia\"), False, Nothing)
     End Sub
 
 #End Region
