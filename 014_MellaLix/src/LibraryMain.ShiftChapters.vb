@@ -56,7 +56,7 @@ Partial Public Class LibraryMain
 
             ' For a CLK, the list and database steps below are skipped and the selected tree
             ' node's Tag is passed on instead. If no node is selected this throws, and the Catch
-            ' below only logs it.
+            ' below logs it and tells the user.
             If TypeOf (Me._browsingObject) Is CLK Then
                 Me.ShiftCLKChapterUp(DirectCast(Me.libraryTreeView.SelectedNode.Tag, CLK))
 
@@ -178,9 +178,12 @@ Partial Public Class LibraryMain
 
             Exit Sub
         Catch ex As Exception
-            ' Any failure in this handler is logged with its own identifier and otherwise
-            ' swallowed, and the user sees no message. Each handler passes a different identifier.
+            ' Any failure in this handler is logged with its own identifier, and the user is
+            ' told the move did not complete. Each handler passes a different identifier.
             Log.LoggerManager(Of GeneralLogger).RecordMessage(ex, Nothing, "{021B0640-35D3-48D8-BA5B-9E354423083F}")
+            MsgBox("The chapter order could not be changed." _
+                 & ControlChars.CrLf & ControlChars.CrLf _
+                 & "Please check the chapter list before trying again.", MsgBoxStyle.Exclamation, "ElvaRia")
 
             Exit Sub
         Finally
