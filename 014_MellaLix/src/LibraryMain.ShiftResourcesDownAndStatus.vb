@@ -100,18 +100,26 @@ Partial Public Class LibraryMain
                 Dim cmdSetPushToResourceOrder As New OleDbCommand(sqlSetPushToResourceOrder, Conn)
                 cmdSetPushToResourceOrder.Parameters.AddWithValue("@ResourceOrder", newResourceOrder)
                 cmdSetPushToResourceOrder.Parameters.AddWithValue("@ID", PushToResourceRecordID)
-                ' Each update opens and closes the shared connection on its own. The two writes
-                ' therefore run as separate statements with no common transaction.
+                ' Both updates run on the shared connection inside one transaction, so either both
+                ' orders are written or neither is.
                 cmdSetPushToResourceOrder.Connection.Open()
-                cmdSetPushToResourceOrder.ExecuteNonQuery()
-                cmdSetPushToResourceOrder.Connection.Close()
+                Dim trnResourceOrder As OleDbTransaction = Conn.BeginTransaction()
+                Try
+                    cmdSetPushToResourceOrder.Transaction = trnResourceOrder
+                    cmdSetPushToResourceOrder.ExecuteNonQuery()
 
-                Dim cmdSetSelectedResourceOrder As New OleDbCommand(sqlSetSelectedResourceOrder, Conn)
-                cmdSetSelectedResourceOrder.Parameters.AddWithValue("@ResourceOrder", newResourceOrder + 1)
-                cmdSetSelectedResourceOrder.Parameters.AddWithValue("@ID", SelectedResourceRecordID)
-                cmdSetSelectedResourceOrder.Connection.Open()
-                cmdSetSelectedResourceOrder.ExecuteNonQuery()
-                cmdSetSelectedResourceOrder.Connection.Close()
+                    Dim cmdSetSelectedResourceOrder As New OleDbCommand(sqlSetSelectedResourceOrder, Conn)
+                    cmdSetSelectedResourceOrder.Parameters.AddWithValue("@ResourceOrder", newResourceOrder + 1)
+                    cmdSetSelectedResourceOrder.Parameters.AddWithValue("@ID", SelectedResourceRecordID)
+                    cmdSetSelectedResourceOrder.Transaction = trnResourceOrder
+                    cmdSetSelectedResourceOrder.ExecuteNonQuery()
+                    trnResourceOrder.Commit()
+                Catch
+                    trnResourceOrder.Rollback()
+                    Throw
+                Finally
+                    Conn.Close()
+                End Try
 
                 Conn.Close()
                 Conn = Nothing
@@ -206,15 +214,23 @@ Partial Public Class LibraryMain
             cmdSetPushToResourceOrder.Parameters.AddWithValue("@ResourceOrder", newResourceOrder)
             cmdSetPushToResourceOrder.Parameters.AddWithValue("@ID", PushToResourceRecordID)
             cmdSetPushToResourceOrder.Connection.Open()
-            cmdSetPushToResourceOrder.ExecuteNonQuery()
-            cmdSetPushToResourceOrder.Connection.Close()
+            Dim trnResourceOrder As OleDbTransaction = Conn.BeginTransaction()
+            Try
+                cmdSetPushToResourceOrder.Transaction = trnResourceOrder
+                cmdSetPushToResourceOrder.ExecuteNonQuery()
 
-            Dim cmdSetSelectedResourceOrder As New OleDbCommand(sqlSetSelectedResourceOrder, Conn)
-            cmdSetSelectedResourceOrder.Parameters.AddWithValue("@ResourceOrder", newResourceOrder + 1)
-            cmdSetSelectedResourceOrder.Parameters.AddWithValue("@ID", SelectedResourceRecordID)
-            cmdSetSelectedResourceOrder.Connection.Open()
-            cmdSetSelectedResourceOrder.ExecuteNonQuery()
-            cmdSetSelectedResourceOrder.Connection.Close()
+                Dim cmdSetSelectedResourceOrder As New OleDbCommand(sqlSetSelectedResourceOrder, Conn)
+                cmdSetSelectedResourceOrder.Parameters.AddWithValue("@ResourceOrder", newResourceOrder + 1)
+                cmdSetSelectedResourceOrder.Parameters.AddWithValue("@ID", SelectedResourceRecordID)
+                cmdSetSelectedResourceOrder.Transaction = trnResourceOrder
+                cmdSetSelectedResourceOrder.ExecuteNonQuery()
+                trnResourceOrder.Commit()
+            Catch
+                trnResourceOrder.Rollback()
+                Throw
+            Finally
+                Conn.Close()
+            End Try
 
             Conn.Close()
             Conn = Nothing
@@ -298,15 +314,23 @@ Partial Public Class LibraryMain
             cmdSetPushToResourceOrder.Parameters.AddWithValue("@ResourceOrder", newResourceOrder)
             cmdSetPushToResourceOrder.Parameters.AddWithValue("@ID", PushToResourceRecordID)
             cmdSetPushToResourceOrder.Connection.Open()
-            cmdSetPushToResourceOrder.ExecuteNonQuery()
-            cmdSetPushToResourceOrder.Connection.Close()
+            Dim trnResourceOrder As OleDbTransaction = Conn.BeginTransaction()
+            Try
+                cmdSetPushToResourceOrder.Transaction = trnResourceOrder
+                cmdSetPushToResourceOrder.ExecuteNonQuery()
 
-            Dim cmdSetSelectedResourceOrder As New OleDbCommand(sqlSetSelectedResourceOrder, Conn)
-            cmdSetSelectedResourceOrder.Parameters.AddWithValue("@ResourceOrder", newResourceOrder + 1)
-            cmdSetSelectedResourceOrder.Parameters.AddWithValue("@ID", SelectedResourceRecordID)
-            cmdSetSelectedResourceOrder.Connection.Open()
-            cmdSetSelectedResourceOrder.ExecuteNonQuery()
-            cmdSetSelectedResourceOrder.Connection.Close()
+                Dim cmdSetSelectedResourceOrder As New OleDbCommand(sqlSetSelectedResourceOrder, Conn)
+                cmdSetSelectedResourceOrder.Parameters.AddWithValue("@ResourceOrder", newResourceOrder + 1)
+                cmdSetSelectedResourceOrder.Parameters.AddWithValue("@ID", SelectedResourceRecordID)
+                cmdSetSelectedResourceOrder.Transaction = trnResourceOrder
+                cmdSetSelectedResourceOrder.ExecuteNonQuery()
+                trnResourceOrder.Commit()
+            Catch
+                trnResourceOrder.Rollback()
+                Throw
+            Finally
+                Conn.Close()
+            End Try
 
             Conn.Close()
             Conn = Nothing
@@ -451,6 +475,8 @@ Partial Public Class LibraryMain
             End If
         Catch ex As Exception
             FenviNor.Log.LoggerManager(Of GeneralLogger).RecordMessage(ex, Nothing, "{FE8C282B-0289-49D4-89DD-2E8AD974DF5D}")
+        Finally
+            If srvServerStatus IsNot Nothing Then srvServerStatus.Dispose()
         End Try
     End Sub
 
