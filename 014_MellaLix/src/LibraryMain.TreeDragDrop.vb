@@ -113,6 +113,7 @@ Partial Public Class LibraryMain
             Dim mediaStoreConversionForm As New frmCustomDialogWindow
             ' Index 2 is the share folder (see the "to share" cases below), so merging is not
             ' offered there.
+            If destinationNode Is Nothing Then Exit Sub
             If destinationNode.ImageIndex = 2 Then mediaStoreConversionForm.DisableMerge()
             Dim mediaStoreConversionResult As DialogResult = mediaStoreConversionForm.ShowDialog()
             Select Case mediaStoreConversionResult
@@ -334,7 +335,7 @@ Partial Public Class LibraryMain
 
                 ' Dropping a node on itself, or where ContainsNode reports the destination inside
                 ' the dragged node, does nothing.
-                If Not (draggedNode.Equals(destinationNode)) AndAlso Not ContainsNode(draggedNode, destinationNode) Then
+                If destinationNode IsNot Nothing AndAlso Not (draggedNode.Equals(destinationNode)) AndAlso Not ContainsNode(draggedNode, destinationNode) Then
 
                     Dim deleteSourceNode As Boolean = False
                     Dim newParentNode As TreeNode = Nothing
