@@ -91,7 +91,7 @@ Partial Public Class LibraryMain
         Dim p As Point
         ' Screen coordinates are converted to tree-view client coordinates before hit-testing.
         p = libraryTreeView.PointToClient(New Point(e.X, e.Y))
-        libraryTreeView.SelectedNode = libraryTreeView.GetNodeAt(p)
+        If libraryTreeView.ClientRectangle.Contains(p) Then libraryTreeView.SelectedNode = libraryTreeView.GetNodeAt(p)
 
     End Sub
 
@@ -172,6 +172,7 @@ Partial Public Class LibraryMain
         Dim DB As Database
         Dim sql As String
         Dim entryPoint As String, fileExt As String, fileId As Integer
+        Dim readError As Exception = Nothing
 
         ' With no data source, the file row is read straight from the database. Otherwise the data
         ' source supplies the same information.
@@ -201,15 +202,17 @@ Partial Public Class LibraryMain
                     entryPoint = "index.html"
                 End Try
 
-                ' A failed read here leaves the value from the previous row.
+                ' A failed read here is passed to the caller once the database objects are released.
                 Try
                     fileExt = CType(datRow("FileExtension"), String)
                 Catch ex As Exception
+                    readError = ex
                 End Try
 
                 Try
                     fileId = CType(datRow("ID"), Integer)
                 Catch ex As Exception
+                    readError = ex
                 End Try
 
 
@@ -220,6 +223,7 @@ Partial Public Class LibraryMain
             command.Connection.Close()
             command.Dispose()
             conn.Close()
+            If readError IsNot Nothing Then Throw readError
 
             result = New FenviNor.ClkPackage.LearningObject With {
                 .ID = fileId,
@@ -298,7 +302,7 @@ Partial Public Class LibraryMain
             End Using
 
         Catch podcastManagerLaunchException As Exception
-            'no action required
+            MsgBox("ElvaRia Publisher encountered an error while opening the Podcast Manager." & vbCrLf & vbCrLf & podcastManagerLaunchException.Message, MsgBoxStyle.Exclamation, Me.Text)
         End Try
     End Sub
 
@@ -352,7 +356,7 @@ Partial Public Class LibraryMain
                 End Using
             End If
         Catch backupUtilityLaunchException As Exception
-
+            MsgBox("ElvaRia Publisher encountered an error while running the backup utility." & vbCrLf & vbCrLf & backupUtilityLaunchException.Message, MsgBoxStyle.Exclamation, Me.Text)
         End Try
     End Sub
 
@@ -438,7 +442,7 @@ Partial Public Class LibraryMain
 
     Private Sub podcastResourceListView_DoubleClick(sender As Object, e As System.EventArgs) Handles podcastResourceListView.DoubleClick
         Try
-            ' With no selection this throws, and the outer Catch ignores it.
+            ' With no selection this throws, and the outer Catch reports it.
             Dim resourceID As Integer = CType(podcastResourceListView.SelectedItems(0).Tag, Integer)
 
             Dim newResource As FenviNor.ClkPackage.Resource = _
@@ -465,6 +469,7 @@ Partial Public Class LibraryMain
             End Try
 
         Catch ResourceOpenError As Exception
+            MsgBox("ElvaRia Publisher encountered an error while opening the resource." & vbCrLf & vbCrLf & ResourceOpenError.Message, MsgBoxStyle.Exclamation, Me.Text)
         End Try
 
     End Sub
@@ -631,22 +636,25 @@ Partial Public Class LibraryMain
 #End Region
 
     Private Sub updateChannelBtn_Click(sender As System.Object, e As System.EventArgs) Handles updateChannelBtn.Click
-        ' Both conditions are evaluated, because And does not short-circuit. Image index 6 is the
-        ' tree node kind this button acts on.
-        If (Me.txtSelectedRecordId.Text <> "") And (libraryTreeView.SelectedNode.ImageIndex = 6) Then
+        ' The conditions short-circuit, so the node is read only when one is selected. Image index
+        ' 6 is the tree node kind this button acts on.
+        If (Me.txtSelectedRecordId.Text <> "") AndAlso (libraryTreeView.SelectedNode IsNot Nothing) AndAlso (libraryTreeView.SelectedNode.ImageIndex = 6) Then
             Me.Cursor = Cursors.WaitCursor
-            ' The episode list is updated in the database first, then the data source reloads it,
-            ' and only then are the chapters redisplayed, so the view shows the new episodes.
-            Using podcastChannel As New DalneZo.PodcastChannelManager(LibraryDatabasePath, DataPath)
-                podcastChannel.UpdateEpisodeList(CInt(Me.txtSelectedRecordId.Text))
-            End Using
+            Try
+                ' The episode list is updated in the database first, then the data source reloads it,
+                ' and only then are the chapters redisplayed, so the view shows the new episodes.
+                Using podcastChannel As New DalneZo.PodcastChannelManager(LibraryDatabasePath, DataPath)
+                    podcastChannel.UpdateEpisodeList(CInt(Me.txtSelectedRecordId.Text))
+                End Using
 
-            Dim channelId As Integer = CType(Me.txtSelectedRecordId.Text, Integer)
-            Dim datasource As DirectLibraryDataSource = Me.GetService(Of DirectLibraryDataSource)()
-            datasource.LoadPodcastEpisode(channelId)
+                Dim channelId As Integer = CType(Me.txtSelectedRecordId.Text, Integer)
+                Dim datasource As DirectLibraryDataSource = Me.GetService(Of DirectLibraryDataSource)()
+                datasource.LoadPodcastEpisode(channelId)
 
-            RefreshPodcastChannelChapters(CType(Me.txtSelectedRecordId.Text, Integer))
-            Me.Cursor = Cursors.Default
+                RefreshPodcastChannelChapters(CType(Me.txtSelectedRecordId.Text, Integer))
+            Finally
+                Me.Cursor = Cursors.Default
+            End Try
         End If
     End Sub
 
@@ -680,6 +688,7 @@ Partial Public Class LibraryMain
                         errDlg = New errorDialog_Directshow_Prechecks()
                         errDlg.SetDetails(registryText)
                         errDlg.Show()
+                        errDlg = Nothing
                     End If
                 End If
             Catch x2 As Exception
@@ -700,16 +709,15 @@ Partial Public Class LibraryMain
         Dim AlwaysShowDVR As Integer = 0
         Try
             ' A missing key makes OpenSubKey return Nothing. The resulting exception is logged and
-            ' the flag stays 0. Opening the key writable also needs write access to
-            ' HKEY_LOCAL_MACHINE.
-            AlwaysShowDVR = CInt(Registry.LocalMachine.OpenSubKey("Software\Elvaria\ElvaRia Library", True).GetValue("AlwaysShowDVRMenuItem", 0))
+            ' the flag stays 0. The key is opened read-only.
+            AlwaysShowDVR = CInt(Registry.LocalMachine.OpenSubKey("Software\Elvaria\ElvaRia Library", False).GetValue("AlwaysShowDVRMenuItem", 0))
         Catch ex As Exception
             Log.LoggerManager(Of GeneralLogger).RecordMessage(ex, Nothing, "{D4C17E06-06BB-4D35-AD20-15535FF33F1E}")
         End Try
 
         Dim AlwaysShow247 As Integer = 0
         Try
-            AlwaysShow247 = CInt(Registry.LocalMachine.OpenSubKey("Software\Elvaria\ElvaRia Library", True).GetValue("AlwaysShow247MenuItem", 0))
+            AlwaysShow247 = CInt(Registry.LocalMachine.OpenSubKey("Software\Elvaria\ElvaRia Library", False).GetValue("AlwaysShow247MenuItem", 0))
         Catch ex As Exception
             Log.LoggerManager(Of GeneralLogger).RecordMessage(ex, Nothing, "{29C52825-B8D9-4311-810A-D21C23928CBD}")
         End Try
