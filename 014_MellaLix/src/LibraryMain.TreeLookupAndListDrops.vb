@@ -129,7 +129,7 @@ Partial Public Class LibraryMain
     Private Function IsWorkingItemTitleTheSame(ByVal node As TreeNode, ByVal workingItemTitle As String, ByVal ignoreCase As Boolean) As Boolean
 
         If (node IsNot Nothing AndAlso node.Tag IsNot Nothing AndAlso TypeOf node.Tag Is CLK) Then
-            Return String.Compare(CType(node.Tag, CLK).Title, workingItemTitle, ignoreCase) <> 0
+            Return String.Compare(CType(node.Tag, CLK).Title, workingItemTitle, ignoreCase) = 0
         End If
 
         Return False
@@ -261,9 +261,8 @@ Partial Public Class LibraryMain
             importDbDataReader.Close()
 
             If firstCheck And secondCheck Then
-                ' The delete matches on VideoTitle alone, so '-1' titled rows are removed whatever
-                ' their CoverImageFile.
-                importDbSQL = "DELETE FROM CV_Videos WHERE VideoTitle = '-1';"
+                ' The delete matches on both VideoTitle and CoverImageFile, the same as the select.
+                importDbSQL = "DELETE FROM CV_Videos WHERE VideoTitle = '-1' AND CoverImageFile = '-1';"
                 Dim deleteDbCommand As New OleDbCommand(importDbSQL, importDbConnection)
                 deleteDbCommand.CommandTimeout = 30
                 deleteDbCommand.ExecuteNonQuery()
@@ -561,10 +560,13 @@ Partial Public Class LibraryMain
             ' The id passes through CType to Integer, so only a number reaches the SQL text.
             SelectLocationBase = "SELECT LocationRef FROM CV_Videos WHERE ID = " & CType(txtSelectedRecordId.Text, Integer) & ";"
             ConversionDbConnection.Open()
-            ConversionDbCommand = New OleDbCommand(SelectLocationBase, ConversionDbConnection)
-            ' A NULL LocationRef makes CLng throw, which is reported by the catch below.
-            LocationBaseConverted = CLng(ConversionDbCommand.ExecuteScalar)
-            ConversionDbConnection.Close()
+            Try
+                ConversionDbCommand = New OleDbCommand(SelectLocationBase, ConversionDbConnection)
+                ' A NULL LocationRef makes CLng throw, which is reported by the catch below.
+                LocationBaseConverted = CLng(ConversionDbCommand.ExecuteScalar)
+            Finally
+                ConversionDbConnection.Close()
+            End Try
             If (LocationBaseConverted Mod conversionConstant = 0) Then
                 MergeChaptersClick(sender, e)
             Else
