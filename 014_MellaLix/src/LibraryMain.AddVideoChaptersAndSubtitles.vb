@@ -71,7 +71,7 @@ Partial Public Class LibraryMain
         Try
             'Retrieve Information from the existing video chapters
             firstChapterNumber = selectedChaptersForMerging.First.Number
-            permission = videoClkPkg.PermissionValue
+            permission = selectedChaptersForMerging.First.Permission
             'MD5 checking 
             md5 = cvCalculator.MD5CalcFile(mergedVideo.FullFilePath)
 
@@ -373,6 +373,7 @@ Partial Public Class LibraryMain
                                 newRes.Path = res.Path
                                 newRes.Extension = res.Extension
                                 newRes.Title = res.Title
+                                newRes.Number = res.Number
                                 resources.Add(newRes)
                             Else
                                 LoggerManager(Of GeneralLogger).RecordMessage(Nothing, String.Format("Failed to duplicate the video resource file of title ""{0}"".", res.Title), "{E61CB1C2-CAA5-4072-909C-DFF22123BB1E}")
@@ -487,6 +488,10 @@ Partial Public Class LibraryMain
 
         End If
 
+        If cvFileCopier IsNot Nothing Then
+            cvFileCopier.Dispose()
+        End If
+
         Return hasSrtFileCopied
     End Function
 
@@ -523,8 +528,8 @@ Partial Public Class LibraryMain
                             LoggerManager(Of GeneralLogger).RecordMessage(Nothing, "Subtitle file is not available!", "{B592F496-CF0E-47AA-8190-C78FD4656D7C}")
                         End If
 
-                    ElseIf File.Exists(subtitleTempFiles(theChapter.Number - 1)) AndAlso New FileInfo(subtitleTempFiles(theChapter.Number - 1)).Length <= 0 Then
-                        'The file content is empty.
+                    ElseIf Not File.Exists(subtitleTempFiles(theChapter.Number - 1)) OrElse New FileInfo(subtitleTempFiles(theChapter.Number - 1)).Length <= 0 Then
+                        'The file is missing or its content is empty.
                     Else
 
                         ' The database flag is set before the copy, so it is set even if the copy
@@ -551,6 +556,10 @@ Partial Public Class LibraryMain
             End If
         Catch ex As Exception
             LoggerManager(Of GeneralLogger).RecordMessage(ex, Nothing, "{5813D3F0-8E91-4FA5-9282-37AB166FFC1B}")
+        Finally
+            If videoClkPkg IsNot Nothing Then
+                videoClkPkg.Dispose()
+            End If
         End Try
 
     End Sub
