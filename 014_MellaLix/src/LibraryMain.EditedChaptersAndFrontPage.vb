@@ -299,7 +299,7 @@ Partial Public Class LibraryMain
                         MsgBox("An error has occurred whilst trying to locate the following audio file:" & vbCrLf & vbCrLf & fne.FileName, MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, Me.Text)
                         Exit For
                     Catch ioe As IOException
-                        MsgBox(String.Format("An I/O error has occurred whilst transferring the compressed audio to ElvaRia file system. Error: -1511{0}" & vbCrLf & "{1}{2}" & vbCrLf & "Please try again.{3}{4}For more information please visit {5}", Chr(13), CvUiUtil.GetIOExcpetionDesription(cvFI.FullName, dest, ioe, "video"), Chr(13), Chr(13), Chr(13), ElvaRia.Resources.HelpSupport), MsgBoxStyle.Critical + MsgBoxStyle.OkOnly, Me.Text)
+                        MsgBox(String.Format("An I/O error has occurred whilst transferring the compressed audio to ElvaRia file system. Error: -1511{0}" & vbCrLf & "{1}{2}" & vbCrLf & "Please try again.{3}{4}For more information please visit {5}", Chr(13), CvUiUtil.GetIOExcpetionDesription(cvFI.FullName, dest, ioe, "audio"), Chr(13), Chr(13), Chr(13), ElvaRia.Resources.HelpSupport), MsgBoxStyle.Critical + MsgBoxStyle.OkOnly, Me.Text)
                         Exit For
                     Catch ex As Exception
                         ' The general handler shows ex.Message directly rather than the built
