@@ -375,6 +375,10 @@ Partial Public Class LibraryMain
                     CloseSplashScreen()
                     MsgBox(String.Format("ElvaRia Publisher Service could not be found.{0}" & vbCrLf & _
                                          "Registry key: remoteServerIP", CR), MsgBoxStyle.OkOnly, Me.Text)
+                Finally
+                    If Not theKeyT Is Nothing Then
+                        theKeyT.Close()
+                    End If
                 End Try
 
                 If (serverIP <> "") Then
@@ -845,7 +849,7 @@ Partial Public Class LibraryMain
             ' Server Checkingbefore setting the icon in system tray: START
             If (isLocalManager And hasValidDataSource) Then
                 ' Check if ElvaRia Library Server reset is needed and check the servvice status
-                Dim myController As New ServiceController("ElvaRia Library Server")
+                Using myController As New ServiceController("ElvaRia Library Server")
 
                 ' menuServerOnline and menuServerOffline are created only in local mode, and this
                 ' branch runs only in local mode, so they are set here. Any exception from the
@@ -865,6 +869,7 @@ Partial Public Class LibraryMain
                     menuServerOffline.Enabled = False
                     icnSystemTray.Text = "ElvaRia Publisher Service - Offline"
                 End If
+                End Using
 
                 connectToLibraryMenuItem.Visible = False
             Else
@@ -1156,10 +1161,12 @@ Partial Public Class LibraryMain
                     End If
 
                     Application.Exit()
+                    Exit Sub
                 End If
             Else
                 MsgBox(String.Format("Database connection string is empty.{0}{0}Please ensure the database is accessible from this machine and then try again.", Environment.NewLine), MsgBoxStyle.Critical, Me.Text)
                 Application.Exit()
+                Exit Sub
             End If
 
             CommunicateToOnlineAsync()
@@ -1178,9 +1185,12 @@ Partial Public Class LibraryMain
             timerUpdateAudioVideoSyncCount = New System.Threading.Timer(AddressOf timerUpdateAudioVideoSyncCount_Elapsed, Nothing, UPDATE_SYNC_AUDIOVIDEO_COUNT_INTERVAL, UPDATE_SYNC_AUDIOVIDEO_COUNT_INTERVAL)
 
         Catch exp As Exception
-            ' Any exception that reaches here is only logged. No message is shown, and every later
+            ' Any exception that reaches here is logged and shown to the user, and every later
             ' startup step is skipped. The form stays in whatever state the failing step left it.
             FenviNor.Log.LoggerManager(Of GeneralLogger).RecordMessage(exp, , "{DEC8186E-44DE-4CC8-ABB8-B42B128A60C3}")
+            CloseSplashScreen()
+            MsgBox(String.Format("ElvaRia Publisher has encountered an error during startup.{0}" & vbCrLf & _
+                                 "Error: {1}", CR, exp.Message), MsgBoxStyle.Exclamation, Me.Text)
         Finally
             ' This Finally runs on every way out of the method, including each Exit Sub above.
             ' CloseSplashScreen is therefore called several times in one startup, often on a
