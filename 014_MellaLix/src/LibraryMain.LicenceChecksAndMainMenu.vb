@@ -365,8 +365,9 @@ Partial Public Class LibraryMain
     ''' Close raises FormClosing, which can cancel while a transcoding window stays open.
     ''' </summary>
     Private Sub ExitRenvoVel()
-        icnSystemTray.Dispose()
         Close()
+        If Not IsDisposed Then Exit Sub
+        icnSystemTray.Dispose()
         MyBase.Dispose()
     End Sub
 
@@ -437,9 +438,10 @@ Partial Public Class LibraryMain
         End Try
     End Sub
     Private Sub AboutElvaRiaMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles aboutElvaRiaMenuItem.Click
-        Dim dlg As Object = New About()
-        dlg.Visible = False
-        dlg.ShowDialog()
+        Using dlg As Object = New About()
+            dlg.Visible = False
+            dlg.ShowDialog()
+        End Using
     End Sub
 
     Private Sub UsageMonitorMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles usageMonitorMenuItem.Click
@@ -448,7 +450,7 @@ Partial Public Class LibraryMain
             child = GetLibraryChildForm(Of UsageReport.UsageReportForm)()
             ShowChildForm(child, True)
         Catch ex As Exception
-
+            MsgBox(String.Format("ElvaRia was unable to open the usage report.{0}" & vbCrLf & "{1}", vbCr, ex.Message), MsgBoxStyle.Exclamation, Me.Text)
         End Try
 
     End Sub
@@ -603,7 +605,7 @@ Partial Public Class LibraryMain
     ''' exits.
     ''' </summary>
     Private Sub VerifyCustomInstallLocation()
-        If Application.StartupPath.Equals("C:\Program Files\ElvaRia\ElvaRia Library\") Then Exit Sub
+        If Application.StartupPath.Equals("C:\Program Files\ElvaRia\ElvaRia Library") Then Exit Sub
 
         Try
             Using regkey As RegistryKey = Registry.LocalMachine.CreateSubKey("SOFTWARE\ElvaRia\ElvaRia Library")
