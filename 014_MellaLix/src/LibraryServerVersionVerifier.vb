@@ -227,7 +227,7 @@ Friend Class LibraryServerVersionVerifier
                 ' Nothing when no row matches. The callers treat this as no version recorded.
                 Dim result As Object = comm.ExecuteScalar()
 
-                If Not (result Is Nothing) Then
+                If Not (result Is Nothing) AndAlso Not (TypeOf result Is DBNull) Then
                     libraryServerVer = CStr(result).Trim()
                 End If
 
