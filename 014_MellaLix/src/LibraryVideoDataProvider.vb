@@ -100,6 +100,7 @@ Friend Class LibraryVideoDataProvider
 		' SetDataSource logs and swallows its own failures. A failed read therefore shows up
 		' here as no package or an ID of zero or less.
 		If hdlClkPkg Is Nothing OrElse hdlClkPkg.ID <= 0 Then
+			Me.Dispose()
 			Throw New ArgumentException(String.Format("Cannot find record from ElvaRia. ID: {0}.", intNewRecordId))
 		End If
 	End Sub
@@ -131,6 +132,11 @@ Friend Class LibraryVideoDataProvider
 
 		Catch ex As Exception
                LoggerManager(Of GeneralLogger).RecordMessage(ex, Nothing, "{6B5C8E65-9A74-4F82-B380-D270C1219EDA}")
+               chapterList.Clear()
+               If hdlClkPkg IsNot Nothing Then
+                   hdlClkPkg.Dispose()
+                   hdlClkPkg = Nothing
+               End If
            End Try
 
 	End Sub
