@@ -246,7 +246,7 @@ Partial Class LocalCacheServerInfoPanel
         If mgr IsNot Nothing AndAlso mgr.Running = False Then
             ' The manager reads the address from this same CvHomeUser instance, so it must be set
             ' before Start.
-            homeUser.CacheServerAddress = currentServerAddress
+            homeUser.CacheServerAddress = currentServerAddress.Trim
             mgr.CommandOption = OnlineInfoManager.CommandOptions.Update
             mgr.Start(True)
         End If
@@ -292,10 +292,10 @@ Partial Class LocalCacheServerInfoPanel
                     Try
                         Dim host As System.Net.IPHostEntry = System.Net.Dns.GetHostEntry(addressString)
                         Dim fullHostName As String = host.HostName
-                        ' The case-insensitive comparison is against the untrimmed entry. A short
+                        ' The case-insensitive comparison is against the trimmed entry. A short
                         ' name such as "server1" that resolves to "server1.corp.local" fails here,
                         ' so only the full name DNS returns is accepted.
-                        If String.Compare(currentServerAddress, fullHostName, True) <> 0 Then
+                        If String.Compare(addressString, fullHostName, True) <> 0 Then
                             Throw New OptionOperationException(String.Format("{1} detected that the provided local cache server address is not the full name of the server." & vbCrLf & vbCrLf & _
                                 "{2}" & vbCrLf & vbCrLf & _
                                 "You have to enter the full name of the local cache server, or its IP address.", vbCrLf, appName, addressString))
@@ -456,19 +456,21 @@ Namespace LocalCacheServerInfo
         ''' running.
         ''' </summary>
         Protected Overrides Sub BeginProcessTask()
+            Dim loaded As Boolean = False
             Try
                 Dim netEx As FenviNor.CvNetEx = Me.GetService(Of FenviNor.CvNetEx)()
                 Me.IsLibraryServer = netEx.IsLocalLibraryServer()
 
                 If Me.CommandOption = CommandOptions.Query Then
                     Me.LoadOnlineInfo()
+                    loaded = True
                 ElseIf Me.CommandOption = CommandOptions.Update Then
                     Me.SaveOnlineInfo()
                 End If
             Finally
-                ' This sits in Finally, so a query that throws still counts as finished and later
+                ' Only a query that completed without throwing counts as finished and later
                 ' lets SaveChanges save.
-                If Me.CommandOption = CommandOptions.Query Then
+                If loaded Then
                     Me.infoLoadFinished = True
                 End If
             End Try
