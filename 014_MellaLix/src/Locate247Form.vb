@@ -22,12 +22,13 @@ Partial Public Class Locate247Form
         Locating247Label.Visible = False
         Location247TxtBox.Visible = False
 
-        ' Opened writable so the 24-7 subkey can be created under Software\ElvaRia when it is
-        ' absent.
-        Dim key As RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("Software\ElvaRia\ElvaRia 24-7", True)
+        ' The parent is opened writable so the 24-7 subkey can be created under Software\ElvaRia
+        ' when it is absent.
+        Dim key As RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("Software\ElvaRia\ElvaRia 24-7", False)
         If (IsNothing(key)) Then
-            key = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("Software\ElvaRia", True)
-            key = key.CreateSubKey("ElvaRia 24-7")
+            Dim parentKey As RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("Software\ElvaRia", True)
+            key = parentKey.CreateSubKey("ElvaRia 24-7")
+            parentKey.Close()
         End If
 
         Dim sPath247 As String
@@ -38,6 +39,7 @@ Partial Public Class Locate247Form
         Else
             sPath247 = key.GetValue("Name", "null").ToString.Trim()
         End If
+        key.Close()
         ' A bare name such as SERVER1 becomes \\SERVER1, so the check below uses a UNC share
         ' path.
         If Not sPath247.StartsWith("\\") Then
@@ -155,6 +157,7 @@ Partial Public Class Locate247Form
                 End If
 
                 localMachineKey.SetValue("247Server", Location247TxtBox.Text)
+                localMachineKey.Close()
 
             End If
 
