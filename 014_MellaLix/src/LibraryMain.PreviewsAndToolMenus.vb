@@ -680,7 +680,7 @@ Partial Public Class LibraryMain
             Dim errDlg As errorDialog_Directshow_Prechecks = Nothing
             Try
                 If (registryText.Length > 0) Then
-                    okKey = Registry.LocalMachine.OpenSubKey("Software\Elvaria\ElvaRia Library", True)
+                    okKey = Registry.LocalMachine.OpenSubKey("Software\Elvaria\ElvaRia Library", False)
                     ' A missing ShowDvrCheckWarnings value counts as 1, so warnings show unless
                     ' the value is set to 0 or less.
                     If CInt(okKey.GetValue("ShowDvrCheckWarnings", 1)) > 0 Then
