@@ -175,7 +175,6 @@ Partial Public Class LibraryMain
 
     Private Sub LibraryMain_Closing(ByVal sender As Object, ByVal e As CancelEventArgs) Handles Me.Closing
         Try
-            icnSystemTray.Dispose()
             If Not IsDVRDisposed(cdvrApp) Then
                 MsgBox(String.Format("{0} has detected that the ElvaRia Digital Video Recorder is still running.", Text) & vbNewLine & vbNewLine _
                      & String.Format("Please close the ElvaRia Digital Video Recorder before exiting the {0}.", Text), MsgBoxStyle.Exclamation, Me.Text)
