@@ -325,4 +325,42 @@ Public Class MellaLixTests
         Assert.False(CBool(Member(main, "ValidateVideo", 12345L, "1", "12345678901234567890", 3)))
     End Sub
 
+    <Fact>
+    Public Sub WorkingItemAudio_ChapterPlaysItsOwnFileWhereAnotherItemHasOneOfTheSameName()
+        ' Two audio working items, each with its chapter file (stored encrypted) of the same name, played in turn.
+        Dim main As LibraryMain = MainWindow.Value
+        Dim tree = CType(Member(main, "libraryTreeView"), TreeView)
+        Dim chapters = CType(Member(main, "audioChaptersListView"), ListView)
+        Dim listHandle As IntPtr = chapters.Handle ' created, as once the window shows
+        Dim player As Object = Member(main, "audioPlayer")
+        Dim fileName As String = Guid.NewGuid().ToString("N") & ".mp3"
+        Dim played As New List(Of String)
+        Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "ElvaRia"))
+        Try
+            For i As Integer = 0 To 1
+                Dim dir As String = NewDir()
+                Dim content() As Byte = Pattern().Select(Function(b) CByte(b Xor i)).ToArray()
+                File.WriteAllBytes(Path.Combine(dir, fileName), content)
+                Call New Global.MellaLix.Encryption().EncryptFile(Path.Combine(dir, fileName))
+                Dim item As New CLK With {.Title = "Talk " & i, .BaseUrl = Path.Combine(dir, "talk.xml"), .ObjectTypeValue = CLK.ObjectTypeID.Audio}
+                item.Chapters.Add(New CLKChapter With {.Title = "Part one", .Path = fileName})
+                Dim node As TreeNode = tree.Nodes.Add(item.Title)
+                node.Tag = item
+                Try
+                    tree.SelectedNode = node
+                    Member(main, "RefreshCLKChapters", item) ' as the selection fills it once the window has loaded
+                    chapters.Items(0).Selected = True
+                    Member(main, "AudioPlayChapter", chapters, EventArgs.Empty)
+                    played.Add(CStr(Member(player, "FileName")))
+                    Assert.Equal(content, File.ReadAllBytes(played(i)))
+                Finally
+                    tree.Nodes.Remove(node)
+                    Directory.Delete(dir, True)
+                End Try
+            Next
+        Finally
+            played.Distinct().ToList().ForEach(AddressOf File.Delete)
+        End Try
+    End Sub
+
 End Class
