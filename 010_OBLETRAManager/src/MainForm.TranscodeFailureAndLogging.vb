@@ -240,9 +240,9 @@ Partial Public Class MainForm
             Dim editNode As XElement = Nothing
 
             If ProgramsNode.Elements().Where(Function(x) x.Name.LocalName.Equals("Program")).Count > 0 Then
-                editNode = ProgramsNode.XPathSelectElement(String.Format("Program[@FileName='{0}']/Edit[@ID={1}]", Path.GetFileName(tcTag.EqTag.FileName), tcTag.ID))
+                editNode = ProgramsNode.XPathSelectElement(String.Format("Program[@FileName={0}]/Edit[@ID={1}]", XPathLiteral(Path.GetFileName(tcTag.EqTag.FileName)), tcTag.ID))
             Else
-                editNode = ProgramsNode.XPathSelectElement(String.Format("QItem[@FileName='{0}']/Edit[@ID={1}]", Path.GetFileName(tcTag.EqTag.FileName), tcTag.ID))
+                editNode = ProgramsNode.XPathSelectElement(String.Format("QItem[@FileName={0}]/Edit[@ID={1}]", XPathLiteral(Path.GetFileName(tcTag.EqTag.FileName)), tcTag.ID))
             End If
 
             ' SetElementValue creates the TargetDirectory child when it is missing.
