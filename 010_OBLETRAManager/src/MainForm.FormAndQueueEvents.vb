@@ -463,16 +463,23 @@ Partial Public Class MainForm
 
         Dim eqTag As EQTag = sf.RecordingTag
         Dim lock As Mutex = eqTag.OBLETRA.LocalCaptureFileMutexList(eqTag.TunerFriendlyID - 1)
+        Dim lockTaken As Boolean = False
         Try
-            lock.WaitOne(6000, False)
+            lockTaken = lock.WaitOne(6000, False)
+        Catch ex As AbandonedMutexException
+            lockTaken = True
+            LogException(ex)
         Catch ex As Exception
             LogException(ex)
         End Try
         Try
+            If Not lockTaken Then
+                Throw New ApplicationException("Could not obtain the capture file lock for tuner " & eqTag.TunerFriendlyID)
+            End If
             Dim fileName = eqTag.OBLETRA.GetLocal247CaptureXmlFileName(eqTag.TunerFriendlyID)
             Dim xmlDoc As New XmlDocument()
             xmlDoc.Load(fileName)
-            Dim program = CType(xmlDoc.DocumentElement.SelectSingleNode(String.Format("*[@FileName='{0}']", Path.GetFileName(eqTag.FileName))), XmlElement)
+            Dim program = CType(xmlDoc.DocumentElement.SelectSingleNode(String.Format("*[@FileName={0}]", XPathLiteral(Path.GetFileName(eqTag.FileName)))), XmlElement)
             If program Is Nothing Then
                 MsgBox("ElvaRia 24-7 Manager could not find the recording in " & fileName & ".", MsgBoxStyle.Exclamation, Me.Text)
                 Return False
@@ -518,7 +525,9 @@ Partial Public Class MainForm
             MsgBox("ElvaRia 24-7 Manager could not save the show." & vbCrLf & vbCrLf & ex.Message, MsgBoxStyle.Exclamation, Me.Text)
             Return False
         Finally
-            lock.ReleaseMutex()
+            If lockTaken Then
+                lock.ReleaseMutex()
+            End If
         End Try
 
         RebuildTranscodeQueueForAShowTable(eqTag)
