@@ -235,4 +235,34 @@ Public Class OBLETRAManagerTests
         Assert.Equal(2, Table("editingQueueTable").TableModel.Rows.Count)
     End Sub
 
+    <Fact>
+    Public Sub ShowOfARecordingNamedWithAnApostropheIsQueued()
+        ' The recorder's first recording under a name with an apostrophe, then the channel picked again.
+        Dim news = host.SubChannelList(0).CapturedShowList(0).FileName
+        File.Copy(news, Path.Combine(Path.GetDirectoryName(news), "Gardener's World.ts"))
+        Dim device = XElement.Load(host.Get247CaptureXmlFileName(1))
+        device.Elements("Program").First().@FileName = "Gardener's World.ts"
+        device.Save(host.Get247CaptureXmlFileName(1))
+        host.SyncCaptureXmlFilesWith247()
+        Run("lblChannel_MouseClick", host.SubChannelList(0).ChannelLabel, Nothing)
+        Assert.EndsWith("Gardener's World.ts", host.SubChannelList(0).CapturedShowList(0).FileName)
+        Assert.True(CutShow("Gardener's World"))
+        Run("UpdateTranscodeRowStatusToQueued", Table("transcodeQueueForAShowTable").TableModel.Rows(0))
+        Dim saved = XElement.Load(host.GetLocal247CaptureXmlFileName(1)).Descendants("Edit").Single()
+        Assert.Equal("1", saved.<EditStatus>.Value)
+    End Sub
+
+    <Fact>
+    Public Sub RecordingWithAQueuedShowIsLockedForEditing()
+        Dim recordings = host.SubChannelList(0).CapturedShowList
+        For Each recording In recordings.ToList()
+            Using finder As New ShowFinder(form, recording, "ABC TV")
+                Run("CopySplicePoints", finder, New List(Of Long) From {600000000L}, New List(Of Boolean) From {True, False},
+                    "Show", "2026", "PG", "", "ABC TV", 0L, "Local", {"", ""}, {False, False}, {"", ""})
+            End Using
+            Run("UpdateTranscodeRowStatusToQueued", Table("transcodeQueueForAShowTable").TableModel.Rows(0))
+        Next
+        Assert.True(CBool(Run("IsVideoInTranscoding", recordings(1))))
+    End Sub
+
 End Class
