@@ -197,8 +197,8 @@ Partial Public Class MainForm
                                         ' String conversion, so "0" and "1" (or "False" and
                                         ' "True") are accepted. Numbering starts at the first
                                         ' selected chapter: "0-1-1-0-1" yields suffixes -2, -3 and
-                                        ' -5.
-                                        If chapter Then
+                                        ' -5. Empty pieces are skipped, as in TCQTag.
+                                        If Not chapter.Equals("") AndAlso chapter Then
                                             numberStart = True
                                             importFilePath.Add(Me.sourceVideoFilePath + sourceFileNameWithoutSuffix + "-" + (number + 1).ToString + ".avi")
                                         End If
