@@ -431,9 +431,9 @@ Friend Class DuplicateItem
                             ' markers, and the real values are written by the update afterwards.
                             query = "INSERT INTO CV_Videos (VideoTitle, ObjectTypeID, Attributes) VALUES ('-1', 1, 0);"
                             myDB.ExecuteQueryOC(query)
-                            ' Rows(0) is taken, so the lookup relies on no other row carrying the
-                            ' same markers.
-                            query = "SELECT ID FROM CV_Videos WHERE  VideoTitle = '-1' AND ObjectTypeID = 1;"
+                            ' Rows(0) is the newest row carrying the markers, so a placeholder left
+                            ' by an earlier failed add is not taken.
+                            query = "SELECT ID FROM CV_Videos WHERE  VideoTitle = '-1' AND ObjectTypeID = 1 ORDER BY ID DESC;"
                             ds = myDB.GetDataOC(query, "Videos")
                             ' The placeholder's ObjectTypeID of 1 is overwritten by the source's
                             ' ObjectTypeID when insertQuery is applied.
@@ -551,7 +551,7 @@ Friend Class DuplicateItem
                                 ' marker values in VideoID and ChapterTitle.
                                 query = "INSERT INTO CV_VideoChapters (VideoID, ChapterTitle) VALUES (-1,'-1');"
                                 myDB.ExecuteQueryOC(query)
-                                query = "SELECT ID FROM CV_VideoChapters WHERE  VideoID = -1 AND ChapterTitle = '-1';"
+                                query = "SELECT ID FROM CV_VideoChapters WHERE  VideoID = -1 AND ChapterTitle = '-1' ORDER BY ID DESC;"
                                 newID = CStr(myDB.GetDataOC(query, "Videos").Tables(0).Rows(0)(0))
                                 query = "UPDATE CV_VideoChapters SET VideoID=" & newVideoID & ", " & insertQuery & " WHERE ID = " & newID & ";"
 
@@ -654,7 +654,7 @@ Friend Class DuplicateItem
 
                                 myDB.ExecuteQueryOC(query)
 
-                                query = "SELECT ID FROM CV_Resources WHERE  VideoID = -1 AND ResourceTitle = '-1';"
+                                query = "SELECT ID FROM CV_Resources WHERE  VideoID = -1 AND ResourceTitle = '-1' ORDER BY ID DESC;"
                                 newID = CStr(myDB.GetDataOC(query, "Videos").Tables(0).Rows(0)(0))
                                 query = "UPDATE CV_Resources SET VideoID=" & newVideoID & ", " & insertQuery & " WHERE ID = " & newID & ";"
                                 myDB.ExecuteQueryOC(query)
