@@ -249,7 +249,7 @@ Friend Class CVPackageImporterAsync
 
             'Get new record ID
             strQuery = "SELECT ID FROM CV_Videos WHERE  " _
-                & "VideoTitle = '-1' AND CoverImageFile = '-1';"
+                & "VideoTitle = '-1' AND CoverImageFile = '-1' ORDER BY ID DESC;"
             NewRecordID = Database.ExecuteScalar(Of Integer)(strQuery, dbConn)
             Try
                 NewRecordTitle = Convert.ToString(row("VideoTitle"))
