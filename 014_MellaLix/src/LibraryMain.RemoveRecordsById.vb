@@ -148,9 +148,11 @@ Partial Public Class LibraryMain
             cmd6.ExecuteNonQuery()
             cmd6.Connection.Close()
             cmd6.Dispose()
-
+            RemoveVideoByID = True
         Catch ex As Exception
 
+        Finally
+            cn.Close()
         End Try
         ' Cached content is cleared even when the database deletes failed. Errors here are
         ' ignored.
@@ -281,9 +283,11 @@ Partial Public Class LibraryMain
             cmd6.ExecuteNonQuery()
             cmd6.Connection.Close()
             cmd6.Dispose()
-
+            RemoveAudioByID = True
         Catch ex As Exception
             MsgBox("ElvaRia Publisher could not delete file, Error : " & ex.Message, MsgBoxStyle.Exclamation, Me.Text)
+        Finally
+            cn.Close()
         End Try
         Try
             Me.GetService(Of ElvaRia.Data.Local.DirectLibraryDataSource)().RemoveRecordContent(ID, FenviNor.ClkPackage.ObjectType.Audio)
@@ -385,9 +389,11 @@ Partial Public Class LibraryMain
             cmd6.ExecuteNonQuery()
             cmd6.Connection.Close()
             cmd6.Dispose()
-
+            RemoveImageCollectionByID = True
         Catch ex As Exception
             MsgBox("ElvaRia Publisher could not delete file, Error : " & ex.Message, MsgBoxStyle.Exclamation, Me.Text)
+        Finally
+            cn.Close()
         End Try
         Try
             Me.GetService(Of ElvaRia.Data.Local.DirectLibraryDataSource)().RemoveRecordContent(ID, FenviNor.ClkPackage.ObjectType.ImageCollection)
