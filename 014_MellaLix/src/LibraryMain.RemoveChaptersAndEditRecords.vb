@@ -409,6 +409,7 @@ Partial Public Class LibraryMain
                             Try
                                 sqlCommand.ExecuteNonQuery()
                             Catch ex As Exception
+                                MsgBox(String.Format("The lesson links for this image could not be removed from ElvaRia.{0}" & vbCrLf & "Error: {1}", ControlChars.Cr, ex.Message), MsgBoxStyle.Exclamation, Text)
 
                             End Try
 
