@@ -878,12 +878,11 @@ Friend Class EditCLKVideoAdvancedForm
 
             m_EditedClk.Series = txtSeries.Text
 
-            ' Duration, publisher, broadcast date and exportable are written only when shown.
-            ' Other fields are written whether or not their control was shown. A hidden text box
-            ' was never filled on load, so its text, usually empty, is what gets stored.
+            ' A field whose control is hidden for this type was never filled on load, so it is
+            ' written only when shown and otherwise keeps its stored value.
             If showDuration Then m_EditedClk.Duration = txtDuration.Text
 
-            m_EditedClk.Year = txtProdYear.Text
+            If showYear Then m_EditedClk.Year = txtProdYear.Text
 
             Try
                 If Not (cmbAudienceFrom.SelectedItem Is Nothing) Then
@@ -914,7 +913,7 @@ Friend Class EditCLKVideoAdvancedForm
 
             If _showPublisher Then m_EditedClk.Publisher = txtPublisher.Text
 
-            m_EditedClk.Distributor = txtDistributor.Text
+            If showDistributor Then m_EditedClk.Distributor = txtDistributor.Text
 
             m_EditedClk.Source = txtSource.Text
 
@@ -928,10 +927,10 @@ Friend Class EditCLKVideoAdvancedForm
                 m_EditedClk.BroadcastDate = Nothing
             End If
 
-            If Me.chkScreenrights.Checked Then
+            If showScreenrightsNotice AndAlso Me.chkScreenrights.Checked Then
                 ' Attributes is written as exactly 1 or 0, replacing any other value it held.
                 m_EditedClk.Attributes = 1
-            Else
+            ElseIf showScreenrightsNotice Then
                 m_EditedClk.Attributes = 0
             End If
 
