@@ -363,4 +363,20 @@ Public Class MellaLixTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub EditAudioWorkingItem_KeepsTheBroadcastDateAndExportFlagItsFormHides()
+        ' The main window edits an audio working item with attribute set 3, which hides both fields.
+        Dim item As New CLK With {.Title = "Birdsong", .ObjectTypeValue = ClkPackage.ObjectType.Audio, .Rating = 1, .BroadcastDate = New Date(2012, 4, 3), .IsExportable = 1}
+        Using form = CType(Activator.CreateInstance(GetType(LibraryMain).Assembly.GetType("MellaLix.EditCLKVideoAdvancedForm"), New Object() {item, MainWindow.Value}), Form)
+            Member(form, "SetEditFormAttributes", 3)
+            form.Show()
+            CType(Member(form, "txtRecordTitle"), TextBox).Text = "Birdsong at dawn"
+            CType(Member(form, "btnSave"), Button).PerformClick()
+            Dim saved = CType(Member(form, "Result"), CLK)
+            Assert.Equal("Birdsong at dawn", saved.Title)
+            Assert.Equal(New Date?(New Date(2012, 4, 3)), saved.BroadcastDate)
+            Assert.Equal(1, saved.IsExportable)
+        End Using
+    End Sub
+
 End Class
