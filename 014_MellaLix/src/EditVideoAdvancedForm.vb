@@ -1165,6 +1165,7 @@ Partial Friend Class EditVideoAdvancedForm
                 End If
             End If
         Catch ex As Exception
+            If (clkPkg.ID > 0 AndAlso Not clkPkg.Series Is Nothing) Then txtSeries.Text = clkPkg.Series.Name
         End Try
 
     End Sub
