@@ -104,4 +104,19 @@ Public Class SelvoRaTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub BackupNowAfterACrashedBackupFindsNoOtherBackup()
+        ' A backup thread that ends holding the backup mutex leaves it abandoned; a first check sees that.
+        Dim crashed As New Thread(Sub() CType(GetType(CVBackup).GetMethod("GetGlobalMutex", BindingFlags.Static Or BindingFlags.NonPublic).Invoke(Nothing, Nothing), Mutex).WaitOne())
+        crashed.Start()
+        crashed.Join()
+        CVBackup.IsBackupInOtherProcess()
+
+        Dim inOtherProcess As Boolean = True
+        Dim backupNow As New Thread(Sub() inOtherProcess = CVBackup.IsBackupInOtherProcess())
+        backupNow.Start()
+        backupNow.Join()
+        Assert.False(inOtherProcess)
+    End Sub
+
 End Class
