@@ -183,6 +183,9 @@ Public Class CvBackupConfiguration
             result.SetAccessControl(msec)
         Catch ex As PlatformNotSupportedException
             ' Mutex security exists on Windows only; elsewhere the mutex stays as created.
+        Catch
+            result.Close()
+            Throw
         End Try
 
         Return result
