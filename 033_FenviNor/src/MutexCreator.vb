@@ -16,7 +16,12 @@ Friend Class MutexCreator
         Dim allowEveryoneRule As New MutexAccessRule(New SecurityIdentifier(WellKnownSidType.WorldSid, Nothing), MutexRights.FullControl, AccessControlType.Allow)
         Dim securitySettings As New MutexSecurity()
         securitySettings.AddAccessRule(allowEveryoneRule)
-        m.SetAccessControl(securitySettings)
+        Try
+            m.SetAccessControl(securitySettings)
+        Catch
+            m.Close()
+            Throw
+        End Try
 
         Return m
     End Function
