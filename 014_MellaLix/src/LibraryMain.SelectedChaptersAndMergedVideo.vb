@@ -108,7 +108,8 @@ Partial Public Class LibraryMain
                         Catch ex As Exception
                             ' All-or-nothing: one failed copy discards the whole result.
                             ' Callers must treat Nothing as failure and an empty list as "no
-                            ' files given".
+                            ' files given". The decrypted copies made so far are deleted.
+                            selectedChapterFiles.ForEach(AddressOf File.Delete)
                             selectedChapterFiles = Nothing
                             LoggerManager(Of GeneralLogger).RecordMessage(ex, String.Format("Failed to copy chapter file from {0} to {1}", sourceFilePath, targetFilePath), "{B8DE6BCA-626B-497C-BAC9-1F17A372704E}")
                             Exit For
@@ -121,6 +122,7 @@ Partial Public Class LibraryMain
 
                             selectedChapterFiles.Add(targetFilePath)
                         Else
+                            selectedChapterFiles.ForEach(AddressOf File.Delete)
                             selectedChapterFiles = Nothing
                             LoggerManager(Of GeneralLogger).RecordMessage(Nothing, String.Format("Unable to copy the file from {0} to {1}. Please ensure sufficient file access permission is granted for the current user.", sourceFilePath, targetFilePath), "{C048E7CB-4AD0-437C-8BB8-95283CF72316}")
                             Exit For
