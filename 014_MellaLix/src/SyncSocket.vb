@@ -445,6 +445,7 @@ Public Class SyncSocket
             CloseConnection(client)
 
         Catch ex As Exception
+            LoggerManager(Of GeneralLogger).RecordMessage(ex, Nothing, "{6E1B7C42-3F9A-4D85-B0C7-2A94E1D3F86B}")
             CloseConnection(client)
             Return data
         End Try
