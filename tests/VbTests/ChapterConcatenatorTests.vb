@@ -230,4 +230,23 @@ Public Class ChapterConcatenatorTests
         File.Delete(notAVideo)
     End Sub
 
+    <Fact>
+    Public Sub ALaterMissingChapterFileLeavesNoDecryptedCopyOfTheEarlierOnes()
+        Dim dataPath = NewDataPath()
+        Dim firstCopy = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "ElvaRia\VideoEditor", "41.mp4")
+        OnGuiThread(Sub()
+                        Using form As New MainForm()
+                            Dim pkg = LibraryVideo(dataPath, True)
+                            File.Delete(Path.Combine(dataPath, "Files", "42.mp4"))
+                            File.Delete(firstCopy)
+                            Dim fileNames As New List(Of String)
+                            Assert.Equal(0, Run(form, "ValidateVideoChapters", pkg, Run(form, "GetSelectedChapterIds", pkg), fileNames))
+
+                            Assert.Null(Run(form, "LoadSelectedChapters", fileNames))
+                            Assert.False(File.Exists(firstCopy))
+                        End Using
+                    End Sub)
+        Directory.Delete(dataPath, True)
+    End Sub
+
 End Class
