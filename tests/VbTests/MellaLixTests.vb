@@ -379,4 +379,28 @@ Public Class MellaLixTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub MissingFiles_WithoutBackupConfigurationAFileOfTheSameNameInTheWorkingFolderIsNoBackup()
+        Dim dataDir As String = NewDir(), workDir As String = NewDir()
+        Dim previousDataPath As String = LibraryMain.DataPath, previousWorkDir As String = Environment.CurrentDirectory
+        File.WriteAllText(Path.Combine(workDir, "7.mp4"), "not the chapter")
+        Dim formType As Type = GetType(LibraryMain).Assembly.GetType("MellaLix.DataManagement.MissingFilesForm")
+        Dim fileType As Object = [Enum].ToObject(GetType(LibraryMain).Assembly.GetType("MellaLix.DataManagement.DataSourceSelect+CVFileType"), 0)
+        Try
+            LibraryMain.DataPath = dataDir
+            Environment.CurrentDirectory = workDir
+            Using form = CType(Activator.CreateInstance(formType, BindingFlags.Instance Or BindingFlags.Public Or BindingFlags.NonPublic, Nothing, New Object() {fileType, New ArrayList From {"7.mp4"}}, Nothing), Form)
+                Member(form, "MissingFilesForm_Load", form, EventArgs.Empty)
+
+                Assert.Equal("Missing", CType(Member(form, "missingFilesListView"), ListView).Items(0).SubItems(1).Text)
+                Assert.False(CType(Member(form, "restoreButton"), Button).Enabled)
+            End Using
+        Finally
+            Environment.CurrentDirectory = previousWorkDir
+            LibraryMain.DataPath = previousDataPath
+            Directory.Delete(dataDir, True)
+            Directory.Delete(workDir, True)
+        End Try
+    End Sub
+
 End Class
