@@ -319,6 +319,9 @@ Partial Public Class LibraryMain
             Exit Sub
         Catch ex As Exception
             Log.LoggerManager(Of GeneralLogger).RecordMessage(ex, Nothing, "{849F2995-D554-4F62-9C3D-0F1B1559C6AA}")
+            MsgBox("The chapter order could not be changed." _
+                 & ControlChars.CrLf & ControlChars.CrLf _
+                 & "Please check the chapter list before trying again.", MsgBoxStyle.Exclamation, "ElvaRia")
 
             Exit Sub
         Finally
@@ -452,6 +455,9 @@ Partial Public Class LibraryMain
             Exit Sub
         Catch ex As Exception
             Log.LoggerManager(Of GeneralLogger).RecordMessage(ex, Nothing, "{8AF94968-00A2-4469-8B6D-90F2FBBABA56}")
+            MsgBox("The image order could not be changed." _
+                 & ControlChars.CrLf & ControlChars.CrLf _
+                 & "Please check the image list before trying again.", MsgBoxStyle.Exclamation, "ElvaRia")
 
             Exit Sub
         Finally
@@ -586,6 +592,9 @@ Partial Public Class LibraryMain
             Exit Sub
         Catch ex As Exception
             Log.LoggerManager(Of GeneralLogger).RecordMessage(ex, Nothing, "{2E251C8D-C494-4B1B-A57E-D2368B369119}")
+            MsgBox("The chapter order could not be changed." _
+                 & ControlChars.CrLf & ControlChars.CrLf _
+                 & "Please check the chapter list before trying again.", MsgBoxStyle.Exclamation, "ElvaRia")
 
             Exit Sub
         Finally
@@ -718,6 +727,9 @@ Partial Public Class LibraryMain
             Exit Sub
         Catch ex As Exception
             Log.LoggerManager(Of GeneralLogger).RecordMessage(ex, Nothing, "{1BC7B5CE-5071-4129-AD16-892C9405E24E}")
+            MsgBox("The chapter order could not be changed." _
+                 & ControlChars.CrLf & ControlChars.CrLf _
+                 & "Please check the chapter list before trying again.", MsgBoxStyle.Exclamation, "ElvaRia")
 
             Exit Sub
         Finally
