@@ -149,6 +149,9 @@ Partial Public Class LibraryMain
 
         Catch ex As Exception
             FenviNor.Log.LoggerManager(Of GeneralLogger).RecordMessage(ex, Nothing, "{C79154B8-035D-49C7-9AB4-FAD6178A2D0B}")
+            MsgBox("The resource order could not be changed." _
+                 & ControlChars.CrLf & ControlChars.CrLf _
+                 & "Please check the resource list before trying again.", MsgBoxStyle.Exclamation, "ElvaRia")
         Finally
             ' This resets the cursor on every path, including the early returns and logged
             ' exceptions.
@@ -252,6 +255,9 @@ Partial Public Class LibraryMain
 
         Catch ex As Exception
             FenviNor.Log.LoggerManager(Of GeneralLogger).RecordMessage(ex, Nothing, "{80EEA0C3-7688-4027-8ABA-0F216F3E34C9}")
+            MsgBox("The resource order could not be changed." _
+                 & ControlChars.CrLf & ControlChars.CrLf _
+                 & "Please check the resource list before trying again.", MsgBoxStyle.Exclamation, "ElvaRia")
         Finally
             Cursor = Cursors.Default
         End Try
@@ -352,6 +358,9 @@ Partial Public Class LibraryMain
 
         Catch ex As Exception
             FenviNor.Log.LoggerManager(Of GeneralLogger).RecordMessage(ex, Nothing, "{12FCCC59-96C3-4399-9C3B-242749704C57}")
+            MsgBox("The resource order could not be changed." _
+                 & ControlChars.CrLf & ControlChars.CrLf _
+                 & "Please check the resource list before trying again.", MsgBoxStyle.Exclamation, "ElvaRia")
         Finally
             Cursor = Cursors.Default
         End Try
