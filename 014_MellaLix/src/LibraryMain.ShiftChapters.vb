@@ -146,17 +146,24 @@ Partial Public Class LibraryMain
                     & " WHERE ID=" & SelectedChapter.ToString() & ";"
                 Dim oleDbCommandTop As System.Data.OleDb.OleDbCommand
                 oleDbCommandTop = New System.Data.OleDb.OleDbCommand(updateStringTop, dbConn)
-                ' Each update opens and closes the shared connection itself. The Close after the
-                ' first statement is required before the second Open.
+                ' Both updates run on the connection inside one transaction, so either both
+                ' numbers are written or neither is.
                 oleDbCommandTop.Connection.Open()
-                oleDbCommandTop.ExecuteNonQuery()
-                oleDbCommandTop.Connection.Close()
-                Dim oleDbCommandBottom As System.Data.OleDb.OleDbCommand
-                oleDbCommandBottom = New System.Data.OleDb.OleDbCommand(updateStringBottom, dbConn)
-                oleDbCommandBottom.Connection.Open()
-                oleDbCommandBottom.ExecuteNonQuery()
-                oleDbCommandBottom.Connection.Close()
-                dbConn.Close()
+                Dim swapTransaction As System.Data.OleDb.OleDbTransaction = dbConn.BeginTransaction()
+                Try
+                    oleDbCommandTop.Transaction = swapTransaction
+                    oleDbCommandTop.ExecuteNonQuery()
+                    Dim oleDbCommandBottom As System.Data.OleDb.OleDbCommand
+                    oleDbCommandBottom = New System.Data.OleDb.OleDbCommand(updateStringBottom, dbConn)
+                    oleDbCommandBottom.Transaction = swapTransaction
+                    oleDbCommandBottom.ExecuteNonQuery()
+                    swapTransaction.Commit()
+                Catch
+                    swapTransaction.Rollback()
+                    Throw
+                Finally
+                    dbConn.Close()
+                End Try
                 dbConn = Nothing
 
                 Dim libraryRecordId As Integer = CInt(Me.txtSelectedRecordId.Text)
@@ -290,14 +297,21 @@ Partial Public Class LibraryMain
                 Dim oleDbCommandTop As System.Data.OleDb.OleDbCommand
                 oleDbCommandTop = New System.Data.OleDb.OleDbCommand(updateStringTop, dbConn)
                 oleDbCommandTop.Connection.Open()
-                oleDbCommandTop.ExecuteNonQuery()
-                oleDbCommandTop.Connection.Close()
-                Dim oleDbCommandBottom As System.Data.OleDb.OleDbCommand
-                oleDbCommandBottom = New System.Data.OleDb.OleDbCommand(updateStringBottom, dbConn)
-                oleDbCommandBottom.Connection.Open()
-                oleDbCommandBottom.ExecuteNonQuery()
-                oleDbCommandBottom.Connection.Close()
-                dbConn.Close()
+                Dim swapTransaction As System.Data.OleDb.OleDbTransaction = dbConn.BeginTransaction()
+                Try
+                    oleDbCommandTop.Transaction = swapTransaction
+                    oleDbCommandTop.ExecuteNonQuery()
+                    Dim oleDbCommandBottom As System.Data.OleDb.OleDbCommand
+                    oleDbCommandBottom = New System.Data.OleDb.OleDbCommand(updateStringBottom, dbConn)
+                    oleDbCommandBottom.Transaction = swapTransaction
+                    oleDbCommandBottom.ExecuteNonQuery()
+                    swapTransaction.Commit()
+                Catch
+                    swapTransaction.Rollback()
+                    Throw
+                Finally
+                    dbConn.Close()
+                End Try
                 dbConn = Nothing
 
                 Dim libraryRecordId As Integer = CInt(Me.txtSelectedRecordId.Text)
@@ -426,14 +440,21 @@ Partial Public Class LibraryMain
             Dim oleDbCommandTop As System.Data.OleDb.OleDbCommand
             oleDbCommandTop = New System.Data.OleDb.OleDbCommand(updateStringTop, dbConn)
             oleDbCommandTop.Connection.Open()
-            oleDbCommandTop.ExecuteNonQuery()
-            oleDbCommandTop.Connection.Close()
-            Dim oleDbCommandBottom As System.Data.OleDb.OleDbCommand
-            oleDbCommandBottom = New System.Data.OleDb.OleDbCommand(updateStringBottom, dbConn)
-            oleDbCommandBottom.Connection.Open()
-            oleDbCommandBottom.ExecuteNonQuery()
-            oleDbCommandBottom.Connection.Close()
-            dbConn.Close()
+            Dim swapTransaction As System.Data.OleDb.OleDbTransaction = dbConn.BeginTransaction()
+            Try
+                oleDbCommandTop.Transaction = swapTransaction
+                oleDbCommandTop.ExecuteNonQuery()
+                Dim oleDbCommandBottom As System.Data.OleDb.OleDbCommand
+                oleDbCommandBottom = New System.Data.OleDb.OleDbCommand(updateStringBottom, dbConn)
+                oleDbCommandBottom.Transaction = swapTransaction
+                oleDbCommandBottom.ExecuteNonQuery()
+                swapTransaction.Commit()
+            Catch
+                swapTransaction.Rollback()
+                Throw
+            Finally
+                dbConn.Close()
+            End Try
             dbConn = Nothing
 
             Dim libraryRecordId As Integer = CInt(Me.txtSelectedRecordId.Text)
@@ -564,14 +585,21 @@ Partial Public Class LibraryMain
                 Dim oleDbCommandTop As System.Data.OleDb.OleDbCommand
                 oleDbCommandTop = New System.Data.OleDb.OleDbCommand(updateStringTop, dbConn)
                 oleDbCommandTop.Connection.Open()
-                oleDbCommandTop.ExecuteNonQuery()
-                oleDbCommandTop.Connection.Close()
-                Dim oleDbCommandBottom As System.Data.OleDb.OleDbCommand
-                oleDbCommandBottom = New System.Data.OleDb.OleDbCommand(updateStringBottom, dbConn)
-                oleDbCommandBottom.Connection.Open()
-                oleDbCommandBottom.ExecuteNonQuery()
-                oleDbCommandBottom.Connection.Close()
-                dbConn.Close()
+                Dim swapTransaction As System.Data.OleDb.OleDbTransaction = dbConn.BeginTransaction()
+                Try
+                    oleDbCommandTop.Transaction = swapTransaction
+                    oleDbCommandTop.ExecuteNonQuery()
+                    Dim oleDbCommandBottom As System.Data.OleDb.OleDbCommand
+                    oleDbCommandBottom = New System.Data.OleDb.OleDbCommand(updateStringBottom, dbConn)
+                    oleDbCommandBottom.Transaction = swapTransaction
+                    oleDbCommandBottom.ExecuteNonQuery()
+                    swapTransaction.Commit()
+                Catch
+                    swapTransaction.Rollback()
+                    Throw
+                Finally
+                    dbConn.Close()
+                End Try
                 dbConn = Nothing
 
                 Dim libraryRecordId As Integer = CInt(Me.txtSelectedRecordId.Text)
@@ -699,14 +727,21 @@ Partial Public Class LibraryMain
                 Dim oleDbCommandTop As System.Data.OleDb.OleDbCommand
                 oleDbCommandTop = New System.Data.OleDb.OleDbCommand(updateStringTop, dbConn)
                 oleDbCommandTop.Connection.Open()
-                oleDbCommandTop.ExecuteNonQuery()
-                oleDbCommandTop.Connection.Close()
-                Dim oleDbCommandBottom As System.Data.OleDb.OleDbCommand
-                oleDbCommandBottom = New System.Data.OleDb.OleDbCommand(updateStringBottom, dbConn)
-                oleDbCommandBottom.Connection.Open()
-                oleDbCommandBottom.ExecuteNonQuery()
-                oleDbCommandBottom.Connection.Close()
-                dbConn.Close()
+                Dim swapTransaction As System.Data.OleDb.OleDbTransaction = dbConn.BeginTransaction()
+                Try
+                    oleDbCommandTop.Transaction = swapTransaction
+                    oleDbCommandTop.ExecuteNonQuery()
+                    Dim oleDbCommandBottom As System.Data.OleDb.OleDbCommand
+                    oleDbCommandBottom = New System.Data.OleDb.OleDbCommand(updateStringBottom, dbConn)
+                    oleDbCommandBottom.Transaction = swapTransaction
+                    oleDbCommandBottom.ExecuteNonQuery()
+                    swapTransaction.Commit()
+                Catch
+                    swapTransaction.Rollback()
+                    Throw
+                Finally
+                    dbConn.Close()
+                End Try
                 dbConn = Nothing
 
                 Dim libraryRecordId As Integer = CInt(Me.txtSelectedRecordId.Text)
