@@ -111,27 +111,32 @@ Partial Public Class LibraryMain
 				Dim updateCurrentItem As String = _
 				 "UPDATE CV_ImageFiles SET ImageNumber=? WHERE ID=?;"
 
-				' The neighbour is written first and each update commits on its own. If the second
-				' update throws, both rows hold N and the exception is only logged.
+				' The neighbour is written first. Both updates run in one transaction, so a failing
+				' second update leaves both rows as they were.
 				Dim cmd1 As New OleDbCommand(updateNextItem, dbConn)
 				' OLE DB binds ? markers by position, so the names given here are ignored. The
 				' AddWithValue calls must follow the order of ? in the SQL.
 				cmd1.Parameters.AddWithValue("@ImageNumber", ImageNumber)
 				cmd1.Parameters.AddWithValue("@ID", nextRecordId)
-				' Fill leaves the connection closed, as it found it, so each update opens and
-				' closes the same connection again.
+				' Fill leaves the connection closed, as it found it, so it is opened again here.
 				cmd1.Connection.Open()
-				cmd1.ExecuteNonQuery()
-				cmd1.Connection.Close()
+				Dim swapTransaction As OleDbTransaction = dbConn.BeginTransaction()
+				Try
+					cmd1.Transaction = swapTransaction
+					cmd1.ExecuteNonQuery()
 
-				Dim cmd2 As New OleDbCommand(updateCurrentItem, dbConn)
-				cmd2.Parameters.AddWithValue("@ImageNumber", ImageNumber + 1)
-				cmd2.Parameters.AddWithValue("@ID", currentRecordId)
-				cmd2.Connection.Open()
-				cmd2.ExecuteNonQuery()
-				cmd2.Connection.Close()
-
-				dbConn.Close()
+					Dim cmd2 As New OleDbCommand(updateCurrentItem, dbConn)
+					cmd2.Parameters.AddWithValue("@ImageNumber", ImageNumber + 1)
+					cmd2.Parameters.AddWithValue("@ID", currentRecordId)
+					cmd2.Transaction = swapTransaction
+					cmd2.ExecuteNonQuery()
+					swapTransaction.Commit()
+				Catch
+					swapTransaction.Rollback()
+					Throw
+				Finally
+					dbConn.Close()
+				End Try
 				dbConn = Nothing
 
 
@@ -158,6 +163,9 @@ Partial Public Class LibraryMain
 			' Each handler logs with its own fixed identifier string, so a log entry can be tied
 			' back to the handler that raised it.
 			LoggerManager(Of GeneralLogger).RecordMessage(ex, Nothing, "{FF9ADB96-1D35-47DF-8E22-214FCECA0176}")
+			MsgBox("The image order could not be changed." _
+				 & ControlChars.CrLf & ControlChars.CrLf _
+				 & "Please check the image list before trying again.", MsgBoxStyle.Exclamation, "ElvaRia")
 		Finally
 			Cursor = Cursors.Default
 			imageShiftFileDownButton.Enabled = True
@@ -235,17 +243,23 @@ Partial Public Class LibraryMain
 					cmd1.Parameters.AddWithValue("@ResourceOrder", resourceOrder)
 					cmd1.Parameters.AddWithValue("@ID", nextRecordId)
 					cmd1.Connection.Open()
-					cmd1.ExecuteNonQuery()
-					cmd1.Connection.Close()
+					Dim swapTransaction As OleDbTransaction = dbConn.BeginTransaction()
+					Try
+						cmd1.Transaction = swapTransaction
+						cmd1.ExecuteNonQuery()
 
-					Dim cmd2 As New OleDbCommand(updateCurrentItem, dbConn)
-					cmd2.Parameters.AddWithValue("@ResourceOrder", resourceOrder - 1)
-					cmd2.Parameters.AddWithValue("@ID", currentRecordId)
-					cmd2.Connection.Open()
-					cmd2.ExecuteNonQuery()
-					cmd2.Connection.Close()
-
-					dbConn.Close()
+						Dim cmd2 As New OleDbCommand(updateCurrentItem, dbConn)
+						cmd2.Parameters.AddWithValue("@ResourceOrder", resourceOrder - 1)
+						cmd2.Parameters.AddWithValue("@ID", currentRecordId)
+						cmd2.Transaction = swapTransaction
+						cmd2.ExecuteNonQuery()
+						swapTransaction.Commit()
+					Catch
+						swapTransaction.Rollback()
+						Throw
+					Finally
+						dbConn.Close()
+					End Try
 					dbConn = Nothing
 
 					' The swap is already committed by this point. A non-numeric
@@ -267,6 +281,9 @@ Partial Public Class LibraryMain
 			End If
 		Catch ex As Exception
 			LoggerManager(Of GeneralLogger).RecordMessage(ex, Nothing, "{B5654381-B139-4F5F-A985-9B4F39D0B93A}")
+			MsgBox("The resource order could not be changed." _
+				 & ControlChars.CrLf & ControlChars.CrLf _
+				 & "Please check the resource list before trying again.", MsgBoxStyle.Exclamation, "ElvaRia")
 		Finally
 			Cursor = Cursors.Default
 		End Try
@@ -333,17 +350,23 @@ Partial Public Class LibraryMain
 					cmd1.Parameters.AddWithValue("@ResourceOrder", resourceOrder)
 					cmd1.Parameters.AddWithValue("@ID", nextRecordId)
 					cmd1.Connection.Open()
-					cmd1.ExecuteNonQuery()
-					cmd1.Connection.Close()
+					Dim swapTransaction As OleDbTransaction = dbConn.BeginTransaction()
+					Try
+						cmd1.Transaction = swapTransaction
+						cmd1.ExecuteNonQuery()
 
-					Dim cmd2 As New OleDbCommand(updateCurrentItem, dbConn)
-					cmd2.Parameters.AddWithValue("@ResourceOrder", resourceOrder - 1)
-					cmd2.Parameters.AddWithValue("@ID", currentRecordId)
-					cmd2.Connection.Open()
-					cmd2.ExecuteNonQuery()
-					cmd2.Connection.Close()
-
-					dbConn.Close()
+						Dim cmd2 As New OleDbCommand(updateCurrentItem, dbConn)
+						cmd2.Parameters.AddWithValue("@ResourceOrder", resourceOrder - 1)
+						cmd2.Parameters.AddWithValue("@ID", currentRecordId)
+						cmd2.Transaction = swapTransaction
+						cmd2.ExecuteNonQuery()
+						swapTransaction.Commit()
+					Catch
+						swapTransaction.Rollback()
+						Throw
+					Finally
+						dbConn.Close()
+					End Try
 					dbConn = Nothing
 
 					Dim recordId As Integer = CInt(txtSelectedRecordId.Text)
@@ -360,6 +383,9 @@ Partial Public Class LibraryMain
 			End If
 		Catch ex As Exception
 			LoggerManager(Of GeneralLogger).RecordMessage(ex, Nothing, "{348674FC-BD82-4578-BF53-5A4F46E59166}")
+			MsgBox("The resource order could not be changed." _
+				 & ControlChars.CrLf & ControlChars.CrLf _
+				 & "Please check the resource list before trying again.", MsgBoxStyle.Exclamation, "ElvaRia")
 		Finally
 			Cursor = Cursors.Default
 		End Try
@@ -423,17 +449,23 @@ Partial Public Class LibraryMain
 				cmd1.Parameters.AddWithValue("@ResourceOrder", resourceOrder)
 				cmd1.Parameters.AddWithValue("@ID", nextRecordId)
 				cmd1.Connection.Open()
-				cmd1.ExecuteNonQuery()
-				cmd1.Connection.Close()
+				Dim swapTransaction As OleDbTransaction = dbConn.BeginTransaction()
+				Try
+					cmd1.Transaction = swapTransaction
+					cmd1.ExecuteNonQuery()
 
-				Dim cmd2 As New OleDbCommand(updateCurrentItem, dbConn)
-				cmd2.Parameters.AddWithValue("@ResourceOrder", resourceOrder - 1)
-				cmd2.Parameters.AddWithValue("@ID", currentRecordId)
-				cmd2.Connection.Open()
-				cmd2.ExecuteNonQuery()
-				cmd2.Connection.Close()
-
-				dbConn.Close()
+					Dim cmd2 As New OleDbCommand(updateCurrentItem, dbConn)
+					cmd2.Parameters.AddWithValue("@ResourceOrder", resourceOrder - 1)
+					cmd2.Parameters.AddWithValue("@ID", currentRecordId)
+					cmd2.Transaction = swapTransaction
+					cmd2.ExecuteNonQuery()
+					swapTransaction.Commit()
+				Catch
+					swapTransaction.Rollback()
+					Throw
+				Finally
+					dbConn.Close()
+				End Try
 				dbConn = Nothing
 
 				Dim recordId As Integer = CInt(txtSelectedRecordId.Text)
@@ -449,6 +481,9 @@ Partial Public Class LibraryMain
 			End If
 		Catch ex As Exception
 			LoggerManager(Of GeneralLogger).RecordMessage(ex, Nothing, "{C386FD9F-54F9-4FD9-A115-E2F3C3ABB75E}")
+			MsgBox("The resource order could not be changed." _
+				 & ControlChars.CrLf & ControlChars.CrLf _
+				 & "Please check the resource list before trying again.", MsgBoxStyle.Exclamation, "ElvaRia")
 		Finally
 			Cursor = Cursors.Default
 		End Try
@@ -512,17 +547,23 @@ Partial Public Class LibraryMain
 				cmd1.Parameters.AddWithValue("@ResourceOrder", resourceOrder)
 				cmd1.Parameters.AddWithValue("@ID", nextRecordId)
 				cmd1.Connection.Open()
-				cmd1.ExecuteNonQuery()
-				cmd1.Connection.Close()
+				Dim swapTransaction As OleDbTransaction = dbConn.BeginTransaction()
+				Try
+					cmd1.Transaction = swapTransaction
+					cmd1.ExecuteNonQuery()
 
-				Dim cmd2 As New OleDbCommand(updateCurrentItem, dbConn)
-				cmd2.Parameters.AddWithValue("@ResourceOrder", resourceOrder - 1)
-				cmd2.Parameters.AddWithValue("@ID", currentRecordId)
-				cmd2.Connection.Open()
-				cmd2.ExecuteNonQuery()
-				cmd2.Connection.Close()
-
-				dbConn.Close()
+					Dim cmd2 As New OleDbCommand(updateCurrentItem, dbConn)
+					cmd2.Parameters.AddWithValue("@ResourceOrder", resourceOrder - 1)
+					cmd2.Parameters.AddWithValue("@ID", currentRecordId)
+					cmd2.Transaction = swapTransaction
+					cmd2.ExecuteNonQuery()
+					swapTransaction.Commit()
+				Catch
+					swapTransaction.Rollback()
+					Throw
+				Finally
+					dbConn.Close()
+				End Try
 				dbConn = Nothing
 
 				Dim recordId As Integer = CInt(txtSelectedRecordId.Text)
@@ -538,6 +579,9 @@ Partial Public Class LibraryMain
 			End If
 		Catch ex As Exception
 			LoggerManager(Of GeneralLogger).RecordMessage(ex, Nothing, "{4A0E5912-A108-4650-BE03-FDD444BECB7A}")
+			MsgBox("The resource order could not be changed." _
+				 & ControlChars.CrLf & ControlChars.CrLf _
+				 & "Please check the resource list before trying again.", MsgBoxStyle.Exclamation, "ElvaRia")
 		Finally
 			Cursor = Cursors.Default
 		End Try
@@ -609,17 +653,23 @@ Partial Public Class LibraryMain
 					cmd1.Parameters.AddWithValue("@ResourceOrder", resourceOrder)
 					cmd1.Parameters.AddWithValue("@ID", nextRecordId)
 					cmd1.Connection.Open()
-					cmd1.ExecuteNonQuery()
-					cmd1.Connection.Close()
+					Dim swapTransaction As OleDbTransaction = dbConn.BeginTransaction()
+					Try
+						cmd1.Transaction = swapTransaction
+						cmd1.ExecuteNonQuery()
 
-					Dim cmd2 As New OleDbCommand(updateCurrentItem, dbConn)
-					cmd2.Parameters.AddWithValue("@ResourceOrder", resourceOrder + 1)
-					cmd2.Parameters.AddWithValue("@ID", currentRecordId)
-					cmd2.Connection.Open()
-					cmd2.ExecuteNonQuery()
-					cmd2.Connection.Close()
-
-					dbConn.Close()
+						Dim cmd2 As New OleDbCommand(updateCurrentItem, dbConn)
+						cmd2.Parameters.AddWithValue("@ResourceOrder", resourceOrder + 1)
+						cmd2.Parameters.AddWithValue("@ID", currentRecordId)
+						cmd2.Transaction = swapTransaction
+						cmd2.ExecuteNonQuery()
+						swapTransaction.Commit()
+					Catch
+						swapTransaction.Rollback()
+						Throw
+					Finally
+						dbConn.Close()
+					End Try
 					dbConn = Nothing
 
 					Dim recordId As Integer = CInt(txtSelectedRecordId.Text)
@@ -639,6 +689,9 @@ Partial Public Class LibraryMain
 			End If
 		Catch ex As Exception
 			LoggerManager(Of GeneralLogger).RecordMessage(ex, Nothing, "{8679928E-57E6-4EDD-AA1E-4C167FC93C1D}")
+			MsgBox("The resource order could not be changed." _
+				 & ControlChars.CrLf & ControlChars.CrLf _
+				 & "Please check the resource list before trying again.", MsgBoxStyle.Exclamation, "ElvaRia")
 		Finally
 			Cursor = Cursors.Default
 		End Try
