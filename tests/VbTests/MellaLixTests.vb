@@ -403,4 +403,38 @@ Public Class MellaLixTests
         End Try
     End Sub
 
+    ''' <summary>A library tree on the main window: the root (Tag 0) holding folders 1..count, folder 1 holding video 42.</summary>
+    Private Shared Function FillLibraryTree(ByVal main As LibraryMain, ByVal count As Integer) As TreeView
+        Dim tree = CType(Member(main, "libraryTreeView"), TreeView)
+        Dim windowHandle As IntPtr = main.Handle
+        tree.Nodes.Clear()
+        Dim root As New TreeNode("Video Library") With {.ImageIndex = 2, .SelectedImageIndex = 2, .Tag = 0}
+        tree.Nodes.Add(root)
+        For id As Integer = 1 To count
+            root.Nodes.Add(New TreeNode("Folder " & id) With {.ImageIndex = 1, .SelectedImageIndex = 1, .Tag = id})
+        Next
+        root.Nodes(0).Nodes.Add(New TreeNode("Cells") With {.ImageIndex = 0, .SelectedImageIndex = 0, .Tag = 42})
+        root.Expand()
+        Return tree
+    End Function
+
+    <Fact>
+    Public Sub TreeDragDrop_NodeDroppedBelowTheLastNodeStaysWhereItWas()
+        Dim main As LibraryMain = MainWindow.Value
+        Dim tree As TreeView = FillLibraryTree(main, 2)
+        Dim folder As TreeNode = tree.Nodes(0).Nodes(1)
+        Dim below As Point = tree.PointToScreen(New Point(5, tree.ClientSize.Height - 2))
+        Member(main, "libraryTreeView_DragDrop", tree, New DragEventArgs(New DataObject(folder), 0, below.X, below.Y, DragDropEffects.Move, DragDropEffects.Move))
+        Assert.Same(tree.Nodes(0), folder.Parent)
+    End Sub
+
+    <Fact>
+    Public Sub ExpandTreeViewObject_FindsTheRecordWhenTheTreeIsScrolledPastTheRoot()
+        Dim main As LibraryMain = MainWindow.Value
+        Dim tree As TreeView = FillLibraryTree(main, 200)
+        tree.TopNode = tree.Nodes(0).Nodes(150)
+        Member(main, "ExpandTreeViewObject", 42, 0)
+        Assert.Equal(42, tree.SelectedNode.Tag)
+    End Sub
+
 End Class
