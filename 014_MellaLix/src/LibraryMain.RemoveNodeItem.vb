@@ -541,9 +541,10 @@ Partial Public Class LibraryMain
           objDataAdapter3.Dispose()
           objCommand3.Dispose()
         Catch ex As Exception
-          ' File pass failures that escape the per-file handlers are only logged. The record
+          ' File pass failures that escape the per-file handlers are logged and shown. The record
           ' deletes below still run.
           FenviNor.Log.LoggerManager(Of GeneralLogger).RecordMessage(ex, Nothing, "{C41A7402-4B3C-4AAF-9ACC-3AFF3F0FEF4A}")
+          MsgBox("ElvaRia Publisher could not delete file, Error : " & ex.Message, MsgBoxStyle.Exclamation, Me.Text)
         Finally
           If objConnection IsNot Nothing Then
             objConnection.Close()
