@@ -256,7 +256,7 @@ Partial Public Class LibraryMain
             ' a number.
             newVideosNode.Tag = catID.ToString
 
-            libraryTreeView.TopNode.Nodes.Add(newVideosNode)
+            libraryTreeView.Nodes(0).Nodes.Add(newVideosNode)
 
             For Each strSourceFilePath As String In sourceFiles
                 Try
