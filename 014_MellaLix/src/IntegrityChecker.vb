@@ -337,6 +337,7 @@ Public Class IntegrityChecker
                     deleteLessonContent.ExecuteNonQuery()
                     deleteLessonContent.Connection.Close()
                 Catch ex As Exception
+                    cn.Close()
                     Return False
                 End Try
             End If
@@ -379,6 +380,7 @@ Public Class IntegrityChecker
                     deleteLessonContent.ExecuteNonQuery()
                     deleteLessonContent.Connection.Close()
                 Catch ex As Exception
+                    cn.Close()
                     Return False
                 End Try
             End If
@@ -420,6 +422,7 @@ Public Class IntegrityChecker
                     deleteLessonContent.ExecuteNonQuery()
                     deleteLessonContent.Connection.Close()
                 Catch ex As Exception
+                    cn.Close()
                     Return False
                 End Try
             End If
@@ -507,6 +510,7 @@ Public Class IntegrityChecker
                     deleteChapter.ExecuteNonQuery()
                     deleteChapter.Connection.Close()
                 Catch ex As Exception
+                    cn.Close()
                     Return False
                 End Try
             End If
@@ -551,6 +555,7 @@ Public Class IntegrityChecker
                     deleteRemoteResource.ExecuteNonQuery()
                     deleteRemoteResource.Connection.Close()
                 Catch ex As Exception
+                    cn.Close()
                     MsgBox("ERROR in remoteresource integrity check")
                     Return False
                 End Try
