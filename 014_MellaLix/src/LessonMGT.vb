@@ -431,9 +431,15 @@ Public Class LessonMGT
                     Dim myStatement As OleDbCommand
                     myStatement = New OleDbCommand("DELETE FROM CV_LessonCategories WHERE ID = ?;", cn)
                     myStatement.Parameters.AddWithValue("?", CInt(Me.lessonsTreeView.SelectedNode.Tag.ToString()))
-                    myStatement.Connection.Open()
-                    myStatement.ExecuteNonQuery()
-                    myStatement.Connection.Close()
+                    Try
+                        myStatement.Connection.Open()
+                        myStatement.ExecuteNonQuery()
+                        myStatement.Connection.Close()
+                    Catch ex As Exception
+                        cn.Close()
+                        MsgBox("ElvaRia was not able to remove this folder.", MsgBoxStyle.Exclamation, Me.Text)
+                        Exit Sub
+                    End Try
                     cn.Close()
                     Me.lessonsTreeView.SelectedNode.Remove()
 
