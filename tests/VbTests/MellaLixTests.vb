@@ -437,4 +437,28 @@ Public Class MellaLixTests
         Assert.Equal(42, tree.SelectedNode.Tag)
     End Sub
 
+    Private Class StatusLine
+        Implements IProgressDisplayer
+        Public Property Message As String Implements IProgressDisplayer.Message
+        Public Property Progress As Integer Implements IProgressDisplayer.Progress
+    End Class
+
+    <Fact>
+    Public Sub LocalCacheServerInfo_FailedQueryOfTheHomeServiceLeavesTheSettingsUnloaded()
+        ' The services the options panel gives its manager; the home service at the default address is not reached.
+        Dim services As New ComponentModel.Design.ServiceContainer()
+        Dim status As New StatusLine()
+        services.AddService(GetType(IProgressDisplayer), status)
+        services.AddService(GetType(ElvaRia.Upload.Components.CvHomeUser), New ElvaRia.Upload.Components.CvHomeUser())
+        services.AddService(GetType(CvNetEx), New CvNetEx())
+        Dim managerType As Type = GetType(LibraryMain).Assembly.GetType("MellaLix.LocalCacheServerInfo.OnlineInfoManager")
+        Using manager = CType(Activator.CreateInstance(managerType, services), ElvaRia.Upload.Components.Controller.ProcessControllerInThreadPool)
+            managerType.GetProperty("CommandOption").SetValue(manager, [Enum].Parse(managerType.GetProperty("CommandOption").PropertyType, "Query"))
+            manager.Start(True)
+            Assert.Equal("Failed to load the local cache server settings from remote server.", status.Message)
+            ' The panel's SaveChanges pushes the settings to the remote server only once they were loaded.
+            Assert.False(CBool(managerType.GetProperty("LibraryInfoLoadFinish").GetValue(manager)))
+        End Using
+    End Sub
+
 End Class
