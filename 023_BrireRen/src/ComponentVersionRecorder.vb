@@ -80,7 +80,7 @@ Friend Class ComponentVersionRecorder
                         Dim obj As Object = mysStudioCmd.ExecuteScalar()
 
                         ' Version exists, should check version to see if a new version is added
-                        If obj Is Nothing Then
+                        If obj Is Nothing OrElse TypeOf obj Is DBNull Then
                             shouldAddVersionInfo = True
                         ElseIf CStr(obj).Trim() <> productVer Then
                             shouldAddVersionInfo = True
