@@ -599,7 +599,10 @@ Partial Public Class MainForm
                             If subtitleFileInfo.Length <= 0 Then
                                 Continue For
                             End If
-
+                        Else
+                            ' A missing subtitle file is skipped too, so its chapter is not
+                            ' flagged and the copy cannot end the loop.
+                            Continue For
                         End If
 
                     End If
