@@ -109,6 +109,27 @@ Friend Class Database
     End Sub
 
     ''' <summary>
+    ''' Runs the commands, which share one connection the caller has opened, in one transaction:
+    ''' all are written or none is. The connection is closed again, also when one fails.
+    ''' </summary>
+    Public Shared Sub ExecuteInOneTransaction(ByVal ParamArray commands() As OleDbCommand)
+        Dim conn As OleDbConnection = commands(0).Connection
+        Dim transaction As OleDbTransaction = conn.BeginTransaction()
+        Try
+            For Each cmd As OleDbCommand In commands
+                cmd.Transaction = transaction
+                cmd.ExecuteNonQuery()
+            Next
+            transaction.Commit()
+        Catch
+            transaction.Rollback()
+            Throw
+        Finally
+            conn.Close()
+        End Try
+    End Sub
+
+    ''' <summary>
     ''' Uses LibraryDatabasePath, not the path given to the constructor.
     ''' </summary>
     Public Function ExecuteQueryOC(ByVal sql As String) As Integer

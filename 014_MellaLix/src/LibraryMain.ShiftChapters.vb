@@ -149,21 +149,9 @@ Partial Public Class LibraryMain
                 ' Both updates run on the connection inside one transaction, so either both
                 ' numbers are written or neither is.
                 oleDbCommandTop.Connection.Open()
-                Dim swapTransaction As System.Data.OleDb.OleDbTransaction = dbConn.BeginTransaction()
-                Try
-                    oleDbCommandTop.Transaction = swapTransaction
-                    oleDbCommandTop.ExecuteNonQuery()
-                    Dim oleDbCommandBottom As System.Data.OleDb.OleDbCommand
-                    oleDbCommandBottom = New System.Data.OleDb.OleDbCommand(updateStringBottom, dbConn)
-                    oleDbCommandBottom.Transaction = swapTransaction
-                    oleDbCommandBottom.ExecuteNonQuery()
-                    swapTransaction.Commit()
-                Catch
-                    swapTransaction.Rollback()
-                    Throw
-                Finally
-                    dbConn.Close()
-                End Try
+                Dim oleDbCommandBottom As System.Data.OleDb.OleDbCommand
+                oleDbCommandBottom = New System.Data.OleDb.OleDbCommand(updateStringBottom, dbConn)
+                Database.ExecuteInOneTransaction(oleDbCommandTop, oleDbCommandBottom)
                 dbConn = Nothing
 
                 Dim libraryRecordId As Integer = CInt(Me.txtSelectedRecordId.Text)
@@ -297,21 +285,9 @@ Partial Public Class LibraryMain
                 Dim oleDbCommandTop As System.Data.OleDb.OleDbCommand
                 oleDbCommandTop = New System.Data.OleDb.OleDbCommand(updateStringTop, dbConn)
                 oleDbCommandTop.Connection.Open()
-                Dim swapTransaction As System.Data.OleDb.OleDbTransaction = dbConn.BeginTransaction()
-                Try
-                    oleDbCommandTop.Transaction = swapTransaction
-                    oleDbCommandTop.ExecuteNonQuery()
-                    Dim oleDbCommandBottom As System.Data.OleDb.OleDbCommand
-                    oleDbCommandBottom = New System.Data.OleDb.OleDbCommand(updateStringBottom, dbConn)
-                    oleDbCommandBottom.Transaction = swapTransaction
-                    oleDbCommandBottom.ExecuteNonQuery()
-                    swapTransaction.Commit()
-                Catch
-                    swapTransaction.Rollback()
-                    Throw
-                Finally
-                    dbConn.Close()
-                End Try
+                Dim oleDbCommandBottom As System.Data.OleDb.OleDbCommand
+                oleDbCommandBottom = New System.Data.OleDb.OleDbCommand(updateStringBottom, dbConn)
+                Database.ExecuteInOneTransaction(oleDbCommandTop, oleDbCommandBottom)
                 dbConn = Nothing
 
                 Dim libraryRecordId As Integer = CInt(Me.txtSelectedRecordId.Text)
@@ -440,21 +416,9 @@ Partial Public Class LibraryMain
             Dim oleDbCommandTop As System.Data.OleDb.OleDbCommand
             oleDbCommandTop = New System.Data.OleDb.OleDbCommand(updateStringTop, dbConn)
             oleDbCommandTop.Connection.Open()
-            Dim swapTransaction As System.Data.OleDb.OleDbTransaction = dbConn.BeginTransaction()
-            Try
-                oleDbCommandTop.Transaction = swapTransaction
-                oleDbCommandTop.ExecuteNonQuery()
-                Dim oleDbCommandBottom As System.Data.OleDb.OleDbCommand
-                oleDbCommandBottom = New System.Data.OleDb.OleDbCommand(updateStringBottom, dbConn)
-                oleDbCommandBottom.Transaction = swapTransaction
-                oleDbCommandBottom.ExecuteNonQuery()
-                swapTransaction.Commit()
-            Catch
-                swapTransaction.Rollback()
-                Throw
-            Finally
-                dbConn.Close()
-            End Try
+            Dim oleDbCommandBottom As System.Data.OleDb.OleDbCommand
+            oleDbCommandBottom = New System.Data.OleDb.OleDbCommand(updateStringBottom, dbConn)
+            Database.ExecuteInOneTransaction(oleDbCommandTop, oleDbCommandBottom)
             dbConn = Nothing
 
             Dim libraryRecordId As Integer = CInt(Me.txtSelectedRecordId.Text)
@@ -585,21 +549,9 @@ Partial Public Class LibraryMain
                 Dim oleDbCommandTop As System.Data.OleDb.OleDbCommand
                 oleDbCommandTop = New System.Data.OleDb.OleDbCommand(updateStringTop, dbConn)
                 oleDbCommandTop.Connection.Open()
-                Dim swapTransaction As System.Data.OleDb.OleDbTransaction = dbConn.BeginTransaction()
-                Try
-                    oleDbCommandTop.Transaction = swapTransaction
-                    oleDbCommandTop.ExecuteNonQuery()
-                    Dim oleDbCommandBottom As System.Data.OleDb.OleDbCommand
-                    oleDbCommandBottom = New System.Data.OleDb.OleDbCommand(updateStringBottom, dbConn)
-                    oleDbCommandBottom.Transaction = swapTransaction
-                    oleDbCommandBottom.ExecuteNonQuery()
-                    swapTransaction.Commit()
-                Catch
-                    swapTransaction.Rollback()
-                    Throw
-                Finally
-                    dbConn.Close()
-                End Try
+                Dim oleDbCommandBottom As System.Data.OleDb.OleDbCommand
+                oleDbCommandBottom = New System.Data.OleDb.OleDbCommand(updateStringBottom, dbConn)
+                Database.ExecuteInOneTransaction(oleDbCommandTop, oleDbCommandBottom)
                 dbConn = Nothing
 
                 Dim libraryRecordId As Integer = CInt(Me.txtSelectedRecordId.Text)
@@ -727,21 +679,9 @@ Partial Public Class LibraryMain
                 Dim oleDbCommandTop As System.Data.OleDb.OleDbCommand
                 oleDbCommandTop = New System.Data.OleDb.OleDbCommand(updateStringTop, dbConn)
                 oleDbCommandTop.Connection.Open()
-                Dim swapTransaction As System.Data.OleDb.OleDbTransaction = dbConn.BeginTransaction()
-                Try
-                    oleDbCommandTop.Transaction = swapTransaction
-                    oleDbCommandTop.ExecuteNonQuery()
-                    Dim oleDbCommandBottom As System.Data.OleDb.OleDbCommand
-                    oleDbCommandBottom = New System.Data.OleDb.OleDbCommand(updateStringBottom, dbConn)
-                    oleDbCommandBottom.Transaction = swapTransaction
-                    oleDbCommandBottom.ExecuteNonQuery()
-                    swapTransaction.Commit()
-                Catch
-                    swapTransaction.Rollback()
-                    Throw
-                Finally
-                    dbConn.Close()
-                End Try
+                Dim oleDbCommandBottom As System.Data.OleDb.OleDbCommand
+                oleDbCommandBottom = New System.Data.OleDb.OleDbCommand(updateStringBottom, dbConn)
+                Database.ExecuteInOneTransaction(oleDbCommandTop, oleDbCommandBottom)
                 dbConn = Nothing
 
                 Dim libraryRecordId As Integer = CInt(Me.txtSelectedRecordId.Text)

@@ -120,23 +120,10 @@ Partial Public Class LibraryMain
 				cmd1.Parameters.AddWithValue("@ID", nextRecordId)
 				' Fill leaves the connection closed, as it found it, so it is opened again here.
 				cmd1.Connection.Open()
-				Dim swapTransaction As OleDbTransaction = dbConn.BeginTransaction()
-				Try
-					cmd1.Transaction = swapTransaction
-					cmd1.ExecuteNonQuery()
-
-					Dim cmd2 As New OleDbCommand(updateCurrentItem, dbConn)
-					cmd2.Parameters.AddWithValue("@ImageNumber", ImageNumber + 1)
-					cmd2.Parameters.AddWithValue("@ID", currentRecordId)
-					cmd2.Transaction = swapTransaction
-					cmd2.ExecuteNonQuery()
-					swapTransaction.Commit()
-				Catch
-					swapTransaction.Rollback()
-					Throw
-				Finally
-					dbConn.Close()
-				End Try
+				Dim cmd2 As New OleDbCommand(updateCurrentItem, dbConn)
+				cmd2.Parameters.AddWithValue("@ImageNumber", ImageNumber + 1)
+				cmd2.Parameters.AddWithValue("@ID", currentRecordId)
+				Database.ExecuteInOneTransaction(cmd1, cmd2)
 				dbConn = Nothing
 
 
@@ -243,23 +230,10 @@ Partial Public Class LibraryMain
 					cmd1.Parameters.AddWithValue("@ResourceOrder", resourceOrder)
 					cmd1.Parameters.AddWithValue("@ID", nextRecordId)
 					cmd1.Connection.Open()
-					Dim swapTransaction As OleDbTransaction = dbConn.BeginTransaction()
-					Try
-						cmd1.Transaction = swapTransaction
-						cmd1.ExecuteNonQuery()
-
-						Dim cmd2 As New OleDbCommand(updateCurrentItem, dbConn)
-						cmd2.Parameters.AddWithValue("@ResourceOrder", resourceOrder - 1)
-						cmd2.Parameters.AddWithValue("@ID", currentRecordId)
-						cmd2.Transaction = swapTransaction
-						cmd2.ExecuteNonQuery()
-						swapTransaction.Commit()
-					Catch
-						swapTransaction.Rollback()
-						Throw
-					Finally
-						dbConn.Close()
-					End Try
+					Dim cmd2 As New OleDbCommand(updateCurrentItem, dbConn)
+					cmd2.Parameters.AddWithValue("@ResourceOrder", resourceOrder - 1)
+					cmd2.Parameters.AddWithValue("@ID", currentRecordId)
+					Database.ExecuteInOneTransaction(cmd1, cmd2)
 					dbConn = Nothing
 
 					' The swap is already committed by this point. A non-numeric
@@ -350,23 +324,10 @@ Partial Public Class LibraryMain
 					cmd1.Parameters.AddWithValue("@ResourceOrder", resourceOrder)
 					cmd1.Parameters.AddWithValue("@ID", nextRecordId)
 					cmd1.Connection.Open()
-					Dim swapTransaction As OleDbTransaction = dbConn.BeginTransaction()
-					Try
-						cmd1.Transaction = swapTransaction
-						cmd1.ExecuteNonQuery()
-
-						Dim cmd2 As New OleDbCommand(updateCurrentItem, dbConn)
-						cmd2.Parameters.AddWithValue("@ResourceOrder", resourceOrder - 1)
-						cmd2.Parameters.AddWithValue("@ID", currentRecordId)
-						cmd2.Transaction = swapTransaction
-						cmd2.ExecuteNonQuery()
-						swapTransaction.Commit()
-					Catch
-						swapTransaction.Rollback()
-						Throw
-					Finally
-						dbConn.Close()
-					End Try
+					Dim cmd2 As New OleDbCommand(updateCurrentItem, dbConn)
+					cmd2.Parameters.AddWithValue("@ResourceOrder", resourceOrder - 1)
+					cmd2.Parameters.AddWithValue("@ID", currentRecordId)
+					Database.ExecuteInOneTransaction(cmd1, cmd2)
 					dbConn = Nothing
 
 					Dim recordId As Integer = CInt(txtSelectedRecordId.Text)
@@ -449,23 +410,10 @@ Partial Public Class LibraryMain
 				cmd1.Parameters.AddWithValue("@ResourceOrder", resourceOrder)
 				cmd1.Parameters.AddWithValue("@ID", nextRecordId)
 				cmd1.Connection.Open()
-				Dim swapTransaction As OleDbTransaction = dbConn.BeginTransaction()
-				Try
-					cmd1.Transaction = swapTransaction
-					cmd1.ExecuteNonQuery()
-
-					Dim cmd2 As New OleDbCommand(updateCurrentItem, dbConn)
-					cmd2.Parameters.AddWithValue("@ResourceOrder", resourceOrder - 1)
-					cmd2.Parameters.AddWithValue("@ID", currentRecordId)
-					cmd2.Transaction = swapTransaction
-					cmd2.ExecuteNonQuery()
-					swapTransaction.Commit()
-				Catch
-					swapTransaction.Rollback()
-					Throw
-				Finally
-					dbConn.Close()
-				End Try
+				Dim cmd2 As New OleDbCommand(updateCurrentItem, dbConn)
+				cmd2.Parameters.AddWithValue("@ResourceOrder", resourceOrder - 1)
+				cmd2.Parameters.AddWithValue("@ID", currentRecordId)
+				Database.ExecuteInOneTransaction(cmd1, cmd2)
 				dbConn = Nothing
 
 				Dim recordId As Integer = CInt(txtSelectedRecordId.Text)
@@ -547,23 +495,10 @@ Partial Public Class LibraryMain
 				cmd1.Parameters.AddWithValue("@ResourceOrder", resourceOrder)
 				cmd1.Parameters.AddWithValue("@ID", nextRecordId)
 				cmd1.Connection.Open()
-				Dim swapTransaction As OleDbTransaction = dbConn.BeginTransaction()
-				Try
-					cmd1.Transaction = swapTransaction
-					cmd1.ExecuteNonQuery()
-
-					Dim cmd2 As New OleDbCommand(updateCurrentItem, dbConn)
-					cmd2.Parameters.AddWithValue("@ResourceOrder", resourceOrder - 1)
-					cmd2.Parameters.AddWithValue("@ID", currentRecordId)
-					cmd2.Transaction = swapTransaction
-					cmd2.ExecuteNonQuery()
-					swapTransaction.Commit()
-				Catch
-					swapTransaction.Rollback()
-					Throw
-				Finally
-					dbConn.Close()
-				End Try
+				Dim cmd2 As New OleDbCommand(updateCurrentItem, dbConn)
+				cmd2.Parameters.AddWithValue("@ResourceOrder", resourceOrder - 1)
+				cmd2.Parameters.AddWithValue("@ID", currentRecordId)
+				Database.ExecuteInOneTransaction(cmd1, cmd2)
 				dbConn = Nothing
 
 				Dim recordId As Integer = CInt(txtSelectedRecordId.Text)
@@ -653,23 +588,10 @@ Partial Public Class LibraryMain
 					cmd1.Parameters.AddWithValue("@ResourceOrder", resourceOrder)
 					cmd1.Parameters.AddWithValue("@ID", nextRecordId)
 					cmd1.Connection.Open()
-					Dim swapTransaction As OleDbTransaction = dbConn.BeginTransaction()
-					Try
-						cmd1.Transaction = swapTransaction
-						cmd1.ExecuteNonQuery()
-
-						Dim cmd2 As New OleDbCommand(updateCurrentItem, dbConn)
-						cmd2.Parameters.AddWithValue("@ResourceOrder", resourceOrder + 1)
-						cmd2.Parameters.AddWithValue("@ID", currentRecordId)
-						cmd2.Transaction = swapTransaction
-						cmd2.ExecuteNonQuery()
-						swapTransaction.Commit()
-					Catch
-						swapTransaction.Rollback()
-						Throw
-					Finally
-						dbConn.Close()
-					End Try
+					Dim cmd2 As New OleDbCommand(updateCurrentItem, dbConn)
+					cmd2.Parameters.AddWithValue("@ResourceOrder", resourceOrder + 1)
+					cmd2.Parameters.AddWithValue("@ID", currentRecordId)
+					Database.ExecuteInOneTransaction(cmd1, cmd2)
 					dbConn = Nothing
 
 					Dim recordId As Integer = CInt(txtSelectedRecordId.Text)

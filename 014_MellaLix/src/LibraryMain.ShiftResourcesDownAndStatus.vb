@@ -103,23 +103,10 @@ Partial Public Class LibraryMain
                 ' Both updates run on the shared connection inside one transaction, so either both
                 ' orders are written or neither is.
                 cmdSetPushToResourceOrder.Connection.Open()
-                Dim trnResourceOrder As OleDbTransaction = Conn.BeginTransaction()
-                Try
-                    cmdSetPushToResourceOrder.Transaction = trnResourceOrder
-                    cmdSetPushToResourceOrder.ExecuteNonQuery()
-
-                    Dim cmdSetSelectedResourceOrder As New OleDbCommand(sqlSetSelectedResourceOrder, Conn)
-                    cmdSetSelectedResourceOrder.Parameters.AddWithValue("@ResourceOrder", newResourceOrder + 1)
-                    cmdSetSelectedResourceOrder.Parameters.AddWithValue("@ID", SelectedResourceRecordID)
-                    cmdSetSelectedResourceOrder.Transaction = trnResourceOrder
-                    cmdSetSelectedResourceOrder.ExecuteNonQuery()
-                    trnResourceOrder.Commit()
-                Catch
-                    trnResourceOrder.Rollback()
-                    Throw
-                Finally
-                    Conn.Close()
-                End Try
+                Dim cmdSetSelectedResourceOrder As New OleDbCommand(sqlSetSelectedResourceOrder, Conn)
+                cmdSetSelectedResourceOrder.Parameters.AddWithValue("@ResourceOrder", newResourceOrder + 1)
+                cmdSetSelectedResourceOrder.Parameters.AddWithValue("@ID", SelectedResourceRecordID)
+                Database.ExecuteInOneTransaction(cmdSetPushToResourceOrder, cmdSetSelectedResourceOrder)
 
                 Conn.Close()
                 Conn = Nothing
@@ -217,23 +204,10 @@ Partial Public Class LibraryMain
             cmdSetPushToResourceOrder.Parameters.AddWithValue("@ResourceOrder", newResourceOrder)
             cmdSetPushToResourceOrder.Parameters.AddWithValue("@ID", PushToResourceRecordID)
             cmdSetPushToResourceOrder.Connection.Open()
-            Dim trnResourceOrder As OleDbTransaction = Conn.BeginTransaction()
-            Try
-                cmdSetPushToResourceOrder.Transaction = trnResourceOrder
-                cmdSetPushToResourceOrder.ExecuteNonQuery()
-
-                Dim cmdSetSelectedResourceOrder As New OleDbCommand(sqlSetSelectedResourceOrder, Conn)
-                cmdSetSelectedResourceOrder.Parameters.AddWithValue("@ResourceOrder", newResourceOrder + 1)
-                cmdSetSelectedResourceOrder.Parameters.AddWithValue("@ID", SelectedResourceRecordID)
-                cmdSetSelectedResourceOrder.Transaction = trnResourceOrder
-                cmdSetSelectedResourceOrder.ExecuteNonQuery()
-                trnResourceOrder.Commit()
-            Catch
-                trnResourceOrder.Rollback()
-                Throw
-            Finally
-                Conn.Close()
-            End Try
+            Dim cmdSetSelectedResourceOrder As New OleDbCommand(sqlSetSelectedResourceOrder, Conn)
+            cmdSetSelectedResourceOrder.Parameters.AddWithValue("@ResourceOrder", newResourceOrder + 1)
+            cmdSetSelectedResourceOrder.Parameters.AddWithValue("@ID", SelectedResourceRecordID)
+            Database.ExecuteInOneTransaction(cmdSetPushToResourceOrder, cmdSetSelectedResourceOrder)
 
             Conn.Close()
             Conn = Nothing
@@ -320,23 +294,10 @@ Partial Public Class LibraryMain
             cmdSetPushToResourceOrder.Parameters.AddWithValue("@ResourceOrder", newResourceOrder)
             cmdSetPushToResourceOrder.Parameters.AddWithValue("@ID", PushToResourceRecordID)
             cmdSetPushToResourceOrder.Connection.Open()
-            Dim trnResourceOrder As OleDbTransaction = Conn.BeginTransaction()
-            Try
-                cmdSetPushToResourceOrder.Transaction = trnResourceOrder
-                cmdSetPushToResourceOrder.ExecuteNonQuery()
-
-                Dim cmdSetSelectedResourceOrder As New OleDbCommand(sqlSetSelectedResourceOrder, Conn)
-                cmdSetSelectedResourceOrder.Parameters.AddWithValue("@ResourceOrder", newResourceOrder + 1)
-                cmdSetSelectedResourceOrder.Parameters.AddWithValue("@ID", SelectedResourceRecordID)
-                cmdSetSelectedResourceOrder.Transaction = trnResourceOrder
-                cmdSetSelectedResourceOrder.ExecuteNonQuery()
-                trnResourceOrder.Commit()
-            Catch
-                trnResourceOrder.Rollback()
-                Throw
-            Finally
-                Conn.Close()
-            End Try
+            Dim cmdSetSelectedResourceOrder As New OleDbCommand(sqlSetSelectedResourceOrder, Conn)
+            cmdSetSelectedResourceOrder.Parameters.AddWithValue("@ResourceOrder", newResourceOrder + 1)
+            cmdSetSelectedResourceOrder.Parameters.AddWithValue("@ID", SelectedResourceRecordID)
+            Database.ExecuteInOneTransaction(cmdSetPushToResourceOrder, cmdSetSelectedResourceOrder)
 
             Conn.Close()
             Conn = Nothing
