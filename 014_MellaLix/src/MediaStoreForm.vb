@@ -38,6 +38,10 @@ Public Class MediaStoreForm
         SetStyle(ControlStyles.Opaque, True)
     End Sub
 
+    Private Sub MediaStoreForm_Disposed(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Disposed
+        Application.RemoveMessageFilter(Me)
+    End Sub
+
     Public Sub SetParentForm(ByVal parentForm As LibraryMain)
         baseForm = parentForm
     End Sub
@@ -58,7 +62,7 @@ Public Class MediaStoreForm
 
             If (r.IsMatch(e.uRL)) Then
                 Trace.WriteLine("MediaStore download")
-                Dim myArgs As Hashtable = Me.FillFromString(e.uRL)
+                Dim myArgs As Hashtable = Me.FillFromString(e.uRL.Substring(e.uRL.IndexOf("?"c) + 1))
 
                 Dim title As String = "Media Store Video"
 
@@ -69,11 +73,17 @@ Public Class MediaStoreForm
                 Dim sf As New SelectFolder(baseForm)
                 sf.Text = "ElvaRia Media Store"
                 sf.descriptionLabel.Text = "Please select a target folder for the Media Store Video"
-                sf.ShowDialog()
+                If sf.ShowDialog() <> DialogResult.OK Then
+                    e.cancel = True
+                    Exit Sub
+                End If
                 folderID = sf.folderID
 
+                Dim pkgDir As String = "C:\MediaStore"
+                System.IO.Directory.CreateDirectory(pkgDir)
+                Dim pkgPath As String = System.IO.Path.Combine(pkgDir, Guid.NewGuid().ToString("N") & ".clk")
                 Dim f As New VideoDownloadProgressBar(title, "1")
-                f.DownloadVideo(e.uRL, "C:\MediaStore\test.clk")
+                f.DownloadVideo(e.uRL, pkgPath)
                 f.Close()
                 e.cancel = True
 
@@ -81,9 +91,9 @@ Public Class MediaStoreForm
                 tvn.Tag = folderID
                 Dim cvpi As CVPackageImporterAsync
                 cvpi = New CVPackageImporterAsync(Me)
-                cvpi.FileName = "C:\MediaStore\test.clk"
+                cvpi.FileName = pkgPath
                 cvpi.SelectedNode = tvn
-                If Not cvpi.ValidateElvaRiaPackage("C:\MediaStore\test.clk") Then
+                If Not cvpi.ValidateElvaRiaPackage(pkgPath) Then
                     cvpi = Nothing
                     Exit Sub
                 Else
@@ -98,6 +108,7 @@ Public Class MediaStoreForm
                     baseForm.RefreshTreeView(dlds)
 
                 Catch ex As Exception
+                    MessageBox.Show(ex.Message, "ElvaRia Media Store")
                 End Try
 
 
