@@ -99,11 +99,12 @@ Class MainController
 
     Public Shared Function IsReencodeToWmvEnabled() As Boolean
         ' Load registry information
+        Try
         Using regVideoLinks As Microsoft.Win32.RegistryKey = _
             Microsoft.Win32.Registry.LocalMachine.CreateSubKey( _
                 "SOFTWARE\ElvaRia\ElvaRia Library")
             ' CreateSubKey creates the key if it is missing and needs write access to HKLM, so
-            ' this can throw without that right.
+            ' this can throw without that right; the function then returns False.
             If (regVideoLinks Is Nothing = False) Then
                 ' Registry entry exist
                 Dim nWmvReencodeEnabled As Integer = 0
@@ -120,6 +121,11 @@ Class MainController
                 End If
             End If
         End Using
+        Catch ex As UnauthorizedAccessException
+            ' No write access to the registry key: treat as disabled.
+        Catch ex As System.Security.SecurityException
+            ' No permission to access the registry key: treat as disabled.
+        End Try
 
         Return False
     End Function
