@@ -93,7 +93,9 @@ Friend Class NetworkShareHelper
             End If
         End If
 
-        SetupSharePermission(shareName, sharePath)
+        If ret = 0 Then
+            SetupSharePermission(shareName, sharePath)
+        End If
 
         Return ret
     End Function
