@@ -128,7 +128,12 @@ Friend Class ExchangeSettingManager
     Private Sub SetClkSavingDirPath(configFilePath As String, clkDirPath As String)
         If Not String.IsNullOrEmpty(clkDirPath) Then
             clkDirPath = Path.GetFullPath(clkDirPath)
-            Dim xdoc As XDocument = XDocument.Load(configFilePath)
+            Dim xdoc As XDocument
+            If File.Exists(configFilePath) Then
+                xdoc = XDocument.Load(configFilePath)
+            Else
+                xdoc = New XDocument(New XElement("ExchangeFileSavingPath"))
+            End If
             Dim fileSystemSaveElement As XElement = xdoc.Descendants("ExchangeFileSavingPath").FirstOrDefault
             If fileSystemSaveElement IsNot Nothing Then
                 If Not Directory.Exists(clkDirPath) Then
