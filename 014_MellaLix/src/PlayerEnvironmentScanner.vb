@@ -95,7 +95,7 @@ Friend Class PlayerEnvironmentScanner
     End Function
 
     Private Function CheckFFDshowAvailable() As Boolean
-        Dim ffDShowRegisterKey As RegistryKey
+        Dim ffDShowRegisterKey As RegistryKey = Nothing
         Dim UseOnlyIn As String
         Dim ElvaRiaExe As String = "ElvaRia.exe"
         Try
@@ -124,6 +124,7 @@ Friend Class PlayerEnvironmentScanner
             ffDShowRegisterKey.SetValue("isBlacklist", 0)
             ffDShowRegisterKey.SetValue("isCompMgr", 0)
         Catch ex As Exception
+            If ffDShowRegisterKey IsNot Nothing Then ffDShowRegisterKey.Close()
             Return False
         End Try
 
@@ -132,6 +133,7 @@ Friend Class PlayerEnvironmentScanner
             ' above stay in place.
             SeamlessPlayer.CheckFfDShowVideoDecoder()
         Catch ex As Exception
+            ffDShowRegisterKey.Close()
             Return False
         End Try
 
@@ -247,6 +249,8 @@ Friend Class PlayerEnvironmentScanner
             Return True
         Catch ex As Exception
             Return False
+        Finally
+            ffDShowRegisterKey.Close()
         End Try
     End Function
 
@@ -314,7 +318,10 @@ Friend Class PlayerEnvironmentScanner
             For Each disk In queryCollection
                 Console.WriteLine("Sound card {0}", disk.GetPropertyValue("ProductName"))
                 totalSoundcard += 1
+                disk.Dispose()
             Next
+            queryCollection.Dispose()
+            query.Dispose()
 
             If totalSoundcard <= 0 Then
                 TryToShowNoSoundcardWarningMessage()
