@@ -207,6 +207,7 @@ Friend Class PlayerMp4PrerequisiteChecker
 
     Private Shared Sub SetNoWarningValue(ByVal val As Boolean?)
 
+        Try
         Using regClkLibKey As RegistryKey = Registry.LocalMachine.CreateSubKey("SOFTWARE\ElvaRia\ElvaRia Library")
             If Not val.HasValue Then
                 ' 刪除 key
@@ -220,6 +221,11 @@ Friend Class PlayerMp4PrerequisiteChecker
                 regClkLibKey.SetValue(SHOW_NO_H264_DECODER_WARNING, intValue)
             End If
         End Using
+        Catch ex As UnauthorizedAccessException
+            ' Without write access the choice applies to this process only.
+        Catch ex As Security.SecurityException
+            ' Without write access the choice applies to this process only.
+        End Try
 
     End Sub
 
@@ -246,9 +252,9 @@ Friend Class PlayerMp4PrerequisiteChecker
                     ' 1. Bypass the keys which have no uninstall entries
                     keyName = "SystemComponent"
                     valIntResult = skpKey.GetValueInType(Of Integer)(keyName, result)
-                    ' An entry is kept only when SystemComponent and WindowsInstaller are both
-                    ' present and not greater than zero.
-                    If Not result OrElse valIntResult > 0 Then
+                    ' An entry is skipped when SystemComponent is greater than zero, and kept only
+                    ' when WindowsInstaller is present and not greater than zero.
+                    If result AndAlso valIntResult > 0 Then
                         Continue For
                     End If
 
@@ -267,6 +273,9 @@ Friend Class PlayerMp4PrerequisiteChecker
                     ' 2. Bypass the keys which are patch
                     keyName = "ReleaseType"
                     valStrResult = skpKey.GetValueInType(Of String)(keyName, result)
+                    If result AndAlso Not String.IsNullOrEmpty(valStrResult) Then
+                        Continue For
+                    End If
 
 
                     keyName = "ParentKeyName"
