@@ -103,7 +103,10 @@ Class RegistryKeyReader
             Dim type As RegistryValueKind = RegistryValueKind.[Unknown]
             Dim size As UInt32 = 1024
             Dim sb As New StringBuilder(1024)
-            RegistryKeyReader.RegQueryValueEx(hkey, valueName, 0, type, sb, size)
+            Dim queryResult As Int32 = RegistryKeyReader.RegQueryValueEx(hkey, valueName, 0, type, sb, size)
+            If queryResult <> 0 Then
+                Return Nothing
+            End If
             Dim returnValue As String = sb.ToString()
             Return returnValue
         Finally
@@ -125,13 +128,13 @@ Class RegistryKeyReader
             End If
             Dim type As RegistryValueKind = RegistryValueKind.[Unknown]
             Dim size As UInt32 = 2048
-            Dim databuff As [Byte]() = New [Byte](1024) {}
+            Dim databuff As [Byte]() = New [Byte](2047) {}
             ' This first call only learns the value's byte length into size. The second call reads
             ' into the resized buffer.
             RegistryKeyReader.RegQueryValueEx(hkey, inPropertyName, 0, type, databuff, size)
-            ' ReDim takes an upper bound, so a reported size of 12 allocates 13 bytes. The
-            ' returned array is one byte longer than the value, and its last byte stays 0.
-            ReDim databuff(CInt(size))
+            ' ReDim takes an upper bound, so a reported size of 12 needs an upper bound of 11. The
+            ' returned array is exactly as long as the value.
+            ReDim databuff(CInt(size) - 1)
             RegistryKeyReader.RegQueryValueEx(hkey, inPropertyName, 0, type, databuff, size)
             Return databuff
         Finally
