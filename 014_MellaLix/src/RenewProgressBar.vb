@@ -104,9 +104,10 @@ Public Class RenewProgressBar
             If (LibraryMain.isLocalManager) Then
                 ' The first two characters of DataPath, such as "C:", name the logical disk
                 ' queried through WMI.
-                Dim disk As New Management.ManagementObject("win32_logicaldisk.deviceid=""" & LibraryMain.DataPath.Substring(0, 2) & """")
-                disk.Get()
-                Return CULng(disk("FreeSpace"))
+                Using disk As New Management.ManagementObject("win32_logicaldisk.deviceid=""" & LibraryMain.DataPath.Substring(0, 2) & """")
+                    disk.Get()
+                    Return CULng(disk("FreeSpace"))
+                End Using
             Else
                 Dim sc As New SyncSocket
                 Return Convert.ToUInt64(sc.StartConnection20())
