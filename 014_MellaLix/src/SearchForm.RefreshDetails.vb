@@ -44,6 +44,7 @@ Partial Public Class SearchForm
         cmd.CommandTimeout = 30
 
         Dim da As New OleDb.OleDbDataAdapter
+        Try
         da.SelectCommand = cmd
 
         Dim ds As New DataSet
@@ -122,6 +123,7 @@ Partial Public Class SearchForm
         End If
 
         dt.Dispose()
+        Finally
         da.Dispose()
 
         cmd.Connection.Dispose()
@@ -129,6 +131,7 @@ Partial Public Class SearchForm
 
         conn.Close()
         conn.Dispose()
+        End Try
 
 
     End Sub
@@ -159,8 +162,8 @@ Partial Public Class SearchForm
 
     ''' <summary>
     ''' A datasource of Nothing means read straight from the database; anything else is read from
-    ''' the cache. Any exception from either path is swallowed, so the audio group box is still
-    ''' brought to the front. Its fields then keep whatever they held before.
+    ''' the cache. Any exception from either path is reported in a message, and the audio group box
+    ''' is still brought to the front. Its fields then keep whatever they held before.
     ''' </summary>
     Private Sub RefreshAudioDetails(ByVal videoID As Integer, ByVal datasource As ICvdbReader)
 
@@ -171,7 +174,7 @@ Partial Public Class SearchForm
                 RefreshAudioDetails_Cache(videoID, datasource)
             End If
         Catch ex As Exception
-
+            MsgBox(ex.Message, MsgBoxStyle.Exclamation, Me.Text)
         End Try
 
         audioDetailsGroupBox.BringToFront()
@@ -207,6 +210,7 @@ Partial Public Class SearchForm
         cmd.CommandTimeout = 30
 
         Dim da As New OleDb.OleDbDataAdapter
+        Try
         da.SelectCommand = cmd
 
         Dim ds As New DataSet
@@ -251,6 +255,7 @@ Partial Public Class SearchForm
         End If
 
         dt.Dispose()
+        Finally
         da.Dispose()
 
         cmd.Connection.Dispose()
@@ -258,6 +263,7 @@ Partial Public Class SearchForm
 
         conn.Close()
         conn.Dispose()
+        End Try
 
     End Sub
 
@@ -280,7 +286,7 @@ Partial Public Class SearchForm
 
     ''' <summary>
     ''' Same dispatch as the audio method: Nothing selects the database path, and errors are
-    ''' absorbed before the podcast group box is raised.
+    ''' reported before the podcast group box is raised.
     ''' </summary>
     Private Sub RefreshPodcastChannelDetails(ByVal videoID As Integer, ByVal datasource As ICvdbReader)
 
@@ -291,7 +297,7 @@ Partial Public Class SearchForm
                 RefreshPodcastChannelDetails_Cache(videoID, datasource)
             End If
         Catch ex As Exception
-
+            MsgBox(ex.Message, MsgBoxStyle.Exclamation, Me.Text)
         End Try
 
         podcastDetailsGroupBox.BringToFront()
@@ -327,6 +333,7 @@ Partial Public Class SearchForm
         cmd.CommandTimeout = 30
 
         Dim da As New OleDb.OleDbDataAdapter
+        Try
         da.SelectCommand = cmd
 
         Dim ds As New DataSet
@@ -373,6 +380,7 @@ Partial Public Class SearchForm
         End If
 
         dt.Dispose()
+        Finally
         da.Dispose()
 
         cmd.Connection.Dispose()
@@ -380,6 +388,7 @@ Partial Public Class SearchForm
 
         conn.Close()
         conn.Dispose()
+        End Try
 
     End Sub
 
@@ -411,7 +420,7 @@ Partial Public Class SearchForm
                 RefreshImageDetails_Cache(videoID, datasource)
             End If
         Catch ex As Exception
-
+            MsgBox(ex.Message, MsgBoxStyle.Exclamation, Me.Text)
         End Try
 
         imageDetailsGroupBox.BringToFront()
@@ -447,6 +456,7 @@ Partial Public Class SearchForm
         cmd.CommandTimeout = 30
 
         Dim da As New OleDb.OleDbDataAdapter
+        Try
         da.SelectCommand = cmd
 
         Dim ds As New DataSet
@@ -489,6 +499,7 @@ Partial Public Class SearchForm
         End If
 
         dt.Dispose()
+        Finally
         da.Dispose()
 
         cmd.Connection.Dispose()
@@ -496,6 +507,7 @@ Partial Public Class SearchForm
 
         conn.Close()
         conn.Dispose()
+        End Try
 
     End Sub
 
@@ -531,7 +543,7 @@ Partial Public Class SearchForm
                 RefreshLearningObjectDetails_Cache(videoID, datasource)
             End If
         Catch ex As Exception
-
+            MsgBox(ex.Message, MsgBoxStyle.Exclamation, Me.Text)
         End Try
 
         loDetailsGroupBox.BringToFront()
@@ -567,6 +579,7 @@ Partial Public Class SearchForm
         cmd.CommandTimeout = 30
 
         Dim da As New OleDb.OleDbDataAdapter
+        Try
         da.SelectCommand = cmd
 
         Dim ds As New DataSet
@@ -609,6 +622,7 @@ Partial Public Class SearchForm
         End If
 
         dt.Dispose()
+        Finally
         da.Dispose()
 
         cmd.Connection.Dispose()
@@ -616,6 +630,7 @@ Partial Public Class SearchForm
 
         conn.Close()
         conn.Dispose()
+        End Try
 
     End Sub
 
@@ -767,8 +782,9 @@ Partial Public Class SearchForm
 
         ratingTextBox.Text = rating
 
-        ' The age group is written only when Audience is positive. Otherwise the box keeps the
-        ' text from the previously shown item.
+        ' The age group is written only when Audience is positive. Otherwise the box is left
+        ' empty.
+        ageGroupTextBox.Text = String.Empty
         If workingItem.Audience > 0 Then
             Try
                 ageGroupTextBox.Text = AudienceLevelUtils.AudienceStringByIntended(workingItem.Audience)
