@@ -249,6 +249,7 @@ Partial Public Class SearchForm
                 ' old set or the new one, never a partly filled one.
                 workingItems = items
             Catch ex As Exception
+                MessageBox.Show(ex.Message, String.Empty, MessageBoxButtons.OK, MessageBoxIcon.Error)
             Finally
                 ' The flag is cleared in Finally so that a failed load does not block every later
                 ' load.
