@@ -86,6 +86,10 @@ Public Class SearchSQLConverter
         lstOrElement = GetOrClauseElementList(lstElement)
         'Constructs the where clause SQL from criteria
         delOrClause = GetDelegateOrClause(lstOrElement, delFieldName)
+        'Criteria that leaves no words after filtering is treated as blank
+        If delOrClause.Length = 0 Then
+            Return DEFAULT_SQL
+        End If
 
         ' Only the joined tables get a key match, title field and table name. Videos and
         ' LearningObjects search CV_Videos alone, so their three values stay empty.
@@ -310,6 +314,11 @@ Public Class SearchSQLConverter
                     End If
                 End If
             Next
+
+            'Skip a sub-criteria whose words were all ignored
+            If delSubClause.Length = 0 Then
+                Continue For
+            End If
 
             If isOrdered = False Then
                 delOrClause += "(" & delSubClause & ") "
