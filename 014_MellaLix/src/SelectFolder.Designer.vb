@@ -67,7 +67,6 @@ Partial Class SelectFolder
         '
         'okButton
         '
-        Me.okButton.DialogResult = System.Windows.Forms.DialogResult.OK
         Me.okButton.FlatStyle = System.Windows.Forms.FlatStyle.System
         Me.okButton.Location = New System.Drawing.Point(104, 506)
         Me.okButton.Name = "okButton"

@@ -128,10 +128,10 @@ Partial Public Class SelectFolder
         Try
             folderID = SetFolder()
 
-            ' Zero means the root or no usable folder, so Close is skipped.
+            ' Zero means the root or no usable folder, so the dialog stays open.
             If folderID = 0 Then Exit Sub
 
-            Me.Close()
+            Me.DialogResult = System.Windows.Forms.DialogResult.OK
         Catch ex As Exception
         End Try
     End Sub
