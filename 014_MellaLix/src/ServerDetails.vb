@@ -224,6 +224,7 @@ Public Class ServerDetails
 
                     checkServerThread = New Threading.Thread(AddressOf ConnectionTimeOutCheck)
                     checkServerThread.Priority = System.Threading.ThreadPriority.BelowNormal
+                    elvariaSocket = serviceSocket
 
                     checkServerThread.Start()
 
@@ -247,6 +248,7 @@ Public Class ServerDetails
                     isRenvoVelServerOnline = False
                     networkPathGroupBox.Enabled = False
                     checkServerThread.Abort()
+                    serviceSocket.Close()
                     Return
 
                 End Try
@@ -835,6 +837,7 @@ Public Class ServerDetails
                     Try
                         tmpElvariaSocket.Connect(endpt)
                     Catch failConnEx As Exception
+                        tmpElvariaSocket.Close()
                         MsgBox("Could not connect to ElvaRia Publisher Service." & vbNewLine & vbNewLine & _
                           "Please ensure that it is online.", MsgBoxStyle.Exclamation, "ElvaRia Publisher")
                         Return False
@@ -1034,11 +1037,11 @@ Public Class ServerDetails
                 End Try
 
                 ' Test update ElvaRia database 
-                sqlStr = "UPDATE CV_Options SET OptionValue = '1'" & _
+                sqlStr = "UPDATE CV_Options SET OptionValue = OptionValue" & _
                     " WHERE OptionTitle = 'ServerAutoStart';"
 
-                ' This test is a real write. It sets the ServerAutoStart option to '1' in the
-                ' chosen database.
+                ' This test is a real write. It writes the ServerAutoStart option back with its
+                ' current value in the chosen database.
                 Dim db As New Database(databaseLocationTextBox.Text)
                 conn = db.GetConnection
 
@@ -1049,12 +1052,14 @@ Public Class ServerDetails
                     Return False
                 End If
                 cmd = New OleDb.OleDbCommand(sqlStr, conn)
-                cmd.Connection.Open()
 
                 Try
+                    cmd.Connection.Open()
                     Dim intAffectedRows As Int32 = cmd.ExecuteNonQuery()
 
                 Catch updateEx As Exception
+                    conn.Close()
+                    conn.Dispose()
 
                     MsgBox("ElvaRia database file at the following location is not updatable from this computer:" & vbNewLine & vbNewLine & _
                      databaseLocationTextBox.Text & vbNewLine & vbNewLine & _
@@ -1400,18 +1405,18 @@ Public Class ServerDetails
                 End If
 
                 allowRemoteAdmin = True
-                If ipRegKey.GetValue("allowRemoteAdmin", "0") = "1" Then
+                If ReadRegValue(ipRegKey, "allowRemoteAdmin", "0") = "1" Then
                     allowRemoteAdmin = True
                 Else
                     allowRemoteAdmin = False
                 End If
 
                 ' These defaults are used only when the registry has no saved remote path.
-                databaseLocationTextBox.Text = ipRegKey.GetValue("remoteDatabasePath", "\\" & ipHostName & "\ElvaRia\CVDB.mdb")
-                dataLocationTextBox.Text = ipRegKey.GetValue("remoteDataPath", "\\" & ipHostName & "\ElvaRia\")
+                databaseLocationTextBox.Text = ReadRegValue(ipRegKey, "remoteDatabasePath", "\\" & ipHostName & "\ElvaRia\CVDB.mdb")
+                dataLocationTextBox.Text = ReadRegValue(ipRegKey, "remoteDataPath", "\\" & ipHostName & "\ElvaRia\")
 
                 If isLocalCacheExisted Then
-                    txtLocalCacheLocation.Text = ipRegKey.GetValue("remoteLocalCachePath", "\\" & ipHostName & "\ElvaRiaLocalCache\")
+                    txtLocalCacheLocation.Text = ReadRegValue(ipRegKey, "remoteLocalCachePath", "\\" & ipHostName & "\ElvaRiaLocalCache\")
                 Else
                     txtLocalCacheLocation.Text = String.Empty
                 End If
@@ -1571,6 +1576,10 @@ Public Class ServerDetails
             blRefreshDone = True
         End Try
     End Sub
+    Private Shared Function ReadRegValue(ByVal key As RegistryKey, ByVal name As String, ByVal defaultValue As Object) As Object
+        If key Is Nothing Then Return defaultValue
+        Return key.GetValue(name, defaultValue)
+    End Function
 #End Region
 
 #Region "Process Handling"
