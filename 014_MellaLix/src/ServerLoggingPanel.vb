@@ -15,7 +15,7 @@ Class ServerLoggingPanel
         MyBase.LoadParameters(parameters)
         ' appPath must be set here before either clear button is clicked, since both build their
         ' file paths from it.
-        appPath = IO.Path.GetDirectoryName(System.Reflection.Assembly.GetEntryAssembly.Location)
+        appPath = IO.Path.GetDirectoryName(System.Reflection.Assembly.GetEntryAssembly.Location) & IO.Path.DirectorySeparatorChar
         chkLogServerEvents.Checked = GetServerLogEnableStatus()
     End Sub
 
