@@ -134,7 +134,18 @@ Friend Class ServiceLoginSettingPanel
     Dim pw As String = txtPassword.Text
     Dim fpw As String = txtPasswordConfirm.Text
 
-    ' If both placeholders are untouched, nothing is saved and False is returned.
+    ' Both placeholders untouched means the current password is kept. The password of a loaded
+    ' account cannot be read back, so a new account name then needs its password typed.
+    If (pw = EMPTY_PASSWORD) AndAlso (fpw = EMPTY_PASSWORD_CONFIRM) AndAlso (definedCredential IsNot Nothing) Then
+      If (accName <> definedCredential.UserName) AndAlso (definedCredential.Password Is Nothing) Then
+        MessageBox.Show(Me, "Please enter a valid password.", targetServiceName, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+        Return False
+      End If
+      pw = definedCredential.Password
+      fpw = pw
+    End If
+
+    ' If both placeholders are untouched with no loaded credential, nothing is saved and False is returned.
     If (pw <> EMPTY_PASSWORD) OrElse (fpw <> EMPTY_PASSWORD_CONFIRM) Then
       If (pw <> fpw) Then
         MessageBox.Show(Me, "The password entered is not matched. Please enter same password to confirm.", targetServiceName, MessageBoxButtons.OK, MessageBoxIcon.Error)
