@@ -14,7 +14,12 @@ Class ShareFolderChapterDataEntry
                 Using hdlCrypto As New FenviNor.CvCrypto()
 
                     IO.File.Copy(Me.SourceFilePath, Me.DataPath)
-                    hdlCrypto.DecryptFile(Me.DataPath)
+                    Try
+                        hdlCrypto.DecryptFile(Me.DataPath)
+                    Catch
+                        IO.File.Delete(Me.DataPath)
+                        Throw
+                    End Try
 
                 End Using
             End If
