@@ -81,9 +81,9 @@ Public Class ShareFolderVideoDataProvider
 
             ' Chapter paths are resolved relative to the folder that holds the package file.
             Dim sourceFilePath As String = LongPath.Combine(clkDirPath, chapter.Path)
-            ' The temp file keeps the source file name, so two chapters with the same file name
-            ' share one temp path.
-            Dim tmpFilePath As String = LongPath.Combine(Me.hdlCtrlTmpFile.TempPath, LongPath.GetFileName(sourceFilePath))
+            ' The temp file keeps the source file name behind the chapter index, so two chapters
+            ' with the same file name get separate temp paths.
+            Dim tmpFilePath As String = LongPath.Combine(Me.hdlCtrlTmpFile.TempPath, String.Format("{0}_{1}", Me._dataList.Count, LongPath.GetFileName(sourceFilePath)))
             ' Registered for deletion before the file exists; PrepareFile creates it later.
             hdlCtrlTmpFile.AddToAutoDeleteList(tmpFilePath)
 
