@@ -30,7 +30,7 @@ Partial Friend Class SsoSettingPanel
 
     End Sub
 
-    Private Sub ReleaseResources()
+    Private Sub ReleaseResources() Handles Me.Disposed
         Try
             If Me.tooltipMgr IsNot Nothing Then
                 Me.tooltipMgr.Dispose()
