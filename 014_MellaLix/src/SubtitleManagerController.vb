@@ -138,6 +138,12 @@ Friend Class SubtitleManagerController
     End Sub
 
     Protected Sub Dispose(ByVal disposing As Boolean)
+        If disposing Then
+            For Each hdlProcess As System.Diagnostics.Process In cntLstEditorProce
+                If hdlProcess IsNot Nothing Then hdlProcess.Dispose()
+            Next
+            cntLstEditorProce.Clear()
+        End If
     End Sub
 
 #End Region
@@ -152,8 +158,7 @@ Friend Class SubtitleManagerController
         Try
             ' Start new process if editor program file path is not empty.
             If strEditorFilePath.Length > 0 Then
-                hdlProcess = New Process
-                Process.Start(strEditorFilePath)
+                hdlProcess = Process.Start(strEditorFilePath)
                 cntLstEditorProce.Add(hdlProcess)
             End If
         Catch lpHdlEx As System.Threading.ThreadAbortException
@@ -280,6 +285,7 @@ Friend Class SubtitleManagerController
                     ' Entries that already exited, or were never started, are dropped here without
                     ' being killed.
                     cntLstEditorProce.Remove(hdlProcess)
+                    If hdlProcess IsNot Nothing Then hdlProcess.Dispose()
                 Catch lpHdlEx As System.Threading.ThreadAbortException
                     Throw lpHdlEx
                 Catch lpHdlEx As Exception
