@@ -42,10 +42,14 @@ Public Class SyncSocket
 
         Try
             If regHKLM Is Nothing = False Then
-                mvarIPs = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("Software\\ElvaRia\\ElvaRia").GetValue("ServerIP")
+                mvarIPs = regHKLM.GetValue("ServerIP")
             End If
         Catch ex As Exception
             MsgBox("ElvaRia encountered an error while accessing the IP address. Error: -2161" & Chr(13) & Chr(13) & "Please contact your system administrator." & Chr(13) & Chr(13) & "For more information please visit " & ElvaRia.Resources.HelpSupport, MsgBoxStyle.Critical, "ElvaRia")
+        Finally
+            If regHKLM IsNot Nothing Then
+                regHKLM.Close()
+            End If
         End Try
         Return mvarIPs
     End Function
@@ -93,6 +97,10 @@ Public Class SyncSocket
             Catch ex As Exception
                 LoggerManager(Of GeneralLogger).RecordMessage(ex, Nothing, "{03E570BD-B483-4608-BF76-3D914B1B2338}")
                 t.Abort()
+                If client IsNot Nothing Then
+                    client.Close()
+                    client = Nothing
+                End If
                 Return Nothing
             End Try
 
@@ -691,16 +699,23 @@ Public Class SyncSocket
             Return False
         End If
         output = New System.IO.FileStream(filename, System.IO.FileMode.CreateNew, System.IO.FileAccess.Write)
-        writer = New System.IO.BinaryWriter(output)
-        buf = New IO.MemoryStream
-        bin = New IO.BinaryReader(buf)
-        While bytes > 0
+        Try
+            writer = New System.IO.BinaryWriter(output)
+            buf = New IO.MemoryStream
+            bin = New IO.BinaryReader(buf)
+            While bytes > 0
 
-            buf.Write(readBuf, 0, bytes)
-            bytes = client.Receive(readBuf, 65536, SocketFlags.None)
-        End While
-        buf.Seek(0, IO.SeekOrigin.Begin)
-        writer.Write(Decrypt(bin.ReadBytes(buf.Length), buf.Length))
+                buf.Write(readBuf, 0, bytes)
+                bytes = client.Receive(readBuf, 65536, SocketFlags.None)
+            End While
+            buf.Seek(0, IO.SeekOrigin.Begin)
+            writer.Write(Decrypt(bin.ReadBytes(buf.Length), buf.Length))
+        Catch
+            CloseStream(output)
+            DeleteFile(filename)
+            CloseConnection(client)
+            Throw
+        End Try
         CloseStream(output)
         CloseStream(buf)
         readBuf = Nothing
