@@ -29,7 +29,7 @@ Public Class TeacherAccessConfig
         End Try
 
         applyButton.Enabled = False
-        regKey.Close()
+        If regKey IsNot Nothing Then regKey.Close()
 
     End Sub
 
