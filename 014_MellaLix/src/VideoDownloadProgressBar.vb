@@ -116,7 +116,8 @@ Public Class VideoDownloadProgressBar
 
     Private currentDownloadEpisodeProgress As Double
     ''' <summary>
-    ''' Returns False if the request cannot be created, the length is unknown, or the user cancels.
+    ''' Returns False if the request cannot be created, the file cannot be created, the length is
+    ''' unknown, the read fails, or the user cancels.
     ''' It throws if the server gives no response.
     ''' </summary>
     Public Function DownloadVideo(ByVal URL As String, ByVal saveLocation As String) As Boolean
@@ -146,6 +147,7 @@ Public Class VideoDownloadProgressBar
         Dim timer As System.Timers.Timer
 
         timer = New System.Timers.Timer(1000)
+        timer.SynchronizingObject = Me
         AddHandler timer.Elapsed, AddressOf TimerFired
 
         Me.Show()
@@ -256,6 +258,9 @@ Public Class VideoDownloadProgressBar
         Catch ex As Exception
 
             MsgBox("ElvaRia Player encountered a problem while waiting for a response from the server. " & vbCrLf & vbCrLf & ex.Message, MsgBoxStyle.Exclamation, "ElvaRia Player")
+            If file IsNot Nothing Then file.Close()
+            webResponse.Close()
+            Return False
         End Try
 
         '---loop through the buffer until the buffer is empty---
@@ -267,6 +272,7 @@ Public Class VideoDownloadProgressBar
             ' because progress is computed from that length.
             If Convert.ToInt32(webResponse.ContentLength) < 0 Then
                 file.Close()
+                webResponse.Close()
                 If continueDownload = False Then
                     continueDownload = True
                 End If
@@ -326,9 +332,12 @@ Public Class VideoDownloadProgressBar
         Catch ex As Exception
 
             MsgBox("ElvaRia Player encountered a problem while waiting for a response from the server. " & vbCrLf & vbCrLf & ex.Message, MsgBoxStyle.Exclamation, "ElvaRia Player")
+            timer.Enabled = False
+            Return False
         Finally
 
             file.Close()
+            webResponse.Close()
 
         End Try
 
