@@ -36,10 +36,12 @@ Public Class VideoEditFormForDrDivX
 
     ''' <summary>
     ''' Resets the chapter list to one chapter covering the whole loaded video. Any exception makes
-    ''' it call itself again until findFileAttempt reaches 20000. That counter is only ever
-    ''' increased, so attempts used by one load are not available to later loads.
+    ''' it try again until findFileAttempt reaches 20000. That counter is reset on each call, so
+    ''' every load gets the full number of attempts.
     ''' </summary>
     Private Function OpenInputFile() As Boolean
+        findFileAttempt = 1
+Retry:
         Try
             Dim Totaltime As Integer = CInt(player.Duration)
             ' The chapter slider maps onto currentChapterStart..currentChapterEnd, so until a
@@ -56,9 +58,7 @@ Public Class VideoEditFormForDrDivX
         Catch ex As Exception
             If findFileAttempt < 20000 Then
                 findFileAttempt += 1
-                If OpenInputFile() Then
-                    Return True
-                End If
+                GoTo Retry
             End If
 
             DisableVideoEditButtons()
@@ -133,7 +133,11 @@ Public Class VideoEditFormForDrDivX
         Try
             ' Opened without autostart; Play is called only after Owner binds the video to
             ' PlayerPanel.
-            player = New Microsoft.DirectX.AudioVideoPlayback.Video(filename, False)
+            Dim newPlayer As New Microsoft.DirectX.AudioVideoPlayback.Video(filename, False)
+            If Not player Is Nothing Then
+                player.Dispose()
+            End If
+            player = newPlayer
             player.Owner = PlayerPanel
             PlayerPanel.Size = New Size(424, 296)
             player.Play()
@@ -352,7 +356,7 @@ Public Class VideoEditFormForDrDivX
         Dim minute As Integer
         Dim second As Integer
 
-        second = CDbl(seconds) Mod 60
+        second = Fix(CDbl(seconds)) Mod 60
         minute = ((CDbl(seconds) - second) / 60) Mod 60
         hour = CInt((((CDbl(seconds) - second) / 60) - minute) / 60)
 
@@ -372,7 +376,7 @@ Public Class VideoEditFormForDrDivX
 
         ' Takes seconds. E.g. 3725 gives second 5, minute 3720 / 60 = 62 Mod 60 = 2, and hour (62
         ' - 2) / 60 = 1, returning {"01", "02", "05"}.
-        second = CDbl(seconds) Mod 60
+        second = Fix(CDbl(seconds)) Mod 60
         minute = ((CDbl(seconds) - second) / 60) Mod 60
         hour = CInt((((CDbl(seconds) - second) / 60) - minute) / 60)
 
@@ -558,6 +562,7 @@ Public Class VideoEditFormForDrDivX
         ' Runs backwards so removing an item does not shift entries still to be visited.
         For i As Integer = splitMarkers.Count - 1 To 0 Step -1
             GroupBox2.Controls.Remove(CType(splitMarkers(i), Label))
+            CType(splitMarkers(i), Label).Dispose()
             splitMarkers.Remove(splitMarkers(i))
         Next
     End Sub
@@ -598,9 +603,10 @@ Public Class VideoEditFormForDrDivX
         updatePlayerPositionTimer.Enabled = False
         updateSliderPositionTimer.Enabled = False
 
-        ' Uses the chapter list as it stands (autoSplit False) and the folder from
-        ' SplitFilesLocation. A non-Nothing result hides the form before it is closed.
-        If Not SplitVideo(TextBoxInput.Text, outputLocation, False) Is Nothing Then
+        ' Uses the chapter list as it stands in advanced mode, an automatic split in basic mode,
+        ' and the folder from SplitFilesLocation. A non-Nothing result hides the form before it
+        ' is closed.
+        If Not SplitVideo(TextBoxInput.Text, outputLocation, Not advancedMode) Is Nothing Then
             ButtonClose.PerformClick()
         End If
 
@@ -711,9 +717,9 @@ Public Class VideoEditFormForDrDivX
             ' A multi-row selection is for merging, so it does not seek.
             If ListViewChapterSplitTimes.SelectedItems.Count <> 1 Then Exit Sub
 
-            ' SubItems(1) holds the chapter start in 100-ns units, and CInt rounds it to whole
-            ' seconds; e.g. 1234567890 becomes 123.456789 s, then 123.
-            Dim curframe As Integer = CInt(ListViewChapterSplitTimes.SelectedItems.Item(0).SubItems(1).Text / 10000000)
+            ' SubItems(1) holds the chapter start in 100-ns units, converted here to
+            ' seconds; e.g. 1234567890 becomes 123.456789 s.
+            Dim curframe As Double = CDbl(ListViewChapterSplitTimes.SelectedItems.Item(0).SubItems(1).Text) / 10000000
 
             If (curframe = 1) Then
                 player.CurrentPosition = 0
@@ -875,7 +881,7 @@ Public Class VideoEditFormForDrDivX
             If updateChapter Then
                 ' Same mapping, but within the current chapter's start..end.
                 Dim percentageFinished As Double = (curPos - currentChapterStart) / (currentChapterEnd - currentChapterStart)
-                If percentageFinished > 100 Then percentageFinished = 99.999
+                If percentageFinished > 1 Then percentageFinished = 1
                 If percentageFinished < 0 Then percentageFinished = 0
                 '408 is the width of the dynamic progress bar, 428 is the location of the end of the progress bar
                 chapterCurrentPosButton.Location = New System.Drawing.Point(20 + CInt(percentageFinished * 408), chapterCurrentPosButton.Location.Y)
