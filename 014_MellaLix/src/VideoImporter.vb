@@ -192,7 +192,7 @@ Public Class VideoImporter
                 errorMsg = ex.Message
             End If
 
-            If Not (_converter.OutputFileNames Is Nothing) AndAlso (_converter.OutputFileNames.Count > 0) Then
+            If Not (_converter Is Nothing) AndAlso Not (_converter.OutputFileNames Is Nothing) AndAlso (_converter.OutputFileNames.Count > 0) Then
                 DeleteTempFiles(_converter.OutputFileNames(0))
             End If
         Finally
