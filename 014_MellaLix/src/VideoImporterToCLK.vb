@@ -122,8 +122,6 @@ Public Class VideoImporterToCLK
 
             Dim importError As String = Nothing
 
-            ' A failure with no message, meaning an exception that was only logged, shows
-            ' nothing to the user.
             If Not (ImportVideo(importError)) AndAlso (Not importError Is Nothing) Then
                 MsgBox(importError, MsgBoxStyle.Exclamation, "ElvaRia Publisher")
             End If
@@ -153,9 +151,8 @@ Public Class VideoImporterToCLK
 
     ''' <summary>
     ''' Appends one chapter per validated file and names each by the MD5 of its content. It then
-    ''' updates the total duration and saves the package XML to BaseUrl. Copy errors return
-    ''' False with importError set; other exceptions return False with importError left as
-    ''' Nothing.
+    ''' updates the total duration and saves the package XML to BaseUrl. Copy errors and other
+    ''' exceptions return False with importError set.
     ''' </summary>
     Private Function ImportVideo(ByRef importError As String) As Boolean
         Dim isSuccessful As Boolean = False
@@ -294,6 +291,7 @@ Public Class VideoImporterToCLK
             isSuccessful = True
         Catch ex As Exception
             Log.LoggerManager(Of GeneralLogger).RecordMessage(ex, , "{BF5CBD37-A16A-4119-B984-86DC5F6C9EC3}")
+            importError = String.Format("An error has occurred while saving the video chapters to the package: {0}", ex.Message)
         Finally
             If Not (md5Calculator Is Nothing) Then
                 md5Calculator.Dispose()
