@@ -113,7 +113,11 @@ Public Class VideoImporterToLibrary
             ' transcoding is successful, get the list of transcoded files
             If _conversionRequired = True Then
                 ' Revalidate converted files
-                _sourceValidatedFileList.Clear()
+                If _sourceValidatedFileList Is Nothing Then
+                    _sourceValidatedFileList = New List(Of ExternalVideoFile)
+                Else
+                    _sourceValidatedFileList.Clear()
+                End If
                 ' The validated list is rebuilt from the converted paths, so ImportVideo reads the
                 ' converted files and not the originals.
                 If Not VerifyVideoFiles((From tcf As TempConvertedFile In transcodeFileList Select tcf.FullPath).ToList(), _sourceValidatedFileList) Then
@@ -134,7 +138,9 @@ Public Class VideoImporterToLibrary
             If ImportVideo(importError, videoDuration) = False AndAlso importError IsNot Nothing Then
                 MsgBox(importError, MsgBoxStyle.Exclamation, "ElvaRia Publisher")
             End If
-            _progressForm.HasImportCompleted = True
+            If _progressForm IsNot Nothing Then
+                _progressForm.HasImportCompleted = True
+            End If
 
             ' Raised after a failed import too, with a Nothing duration.
             RaiseEvent ImportingCompleted(_clkPkg.ID, videoDuration)
