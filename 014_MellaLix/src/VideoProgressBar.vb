@@ -176,7 +176,7 @@ Partial Public Class VideoProgressBar : Inherits System.Windows.Forms.Form
                 If stopGettingDiskInfo Then Return 0
                 ' The first two characters of DataPath, e.g. "D:" from "D:\Videos", form the
                 ' Win32_LogicalDisk key.
-                Dim disk As New System.Management.ManagementObject("win32_logicaldisk.deviceid=""" + LibraryMain.DataPath.Substring(0, 2) + """")
+                Using disk As New System.Management.ManagementObject("win32_logicaldisk.deviceid=""" + LibraryMain.DataPath.Substring(0, 2) + """")
                 Try
                     disk.Get()
                 Catch ex As System.Management.ManagementException
@@ -186,6 +186,7 @@ Partial Public Class VideoProgressBar : Inherits System.Windows.Forms.Form
                     Return 0
                 End Try
                 Return disk("FreeSpace")
+                End Using
             Else
                 Dim syncsocket As New SyncSocket
                 Dim strSpace As String = syncsocket.StartConnection20
