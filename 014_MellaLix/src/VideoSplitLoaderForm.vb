@@ -38,8 +38,8 @@ Public Class VideoSplitLoaderForm
     End Function
 
     Private Sub VideoSplitLoaderForm_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        ' The check is case-sensitive, so ".AVI" also disables the editor.
-        If Not (Me.filename.EndsWith(".avi")) Then
+        ' The check ignores case, so ".AVI" also keeps the editor enabled.
+        If Not (Me.filename.EndsWith(".avi", StringComparison.OrdinalIgnoreCase)) Then
             Me.RadioButtonManualSplit.Enabled = False
             Me.RadioButtonDoNotSplit.Select()
         End If
@@ -91,6 +91,8 @@ Public Class VideoSplitLoaderForm
         Catch ex As Exception
             Me.outputFileNames = New String() {filename}
             Me.deleteFile = False
+        Finally
+            Me.Cursor = Cursors.Default
         End Try
     End Sub
 
