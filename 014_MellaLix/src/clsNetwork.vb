@@ -157,6 +157,7 @@ Public Class clsNetwork
         Dim nr As NETRESOURCE
         Dim lngBufferSize As Integer = 1023 * Len(nr)
         Dim lngCount As Integer = -1
+        Dim lngParentHandle As Integer = lngEnumHandle
         If fStop Then Exit Sub
 
         Dim i As Integer
@@ -209,6 +210,7 @@ Public Class clsNetwork
         If lngBuffer <> 0 Then
             GlobalFree(lngBuffer)
         End If
+        RecurseNetworkLevels(lngParentHandle)
     End Sub
 
     Private Sub ProcessEntry(ByRef nr As NETRESOURCE)
@@ -330,7 +332,7 @@ Public Class clsNetwork
             objServer = New clsServer
             ptr = New IntPtr(lngBuffer)
             si101 = CType(Marshal.PtrToStructure(ptr, GetType(Server_info_101)), Server_info_101)
-            lngBuffer = lngBuffer + Len(si101)
+            lngBuffer = lngBuffer + Marshal.SizeOf(GetType(Server_info_101))
             With objServer
                 .Name = si101.Name
                 .Comment = si101.Comment
