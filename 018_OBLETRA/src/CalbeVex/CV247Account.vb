@@ -10,9 +10,9 @@ Namespace CalbeVex
     Public CV247AccountID As Integer
 
     ''' <summary>
-    ''' Overloads, not Overrides: calls through an Object reference skip this.
+    ''' Overrides, so calls through an Object reference also use this.
     ''' </summary>
-    Public Overloads Function ToString() As String
+    Public Overrides Function ToString() As String
         Return CV247AccountID.ToString
     End Function
 End Class
