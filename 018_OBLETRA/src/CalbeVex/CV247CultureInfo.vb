@@ -78,11 +78,11 @@ Public Class CV247CultureInfo
     End Function
 
     ''' <summary>
-    ''' This reads _cultureInfo, so call SetCulture with a matching code first.
+    ''' This reads _cultureInfo, which shows as empty until SetCulture is called with a matching code.
     ''' </summary>
     Public Overrides Function ToString() As String
         Return "country code = " + Me._countryCode.ToString + ControlChars.CrLf + _
-                "cultureInfo = " + Me._cultureInfo.ToString
+                "cultureInfo = " + If(Me._cultureInfo Is Nothing, String.Empty, Me._cultureInfo.ToString)
     End Function
 
 End Class
