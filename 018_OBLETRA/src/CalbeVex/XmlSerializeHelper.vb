@@ -2,6 +2,7 @@ Imports System.Xml
 Imports System.Xml.Schema
 Imports System.Xml.Serialization
 Imports System.IO
+Imports System.Collections.Generic
 
 Namespace CalbeVex
     Public Class XmlSerializeHelper
@@ -9,9 +10,22 @@ Namespace CalbeVex
         Private Sub New()
         End Sub
 
+        Private Shared ReadOnly serializerCache As New Dictionary(Of String, XmlSerializer)()
+
+        Private Shared Function GetSerializer(ByVal t As Type, ByVal rootName As String) As XmlSerializer
+            Dim key As String = t.AssemblyQualifiedName & vbNullChar & rootName
+            SyncLock serializerCache
+                Dim s As XmlSerializer = Nothing
+                If Not serializerCache.TryGetValue(key, s) Then
+                    s = New XmlSerializer(t, New XmlRootAttribute(rootName))
+                    serializerCache(key) = s
+                End If
+                Return s
+            End SyncLock
+        End Function
+
         Public Shared Function Deserialize(ByVal t As Type, ByVal element As XmlElement) As Object
-            Dim root As New XmlRootAttribute(element.Name)
-            Dim s As New XmlSerializer(t, root)
+            Dim s As XmlSerializer = GetSerializer(t, element.Name)
             Dim reader As New XmlNodeReader(element)
             Return s.Deserialize(reader)
         End Function
@@ -19,8 +33,7 @@ Namespace CalbeVex
         Public Shared Function Serialize(ByVal o As Object, ByVal doc As XmlDocument, Optional ByVal elementName As String = Nothing) As XmlElement
             Dim s As XmlSerializer
             If Not elementName Is Nothing AndAlso elementName <> String.Empty Then
-                Dim root As New XmlRootAttribute(elementName)
-                s = New XmlSerializer(o.GetType(), root)
+                s = GetSerializer(o.GetType(), elementName)
             Else
                 s = New XmlSerializer(o.GetType())
             End If
