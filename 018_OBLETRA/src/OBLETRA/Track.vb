@@ -193,7 +193,6 @@ Namespace OBLETRA
                     End Select
 
                 End SyncLock
-                Throw
             End Try
         End Sub
 
