@@ -45,12 +45,14 @@ Namespace OBLETRA
         End Structure
 
         Private Sub OnTrackAdded(ByVal id As Guid)
-            If Not TrackAddedEvent Is Nothing Then
+            Dim handlers As TrackDelegate
+            SyncLock _delegateSyncRoot
+                handlers = TrackAddedEvent
+            End SyncLock
+            If Not handlers Is Nothing Then
 
                 Dim invocations() As System.Delegate
-                SyncLock _delegateSyncRoot
-                    invocations = TrackAddedEvent.GetInvocationList()
-                End SyncLock
+                invocations = handlers.GetInvocationList()
 
                 For Each trackAddedDelegate As System.Delegate In invocations
                     Dim info As New TrackAddedEventInfo
@@ -70,7 +72,6 @@ Namespace OBLETRA
                 SyncLock _delegateSyncRoot
                     TrackAddedEvent = CType(System.Delegate.Remove(TrackAddedEvent, info.Invocation), TrackDelegate)
                 End SyncLock
-                Throw
             End Try
         End Sub
 
