@@ -28,13 +28,17 @@ Namespace OBLETRA
                     _filter = Value
                     If Not _filter Is Nothing AndAlso _filter IsNot String.Empty Then
                         _filterRegex = New Regex(_filter)
+                    Else
+                        _filterRegex = Nothing
                     End If
                 End If
             End Set
         End Property
 
         Private Function GetProcentageText(ByVal track As ITrackListener) As String
-            Dim value As Double = CDbl((track.Value * 100) / (track.MaxValue - track.MinValue))
+            Dim range As Double = CDbl(track.MaxValue) - CDbl(track.MinValue)
+            Dim value As Double = 0
+            If range <> 0 Then value = (CDbl(track.Value) - CDbl(track.MinValue)) * 100 / range
             Return String.Format("{0:f2}%", value)
         End Function
         Private _maxCount As Integer = 100
@@ -108,7 +112,7 @@ Namespace OBLETRA
                         item.SubItems(4).Text = subItemText
                     End If
                     Dim dr As TimeSpan = track.Duration
-                    subItemText = String.Format("{0:d2}:{1:d2}:{2:d2}", dr.Hours, dr.Minutes, dr.Seconds)
+                    subItemText = String.Format("{0:d2}:{1:d2}:{2:d2}", CInt(Math.Floor(dr.TotalHours)), dr.Minutes, dr.Seconds)
                     If subItemText <> item.SubItems(5).Text Then
                         item.SubItems(5).Text = subItemText
                     End If
@@ -156,6 +160,7 @@ Namespace OBLETRA
         End Sub
         Public Sub EndTrack()
             SyncLock Me
+                RemoveHandler TrackManagerAccessor.Manager().TrackAdded, New TrackManager.TrackDelegate(AddressOf Me.TrackManagerTrackAdded)
                 _trackItems.Clear()
                 For Each item As ListViewItem In Me.ListView.Items
                     Dim track As ITrackListener = CType(item.Tag, ITrackListener)
