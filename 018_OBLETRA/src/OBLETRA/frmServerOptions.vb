@@ -133,6 +133,8 @@ Public Class frmServerOptions
                 proxyServerCheckBox.Checked = True
                 automaticScriptConfigurationRadioBtn.Checked = True
                 autoProxyTxtBox.Text = autoProxyAddress
+                proxyAddressTextBox.Text = proxyAddress
+                proxyPortTextBox.Text = proxyPort
 
             Else
 
@@ -252,7 +254,9 @@ Public Class frmServerOptions
             End If
 
         Catch ex As Exception
-
+            MsgBox("ElvaRia 24-7 was unable to save data in your Local Machine registry." & vbCrLf & vbCrLf & _
+                   "Please use an administrator account to alter these details." & vbCrLf & vbCrLf & ex.Message, _
+                    MsgBoxStyle.Exclamation, Me.Text)
         Finally
             If Not IsNothing(regKey) Then regKey.Close()
         End Try
