@@ -174,6 +174,7 @@ Public Class ActionQueue : Inherits AbstractService : Implements IDisposable
 
     Protected Function CheckAndAddAItemToQueue(ByVal value As Tuner) As Boolean
         ' itemAddSyncLock is Shared, so additions on all six tuners run one at a time.
+        SyncLock _syncLockObj
         SyncLock itemAddSyncLock
             ' Returns True only for a new, unexpired item that has neither a valid SBE profile
             ' nor a failed status; callers sort and save only in that case.
@@ -227,6 +228,7 @@ Public Class ActionQueue : Inherits AbstractService : Implements IDisposable
                         Log("Do nothing")
                 End Select
             End If
+        End SyncLock
         End SyncLock
     End Function
 
@@ -412,7 +414,7 @@ Public Class ActionQueue : Inherits AbstractService : Implements IDisposable
                 ' Find returns the first match in list order, which is the earliest start time
                 ' while the queue is kept sorted.
                 Dim nextItemToRecord As Tuner = TunerActionQueue.Find(Function(p1 As Tuner) p1.StartTimeValue > Now.AddSeconds(5))
-                If Not IsNothing(nextItemToRecord) AndAlso nextItemToRecord.ID = tunerFriendlyID AndAlso Not nextItemToRecord Is scheduledItem Then
+                If Not IsNothing(nextItemToRecord) AndAlso Me.TunerFriendlyID = tunerFriendlyID AndAlso Not nextItemToRecord Is scheduledItem Then
                     'get next item
                     Log("Found a more recent item: " & nextItemToRecord.ToString & " on T" & tunerFriendlyID.ToString)
                     Return False
