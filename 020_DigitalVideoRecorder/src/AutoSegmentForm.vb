@@ -59,11 +59,13 @@ Public Class AutoSegmentForm
         End Try
 
         Try
-            ' Both fields at zero would give a zero interval, so five minutes (300 seconds) is
+            ' A total of zero or less would give no usable interval, so five minutes (300 seconds) is
             ' used instead.
-            If (minutes = 0 And seconds = 0) Then
+            If (seconds + (minutes * 60) <= 0) Then
                 Me.autoInsertMinutesTextBox.Text = "05"
                 minutes = 5
+                Me.autoInsertSecondsTextBox.Text = "00"
+                seconds = 0
             End If
         Catch ex As Exception
             Me.autoInsertMinutesTextBox.Text = "00"
