@@ -33,7 +33,7 @@ Public Class CDVRExceptionForm
 
         errMsgLabel.Location = New Point(96, 24)
         errMsgLabel.Height = errorSize.Height
-        kbLinkLabel.Location = New Point(96, errorSize.Height + 10)
+        kbLinkLabel.Location = New Point(96, errMsgLabel.Location.Y + errorSize.Height + 10)
         Dim kbMessage As String = vbCrLf & vbCrLf & "*************************************************************" & vbCrLf & "Please visit ElvaRia knowledge base articles at:" & vbCrLf
         If ex.HelpLink Is Nothing Then
             ex.HelpLink = "http://support.example/knowledge.php#CaptureDevice"
