@@ -56,7 +56,7 @@ Partial Public Class CDVRMultipleCaptureDevices
             End If
             ' With no channel found, the placeholder icon and its resource key are used.
             Dim imgDVBT4 As System.Drawing.Image = If(IsNothing(title), TunerComboBoxItem.GetPlaceHolderIcon, title.GetIcon_ListView)
-            If (captureItem.m_tuner.IsExternalItem) Then
+            If (captureItem.m_tuner.IsExternalItem AndAlso Not IsNothing(title)) Then
                 imgDVBT4 = title.GetIcon_ListView_ExternalFile
             End If
             Dim strDVBT4 As String = If(IsNothing(title), TunerComboBoxItem.GetPlaceHolderIconResource, title.ChannelIconResource)
