@@ -514,13 +514,15 @@ Partial Public Class CDVRMultipleCaptureDevices
         End If
 
         ' After a timeout, any slot still False makes the result False.
-        For Each re In waitResults
-            Me.Log(String.Format("waitResults({0}):{1}", waitResults.IndexOf(re).ToString, re.ToString))
-            If Not re Then
-                retValue = False
-                Exit For
-            End If
-        Next
+        SyncLock waitResults
+            For Each re In waitResults
+                Me.Log(String.Format("waitResults({0}):{1}", waitResults.IndexOf(re).ToString, re.ToString))
+                If Not re Then
+                    retValue = False
+                    Exit For
+                End If
+            Next
+        End SyncLock
 
         Return retValue
     End Function
