@@ -309,7 +309,7 @@ Partial Public Class CDVRMultipleCaptureDevices
       ' All confirmations are asked before anything is deleted. Answering No for one item does
       ' not stop the others.
       For Each itm As ListViewItem In Me.step2ListView.SelectedItems
-        If MsgBox("Are you sure that you want to delete this recording?" & vbNewLine & vbNewLine & itm.Text & vbNewLine & vbNewLine & "Warning: You will no longer be able to edit or export this recording.", MsgBoxStyle.Critical Or MsgBoxStyle.YesNo Or MsgBoxStyle.Question, "ElvaRia Digital Video Recorder") = MsgBoxResult.Yes Then
+        If MsgBox("Are you sure that you want to delete this recording?" & vbNewLine & vbNewLine & itm.Text & vbNewLine & vbNewLine & "Warning: You will no longer be able to edit or export this recording.", MsgBoxStyle.Critical Or MsgBoxStyle.YesNo, "ElvaRia Digital Video Recorder") = MsgBoxResult.Yes Then
           confirmList.Add(CType(itm.Tag, TunerScheduleItem))
         End If
       Next
@@ -534,7 +534,7 @@ Partial Public Class CDVRMultipleCaptureDevices
       Me.Cursor = Cursors.WaitCursor
       For Each itm As ListViewItem In confirmList
         Try
-          Me.RemoveStep3Item(itm, itm.Index = confirmList.Count - 1)
+          Me.RemoveStep3Item(itm, confirmList.IndexOf(itm) = confirmList.Count - 1)
         Catch ex As Exception
           LogException(ex)
         End Try
