@@ -66,7 +66,7 @@ Partial Public Class CDVRMultipleCaptureDevices
         Next
 
         For Each lvItem As ListViewItem In entryToRemove
-            RemoveStep3Item(lvItem, lvItem.Index = entryToRemove.Count - 1)
+            RemoveStep3Item(lvItem, True)
         Next
 
         step2ListView.SuspendLayout()
