@@ -138,9 +138,10 @@ Partial Public Class CDVRMultipleCaptureDevices
     ''' </summary>
     Public Overloads Function beginEditItemProcess(ByVal selectedLVI As ListViewItem) As Integer
 
+        Dim tunerMuteStatusList As List(Of Boolean) = Nothing
         Try
             'mute all tuner first, to avoid the audio pops
-            Dim tunerMuteStatusList As List(Of Boolean) = New List(Of Boolean)(deviceControls.Count)
+            tunerMuteStatusList = New List(Of Boolean)(deviceControls.Count)
             For Each recordControl As CDVRRecordControl In deviceControls
                 tunerMuteStatusList.Add(recordControl.IsTunerMute)
                 recordControl.SetTunerMute(True)
@@ -235,9 +236,9 @@ Partial Public Class CDVRMultipleCaptureDevices
                 End If
 
                 Dim CIL_image As Image = If(IsNothing(cboitem), TunerComboBoxItem.GetPlaceHolderIcon, cboitem.GetIcon_ListView)
-                ' External files always use the external-file icon, whatever the channel icon
-                ' was.
-                If CVTVD.m_tuner.IsExternalItem Then
+                ' External files with a channel item use the external-file icon, whatever the
+                ' channel icon was.
+                If CVTVD.m_tuner.IsExternalItem AndAlso Not IsNothing(cboitem) Then
                     CIL_image = cboitem.GetIcon_ListView_ExternalFile
                 End If
 
@@ -264,6 +265,12 @@ Partial Public Class CDVRMultipleCaptureDevices
                 Return 1
             End If
         Catch ex As Exception
+            'restore the original volume of all tuners muted so far
+            If tunerMuteStatusList IsNot Nothing Then
+                For i As Integer = 0 To tunerMuteStatusList.Count - 1
+                    deviceControls(i).SetTunerMute(tunerMuteStatusList(i))
+                Next
+            End If
             MsgBox("The ElvaRia Digital Video Recorder could not start to edit current video file." & vbCrLf & vbCrLf & ex.Message, MsgBoxStyle.Exclamation, "ElvaRia Digital Video Recorder")
         End Try
         Return -1
