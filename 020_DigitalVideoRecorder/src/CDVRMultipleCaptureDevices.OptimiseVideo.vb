@@ -436,9 +436,15 @@ Partial Public Class CDVRMultipleCaptureDevices
             UpdateComponentText(optimisationStatusLabel, "An error has occurred during the compression process. Click for more info")
             RaiseEvent OnTranscodeVideoError(ex.Message)
         Finally
+            If Not IsNothing(splitProgressForm) Then
+                splitProgressForm.Close()
+                splitProgressForm = Nothing
+            End If
             ' The caller's list is emptied on every exit path, including errors, so the same items
             ' are not processed again.
-            optimiseTask.Clear()
+            If Not IsNothing(optimiseTask) Then
+                optimiseTask.Clear()
+            End If
             SetListViewContextMenu(step3ListView, optimiseContextMenu, False)
             ' Clearing the thread reference marks that no compression run is active.
             Me.th = Nothing
