@@ -51,18 +51,21 @@ Partial Public Class CDVRMultipleCaptureDevices
             Dim tempEditPlayer As New VelreZa.CVEditPlayer(videoPath, False, ApplicationSource.DVR)
             Dim tempPanel As New Panel
 
-            ' The player is given a hidden panel as owner and started only so Duration can be
-            ' read. It is disposed straight afterwards.
-            tempEditPlayer.Owner = tempPanel.Handle.ToInt32
-            tempPanel.Size = New Size(424, 296)
-            tempEditPlayer.Open(videoPath)
+            Try
+                ' The player is given a hidden panel as owner and started only so Duration can be
+                ' read. It is disposed straight afterwards.
+                tempEditPlayer.Owner = tempPanel.Handle.ToInt32
+                tempPanel.Size = New Size(424, 296)
+                tempEditPlayer.Open(videoPath)
 
-            tempEditPlayer.Play()
+                tempEditPlayer.Play()
 
-            duration = tempEditPlayer.Duration
-
-            tempEditPlayer.Dispose()
-            tempEditPlayer = Nothing
+                duration = tempEditPlayer.Duration
+            Finally
+                tempEditPlayer.Dispose()
+                tempEditPlayer = Nothing
+                tempPanel.Dispose()
+            End Try
         Catch ex As Exception
             ' If the video cannot be opened, duration stays 0 and processing carries on. The loop
             ' then yields the points 0 and 0, and a single-chapter item is still written.
@@ -183,9 +186,9 @@ Partial Public Class CDVRMultipleCaptureDevices
                     'now find the latest added file by searching off the last file in the sorted list
 
                     Dim latestFilePath As String = files(files.Length - 1)
-                    Dim startBracket As Integer = latestFilePath.IndexOf("(")
-                    Dim endBracket As Integer = latestFilePath.IndexOf(")")
-                    ' Reads the number between the first "(" and the first ")" of the full path.
+                    Dim startBracket As Integer = latestFilePath.LastIndexOf("(")
+                    Dim endBracket As Integer = latestFilePath.LastIndexOf(")")
+                    ' Reads the number between the last "(" and the last ")" of the full path.
                     latestFilePath = latestFilePath.Substring(startBracket + 1, endBracket - startBracket - 1)
 
                     'now create the new filepath...
@@ -340,6 +343,8 @@ Partial Public Class CDVRMultipleCaptureDevices
             ' fails only when this line runs. This form is already closed and disposed, so nothing
             ' after this should use its controls.
             base.OpenDVRDelegate()
+        Else
+            Settings.Dispose()
         End If
     End Sub
 #End Region
@@ -374,6 +379,13 @@ Partial Public Class CDVRMultipleCaptureDevices
                 scController.CloseLoadScreen()
             Catch ex As Exception
                 LogException(ex)
+                canProceed = False
+                errorString = String.Concat(errorString, String.Format(" - Stop the {0}.", "ElvaRia DVR Recording Service"), ControlChars.NewLine, ControlChars.NewLine)
+                Try
+                    If Not IsNothing(scController) Then scController.CloseLoadScreen()
+                Catch closeEx As Exception
+                    LogException(closeEx)
+                End Try
             Finally
                 If Not IsNothing(scController) Then
                     For Each crc As CDVRRecordControl In deviceControls
@@ -398,6 +410,8 @@ Partial Public Class CDVRMultipleCaptureDevices
                 RemoveLogFile()
                 Me.Dispose()
                 base.OpenDVRDelegate()
+            Else
+                workDir2.Dispose()
             End If
         Else
             Call MsgBox("The ElvaRia Digital Video Recorder has detected that tuners are busy. Please complete following tasks before continuing to change recording folder of the ElvaRia Digital Video Recorder:" & ControlChars.NewLine & ControlChars.NewLine & errorString.TrimEnd, MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, "ElvaRia Digital Video Recorder")
