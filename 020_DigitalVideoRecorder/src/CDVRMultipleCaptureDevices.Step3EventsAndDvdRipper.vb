@@ -90,6 +90,7 @@ Partial Public Class CDVRMultipleCaptureDevices
                 If optimiseItem.Item.IsTranscodeError() Then
                     Dim errorDialog As New ErrorDialogForm(ErrorConfigs.DVRPublisherTranscodingErrorConfig.Code, ErrorConfigs.DVRPublisherTranscodingErrorConfig.Title, optimiseItem.Item.TranscodeError, ErrorDialogFormTypes.Ok, ErrorConfigs.DVRPublisherTranscodingErrorConfig.KnowledgeBaseURL, "ElvaRia Digital Video Recorder")
                     errorDialog.ShowDialog()
+                    errorDialog.Dispose()
                 End If
             End If
         End If
@@ -136,12 +137,14 @@ Partial Public Class CDVRMultipleCaptureDevices
 
                     Me.Cursor = Cursors.WaitCursor
                     For Each selectedItem As ListViewItem In selected
-                        RemoveStep3Item(selectedItem, selectedItem.Index = selected.Count - 1)
+                        RemoveStep3Item(selectedItem, selected.IndexOf(selectedItem) = selected.Count - 1)
                     Next
                     Me.Cursor = Cursors.Default
                 End If
             End If
         Catch ex As Exception
+            LogException(ex)
+            Me.Cursor = Cursors.Default
         End Try
     End Sub
 
@@ -235,7 +238,7 @@ Partial Public Class CDVRMultipleCaptureDevices
 
         ' AddRange copies the elements, so clearing the returned list leaves specificationMet
         ' intact.
-        specifications.Clear()
+        If Not IsNothing(specifications) Then specifications.Clear()
         specifications = _osd.CheckDVRSystemRequirements()
         If Not IsNothing(specifications) AndAlso specifications.Count > 0 Then
             specificationMet.AddRange(specifications)
@@ -243,7 +246,7 @@ Partial Public Class CDVRMultipleCaptureDevices
 
         systemDetector = giggi.CreateDVRSystemDetector()
 
-        specifications.Clear()
+        If Not IsNothing(specifications) Then specifications.Clear()
         systemDetector.QueryForProperties()
         specifications = systemDetector.CheckDVRSystemRequirements()
         If Not IsNothing(specifications) AndAlso specifications.Count > 0 Then
@@ -261,7 +264,7 @@ Partial Public Class CDVRMultipleCaptureDevices
                 message += "- " & spec & vbCrLf & vbCrLf
             Next
 
-            MsgBox(message, CType(MsgBoxStyle.SystemModal + MsgBoxStyle.Critical + MsgBoxStyle.Question, MsgBoxStyle), "ElvaRia Digital Video Recorder")
+            MsgBox(message, CType(MsgBoxStyle.SystemModal + MsgBoxStyle.Critical, MsgBoxStyle), "ElvaRia Digital Video Recorder")
             Return False
         End If
 
@@ -367,9 +370,12 @@ Partial Public Class CDVRMultipleCaptureDevices
             Dim progressMonitor As New ProgressBarMonitor(Me.optimiseProgressBar)
             container.AddService(GetType(IProgressMonitor), progressMonitor)
 
+            _dvdRipper = Nothing
             _dvdRipper = New DVDRipper(cdDevice.Drive, GetDVRCaptureFolder, cdDevice.VolumeName, container)
 
             _dvdRipper.StartRun()
+        Catch ex As Exception
+            LogException(ex)
         Finally
             ' Runs on the UI thread whether the rip finishes or throws.
             Me.Invoke(New MethodInvoker(AddressOf EndRipDVD))
@@ -422,7 +428,7 @@ Partial Public Class CDVRMultipleCaptureDevices
 
         CalbeVex.Instance().UpdateFormProgressBarValue(Me.optimiseProgressBar, 0)
         ' Only a rip that produced its target file goes into the edit queue.
-        If File.Exists(_dvdRipper.TargetFile) Then
+        If _dvdRipper IsNot Nothing AndAlso File.Exists(_dvdRipper.TargetFile) Then
             Dim targetFileInfo As New FileInfo(_dvdRipper.TargetFile)
             addVideoFileToEditQueue("External", _dvdRipper.TargetFile, targetFileInfo.Name, False, True, Date.MinValue, False)
         End If
