@@ -183,6 +183,7 @@ Partial Public Class CDVRMultipleCaptureDevices : Inherits System.Windows.Forms.
         Me.DataPath = DataPath
         Me.DatabasePath = DatabasePath
         Me.isLocalManager = isLocalManager
+        Me.serverIP = serverIP
         Me.Visible = False
 
         IniMenuItem()
