@@ -324,6 +324,8 @@ Partial Public Class CDVRRecordControl
             WMIStopWatcher.Dispose()
             WMIStopWatcher = Nothing
         End If
+
+        MyBase.OnHandleDestroyed(e)
     End Sub
 
     ''' <summary>
@@ -479,8 +481,8 @@ Partial Public Class CDVRRecordControl
             MsgBox(String.Format("The ElvaRia Digital Video Recorder encountered a fatal error whilst starting running.{0}{0}" & _
                                  "Please restart ElvaRia Digital Video Recorder and try again.{0}{0}{1}", vbCrLf, ex.ToString), _
                                  MsgBoxStyle.Critical + MsgBoxStyle.Question + MsgBoxStyle.SystemModal, Me.Text)
-            Me.Dispose()
-            Me.Enabled = False
+            UpdateComponentEnabled(Me, False)
+            Me.BeginInvoke(New MethodInvoker(AddressOf Me.Dispose))
 
         End Try
 
@@ -926,13 +928,16 @@ Partial Public Class CDVRRecordControl
 
             End If
 
-            Dim channelIcon As Image = channelItem.GetIcon_ListView()
+            Dim iconIndex As Integer = -1
+            If Not IsNothing(channelItem) Then
+                Dim channelIcon As Image = channelItem.GetIcon_ListView()
 
-            images.Images.Add(channelItem.ChannelIconResource, channelIcon)
+                images.Images.Add(channelItem.ChannelIconResource, channelIcon)
 
-            ' IndexOfKey returns the first image with that key, so a channel seen before reuses
-            ' that icon's index.
-            Dim iconIndex As Integer = images.Images.IndexOfKey(channelItem.ChannelIconResource)
+                ' IndexOfKey returns the first image with that key, so a channel seen before reuses
+                ' that icon's index.
+                iconIndex = images.Images.IndexOfKey(channelItem.ChannelIconResource)
+            End If
             Log("iconIndex: " & iconIndex.ToString)
 
             guiComponent.LargeImageList = images
@@ -1081,10 +1086,10 @@ Partial Public Class CDVRRecordControl
             End If
         End If
 
-        ' The disk-space check runs whenever the earlier checks passed. IsLowHDSpace is only ever
-        ' set True in this class, so after the first low-space event this check fails for every
-        ' later call. HDSpace is the figure from that event.
-        If result AndAlso Not EnoughHDSpace() Then
+        ' The disk-space check runs when asked for and the earlier checks passed. IsLowHDSpace is
+        ' only ever set True in this class, so after the first low-space event this check fails for
+        ' every later call that asks for it. HDSpace is the figure from that event.
+        If result AndAlso checkHDSpace AndAlso Not EnoughHDSpace() Then
             shortMsg = String.Format("hard drive space is less than {0}.", CalbeVex.Instance().GetFormattedHDSpace(HDSpace))
             result = False
         End If
@@ -1109,7 +1114,7 @@ Partial Public Class CDVRRecordControl
             If IsTunerManualCapturing() OrElse IsTunerScheduleCapturing() Then
                 warningMsg = String.Format("- Stop recording on {0} (tuner {1}).{2}{2}", ActionQueue.Instance(TunerFriendlyID).GetTunerDisplayName(), TunerFriendlyID.ToString(), vbCrLf)
             Else
-                warningMsg = String.Format("- Wait for the tuner {0} (tuner {1}) to complete the task.", ActionQueue.Instance(TunerFriendlyID).GetTunerDisplayName(), TunerFriendlyID.ToString())
+                warningMsg = String.Format("- Wait for the tuner {0} (tuner {1}) to complete the task.{2}{2}", ActionQueue.Instance(TunerFriendlyID).GetTunerDisplayName(), TunerFriendlyID.ToString(), vbCrLf)
             End If
             result = False
         End If
@@ -1349,7 +1354,6 @@ Partial Public Class CDVRRecordControl
         Dim sizefRect As New SizeF(Me.previewPanel.Width, 5000)
         Dim measuredSize As SizeF = g.MeasureString(msg, tunerInputFont, sizefRect)
         g.DrawString(msg, tunerInputFont, textB, recF)
-        g.Dispose()
         textB.Dispose()
         tunerInputFont.Dispose()
 
@@ -2556,8 +2560,8 @@ Partial Public Class CDVRRecordControl
 
     ''' <summary>
     ''' Refused under 15 counted seconds: a counter of 14 shows the minimum-length message and keeps
-    ''' recording. Also refused when a schedule item is near or disk space is low. The timer is
-    ''' stopped only after both checks pass, so a refusal from a tick is retried on the next tick.
+    ''' recording. Also refused when a schedule item is near. The timer is stopped only after both
+    ''' checks pass, so a refusal from a tick is retried on the next tick.
     ''' </summary>
     Private Sub StopManualCapture(ByVal displayMsg As Boolean)
         Try
@@ -2574,7 +2578,7 @@ Partial Public Class CDVRRecordControl
 
             Dim shortMsg As String = String.Empty
             Dim longMsg As String = String.Empty
-            Dim toStop As Boolean = ContinueToTune(False, True, True, shortMsg, longMsg)
+            Dim toStop As Boolean = ContinueToTune(False, True, False, shortMsg, longMsg)
             If Not toStop Then
                 Log(shortMsg)
                 If displayMsg Then
@@ -2662,7 +2666,9 @@ Partial Public Class CDVRRecordControl
     Private Sub DrawRescanWarningMsg()
         If IsTunerIdle() Then
             Dim textBoxRect As New RectangleF(New PointF(30, 110), New SizeF(360, 80))
-            DrawText(previewPanel.CreateGraphics(), legacyTuningXmlFileMsg, textBoxRect)
+            Using g As Graphics = previewPanel.CreateGraphics()
+                DrawText(g, legacyTuningXmlFileMsg, textBoxRect)
+            End Using
         End If
     End Sub
 
