@@ -41,7 +41,7 @@ Public Class CDVRServiceController
         Dim checkAndStopDVRRecordingServiceRet As Boolean = False
         Try
             UpdateDVRLoadScreenMsg("Checking ElvaRia DVR Recording Service.", onScreen:=2000, showWait:=True)
-            Dim dvrService As New ServiceController()
+            Using dvrService As New ServiceController()
             ' "." names the local machine.
             dvrService.MachineName = "."
             dvrService.ServiceName = "ElvaRia DVR Record Service"
@@ -51,8 +51,6 @@ Public Class CDVRServiceController
 
             Dim stopRecordingService As Boolean = False
             Select Case dvrService.Status
-                Case ServiceControllerStatus.StartPending
-
                 Case ServiceControllerStatus.StopPending, ServiceControllerStatus.StartPending
                     Dim strStatus As String = ""
                     Dim strStatusPending As ServiceControllerStatus
@@ -82,6 +80,9 @@ Public Class CDVRServiceController
                         ' service, so the user is asked to stop it.
                         stopRecordingService = True
                     End If
+                    ' A service that has finished starting is running now, so the user is asked
+                    ' to stop it as below.
+                    If dvrService.Status = ServiceControllerStatus.Running Then stopRecordingService = True
 
                 Case ServiceControllerStatus.Running
                     UpdateDVRLoadScreenMsg(String.Format("ElvaRia DVR Recording Service is running."), onScreen:=2000, showWait:=True)
@@ -133,6 +134,7 @@ Public Class CDVRServiceController
             End If
 
             Return checkAndStopDVRRecordingServiceRet
+            End Using
         Catch ex As Exception
             MsgBox(String.Format("ElvaRia Digital Video Recorder could not detect {0} status.", "ElvaRia DVR Recording Service") & vbCrLf & vbCrLf & _
                                 "Please restart the ElvaRia Digital Video Recorder.", _
@@ -153,7 +155,7 @@ Public Class CDVRServiceController
             Dim startDVRService As Boolean = False
             Dim setServiceLogonCred As Boolean = False
             Dim dvrServiceLogInForm As DVRRecordingServiceLogInForm
-            Dim dvrService As New ServiceController()
+            Using dvrService As New ServiceController()
             dvrService.MachineName = "."
             dvrService.ServiceName = "ElvaRia DVR Record Service"
             dvrService.Refresh()
@@ -191,7 +193,7 @@ Public Class CDVRServiceController
                         thd = CreateThread(AddressOf OnWaitForDVRRecordingServiceStatus)
                         sscw = New ServiceStatusCheckWrapper
                         sscw.m_serviceController = dvrService
-                        sscw.m_serviceStatus = strStatusPending
+                        sscw.m_serviceStatus = ServiceControllerStatus.Stopped
                         thd.Start(sscw)
                         thd.Join()
                     Catch ex As Exception
@@ -283,6 +285,7 @@ Public Class CDVRServiceController
             End If
             Log("dvrServiceStarted: " & checkProgramConfigDVRService.ToString)
             Return checkProgramConfigDVRService
+            End Using
         Catch ex As Exception
             MsgBox(String.Format("ElvaRia Digital Video Recorder could not detect {0} status.", "ElvaRia DVR Recording Service") & vbCrLf & vbCrLf & _
                                 "Please restart the ElvaRia Digital Video Recorder.", _
