@@ -25,6 +25,7 @@ Private _SplicePoints As Long()
 Private _DesiredChapters As Boolean()
     Private _IsAlertService As Boolean = False
 Private _CVLogger As Diagnostics.TextWriterTraceListener
+Private _conversionFailure As System.Exception
 #End Region
 
 Public Property InputWTVFileFullPath() As String
@@ -131,6 +132,10 @@ _convertGraph.Start()
 ' never returns.
 BlockAndWait()
 
+If _conversionFailure IsNot Nothing Then
+Throw New Exception("The conversion failed.", _conversionFailure)
+End If
+
 LogLn("Start done.")
 Catch ex As Exception
 LnLog("Encountered an excpetion in Start." & vbNewLine & ex.ToString)
@@ -143,8 +148,10 @@ Private Sub OnConversionFailure(ByVal ex As System.Exception)
 Try
 LnLog("OnConversionFailure...")
 
-' Failure and completion release the wait the same way, so Start returns normally
-' in both cases. The failure is only visible in the log.
+' Failure and completion release the wait the same way. The failure is logged and
+' kept, so Start throws it once the wait ends.
+Log(ex.ToString())
+_conversionFailure = ex
 ExitProcess()
 
 LogLn("OnConversionFailure DONE.")
@@ -176,6 +183,11 @@ End Sub
 
         exitEvent.WaitOne()
 
+        SyncLock Me
+            exitEvent.Close()
+            exitEvent = Nothing
+        End SyncLock
+
         ' This line must be written before the log file is closed below.
         LogLn("BlockAndWait DONE.")
 ' remove 247 capture log file
@@ -194,17 +206,17 @@ CVLogger = Nothing
     Protected exitEvent As New ManualResetEvent(False)
 
 ''' <summary>
-''' Set wakes BlockAndWait. The event is then closed and cleared, so a second call from the
+''' Set wakes BlockAndWait, which then closes and clears the event, so a later call from the
 ''' other callback does nothing.
 ''' </summary>
 Public Overridable Sub ExitProcess()
 
+SyncLock Me
 If Not IsNothing(exitEvent) Then
 exitEvent.Set()
-exitEvent.Close()
-exitEvent = Nothing
 
 End If
+End SyncLock
 
 End Sub
 
