@@ -15,6 +15,7 @@ Public Class DVRActionFileWatcher
     Protected Property TunerFriendlyID As Byte
 	Private Shared _syncLockObj As Object = New Object
     Private Shared _instance As IList(Of DVRActionFileWatcher)
+    Private _running As Boolean = False
 
 
 #Region "Constructors"
@@ -129,9 +130,9 @@ Public Class DVRActionFileWatcher
 
             End SyncLock
         Catch ex As Exception
-
+            LogException(ex)
         Finally
-            Me.EnableRaisingEvents = True
+            Me.EnableRaisingEvents = _running
         End Try
     End Sub
 
@@ -152,6 +153,7 @@ Public Class DVRActionFileWatcher
 
             End SyncLock
             'FileWatch can enable.
+            _running = True
             EnableRaisingEvents = True
 
             LogLn("FileWatch::OnStart DONE.")
@@ -163,16 +165,19 @@ Public Class DVRActionFileWatcher
     End Sub
 
     Public Overridable Sub OnPause() Implements IService.OnPause
+        _running = False
         Me.EnableRaisingEvents = False
     End Sub
 
     Public Overridable Sub OnEnd() Implements IService.OnEnd
         LnLog("FileWatch::OnEnd...")
+        _running = False
         Me.EnableRaisingEvents = False
         LogLn("FileWatch::OnEnd DONE.")
     End Sub
 
     Public Overridable Sub OnContinue() Implements IService.OnContinue
+        _running = True
         Me.EnableRaisingEvents = True
     End Sub
 
@@ -220,6 +225,7 @@ Public Class DVRActionFileWatcher
             End If
         End If
         Me.disposedValue = True
+        MyBase.Dispose(disposing)
     End Sub
 
     Public Overridable Sub Uninitialize() Implements IService.Uninitialize
