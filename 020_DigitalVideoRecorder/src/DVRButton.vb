@@ -59,7 +59,7 @@ Public Class DVRButton
 			' Text is cleared again on each disabled paint, because OnEnabledChanged restores it
 			' after the base handler runs.
 			MyBase.Text = String.Empty
-			pevent.Graphics.DrawString(TextToDraw, Font, brush, pevent.ClipRectangle, sf)
+			pevent.Graphics.DrawString(TextToDraw, Font, brush, ClientRectangle, sf)
 			brush.Dispose()
 			sf.Dispose()
 		End If
