@@ -265,6 +265,7 @@ Public Class DVRComboBox
             Else
                 e.Graphics.DrawString(Me.Text, e.Font, textColor, e.Bounds.Left, e.Bounds.Top)
             End If
+            textColor.Dispose()
 
         End Try
     End Sub
@@ -294,7 +295,7 @@ Public Class DVRComboBox
     ''' <param name="msg"></param>
     ''' <remarks></remarks>
     Public Overloads Sub LogLn(ByVal msg As String)
-        LogLn(msg)
+        Logger.LogLn(msg)
     End Sub
 
     ''' <summary>
