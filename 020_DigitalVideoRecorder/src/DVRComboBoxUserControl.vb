@@ -240,7 +240,7 @@ Public Class DVRComboBoxUserControl
     ''' <param name="msg"></param>
     ''' <remarks></remarks>
     Public Overloads Sub LogLn(ByVal msg As String)
-        LogLn(msg)
+        Logger.LogLn(msg)
     End Sub
 
     ''' <summary>
