@@ -17,7 +17,9 @@ Public Class DVRUtility
         Get
 
             ' The first access opens the log file and trims it.
-            If _logWriter Is Nothing Then CreateLogWriter()
+            SyncLock GetType(DVRUtility)
+                If _logWriter Is Nothing Then CreateLogWriter()
+            End SyncLock
 
             Return _logWriter
         End Get
