@@ -100,10 +100,11 @@ Public Class Database
     ''' <returns>Boolean value, true if database is empty, false else</returns>
     Public Function isDatabaseEmpty() As Boolean
         'check for chapters
+        Dim cn As OleDbConnection = Nothing
         Try
 
             'procedure variables
-            Dim cn As OleDbConnection = Me.getConnection()
+            cn = Me.getConnection()
             ' This starts as True, and only a readable count above zero clears it. An unreadable
             ' count therefore reports the database as empty.
             Dim success As Boolean = True
@@ -141,6 +142,7 @@ Public Class Database
 
         Catch
             ' Any failure counts as an empty database.
+            If cn IsNot Nothing Then cn.Close()
             Return True
         End Try
 
@@ -152,13 +154,16 @@ Public Class Database
 	''' </summary>
 	Public Function GetDataOC(ByVal query As String, ByVal table As String) As DataSet
 		Dim ds As New DataSet()
-		OpenDB()
+		If Not OpenDB() Then Return ds
 		Dim cmd As New OleDbCommand(query, DBCn)
 		cmd.CommandTimeout = 30
 		Dim da As New OleDbDataAdapter
 		da.SelectCommand = cmd
-		da.Fill(ds, table)
-		CloseDB()
+		Try
+			da.Fill(ds, table)
+		Finally
+			CloseDB()
+		End Try
 		Return ds
 	End Function
 
