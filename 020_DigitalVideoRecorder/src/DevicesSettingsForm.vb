@@ -107,7 +107,7 @@ Public Class DevicesSettingsForm
 		Next
 
 		' OK stays disabled when too many tuners are checked or when nothing differs from the
-		' stored setting. IDs are joined in list order, so the comparison is order-sensitive.
+		' stored setting. Stored IDs keep their order and new ones follow, so the comparison is order-sensitive.
 		Me.OKBtn.Enabled = (checkedCount <= ElvaRia.Components.Configuration.CConfig.DVR.MaxTunersCount AndAlso Not Equals(GetDisabledString(), _oldDisabledString))
 		
 	End Sub
@@ -115,9 +115,25 @@ Public Class DevicesSettingsForm
 	Private Function GetDisabledString() As String
 
 		Dim sb As New Text.StringBuilder()
+		Dim currentIDs As New List(Of String)(TunerCheckBoxList.Count)
+		For Each checkBox As CheckBox In TunerCheckBoxList
+			currentIDs.Add(CStr(checkBox.Tag))
+		Next
+
+		' Stored IDs keep their order; IDs of tuners not shown here are kept as they are.
+		Dim oldIDs As String() = _oldDisabledString.Split(New Char() {";"c})
+		For Each oldID As String In oldIDs
+			If oldID.Length = 0 Then Continue For
+			Dim index As Integer = currentIDs.IndexOf(oldID)
+			If index >= 0 AndAlso Not (TunerCheckBoxList(index).Visible AndAlso Not TunerCheckBoxList(index).Checked) Then Continue For
+			If sb.Length > 0 Then
+				sb.Append(";")
+			End If
+			sb.Append(oldID)
+		Next
 
 		For Each checkBox As CheckBox In TunerCheckBoxList
-			If checkBox.Visible AndAlso Not checkBox.Checked Then
+			If checkBox.Visible AndAlso Not checkBox.Checked AndAlso Array.IndexOf(oldIDs, CStr(checkBox.Tag)) < 0 Then
 				If sb.Length > 0 Then
 					sb.Append(";")
 				End If
