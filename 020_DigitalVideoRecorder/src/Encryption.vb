@@ -30,6 +30,7 @@ Public Class Encryption
             "Please contact your system administrator." & vbCr & vbCr & _
             "For more information please visit the ElvaRia Support website", _
             MsgBoxStyle.Critical, "ElvaRia")
+            Throw
         Finally
             If fileStream IsNot Nothing Then
                 fileStream.Close()
