@@ -68,17 +68,19 @@ Public Class SplitObjectForMultipleCaptureDevices
     End Function
 
     ''' <summary>
-    ''' Repeats the whole import until it completes or the user declines to retry. videoId receives
+    ''' Repeats the import until it completes or the user declines to retry. videoId receives
     ''' the new CV_Videos ID. Duration and copy failures return False at once, with no retry prompt.
-    ''' Once the loop ends the result is True, even after the user answers No.
+    ''' Once the loop ends the result is False if the user answered No.
     ''' </summary>
     Public Function ImportVideo(ByRef videoId As Integer) As Boolean
         Dim retry As Boolean = True
         Dim errorOccurred As Boolean = False
         Dim permissionValue As Integer = 0
+        Dim videoCreated As Boolean = False
+        Dim nextChapter As Integer = 0
 
-        ' Each pass starts from the top, so a retry inserts another CV_Videos row. Rows and files
-        ' from the failed pass stay.
+        ' A retry reuses the CV_Videos row and the chapters that an earlier pass completed. Rows
+        ' and files from a chapter that failed part way stay.
         While retry = True
 
             errorOccurred = False
@@ -106,6 +108,7 @@ Public Class SplitObjectForMultipleCaptureDevices
             Dim duration As TimeSpan = TimeSpan.Zero
 
             Try
+                If videoCreated Then Exit Try
 
                 For Each vid In fileNames
                     Dim tmpVideoDuration As Double = 0
@@ -126,11 +129,14 @@ Public Class SplitObjectForMultipleCaptureDevices
                 ' Each write command gets its own connection from the connection string and opens
                 ' and closes it around its one call.
                 cmd.Connection = New OleDbConnection(cat_DB.getConnectionString)
-                cmd.Connection.Open()
-                ' With no category row ExecuteScalar returns Nothing, which converts to 0. A
-                ' DBNull PermissionValue throws here and ends at the retry prompt.
-                permissionValue = Convert.ToInt32(cmd.ExecuteScalar())
-                cmd.Connection.Close()
+                Try
+                    cmd.Connection.Open()
+                    ' With no category row ExecuteScalar returns Nothing, which converts to 0. A
+                    ' DBNull PermissionValue throws here and ends at the retry prompt.
+                    permissionValue = Convert.ToInt32(cmd.ExecuteScalar())
+                Finally
+                    cmd.Connection.Close()
+                End Try
                 cmd.Dispose()
 
 
@@ -161,9 +167,12 @@ Public Class SplitObjectForMultipleCaptureDevices
                 ObjectAddCmd = New OleDbCommand(SqlTxt, connection)
 
                 ObjectAddCmd.Connection = New OleDbConnection(cat_DB.getConnectionString)
-                ObjectAddCmd.Connection.Open()
-                ObjectAddCmd.ExecuteNonQuery()
-                ObjectAddCmd.Connection.Close()
+                Try
+                    ObjectAddCmd.Connection.Open()
+                    ObjectAddCmd.ExecuteNonQuery()
+                Finally
+                    ObjectAddCmd.Connection.Close()
+                End Try
                 ObjectAddCmd.Dispose()
 
                 'Create SQL statement
@@ -230,10 +239,14 @@ Public Class SplitObjectForMultipleCaptureDevices
                 ' rounded into 1..11. For example, a multiplier of 3 and videoId 5 give 125685.
                 ChapterCmd = New OleDbCommand(ChapterTitleTxt, connection)
                 ChapterCmd.Connection = New OleDbConnection(cat_DB.getConnectionString)
-                ChapterCmd.Connection.Open()
-                ChapterCmd.ExecuteNonQuery()
-                ChapterCmd.Connection.Close()
+                Try
+                    ChapterCmd.Connection.Open()
+                    ChapterCmd.ExecuteNonQuery()
+                Finally
+                    ChapterCmd.Connection.Close()
+                End Try
                 ChapterCmd.Dispose()
+                videoCreated = True
             Catch ex As Exception
                 ' Any failure before the file phase skips it and goes straight to the prompt, with
                 ' an empty errMsg.
@@ -257,7 +270,7 @@ Public Class SplitObjectForMultipleCaptureDevices
                     cat_DB = New Database(Me.databasePath)
                     connection = cat_DB.getConnection()
 
-                    Dim chapterIndex As Integer = 0
+                    Dim chapterIndex As Integer = nextChapter
 
                     If Not fileNames Is Nothing Then
                         Do While chapterIndex < fileNames.Length
@@ -336,9 +349,12 @@ Public Class SplitObjectForMultipleCaptureDevices
                             ChapterCmd.Parameters.AddWithValue("@ChapterTitle", If(ChapterTitle, String.Empty))
 
                             ChapterCmd.Connection = New OleDbConnection(cat_DB.getConnectionString)
-                            ChapterCmd.Connection.Open()
-                            ChapterCmd.ExecuteNonQuery()
-                            ChapterCmd.Connection.Close()
+                            Try
+                                ChapterCmd.Connection.Open()
+                                ChapterCmd.ExecuteNonQuery()
+                            Finally
+                                ChapterCmd.Connection.Close()
+                            End Try
                             ChapterCmd.Dispose()
 
                             'Get the inserted chapter ID.                        
@@ -418,6 +434,7 @@ Public Class SplitObjectForMultipleCaptureDevices
                                 End If
                             End If
                             chapterIndex = chapterIndex + 1
+                            nextChapter = chapterIndex
                             Application.DoEvents()
                         Loop
                     End If
@@ -442,10 +459,10 @@ Public Class SplitObjectForMultipleCaptureDevices
                 End Try
             End If
 
-            ' retry is still True only after a failure. Yes runs the whole import again from the
-            ' first step.
+            ' retry is still True only after a failure. Yes runs the import again, resuming after
+            ' the steps already completed.
             If retry Then
-                Dim reply As MsgBoxResult = MsgBox("The ElvaRia Digital Video Recorder was not able to import the selected video to your ElvaRia Library Server." + vbCrLf + vbCrLf + errMsg + "Please check your connection to the ElvaRia Library Server." + vbCrLf + vbCrLf + "Try again?", MsgBoxStyle.YesNo + MsgBoxStyle.Critical + MsgBoxStyle.Question, "ElvaRia Digital Video Recorder")
+                Dim reply As MsgBoxResult = MsgBox("The ElvaRia Digital Video Recorder was not able to import the selected video to your ElvaRia Library Server." + vbCrLf + vbCrLf + errMsg + "Please check your connection to the ElvaRia Library Server." + vbCrLf + vbCrLf + "Try again?", MsgBoxStyle.YesNo + MsgBoxStyle.Critical, "ElvaRia Digital Video Recorder")
                 If reply = MsgBoxResult.Yes Then
                     retry = True
                 Else
@@ -454,7 +471,7 @@ Public Class SplitObjectForMultipleCaptureDevices
             End If
         End While
 
-        Return True
+        Return Not errorOccurred
     End Function
 
 End Class
