@@ -313,8 +313,8 @@ Partial Public Class VideoEditFormForDirectShow
                 Array.Sort(destFiles, comparer)
                 Dim lastCreatedFile As String = destFiles(destFiles.Length - 1)
                 ' Get the counter index from the file name
-                Dim start As Integer = lastCreatedFile.IndexOf("(")
-                Dim last As Integer = lastCreatedFile.IndexOf(")")
+                Dim start As Integer = lastCreatedFile.LastIndexOf("(")
+                Dim last As Integer = lastCreatedFile.LastIndexOf(")")
                 lastCreatedFile = lastCreatedFile.Substring(start + 1, last - start - 1)
                 lastCreatedFile = String.Concat(videoDestDirectory, fileName, "(", (CInt(lastCreatedFile) + 1).ToString(), ")", addFileExtension)
                 fileName = lastCreatedFile
@@ -516,28 +516,31 @@ Partial Public Class VideoEditFormForDirectShow
     End Sub
 
     Private Function OpenInputFile() As Boolean
-        Try
-            ' The current chapter spans the whole video until the chapter list is rebuilt
-            ' below.
-            currentChapterEnd = player.DurationInRefTime
-            Application.DoEvents()
+        findFileAttempt = 0
+        Do
+            Try
+                ' The current chapter spans the whole video until the chapter list is rebuilt
+                ' below.
+                currentChapterEnd = player.DurationInRefTime
+                Application.DoEvents()
 
-            ResetChapterTimesArray()
-            RemoveSplitLabels()
-            ListViewChapterSplitTimes.Items.Clear()
-            EnableVideoEditButtons()
-            DisplayChapterSplits()
-        Catch ex As Exception
-            ' findFileAttempt is never reset here, so the 20000 retries are shared by every
-            ' later call. Each retry recurses.
-            If findFileAttempt < 20000 Then
-                findFileAttempt += 1
-                If OpenInputFile() Then Return True
-            End If
-
-            DisableVideoEditButtons()
-            Return False
-        End Try
+                ResetChapterTimesArray()
+                RemoveSplitLabels()
+                ListViewChapterSplitTimes.Items.Clear()
+                EnableVideoEditButtons()
+                DisplayChapterSplits()
+                Exit Do
+            Catch ex As Exception
+                ' findFileAttempt is reset on each call, so every call gets its own 20000
+                ' retries. Each retry loops.
+                If findFileAttempt < 20000 Then
+                    findFileAttempt += 1
+                Else
+                    DisableVideoEditButtons()
+                    Return False
+                End If
+            End Try
+        Loop
 
         ' video file can be retrieved
         Return True
@@ -572,12 +575,14 @@ Partial Public Class VideoEditFormForDirectShow
             loadFromFile.Filter = "AVI Video Files|*.avi;"
 
             If loadFromFile.ShowDialog() <> DialogResult.OK Then
+                loadFromFile.Dispose()
                 Me.Cursor = Cursors.Default
                 Return False
             End If
 
             filename = loadFromFile.FileName
         End If
+        loadFromFile.Dispose()
 
         Me.TextBoxInput.Text = filename
         Me.sourceType = sourceType
@@ -591,6 +596,14 @@ Partial Public Class VideoEditFormForDirectShow
 
             Utilities.Logger.AddLogFile(DVRUtility.DVRLogger)
 
+            If Not player Is Nothing Then
+                Try
+                    player.Stop()
+                Finally
+                    player.Dispose()
+                    player = Nothing
+                End Try
+            End If
             player = New CVEditPlayer(filename, False, ApplicationSource.DigitalVideoRecorder)
             If MpegHelper.IsMpegFile(filename) Then
                 player.IndexPath = DirectShowUtils.Instance.GetFullPathToDefaultCaptureFolder(ApplicationSource.DigitalVideoRecorder)
