@@ -672,8 +672,10 @@ Partial Public Class VideoEditFormForDirectShow
 		Dim index As Integer = splitMarkers.Count - 1
 		' The walk runs from the end so removing entries does not shift the ones still to visit.
 		While index >= 0
-			Me.grpVideoPreview.Controls.Remove(CType(splitMarkers(index), Label))
+			Dim marker As Label = CType(splitMarkers(index), Label)
+			Me.grpVideoPreview.Controls.Remove(marker)
 			splitMarkers.Remove(splitMarkers(index))
+			marker.Dispose()
 			index -= 1
 		End While
 	End Sub
@@ -723,6 +725,7 @@ Partial Public Class VideoEditFormForDirectShow
 				Return False
 			End If
 
+			outputLocation = fbdlg.SelectedPath
 			Cursor = Cursors.WaitCursor
 			Me.Refresh()
 
