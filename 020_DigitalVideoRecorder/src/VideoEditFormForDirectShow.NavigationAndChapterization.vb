@@ -72,7 +72,7 @@ Partial Public Class VideoEditFormForDirectShow
                 positionX = startPos
             End If
             ' Set the location of the button
-            chapterCurrentPosButton.Location = New Point(Convert.ToInt32(positionX - currentPosButton.Width / 2.0), chapterCurrentPosButton.Location.Y)
+            chapterCurrentPosButton.Location = New Point(Convert.ToInt32(positionX - chapterCurrentPosButton.Width / 2.0), chapterCurrentPosButton.Location.Y)
 
             ' Set the player position with respect to the location of the mouse
             Dim totalChapterDuration As Long = currentChapterEnd - currentChapterStart
@@ -125,6 +125,8 @@ Partial Public Class VideoEditFormForDirectShow
             New Rectangle(0, 0, original.Width, original.Height), _
                     0, 0, original.Width, original.Height, _
                     GraphicsUnit.Pixel, ia)
+            ia.Dispose()
+            frame.Dispose()
 
             frames(i) = newImage
 
@@ -432,6 +434,15 @@ Partial Public Class VideoEditFormForDirectShow
 
         ' Get the chapterization file name
         If File.Exists(ChapterizationFileName()) Then
+            ' Get the information from the XML file
+            Dim XMLSerializer As New XmlSerializer(GetType(ElvaRia.Components.MediaEditor.MediaInfo))
+            Dim info As ElvaRia.Components.MediaEditor.MediaInfo = GetMediaInfo(ChapterizationFileName())
+
+            ' If there is no info details, then bail out
+            If info Is Nothing Then
+                Exit Sub
+            End If
+
             ' Load the existing chapterization information
             ListViewChapterSplitTimes.SuspendLayout()
 
@@ -442,15 +453,6 @@ Partial Public Class VideoEditFormForDirectShow
 
             ' Names from a previously loaded video are dropped before the file's names are added.
             customNamedItems.Clear()
-
-            ' Get the information from the XML file
-            Dim XMLSerializer As New XmlSerializer(GetType(ElvaRia.Components.MediaEditor.MediaInfo))
-            Dim info As ElvaRia.Components.MediaEditor.MediaInfo = GetMediaInfo(ChapterizationFileName())
-
-            ' If there is no info details, then bail out
-            If info Is Nothing Then
-                Exit Sub
-            End If
 
             ' Set the video title
             Me.txtTitle.Text = info.Caption
