@@ -233,8 +233,8 @@ Partial Public Class addScheduleItemForManagedCPP
                 shouldSelectRecordMode = True
             End If
 
-            ' Only raised when no mode was added. The outer handler below only logs it, so the
-            ' dialog still opens with an empty mode list.
+            ' Only raised when no mode was added. The outer handler below reports it and
+            ' cancels the dialog.
             If Not shouldSelectRecordMode AndAlso (Me.base.IsTunerSupportDVBTTV And (Not Me.base.IsDTTChannleScanned(Me.base.TunerFriendlyID) Or Not File.Exists(fvConfigFilePath))) Then
                 Throw New ApplicationException("Current tuner supports digital TV but finds no digital TV channels." & vbNewLine & vbNewLine & _
                     "Please scan digital TV first.")
@@ -302,6 +302,8 @@ Partial Public Class addScheduleItemForManagedCPP
             Me.scheduledStopMinuteNumericUpDown.Value = roundTime.Minute
         Catch ex As Exception
             Log(ex.ToString)
+            MsgBox(ex.Message, MsgBoxStyle.Exclamation, "ElvaRia Digital Video Recorder")
+            Me.DialogResult = DialogResult.Cancel
         End Try
     End Sub
 
@@ -597,9 +599,9 @@ scheduledStopMinuteNumericUpDown.Leave
                 channelComboBox.EndUpdate()
             End If
         End If
-        ' Index 0 needs at least one item. Composite adds a placeholder entry for that, and
-        ' Freeview needs a non-empty channel list.
-        channelComboBox.SelectedIndex = 0
+        ' Composite adds a placeholder entry, so index 0 exists; an empty Freeview channel list
+        ' leaves nothing selected.
+        If channelComboBox.Items.Count > 0 Then channelComboBox.SelectedIndex = 0
     End Sub
 
     ''' Resizes the GUI to it's original (pre-digiTV) size
