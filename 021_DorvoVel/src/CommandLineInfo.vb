@@ -225,7 +225,7 @@ Friend Class CommandLineInfo
                                 i = i + 1
                             End If
                         ElseIf String.Compare(strArg, CommandLineInfo.COMMAND_ARGS_CLK_FILE_PATH, True) = 0 Then
-                            If strArgs.Length > i + 1 Then
+                            If strArgs.Length > i + 2 Then
                                 ' Expects two values: the package file path, then the chapter
                                 ' checksum.
                                 Me.SetCLKRelatedPaths(strArgs(i + 1), strArgs(i + 2))
@@ -235,7 +235,7 @@ Friend Class CommandLineInfo
                             ' This is set as soon as -v is seen, even when no values follow
                             ' it.
                             Me._binaryDataAvailable = False
-                            If strArgs.Length > i + 1 Then
+                            If strArgs.Length > i + 2 Then
                                 ' Expects two values: a numeric chapter id, then the video
                                 ' file path. A non-numeric id throws on conversion and is
                                 ' logged by the inner handler.
@@ -329,9 +329,9 @@ Friend Class CommandLineInfo
 
             If File.Exists(clkBaseUrl) Then
                 Me.m_SourceClk = ElvaRia.Components.CommonFolder.CLK.LoadXml(clkBaseUrl)
-                Me.m_SourceClk.BaseUrl = clkBaseUrl
                 Me.m_ClkChapterChecksum = clkChapterChecksum
                 If Not Me.m_SourceClk Is Nothing Then
+                    Me.m_SourceClk.BaseUrl = clkBaseUrl
                     For Each clkChapter In Me.m_SourceClk.Chapters
                         If String.Compare(clkChapter.Checksum, clkChapterChecksum, True) = 0 Then
                             clkChapterPath = clkChapter.Path
