@@ -109,10 +109,10 @@ Friend Class CvConverter
             strTimeParts = lpStrTime.Split(":"c)
             nbrHours = CInt(strTimeParts(0))
             nbrMinutes = CInt(strTimeParts(1))
-            nbrSeconds = CInt(Math.Floor(CDbl(strTimeParts(2))))
+            nbrSeconds = CInt(Math.Floor(Double.Parse(strTimeParts(2), System.Globalization.CultureInfo.InvariantCulture)))
             ' CInt rounds to the nearest value, so a floating error such as 3449.9999 still
             ' gives 450 ms.
-            nbrMilliseconds = CInt(CDbl(strTimeParts(2)) * 1000 - nbrSeconds * 1000)
+            nbrMilliseconds = CInt(Double.Parse(strTimeParts(2), System.Globalization.CultureInfo.InvariantCulture) * 1000 - nbrSeconds * 1000)
 
             ' Days are passed as 0, and the TimeSpan constructor carries hours above 23 over
             ' into days.
