@@ -177,8 +177,14 @@ Partial Friend Class ElvaRiaSubtitleEditForm
             RemoveHandler Me.txtStartTimeEdit.TimeUpdated, _
                           New TimeSelectionBox.TimeUpdatedEventHandler(AddressOf Me.OnStartTimeChanged)
 
+            RemoveHandler Me.txtStartTimeEdit.TimeEditingComplete, _
+                          New TimeSelectionBox.TimeEditingCompleteEventHandler(AddressOf Me.OnStartTimeEditingComplete)
+
             RemoveHandler Me.txtEndTimeEdit.TimeUpdated, _
                           New TimeSelectionBox.TimeUpdatedEventHandler(AddressOf Me.OnEndTimeChanged)
+
+            RemoveHandler Me.txtEndTimeEdit.TimeEditingComplete, _
+                          New TimeSelectionBox.TimeEditingCompleteEventHandler(AddressOf Me.OnEndTimeEditingComplete)
 
             Exit Sub
 
