@@ -190,13 +190,13 @@ Partial Friend Class ElvaRiaSubtitleEditForm
             If ctrlFile IsNot Nothing Then
                 ctrlFile.Dispose()
             End If
-            CvLog.StopLogging()
             If mutMainProcess IsNot Nothing Then
                 mutMainProcess.Close()
             End If
             ' EndTime is in 100-nanosecond ticks, so it is logged both raw and as a TimeSpan, for
             ' example 25000000 as 00:00:02.5000000.
             CvLog.RecordMessage(Nothing, String.Format("endPoint: {0}, [{1}]", lngEndPoint.ToString(), New TimeSpan(lngEndPoint).ToString()), "{9B9A8A31-9B1D-47BD-AFDC-9AB38FB6C79F}")
+            CvLog.StopLogging()
         Catch ex As Exception
             CvLog.RecordMessage(ex, "Error occurred while main form closed.", "{9E6AD254-CC41-4ebe-94EA-CFDE0C96DBA9}")
         End Try
