@@ -187,6 +187,7 @@ Partial Friend Class ElvaRiaSubtitleEditForm
             CvLog.RecordMessage(ex, _
                                 "Error occurred while importing subtitle data.", _
                                 "{F7C729F6-3338-4f50-BE63-C12A7CEFE7F2}")
+            Me.blSuspendDataGridUpdate = False
             Return
         Finally
             ' Free up resources.
@@ -687,6 +688,7 @@ Partial Friend Class ElvaRiaSubtitleEditForm
         Catch ex As Exception
             ' Log the exception messages
             Console.WriteLine(ex.ToString)
+            blSuspendUiUpdate = False
         End Try
     End Sub
 
@@ -754,7 +756,7 @@ Partial Friend Class ElvaRiaSubtitleEditForm
                 ' Change the position of the player on the basis of track position.
 
                 ' Set current position
-                If cntPlayer.CurrentPositionIn100NanoSec < ctrlFile.SourceVideoStartSeekingPostion Then
+                If trkProgress.Value * 10000L < ctrlFile.SourceVideoStartSeekingPostion Then
                     ' Make sure new position is not before start time.
                     cntPlayer.CurrentPositionIn100NanoSec = ctrlFile.SourceVideoStartSeekingPostion
                 Else
@@ -867,6 +869,7 @@ Partial Friend Class ElvaRiaSubtitleEditForm
             CvLog.RecordMessage(ex, _
                                "Error occurred while clicking current time label.", _
                                "{F0EC9D07-A6CF-441b-B8EE-E8BA3840309B}")
+            blSuspendUiUpdate = False
             ' The Finally below still runs after this Return and releases the mutex.
             Return
         Finally
