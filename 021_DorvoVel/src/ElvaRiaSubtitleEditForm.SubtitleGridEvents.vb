@@ -133,15 +133,19 @@ Partial Friend Class ElvaRiaSubtitleEditForm
             If (e.RowIndex < 0) Then
 
                 ' Column heading
-                e.Graphics.FillRectangle(New Drawing2D.LinearGradientBrush(e.CellBounds, Color.DodgerBlue, _
-                    Color.DarkBlue, Drawing2D.LinearGradientMode.Vertical), e.CellBounds)
+                Using brHeader As New Drawing2D.LinearGradientBrush(e.CellBounds, Color.DodgerBlue, _
+                    Color.DarkBlue, Drawing2D.LinearGradientMode.Vertical)
+                    e.Graphics.FillRectangle(brHeader, e.CellBounds)
+                End Using
 
                 ' Only LineAlignment is set, so the header text is centred vertically and left at
                 ' the default near alignment horizontally.
-                e.Graphics.DrawString(e.FormattedValue, e.CellStyle.Font, Brushes.White, _
-                                      e.CellBounds, New StringFormat() With { _
+                Using sfHeader As New StringFormat() With { _
                                             .LineAlignment = StringAlignment.Center _
-                                      })
+                                      }
+                    e.Graphics.DrawString(e.FormattedValue, e.CellStyle.Font, Brushes.White, _
+                                          e.CellBounds, sfHeader)
+                End Using
 
                 ' Handled stops the grid from painting the default header over the gradient.
                 e.Handled = True
@@ -865,6 +869,8 @@ Partial Friend Class ElvaRiaSubtitleEditForm
         Catch exThreadAbort As Threading.ThreadAbortException
             Throw exThreadAbort
         Catch ex As Exception
+            ' Resume the UI update
+            blSuspendUiUpdate = False
             CvLog.RecordMessage(ex, "Error occurred while adding new item.", "{09FA7830-0986-4680-A873-1A6E7CF43BB3}")
         End Try
 
