@@ -530,6 +530,7 @@ Partial Friend Class ElvaRiaSubtitleEditForm
                     If txtSubtitleText.Tag Is Nothing Then Exit Sub
                     If TypeOf txtSubtitleText.Tag Is CvSubtitleSet.CvSubtitleItemRow Then
                         selectedRow = CType(txtSubtitleText.Tag, CvSubtitleSet.CvSubtitleItemRow)
+                        If selectedRow.RowState = DataRowState.Deleted Then Exit Sub
                         selectedRow.EndTime = cntPlayer.CurrentPositionIn100NanoSec
                         selectedRow.AcceptChanges()
 
