@@ -101,7 +101,7 @@ Partial Friend Class ElvaRiaSubtitleEditForm
                         ' Inserting at Position gives the new row the current row's index and
                         ' moves the current row down by one. Position is used as a table index, so
                         ' this relies on the bound list being in table order.
-                        dsSubtitle.CvSubtitleItem.Rows.InsertAt(drNewSubtitleItem, cmMainDataManager.Position)
+                        dsSubtitle.CvSubtitleItem.Rows.InsertAt(drNewSubtitleItem, Math.Max(0, cmMainDataManager.Position))
                         ' Changes are committed at once, so RowState does not mark unsaved edits.
                         dsSubtitle.CvSubtitleItem.AcceptChanges()
 
