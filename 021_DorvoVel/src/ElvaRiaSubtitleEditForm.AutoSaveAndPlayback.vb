@@ -58,14 +58,16 @@ Partial Class ElvaRiaSubtitleEditForm
                     If enResult = DialogResult.OK Then
 
                         Try
-                            ' Overwrites an existing target file. A failed copy is only logged,
-                            ' and the user is not told.
+                            ' Overwrites an existing target file. A failed copy is logged,
+                            ' and the user is told.
                             System.IO.File.Copy(ctrlFile.AutoSavedFilePath, dlgFile.FileName, True)
                         Catch ex As System.Threading.ThreadAbortException
                             Throw
 
                         Catch ex As Exception
                             CvLog.RecordMessage(ex, "Error occurred while saving the old auto-saved file.", "{7A7E7FBE-F723-4069-88C0-6B1B29B7F862}")
+                            MessageBox.Show("The auto-saved file could not be saved to the selected file." & ControlChars.NewLine & ControlChars.NewLine & _
+                                ex.Message, My.Application.Info.Title, MessageBoxButtons.OK, MessageBoxIcon.Error)
                         End Try
 
                     End If
@@ -256,9 +258,8 @@ Partial Class ElvaRiaSubtitleEditForm
                 MsgBox(My.Application.Info.Title & " could not find the selected video file." & _
                     ControlChars.NewLine & ControlChars.NewLine & _
                     lpSrcFilePath, MsgBoxStyle.Exclamation, My.Application.Info.Title)
-                ' Skips the rest of the load. The exception is caught by this method's own Catch
-                ' and not passed to the caller, which also shows the unsupported-format message.
-                Throw New FileNotFoundException(lpSrcFilePath)
+                ' Skips the rest of the load. Nothing is passed to the caller.
+                Exit Sub
             End If
 
             If cntPlayer IsNot Nothing Then
@@ -470,7 +471,7 @@ Partial Class ElvaRiaSubtitleEditForm
                 enPlayerPlayerState = CType(value, PlayerControl.CvPlayer.PlayerState)
                 If cntPlayer.State <> enPlayerPlayerState Then
                     If enPlayerPlayerState = PlayerControl.CvPlayer.PlayerState.Playing Then
-                        cntPlayer.Pause()
+                        cntPlayer.Play()
                     ElseIf enPlayerPlayerState = PlayerControl.CvPlayer.PlayerState.Paused Then
                         ' Pause is only sent from Playing, so a stopped player is left stopped.
                         If cntPlayer.State = PlayerControl.CvPlayer.PlayerState.Playing Then
