@@ -251,8 +251,8 @@ Partial Friend Class ElvaRiaSubtitleEditForm
 
                 ' intNxtNewStartTime is -1 after ClearEditorContent. The editor is shown only for
                 ' a non-negative value.
-                cntPlayer.CurrentPositionIn100NanoSec = intNxtNewStartTime
                 If intNxtNewStartTime >= 0 Then
+                    cntPlayer.CurrentPositionIn100NanoSec = intNxtNewStartTime
                     txtStartTimeEdit.TimeTicks = intNxtNewStartTime
                     txtStartTimeEdit.Visible = True
                     txtStartTimeEdit.BringToFront()
@@ -343,11 +343,11 @@ Partial Friend Class ElvaRiaSubtitleEditForm
 
     Private Sub UpdateVideoDetails()
         Dim strTitle As String = String.Empty
-        Dim lstRecordTitles As List(Of String) = Nothing
+        Dim lstRecordTitles As List(Of String) = New List(Of String)
         Try
             strTitle = My.Application.Info.Title
 
-            lstRecordTitles = ctrlFile.GetRecordTitle
+            If ctrlFile IsNot Nothing Then lstRecordTitles = ctrlFile.GetRecordTitle
             If ctrlFile Is Nothing Then
                 ' do nothing
             ElseIf ctrlFile.RecordFromLibrary Or ctrlFile.IsRecordFromCLK Then
@@ -480,6 +480,7 @@ Partial Friend Class ElvaRiaSubtitleEditForm
                 drvCurrent = dsSubtitle.CvSubtitleItem.Rows(bdmCurrency.Position)
                 If cntPlayer.CurrentPositionIn100NanoSec >= drvCurrent.StartTime Then
                     CurrentEditMode = EditMode.Add
+                    Return True
                 End If
             End If
 
