@@ -35,9 +35,9 @@ Friend Class PlaybackController
     Private cntPlayer As CvPlayer = Nothing
 
     ''' <summary>
-    ''' A named mutex, so every instance of this type in any process shares this one lock.
+    ''' An unnamed mutex, so each instance of this type has its own lock.
     ''' </summary>
-    Private mutProcess As New Mutex(False, Me.GetType.Name)
+    Private mutProcess As New Mutex(False)
 
     Private cntPauseRegWaitHandle As RegisteredWaitHandle = Nothing
     Private cntPauseSignalHandle As New AutoResetEvent(False)
@@ -321,7 +321,7 @@ Friend Class PlaybackController
                             ' With smoothness 20 and rate 1.5, speed is 30, so each 20 ms tick
                             ' skips (30 - 20) * 10000 = 100000 units, which is 10 ms, giving
                             ' 1.5x.
-                            RaiseEvent RequestPlayerCurrentPositionUpdate(Me, (intCntPlaybackSpeed - intCntSmoothness) * 10000L)
+                            RaiseEvent RequestPlayerCurrentPositionUpdate(Me, cntPlayer.CurrentPositionIn100NanoSec + (intCntPlaybackSpeed - intCntSmoothness) * 10000L)
 
                             RaiseEvent RequestPlayerStateUpdate(Me, CvPlayer.PlayerState.Playing)
                         End If
