@@ -111,6 +111,7 @@ Friend Class CvPlaybackControl
         Private dblOldPlaybackPitch As Double = 1
         Private dblPlaybackRate As Double = 1
         Private dblPlaybackPitchRate As Double = 1
+        Private blFastForward As Boolean = False
 
         Friend Property PlaybackRate() As Double
             Get
@@ -152,12 +153,15 @@ Friend Class CvPlaybackControl
         Friend Sub StartFastForwardRate()
             Try
                 ' The current rate and pitch are saved before the unclamped 2x is applied, so
-                ' StopFastForwardRate can return to them. Calling this twice saves 2 as the old
-                ' value, and stopping then clamps it to 1.618.
-                dblOldPlaybackRate = dblPlaybackRate
+                ' StopFastForwardRate can return to them. A repeated call while fast-forward is
+                ' active keeps the values saved by the first call.
+                If Not blFastForward Then
+                    dblOldPlaybackRate = dblPlaybackRate
+                    dblOldPlaybackPitch = dblPlaybackPitchRate
+                    blFastForward = True
+                End If
                 SetPlaybackRate(2, False)
 
-                dblOldPlaybackPitch = dblPlaybackPitchRate
                 SetPlaybackPitchRate(2, False)
             Catch ex As Threading.ThreadAbortException
                 Throw ex
@@ -210,6 +214,7 @@ Friend Class CvPlaybackControl
                 ' Only the fast-forward paths pass False. Without the limit, any value is stored
                 ' as given.
                 If blLimit Then
+                    blFastForward = False
                     If dblNewSpeed < 0.382 Then
                         dblNewSpeed = 0.382
                     ElseIf dblNewSpeed > 1.618 Then
