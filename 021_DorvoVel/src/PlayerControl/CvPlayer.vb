@@ -37,6 +37,7 @@ Namespace PlayerControl
         ''' restores this value, and RewindIncrease doubles it (30 ms, 60 ms, 120 ms...).
         ''' </summary>
         Private intRewindIncrement As Integer = 300000
+        Private objPlayerLock As New Object
 
         Private blDisposed As Boolean = False
         Private intOwnerHandle As Int32 = Nothing
@@ -72,14 +73,21 @@ Namespace PlayerControl
         ''' </summary>
         Private Sub DisposePlayer()
             Try
+                If Me.tmrRewinding IsNot Nothing Then
+                    Me.StopRewind()
+                    RemoveHandler Me.tmrRewinding.Elapsed, AddressOf Me.RewindStep
+                    Me.tmrRewinding.Dispose()
+                End If
                 If Me.cntPlayer IsNot Nothing Then
                     RemoveHandler ctrlPlayback.PlaySpeed.PlaybackRateChanged, AddressOf Me.OnPlaybackRateChanged
+                    RemoveHandler ctrlPlayback.PlaySpeed.PlaybackPitchChanged, AddressOf Me.OnPlaybackPitchChanged
                     RemoveHandler FootpedalEvents.ButtonPress, AddressOf Me.OnFootPedalPressed
                     RemoveHandler FootpedalEvents.ButtonRelease, AddressOf Me.OnFootPedalRelease
 
                     Me.cntPlayer.CVEditPlayerEventCallback = Nothing
                     Me.cntPlayer.CVEditPlayerFailureCallback = Nothing
                     Me.cntPlayer.Dispose()
+                    Me.cntPlayer = Nothing
                 End If
 
             Catch cntEx As System.Threading.ThreadAbortException
@@ -329,6 +337,8 @@ Namespace PlayerControl
         ''' 200,000 it clamps to 0 and rewinding ends.
         ''' </summary>
         Private Sub RewindStep()
+            SyncLock Me.objPlayerLock
+            If Not Me.blRewinding Then Exit Sub
             Dim NewPosition As Long = Me.CurrentPositionIn100NanoSec - Me.intRewindIncrement
             If NewPosition <= 0 Then
                 Me.CurrentPositionIn100NanoSec = 0
@@ -341,6 +351,7 @@ Namespace PlayerControl
             'If the rewind time counts to zero while "rewinding" has already been stopped, 
             'we need to stop rewinded explicitly.
             If Not Me.blRewinding Then Me.StopRewind()
+            End SyncLock
         End Sub
         Friend Sub [Stop]()
             Try
@@ -388,6 +399,8 @@ Namespace PlayerControl
                     ' FastForwarding or Rewinding, so those cases never match.
                     Dim enmPlayerState = Me.State
                     Dim intLastPosition = Me.cntPlayer.CurrentPositionIn100NanoSec
+                    SyncLock Me.objPlayerLock
+                    If Me.blRewinding Then Me.StopRewind()
                     Me.cntPlayer.Dispose()
                     Me.cntPlayer = Nothing
                     ' The handlers and the rewind timer from SetupNewPlayer stay attached. Only
@@ -398,6 +411,7 @@ Namespace PlayerControl
                     Me.cntPlayer.CVEditPlayerFailureCallback = AddressOf Me.OnPlayerEventFailureCallback
                     Me.cntPlayer.UsePitchShift = True
                     Me.cntPlayer.Open(Me.cntSrcMovieFilePath)
+                    End SyncLock
                     'Wait for player to be loaded.
                     intInstantiationInterval = 200
                     intMaxInstantiationTime = 10 * 1000
@@ -454,7 +468,7 @@ Namespace PlayerControl
         End Sub
         Private Sub UnloadPlayer()
             If Me.cntPlayer Is Nothing = False Then
-                Me.cntPlayer.Dispose()
+                Call Me.DisposePlayer()
                 Me.cntPlayer = Nothing
             End If
         End Sub
