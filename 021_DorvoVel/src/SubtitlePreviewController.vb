@@ -50,8 +50,13 @@ Friend Class SubtitlePreviewController : Inherits CvController : Implements ICvP
     End Sub
 
     Protected Overrides Sub Dispose(ByVal disposing As Boolean)
-        ' The registration is removed before the event it waits on is closed.
-        UnregisterMonitorWait()
+        ' The registration is removed before the event it waits on is closed, and any
+        ' callback still running is waited for before the mutex and event go away.
+        If cntProgRegWaitHandle IsNot Nothing Then
+            Using hdlUnregistered As New Threading.ManualResetEvent(False)
+                If cntProgRegWaitHandle.Unregister(hdlUnregistered) Then hdlUnregistered.WaitOne()
+            End Using
+        End If
         If cntProgSignalHandle IsNot Nothing Then cntProgSignalHandle.Close()
         cntDsSubtitle = Nothing
         DisconnectFromPlayer()
