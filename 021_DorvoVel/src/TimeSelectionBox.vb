@@ -87,8 +87,9 @@ Friend Class TimeSelectionBox
             Return Me.intTime
         End Get
         Set(ByVal value As TimeSpan)
-            ' Any TimeSpan is accepted here. There is no range check before the display and
-            ' spinner are refreshed.
+            ' A negative TimeSpan is stored as zero, because the spinner holds only non-negative
+            ' ticks.
+            If value < TimeSpan.Zero Then value = TimeSpan.Zero
             Me.intTime = value
             ' When the ticks differ from the spinner's value, this raises numTime.ValueChanged,
             ' which also raises TimeUpdated.
@@ -449,14 +450,15 @@ Friend Class TimeSelectionBox
     Private Sub SaveTimeChanges()
         Dim intVBuffer As Integer = 0
         Dim udtEventParam As FenviNor.CvEventArgs = Nothing
+        Dim lngOldTicks As Long = Me.intTime.Ticks
 
         Try
             udtEventParam = New FenviNor.CvEventArgs
 
             Select Case intCntSelectedTimeUnit
                 Case SelectedTimeUnit.Hour
-                    ' CInt throws on text that is not a number. The Catch below logs it, and no
-                    ' TimeInputInvalid is raised.
+                    ' CInt throws on text that is not a number. The Catch below raises
+                    ' TimeInputInvalid for it.
                     intVBuffer = CInt(txtHour.Text)
                     ' Only this component is replaced, by adding the difference. With 1.02:30:00
                     ' and 05 typed, 3 hours are added, giving 1.05:30:00, so days and the smaller
@@ -467,8 +469,9 @@ Friend Class TimeSelectionBox
                     Else
                         ' To adapt the case that the day is over 0 
                         Me.Time = New TimeSpan(Me.intTime.Ticks + (intVBuffer - Me.intTime.Hours) * TimeSpan.TicksPerHour)
-                        ' Raised even when the typed value equals the current one.
-                        RaiseEvent TimeUpdated(Me, udtEventParam)
+                        ' Raised here when the typed value equals the current one; otherwise the
+                        ' spinner's change handler raises it.
+                        If Me.intTime.Ticks = lngOldTicks Then RaiseEvent TimeUpdated(Me, udtEventParam)
                     End If
 
                 Case SelectedTimeUnit.Minute
@@ -481,7 +484,7 @@ Friend Class TimeSelectionBox
                     Else
                         ' To adapt the case that the hour is over 0
                         Me.Time = New TimeSpan(Me.intTime.Ticks + (intVBuffer - Me.intTime.Minutes) * TimeSpan.TicksPerMinute)
-                        RaiseEvent TimeUpdated(Me, udtEventParam)
+                        If Me.intTime.Ticks = lngOldTicks Then RaiseEvent TimeUpdated(Me, udtEventParam)
 
                     End If
 
@@ -495,7 +498,7 @@ Friend Class TimeSelectionBox
                         ' To adapt the case that the minute is over 0
                         Me.Time = New TimeSpan(Me.intTime.Ticks + (intVBuffer - Me.intTime.Seconds) * TimeSpan.TicksPerSecond)
 
-                        RaiseEvent TimeUpdated(Me, udtEventParam)
+                        If Me.intTime.Ticks = lngOldTicks Then RaiseEvent TimeUpdated(Me, udtEventParam)
                     End If
                 Case SelectedTimeUnit.MillionSecond
                     ' Same pattern. 250 typed over 00:00:01.900 subtracts 650 ms.
@@ -507,13 +510,16 @@ Friend Class TimeSelectionBox
                         ' To adapt the case that the second is over 0
                         Me.Time = New TimeSpan(Me.intTime.Ticks + (intVBuffer - Me.intTime.Milliseconds) * TimeSpan.TicksPerMillisecond)
 
-                        RaiseEvent TimeUpdated(Me, udtEventParam)
+                        If Me.intTime.Ticks = lngOldTicks Then RaiseEvent TimeUpdated(Me, udtEventParam)
                     End If
                 ' Nothing is parsed while no field has been entered.
                 Case SelectedTimeUnit.None
             End Select
         Catch ThreadEx As Threading.ThreadAbortException
             Throw ThreadEx
+        Catch castEx As InvalidCastException
+            udtEventParam.Exception = New FormatException("Time should be an integer.", castEx)
+            RaiseEvent TimeInputInvalid(Me, udtEventParam)
         Catch ex As Exception
             ' The unit name is logged so the failing field can be identified.
             CvLog.RecordMessage(ex, "Error occurred while updating time." & vbCrLf & _
