@@ -223,6 +223,7 @@ Partial Class frmNavigation
         Me.GroupBox1.TabIndex = 0
         Me.GroupBox1.TabStop = False
         Me.GroupBox1.Text = "Navigation Speed"
+        Me.GroupBox1.Visible = False
         '
         'GroupBox2
         '
