@@ -254,14 +254,14 @@ Friend Class frmNavigation
     ''' <param name="sender">The source of the event.</param>
     ''' <param name="e">The <see cref="System.Windows.Forms.KeyEventArgs" /> instance containing the event data.</param>
     Private Sub cmbNaviSpeedScale_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles cmbNaviSpeedScale.KeyDown, ComboBox3.KeyDown
-        ' Runs on every key, not only Enter. KeyDown fires before the typed character reaches
-        ' Text, so the value parsed is the text as it stood before this key.
+        ' A scale typed into the box is applied only on Enter, and text that is not an integer
+        ' is ignored.
         Dim lnScale As Integer = 0
         Try
             If Me.blUpdating = True Then Exit Sub
             If Me.cntPlayer Is Nothing Then Exit Sub
 
-            If Integer.TryParse(Me.cmbNaviSpeedScale.Text, lnScale) = True Then
+            If e.KeyCode = Keys.Enter AndAlso Integer.TryParse(Me.cmbNaviSpeedScale.Text, lnScale) = True Then
                 Me.cntPlayer.PlaybackControl.NaviSpeed.NavigationSpeedScale = lnScale
             End If
 
