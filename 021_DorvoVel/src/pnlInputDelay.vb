@@ -90,6 +90,9 @@ Friend Class pnlInputDelay
                 Return
             End If
 
+            ' Detach from any controller already connected
+            Me.DisconnectFromTextController()
+
             ' Save reference to new control
             Me.ctrlText = lpNewCtrl
 
