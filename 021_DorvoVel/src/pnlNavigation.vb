@@ -466,7 +466,7 @@ Friend Class pnlNavigation
             If cntPlayer Is Nothing Then
                 Return
             End If
-            If Integer.TryParse(cmbNaviSpeedScale.Text, intNavigationSpeedScale) Then
+            If e.KeyCode = Keys.Enter AndAlso Integer.TryParse(cmbNaviSpeedScale.Text, intNavigationSpeedScale) Then
                 cntPlayer.PlaybackControl.NaviSpeed.NavigationSpeedScale = intNavigationSpeedScale
             End If
         Catch ex As Exception
