@@ -71,6 +71,10 @@ Friend Class pnlPlayback
         ' Connecting the same player again unhooks it first, so each handler stays attached only
         ' once.
         AddHandler cntPlayer.PlaybackControl.PlaySpeed.PlaybackPitchChanged, AddressOf OnPlaybackPitchChanged
+
+        ' --- Show the player's current values
+        UpdateSpeedDisplay()
+        UpdatePitchDisplay()
     End Sub
 
     ''' <summary>
@@ -293,7 +297,7 @@ Friend Class pnlPlayback
             ' --- Initialize the numeric up down
             InitializeNumericUpDown()
             ' These fill the controls only if a player is already connected. A player connected
-            ' later refreshes them only through its change events.
+            ' later refreshes them when it is connected.
             UpdateSpeedDisplay()
             UpdatePitchDisplay()
 
