@@ -42,12 +42,17 @@ Public Class HardDriveSpaceDetector : Implements IDisposable
             Return _HDSpaceMonitorTimerInterval
         End Get
         Set(ByVal value As Long)
-            If Not IsNothing(_hdSpaceCheckTimer) Then ' added 2015-12-14 to prevent occasional crash once timer has been disposed for some reasons
+            Dim checkTimer As System.Threading.Timer = _hdSpaceCheckTimer
+            If Not IsNothing(checkTimer) Then ' added 2015-12-14 to prevent occasional crash once timer has been disposed for some reasons
                 _HDSpaceMonitorTimerInterval = value
                 ' A period of 0 makes the timer fire once. OnHDSpaceTimedEvent sets this property
                 ' in its Finally block to schedule the next tick. Once the timer is disposed, the
                 ' value is not stored and nothing is scheduled.
-                _hdSpaceCheckTimer.Change(_HDSpaceMonitorTimerInterval * 1000, 0) ' it will fire once after _HDSpaceMonitorTimerInterval
+                Try
+                    checkTimer.Change(_HDSpaceMonitorTimerInterval * 1000, 0) ' it will fire once after _HDSpaceMonitorTimerInterval
+                Catch ex As ObjectDisposedException
+                    Return
+                End Try
                 LnLog("HDSpaceMonitorTimerInterval will be fired in " & _HDSpaceMonitorTimerInterval & " seconds")
             End If
         End Set
@@ -186,10 +191,10 @@ Public Class HardDriveSpaceDetector : Implements IDisposable
     ''' </summary>
     Private Function CalculateTimerIntervalForNextHDSpaceTimer(ByVal hdSpaceInBytes As UInt64) As Integer
         Dim timerInterval As Integer ' in second
-        ' UInt64 cannot be negative, so this only matches 0. A result of 0 makes Change fire the
-        ' timer again at once.
+        ' UInt64 cannot be negative, so this only matches 0, which gets the same 60 seconds as
+        ' the lowest tier.
         If hdSpaceInBytes <= 0 Then ' the harddrive is buggy
-            timerInterval = 0
+            timerInterval = 60
         Else
             Dim hdSpaceInMB As Long
             Dim remain As Long
@@ -254,6 +259,7 @@ Public Class HardDriveSpaceDetector : Implements IDisposable
         LnLog("OnHDSpaceTimedEvent...")
 
         Dim hdSpaceInByte As UInt64 = 0
+        Dim retryScheduled As Boolean = False
         Try
             ' Two-week-old recordings are removed only while live streaming is on, and before the
             ' space check.
@@ -306,6 +312,7 @@ Public Class HardDriveSpaceDetector : Implements IDisposable
                 Else
                     ' try again after 30 seconds
                     HDSpaceMonitorTimerInterval = 30
+                    retryScheduled = True
                     Return
                 End If
             Else
@@ -343,9 +350,11 @@ Public Class HardDriveSpaceDetector : Implements IDisposable
         Catch ex As Exception
             Log("Encountered an exception in OnHDSpaceTimedEvent." & vbCrLf & ex.ToString)
         Finally
-            ' Runs on every path, including the Returns above. That is what keeps the one-shot
-            ' timer going.
-            HDSpaceMonitorTimerInterval = CalculateTimerIntervalForNextHDSpaceTimer(hdSpaceInByte)
+            ' Runs on every path, including the Returns above, and schedules the next tick unless
+            ' the 30-second retry already has. That is what keeps the one-shot timer going.
+            If Not retryScheduled Then
+                HDSpaceMonitorTimerInterval = CalculateTimerIntervalForNextHDSpaceTimer(hdSpaceInByte)
+            End If
         End Try
     End Sub
 
