@@ -176,10 +176,12 @@ Namespace OBLETRA
       LnLog("OnCheckLogFileSize...")
 
       If CalbeVex.Instance().IsLogFileSizeTooBig(LogFileName) = True Then
-        CalbeVex.CloseLogFileAndRemoveFromTraceListener(_logger)
-        _logger = Nothing
-        LogFileName = Path.Combine(Path.GetDirectoryName(LogFileName), "T" & TunerFriendlyID.ToString() & "_" & Now.ToString("yyyy.MM.dd-HH.mm.ss") & "_action.log")
-        CreateLog()
+        SyncLock _logSyncLockObj
+          CalbeVex.CloseLogFileAndRemoveFromTraceListener(_logger)
+          _logger = Nothing
+          LogFileName = Path.Combine(Path.GetDirectoryName(LogFileName), "T" & TunerFriendlyID.ToString() & "_" & Now.ToString("yyyy.MM.dd-HH.mm.ss") & "_action.log")
+          CreateLog()
+        End SyncLock
       End If
 
       LogLn("OnCheckLogFileSize DONE.")
@@ -264,6 +266,8 @@ Namespace OBLETRA
       End If
 
       If IsNothing(_hdSpaceDetector) = False Then
+        RemoveHandler HardDriveSpaceDetector.HardDriveSpaceRetrievalErrorEvent, AddressOf OnDetectHardDriveSpaceError
+        RemoveHandler HardDriveSpaceDetector.HasEnoughHDSpace, AddressOf OnHasEnoughHardDriveSpaceEvent
         _hdSpaceDetector.Dispose()
         _hdSpaceDetector = Nothing
       End If
