@@ -133,8 +133,8 @@ Namespace OBLETRA
 
         ''' <summary>
         ''' Blocks until the helper exits or killEPGScanProcess is set, checking the flag every 500
-        ''' ms. _epgScanResult is assigned only when HasExited is true; otherwise it keeps its
-        ''' earlier value.
+        ''' ms. _epgScanResult is assigned when HasExited is true and cleared when the helper fails;
+        ''' otherwise it keeps its earlier value.
         ''' </summary>
         Protected Sub ScanMHEG5EPG()
             Try
@@ -170,10 +170,12 @@ Namespace OBLETRA
                 ' we could get a thread abort exception on this thread if another thread
                 ' terminates it by calling abort
             Catch ex As Exception
+                _epgScanResult = False
                 LogException(ex)
             Finally
                 ' make sure ET EPG collect is not running
                 If Not IsNothing(_mheg5EPGScanProc) Then
+                    KillEPGProcess()
                     ' Close releases the handle without stopping the helper. Clearing the field is
                     ' what lets CreateMHEG5EPGCollectProcess run again.
                     Me._mheg5EPGScanProc.Close()
