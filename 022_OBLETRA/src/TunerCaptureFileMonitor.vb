@@ -62,7 +62,7 @@ Namespace OBLETRA
 
         Public Sub New()
 
-            ' StopWork runs whenever TunerCapture raises StopCapturing, and it disposes the check
+            ' StopWork runs when TunerCapture raises StopCapturing, and it disposes the check
             ' timer.
             AddHandler TunerCapture.StopCapturing, AddressOf StopWork
 
@@ -120,6 +120,9 @@ Namespace OBLETRA
                 period = 43200000
             End If
 
+            RemoveHandler TunerCapture.StopCapturing, AddressOf StopWork
+            AddHandler TunerCapture.StopCapturing, AddressOf StopWork
+
             ' The first check runs 300,000 ms (5 minutes) after start, then once every period.
             FileSizeCheckTimer = New Threading.Timer(AddressOf OnCheckCaptureFileSize, Nothing, 300000, period)
             LnLog("Timed capture file monitoring thread is started.")
@@ -139,12 +142,12 @@ Namespace OBLETRA
                 System.Threading.Thread.CurrentThread.CurrentCulture = CalbeVex.Instance().CVCultureInfo.DotNetCultureInfo
                 LnLog("StopWork...")
 
+                RemoveHandler TunerCapture.StopCapturing, AddressOf StopWork
+
                 If Not IsNothing(FileSizeCheckTimer) Then
-                    ' Dispose signals this event when pending callbacks finish, but nothing waits
-                    ' on it, so a check already in progress may still be running after StopWork
-                    ' returns.
-                    Dim resetEvent_stopCaptureFileSizeCheckTimer As New ManualResetEvent(False)
-                    FileSizeCheckTimer.Dispose(resetEvent_stopCaptureFileSizeCheckTimer)
+                    ' Dispose does not wait for pending callbacks, so a check already in progress
+                    ' may still be running after StopWork returns.
+                    FileSizeCheckTimer.Dispose()
                 End If
 
             Catch ex As Exception
