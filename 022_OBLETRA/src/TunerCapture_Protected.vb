@@ -39,14 +39,14 @@ Namespace OBLETRA
 
         LnLog("Entering _sendSyncMsgSyncObj")
 
-        If Me.SendAsyncMessage(pipeName, msg) = False Then
-          Log("Pipe message is not sent. Return.")
-          Exit Sub
-        End If
-
         Try
           If IsNothing(mre) = True Then
             mre = New ManualResetEvent(False)
+          End If
+
+          If Me.SendAsyncMessage(pipeName, msg) = False Then
+            Log("Pipe message is not sent. Return.")
+            Exit Sub
           End If
 
           Log("SendSynchronousMessage:blocked.")
