@@ -1,4 +1,5 @@
 Imports System.Threading
+Imports System.Globalization
 Imports CaptureAndConvert.Utilities
 Imports CaptureAndConvert.Graphs
 
@@ -82,9 +83,9 @@ Namespace OBLETRA
                 Dim tunerSignalStatisticsXmlFile As New IO.FileInfo(IO.Path.Combine(CaptureFolder, "TunerSignalStatistics.xml"))
                 ' Creation time is read once here and afterwards only reset to Now on a wipe. It
                 ' is not re-read from disk.
-                Dim scanFileCreationTime As DateTime = tunerSignalStatisticsXmlFile.CreationTime
+                Dim scanFileCreationTime As DateTime = If(tunerSignalStatisticsXmlFile.Exists, tunerSignalStatisticsXmlFile.CreationTime, Now)
                 Dim resetTunerReceptionScanFile As Boolean = False
-                Do While Not _exitMainThread
+                Do While Not _exitMainThread AndAlso Thread.CurrentThread Is _getTunerSignalStatisticsThread
                     Try
                         ' Sleeping first means the first reading comes 5 minutes after start.
                         Thread.Sleep(300000)   '5 minutes
@@ -138,7 +139,7 @@ Namespace OBLETRA
                         If tunerSignalStatisticsXmlFile.Exists AndAlso Not resetTunerReceptionScanFile Then
                             xmlDVBTReception = Utility.CalbeVex.Instance().ReadXmlTunerReception(tunerSignalStatisticsXmlFile)
                         End If
-                        ' This LogTime string is parsed back with Date.Parse in
+                        ' This LogTime string is parsed back with Date.ParseExact in
                         ' ContinueToSendBadReceptionEmail under the logging thread's culture.
                         Dim dvbtReceptionItem = New Utility.XmlDVBTReception.QItem() With {
                             .Frequency = CType(tunerInput.Frequency, Integer),
@@ -191,9 +192,9 @@ Namespace OBLETRA
                 DVBTReceptionDataQueue.Add(m_dvbtReceptionItem)
                 Log("DVBTReceptionDataQueue size: " & DVBTReceptionDataQueue.Count.ToString())
                 If Me.DVBTReceptionDataQueue.Count >= 3 Then
-                    Dim _1stItem As Date = Date.Parse(DVBTReceptionDataQueue.Item(0).LogTime)
-                    Dim _2ndItem As Date = Date.Parse(DVBTReceptionDataQueue.Item(1).LogTime)
-                    Dim _3rdItem As Date = Date.Parse(DVBTReceptionDataQueue.Item(2).LogTime)
+                    Dim _1stItem As Date = Date.ParseExact(DVBTReceptionDataQueue.Item(0).LogTime, "HH:mm:ss, ddd, dd/MM/yyyy", CultureInfo.CurrentCulture)
+                    Dim _2ndItem As Date = Date.ParseExact(DVBTReceptionDataQueue.Item(1).LogTime, "HH:mm:ss, ddd, dd/MM/yyyy", CultureInfo.CurrentCulture)
+                    Dim _3rdItem As Date = Date.ParseExact(DVBTReceptionDataQueue.Item(2).LogTime, "HH:mm:ss, ddd, dd/MM/yyyy", CultureInfo.CurrentCulture)
                     Log("_1stItem: " & _1stItem.ToString())
                     Log("_2ndItem: " & _2ndItem.ToString())
                     Log("_3rdItem: " & _3rdItem.ToString())
@@ -208,6 +209,7 @@ Namespace OBLETRA
                 Return False
             Catch ex As Exception
                 LogException(ex)
+                DVBTReceptionDataQueue.Clear()
                 Return True
             End Try
         End Function
