@@ -482,7 +482,7 @@ Friend Class BackupController
 
         Else
             Dim fire As Date = targetTime.AddDays(-1)
-            fire.AddMilliseconds(SCHEDULE_CHECK_FREQUENCY)
+            fire = fire.AddMilliseconds(SCHEDULE_CHECK_FREQUENCY)
             If fire >= Date.Now Then
                 Return True
             Else
