@@ -12,7 +12,7 @@ Friend Class CV15DBUpgrade
     End Sub
 
     ''' <summary>
-    ''' Always returns True, even when a step throws, and failures show only on the console. One
+    ''' Returns False when a step throws, and the failure is written to the console and the server log. One
     ''' connection is opened, shared by every step, and closed in Finally whether or not a step
     ''' fails.
     ''' </summary>
@@ -108,6 +108,8 @@ Friend Class CV15DBUpgrade
 
         Catch ex As Exception
             Console.WriteLine(ex.ToString)
+            ServerLog.Log("CV15DBUpgrade error: " + ex.Message)
+            Return False
         Finally
             conn.Close()
         End Try
