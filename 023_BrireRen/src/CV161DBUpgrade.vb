@@ -2,7 +2,7 @@ Imports System.Data.OleDb
 
 ''' <summary>
 ''' Brings a database up to 1.6.1 by adding Checksum to CV_Resources when the probe finds it
-''' missing. Always returns True, and errors are written only to the console.
+''' missing. Returns False when an error occurs, and errors are written only to the console.
 ''' </summary>
 Class CV161DBUpgrade
 
@@ -22,6 +22,7 @@ Class CV161DBUpgrade
             End If
         Catch ex As Exception
             Console.WriteLine(ex.ToString)
+            Return False
         Finally
             conn.Close()
         End Try
