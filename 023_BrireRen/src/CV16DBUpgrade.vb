@@ -17,7 +17,7 @@ Class CV16DBUpgrade
 
     ''' <summary>
     ''' All steps share one connection. An exception in any step is written to the console and skips
-    ''' the remaining steps. The function returns True in every case.
+    ''' the remaining steps. The function returns False when a step throws, otherwise True.
     ''' </summary>
     Public Function StartUpgrade() As Boolean
 
@@ -90,6 +90,7 @@ Class CV16DBUpgrade
 
         Catch ex As Exception
             Console.WriteLine(ex.ToString())
+            Return False
         Finally
             tempDBConn.Close()
         End Try
