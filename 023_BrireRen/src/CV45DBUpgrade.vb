@@ -15,24 +15,29 @@ Public Class CV45DBUpgrade
         Dim dbConnMgr As New Database()
         Dim m_dbConn As OleDbConnection = dbConnMgr.GetConnection()
 
+        Dim success As Boolean = True
+
         Try
             m_dbConn.Open()
 
             If Not AudioChecksumExists(m_dbConn) Then
                 If AddAudioChapterChecksum(m_dbConn) Then
                     ServerLog.Log("Audio chapter checksum is added successfully.")
+                Else
+                    success = False
                 End If
             Else
                 Console.WriteLine("Audio chapter checksum column already exists.")
             End If
         Catch ex As Exception
             ServerLog.Log(String.Format("An error occurred while upgrading Publisher database to be compatible with ElvaRia Publisher 4.5. {0}", ex.ToString()))
+            success = False
         Finally
             m_dbConn.Close()
         End Try
 
-        ' Always returns True. Failures are only logged.
-        Return True
+        ' Returns False when the upgrade fails. Failures are also logged.
+        Return success
     End Function
 
     Private Function AudioChecksumExists(ByVal dbConn As OleDbConnection) As Boolean
