@@ -66,6 +66,7 @@ Public Class CvAccessManagerController
     Protected Overridable Sub Dispose(ByVal disposing As Boolean)
         If Not Me.disposedValue Then
             If disposing Then
+                StopRefresh()
             End If
         End If
         Me.disposedValue = True
@@ -93,7 +94,7 @@ Public Class CvAccessManagerController
     End Sub
 
     ''' <summary>
-    ''' isLdapServerOnline is only ever set to True in this class. Nothing here resets it to False.
+    ''' Sets isLdapServerOnline from the result of the connection check.
     ''' </summary>
     Public Sub RefreshLdapStatus()
         CheckLdapLookupFlag()
@@ -105,6 +106,7 @@ Public Class CvAccessManagerController
                 isLdapServerOnline = True
                 ServerLog.Log("LDAP Server is online")
             Else
+                isLdapServerOnline = False
                 ServerLog.Log("LDAP Server is offline")
             End If
         End If
