@@ -46,6 +46,7 @@ Public Class CVDBUpdater
                     _dbTx.Commit()
                 Catch ex As Exception
                     _dbTx.Rollback()
+                    Throw
                 Finally
                     _dbTx.Dispose()
                     _dbTx = Nothing
@@ -53,6 +54,8 @@ Public Class CVDBUpdater
             Next
 
 
+        Catch ex As Exception
+            ServerLog.Log("Database update error: " + ex.ToString())
         Finally
 
             Connection.Close()
