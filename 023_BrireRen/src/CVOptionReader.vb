@@ -85,9 +85,9 @@ Friend Class CVOptionReader
 
     Protected Shared Function GetLibraryStringValue(ByVal valueName As String) As String
         Try
-            ' CreateSubKey opens the key and creates it when it is missing. A failure here,
-            ' such as no write access to HKLM, falls through to String.Empty.
-            Using key As RegistryKey = Registry.LocalMachine.CreateSubKey(LIBRARY_KEY_NAME)
+            ' OpenSubKey opens the key read-only. A missing key or a failure here
+            ' falls through to String.Empty.
+            Using key As RegistryKey = Registry.LocalMachine.OpenSubKey(LIBRARY_KEY_NAME, False)
                 ' A DWORD value is converted to its digits. A value type CStr cannot convert
                 ' throws, and String.Empty is returned.
                 Return CStr(key.GetValue(valueName, String.Empty))
@@ -100,7 +100,7 @@ Friend Class CVOptionReader
 
     Protected Shared Function GetLibraryIntegerValue(ByVal valueName As String) As Integer
         Try
-            Using key As RegistryKey = Registry.LocalMachine.CreateSubKey(LIBRARY_KEY_NAME)
+            Using key As RegistryKey = Registry.LocalMachine.OpenSubKey(LIBRARY_KEY_NAME, False)
                 ' A numeric string such as "5" converts to 5. Text that cannot convert throws,
                 ' and 0 is returned.
                 Return CInt(key.GetValue(valueName, CInt(0)))
