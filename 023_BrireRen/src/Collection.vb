@@ -29,7 +29,7 @@ Public Class Collection
 
         ' The collection element becomes the document root, and every record element is appended
         ' under it.
-        collectionElem = doc.AppendChild(doc.CreateElement("collection"))
+        collectionElem = doc.AppendChild(doc.CreateElement("collection", "http://www.loc.gov/MARC21/slim"))
 
         ' Records are written in the order they were added.
         For Each currentRecord In recordList
