@@ -138,7 +138,7 @@ Friend Class ComponentVersionRecorder
     End Function
 
     Private Function GetProductVersion(ByVal serverServiceVersionInfo As FileVersionInfo) As String
-        Dim defaultProductVersion As String = "3.2.4"
+        Dim defaultProductVersion As String = String.Format("{0}.{1}.{2}", serverServiceVersionInfo.ProductMajorPart, serverServiceVersionInfo.ProductMinorPart, serverServiceVersionInfo.ProductBuildPart)
 
         Try
             Dim oldComps As New Version(serverServiceVersionInfo.ProductVersion)
