@@ -518,7 +518,7 @@ Friend Class CvFileRequestHandler
         Dim xmlDec As XmlDeclaration = xmlDoc.CreateXmlDeclaration("1.0", "utf-8", "yes")
         xmlDoc.AppendChild(xmlDec)
 
-        Dim root As XmlElement = xmlDoc.CreateElement("RenvoVelService")
+        Dim root As XmlElement = xmlDoc.CreateElement("RenvoVelService", XML_NAMESPACE)
         root.SetAttribute("xmlns", XML_NAMESPACE)
         xmlDoc.AppendChild(root)
 
