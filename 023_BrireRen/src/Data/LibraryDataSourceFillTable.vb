@@ -523,7 +523,7 @@ Namespace Data
             ' ID stay. For a row already accepted, Delete only marks it Deleted, and AcceptChanges
             ' below removes it from the table.
             For Each row As CV_VideosRow In datasource.RawData.CV_Videos
-                If row.ObjectTypeID = CType(ObjectType.Video, Integer) AndAlso Service1.InvalidVideos.Contains(row.ID) Then
+                If row.ObjectTypeID = CType(ObjectType.Video, Integer) AndAlso invalidVideoIDList.Contains(row.ID) Then
                     row.Delete()
                 End If
             Next
