@@ -95,12 +95,13 @@ Class DbUpgradeAll
 
             Catch ex As Exception
                 Console.WriteLine(ex.ToString)
+                Throw
             Finally
                 tempDBConn.Close()
             End Try
 
-            ' If opening the connection or running the check fails, needUpgrade stays False. The
-            ' backup is then skipped, but StartUpgrade still runs.
+            ' If opening the connection or running the check fails, the error goes to the outer
+            ' handler, and neither the backup nor StartUpgrade runs.
             If needUpgrade = True Then
                 ServerLog.Log("Backing up existing version 1.5 database")
                 ' The first backup is CVDB.mdb.backup. Later backups add a number, 1 to 1000: for
@@ -149,6 +150,7 @@ Class DbUpgradeAll
 
             Catch ex As Exception
                 Console.WriteLine(ex.ToString)
+                Throw
             Finally
                 tempDBConn.Close()
             End Try
