@@ -19,6 +19,7 @@ Public Class LibraryServiceHealthCheckManager
     ''' </summary>
     Private _healthStatus As Integer = -1
     Private _locker As Object = Nothing
+    Private _monitorLocker As Object = New Object()
     Private _waitObject As AutoResetEvent = Nothing
     Private _waitHandle As RegisteredWaitHandle = Nothing
 
@@ -102,6 +103,7 @@ Public Class LibraryServiceHealthCheckManager
     End Sub
 
     Private Sub MonitorOnlineServicesHealthStatusCallBack(ByVal state As Object, ByVal timeout As Boolean)
+        SyncLock _monitorLocker
         Try
             If Not _pushToServicesManager Is Nothing Then
                 If _pushToServicesManager.IsOnlineCommonServiceError() Then
@@ -112,7 +114,7 @@ Public Class LibraryServiceHealthCheckManager
             End If
 
             If _currentIntervalCount >= _intervalCount Then
-                _currentIntervalCount = 0
+                _currentIntervalCount = 1
 
                 Dim proxy As IWebProxy = ProxyUtil.GetCurrentProxySettings()
                 ' Replaces the process-wide default proxy, so every later WebRequest in the
@@ -130,6 +132,7 @@ Public Class LibraryServiceHealthCheckManager
         Catch ex As Exception
             ServerLog.Log(ex, "Error occurred while checking the Internet connectivity and various online service endpoint.")
         End Try
+        End SyncLock
     End Sub
 
     Private Function TestInternetConnection(ByVal proxy As IWebProxy) As Boolean
