@@ -26,6 +26,7 @@ Class SyncServer
 
     Private plainDataBufferSize As Integer
     Private timeList As New List(Of Long)
+    Private Shared ReadOnly newLessonFileLock As New Object
 
     ''' <summary>
     ''' Dispose unmanaged resources. Public method.
@@ -91,7 +92,7 @@ Class SyncServer
         plainDataBufferSize = RegistryUtil.GetSendBufferSize()
 
         If plainDataBufferSize < MIN_SEND_BUFFER_SIZE OrElse plainDataBufferSize > MAX_SEND_BUFFER_SIZE Then
-            plainDataBufferSize = MAX_SEND_BUFFER_SIZE
+            plainDataBufferSize = MIN_SEND_BUFFER_SIZE
         End If
     End Sub
 
@@ -199,6 +200,9 @@ Class SyncServer
             ServerLog.Log("AcceptConnection error: " & ex.Message)
             ServerLog.Log("AcceptConnection error: " & ex.StackTrace)
         Finally
+            If handler Is Nothing AndAlso serverState.Status = SyncServerState.ServerStatus.Running Then
+                serverState.ListenerSignaller?.Set()
+            End If
             CloseSocket(handler)
         End Try
     End Sub
@@ -217,7 +221,7 @@ Class SyncServer
             End Try
 
             If intReceivedBytes > 0 Then
-                Dim strHeader As String = System.Text.Encoding.ASCII.GetString(byteData, 0, intReceivedBytes)
+                Dim strHeader As String = System.Text.Encoding.UTF8.GetString(byteData, 0, intReceivedBytes)
 
                 Dim requestHandler As IRequestSocketHandler = Me.GetService(Of IRequestSocketHandler)()
 
@@ -1025,16 +1029,21 @@ Class SyncServer
 
         Try
             'Create a new file
-            While (File.Exists(LibraryInfo.BinaryDirPath & "Files\newlesson" & count & ".xml"))
-                count += 1
-            End While
-
-            Using sr As New StreamWriter(LibraryInfo.BinaryDirPath & "Files\newlesson" & count & ".xml")
-                While (iCount < instruction.Length)
-                    sr.Write(instruction(iCount))
-                    iCount += 1
+            SyncLock newLessonFileLock
+                While (File.Exists(LibraryInfo.BinaryDirPath & "Files\newlesson" & count & ".xml"))
+                    count += 1
                 End While
-            End Using
+
+                Using sr As New StreamWriter(LibraryInfo.BinaryDirPath & "Files\newlesson" & count & ".xml")
+                    While (iCount < instruction.Length)
+                        If iCount > 1 Then
+                            sr.Write("|")
+                        End If
+                        sr.Write(instruction(iCount))
+                        iCount += 1
+                    End While
+                End Using
+            End SyncLock
         Catch ex As Exception
             ServerLog.Log("ERROR while writing the lesson details to disk - " & ex.Message.ToString())
 
@@ -1086,15 +1095,22 @@ Class SyncServer
                 strQuery = "INSERT INTO CV_Lessons (Name, Owner, DateCreated, IPAddress, Message, [Password], categoryID) VALUES ('" & Replace(dRow("Name").ToString(), "'", "''") & "','" & Replace(dRow("Owner").ToString(), "'", "''") & "','" & Date.Today.Day & "/" & Date.Today.Month & "/" & Date.Today.Year & "','" & DirectCast(handler.RemoteEndPoint, IPEndPoint).Address.ToString() & "','" & Replace(dRow("Message").ToString(), "'", "''") & "','" & Replace(dRow("Password").ToString(), "'", "''") & "', " & categoryID & ");"
             End If
 
-            ExecuteNonQueryUnsafe(conn, strQuery)
+            If ExecuteNonQueryUnsafe(conn, strQuery) < 0 Then
+                Throw New InvalidOperationException("The lesson details could not be saved.")
+            End If
 
-            strQuery = "SELECT MAX(LessonID) FROM CV_Lessons;"
+            strQuery = "SELECT @@IDENTITY;"
             Dim newLessonId As Integer = ExecuteScalarUnsafe(Of Integer)(conn, strQuery)
 
             If (lessonID > 0) Then
                 strQuery = "DELETE FROM CV_LessonContent WHERE LessonID = " & lessonID & ";"
-                ExecuteNonQueryUnsafe(conn, strQuery)
+                If ExecuteNonQueryUnsafe(conn, strQuery) < 0 Then
+                    Throw New InvalidOperationException("The lesson contents could not be saved.")
+                End If
             Else
+                If newLessonId <= 0 Then
+                    Throw New InvalidOperationException("The lesson details could not be saved.")
+                End If
                 lessonID = newLessonId
             End If
 
@@ -1103,11 +1119,17 @@ Class SyncServer
                 Dim arrRows As DataRow() = dtTable.Select()
                 For Each dRow In arrRows
                     strQuery = "INSERT INTO CV_LessonContent (LessonID, ContentID, Type) VALUES ('" & lessonID & "','" & Replace(dRow("ContentID").ToString(), "'", "''") & "','" & Replace(dRow("Type").ToString(), "'", "''") & "');"
-                    ExecuteNonQueryUnsafe(conn, strQuery)
+                    If ExecuteNonQueryUnsafe(conn, strQuery) < 0 Then
+                        Throw New InvalidOperationException("The lesson contents could not be saved.")
+                    End If
                 Next
             End If
         Catch ex As Exception
             ServerLog.Log(ex.Message.ToString())
+
+            Dim resultMsg(3) As Byte
+            handler.Send(Encrypt(resultMsg))
+            Return
         Finally
             Try
                 If conn IsNot Nothing Then
@@ -1338,9 +1360,10 @@ Class SyncServer
     End Sub
 
     Private Function ProcessSearchRequest(ByVal handler As Socket, ByVal instruction() As String) As Integer
+        Dim conn As OleDbConnection = Nothing
         Try
             Dim db As New Database
-            Dim conn As OleDbConnection = db.GetConnection()
+            conn = db.GetConnection()
 
             Try
                 conn.Open()
@@ -1394,6 +1417,10 @@ Class SyncServer
             handler.Send(Encrypt(binaryData))
         Catch ex As Exception
             ServerLog.Log(ex.Message.ToString())
+        Finally
+            If conn IsNot Nothing Then
+                conn.Close()
+            End If
         End Try
 
         Return 0
@@ -1477,7 +1504,7 @@ Class SyncServer
             RegKey.Close()
 
             If regPassword.Trim(" "c) = "" Then
-                'No password is set, so no authentication is required
+                'No password is set, so password authentication is disabled
                 IsValid = 0
             ElseIf regPassword = instruction(1) Then
                 'Password is correct
@@ -1908,9 +1935,9 @@ Class SyncServer
         Try
             Dim filePath As String = LibraryInfo.BinaryDirPath & "Updates\" & GetProductExecutable("ElvaRia Player")
             Dim fileVerInfo As FileVersionInfo = FileVersionInfo.GetVersionInfo(filePath)
-            Dim fileVersion As Single = CSng(fileVerInfo.FileMajorPart & "." & fileVerInfo.FileMinorPart)
+            Dim fileVersion As Version = New Version(fileVerInfo.FileMajorPart, fileVerInfo.FileMinorPart)
             Dim requestVersionParts As String() = instruction(1).Split("."c)
-            Dim requestVersion As Single = CSng(requestVersionParts(0) & "." & requestVersionParts(1))
+            Dim requestVersion As Version = New Version(Integer.Parse(requestVersionParts(0), Globalization.CultureInfo.InvariantCulture), Integer.Parse(requestVersionParts(1), Globalization.CultureInfo.InvariantCulture))
 
             If requestVersion >= fileVersion Then
                 Dim binaryData As Byte() = System.Text.Encoding.ASCII.GetBytes("0")
@@ -1934,9 +1961,9 @@ Class SyncServer
             Dim filePath As String = CvLibraryInfo.DatabaseDirPath & "MellaLix.exe"
 
             Dim fileVerInfo As FileVersionInfo = FileVersionInfo.GetVersionInfo(filePath)
-            Dim fileVersion As Single = CSng(fileVerInfo.FileMajorPart & "." & fileVerInfo.FileMinorPart)
+            Dim fileVersion As Version = New Version(fileVerInfo.FileMajorPart, fileVerInfo.FileMinorPart)
             Dim requestVersionParts As String() = instruction(1).Split("."c)
-            Dim requestVersion As Single = CSng(requestVersionParts(0) & "." & requestVersionParts(1))
+            Dim requestVersion As Version = New Version(Integer.Parse(requestVersionParts(0), Globalization.CultureInfo.InvariantCulture), Integer.Parse(requestVersionParts(1), Globalization.CultureInfo.InvariantCulture))
 
             If requestVersion >= fileVersion Then
                 Dim binaryData As Byte() = System.Text.Encoding.ASCII.GetBytes("0")
