@@ -205,6 +205,7 @@ Public Class LoginForm
     End Sub
 
     Private Sub ProxyValidator_ProcessStarted(sender As Object, e As EventArgs)
+        If Me.InvokeRequired Then Me.BeginInvoke(New EventHandler(AddressOf ProxyValidator_ProcessStarted), sender, e) : Exit Sub
         ' This is the same colour as the designer's initial value, FromArgb(0, 82, 155), which is
         ' 0x00, 0x52, 0x9B.
         Me.lblStatusMessage.ForeColor = ColorTranslator.FromHtml("#00529B")
@@ -212,11 +213,13 @@ Public Class LoginForm
     End Sub
 
     Private Sub ProxyValidator_ProcessCompleted(sender As Object, e As EventArgs)
+        If Me.InvokeRequired Then Me.BeginInvoke(New EventHandler(AddressOf ProxyValidator_ProcessCompleted), sender, e) : Exit Sub
         Me.lblStatusMessage.Text = String.Empty
         _isValidProxy = True
     End Sub
 
     Private Sub ProxyValidator_ProcessAborted(sender As Object, e As ProxyEventArgs)
+        If Me.InvokeRequired Then Me.BeginInvoke(New Action(Of Object, ProxyEventArgs)(AddressOf ProxyValidator_ProcessAborted), sender, e) : Exit Sub
 
         LoggerManager(Of ExchangeLoggerManager).RecordMessage(e.Exception, _
                                         String.Format("Proxy validation failed. HTTP Status Code: {0}", e.ConnectionStatus), _
