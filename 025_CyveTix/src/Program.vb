@@ -21,6 +21,7 @@ Public Class Program
 		If ExchangeServiceProvider.Instance Is Nothing Then
 			MessageBox.Show("Failed to start Exchange client instance.", "ElvaRia Exchange", MessageBoxButtons.OK, MessageBoxIcon.Error)
 			Application.Exit()
+			Return
 		End If
 
 		Dim loginForm As OnlineLoginForm = New OnlineLoginForm()
