@@ -203,7 +203,7 @@ Public Class UploadVideoDetails
         metaItem.EpisodeNumber = Nothing
 
         ' Check for user not specifying a broadcast channel
-        If CType(Me.cmbChannel.SelectedItem, MediaChannel).Id = 0 Then
+        If Me.chkTvBroadcast.Checked = False OrElse CType(Me.cmbChannel.SelectedItem, MediaChannel).Id = 0 Then
             masterChannelId = Nothing
         Else
             masterChannelId = CType(Me.cmbChannel.SelectedItem, MediaChannel).Id
@@ -325,6 +325,7 @@ Public Class UploadVideoDetails
             masterRating.DisplayName = "Please choose a rating"
             masterRating.Id = 0
             Me.cmbRating.Items.Add(masterRating)
+            Me.cmbRating.SelectedIndex = 0
 
             If _mainWindow.MasterVideoRatings Is Nothing = False Then
                 For Each mRating As MasterRatingItem In _mainWindow.MasterVideoRatings
