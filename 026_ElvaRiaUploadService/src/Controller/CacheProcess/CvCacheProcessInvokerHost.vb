@@ -5,8 +5,8 @@ Imports ElvaRia.Upload.Service.Log
 Namespace Controller.CacheProcess
 
     ''' <summary>
-    ''' Only invokers made through CreateScheduleInvoker are kept in controllerList, so only those
-    ''' are disposed when this host is disposed.
+    ''' Invokers made through CreateScheduleInvoker, and the record change monitor, are kept in
+    ''' controllerList, so those are disposed when this host is disposed.
     ''' </summary>
     Friend Class CvCacheProcessInvokerHost
         Implements IDisposable
@@ -63,6 +63,7 @@ Namespace Controller.CacheProcess
                         .ScheduleConfig = Me.ScheduleConfig,
                         .ProcessHost = Me.ProcessHost
                     }
+                Me.controllerList.Add(recordMonitor)
                 recordMonitor.StartMonitoring()
 
             Catch ex1 As Threading.ThreadAbortException
