@@ -320,7 +320,7 @@ Namespace Controller.Conversion
             Dim chapterCopyPath As String = Nothing
 
             If chapter Is Nothing Then
-                ServiceLog.RecordMessage(Nothing, String.Format("(Conversion Type: {0}) No video chapter info is found. Chapter ID: {1}", Me.ConversionType, chapter.ID), "{EA2162BA-D0BC-489F-ADAA-8677C0E2E72E}")
+                ServiceLog.RecordMessage(Nothing, String.Format("(Conversion Type: {0}) No video chapter info is found. Record ID: {1}", Me.ConversionType, recordId), "{EA2162BA-D0BC-489F-ADAA-8677C0E2E72E}")
                 Return False
             End If
 
@@ -331,28 +331,36 @@ Namespace Controller.Conversion
             ' owns it.
             chapterCopyPath = Me.GetService(Of CvTempFileController)().GetTempFile(chapter.Extension, False)
 
-            chapter.CopyTo(chapterCopyPath)
+            Dim alreadyConverted As Boolean = False
+            Try
+                chapter.CopyTo(chapterCopyPath)
 
-            Dim validationStatus As VideoValidationStatus = VideoUtility.ValidateVideo(chapter, chapterCopyPath)
-            If validationStatus <> VideoValidationStatus.Normal Then
-                Dim ex2 As InvalidDataException = Nothing
+                Dim validationStatus As VideoValidationStatus = VideoUtility.ValidateVideo(chapter, chapterCopyPath)
+                If validationStatus <> VideoValidationStatus.Normal Then
+                    Dim ex2 As InvalidDataException = Nothing
 
-                If validationStatus = VideoValidationStatus.IncorrectFileSize Then
-                    ex2 = New InvalidDataException(String.Format("Wrong chapter file size in database. Error: The chapter '{0}' has mismatched file size between physical file and chapter metadata.", chapter.Title))
-                ElseIf validationStatus = VideoValidationStatus.IncorrectDuration Then
-                    ex2 = New InvalidDataException(String.Format("Wrong chapter duration in database. Error: The chapter '{0}' has mismatched duration between physical file and chapter metadata.", chapter.Title))
+                    If validationStatus = VideoValidationStatus.IncorrectFileSize Then
+                        ex2 = New InvalidDataException(String.Format("Wrong chapter file size in database. Error: The chapter '{0}' has mismatched file size between physical file and chapter metadata.", chapter.Title))
+                    ElseIf validationStatus = VideoValidationStatus.IncorrectDuration Then
+                        ex2 = New InvalidDataException(String.Format("Wrong chapter duration in database. Error: The chapter '{0}' has mismatched duration between physical file and chapter metadata.", chapter.Title))
+                    End If
+
+                    Me.RecordDvrError(chapter, ex2)
+                    FileAccess.CvFileController.DeleteFileIfExists(chapterCopyPath)
+                    ' Returns True even though nothing was converted, because the chapter has been
+                    ' recorded as broken and its checksum blocked. Only missing chapter info returns
+                    ' False. If the status is neither size nor duration, ex2 stays Nothing, so the
+                    ' error is stored but no record-state message is sent.
+                    Return True
                 End If
 
-                Me.RecordDvrError(chapter, ex2)
+                alreadyConverted = Me.TryToCopyConvertedChapter(chapterCopyPath, chapter)
+            Catch ex As Exception
                 FileAccess.CvFileController.DeleteFileIfExists(chapterCopyPath)
-                ' Returns True even though nothing was converted, because the chapter has been
-                ' recorded as broken and its checksum blocked. Only missing chapter info returns
-                ' False. If the status is neither size nor duration, ex2 stays Nothing, so the
-                ' error is stored but no record-state message is sent.
-                Return True
-            End If
+                Throw
+            End Try
 
-            If Me.TryToCopyConvertedChapter(chapterCopyPath, chapter) Then
+            If alreadyConverted Then
                 ServiceLog.RecordMessage(Nothing, String.Format("(Conversion Type: {0}) Chapter has already been converted: {1}", Me.ConversionType, Controller.DatabaseAccess.ClkPackageRead.GetInfo(chapter)), "{C2216A67-6D29-48cf-9A1D-D6A410ADDFD9}")
                 FileAccess.CvFileController.DeleteFileIfExists(chapterCopyPath)
             Else
@@ -388,32 +396,40 @@ Namespace Controller.Conversion
             Dim chapterCopyPath As String = Nothing
 
             If chapter Is Nothing Then
-                ServiceLog.RecordMessage(Nothing, String.Format("(Conversion Type: {0}) No audio chapter info is found. Chapter ID: {1}", Me.ConversionType, chapter.ID), "{20553D18-02D9-4F4F-AC67-E896389172E5}")
+                ServiceLog.RecordMessage(Nothing, String.Format("(Conversion Type: {0}) No audio chapter info is found. Record ID: {1}", Me.ConversionType, recordId), "{20553D18-02D9-4F4F-AC67-E896389172E5}")
                 Return False
             End If
 
             ServiceLog.RecordMessage(Nothing, String.Format("(Conversion Type: {0}) An audio chapter file selected for conversion: {1}.", Me.ConversionType, Controller.DatabaseAccess.ClkPackageRead.GetInfo(chapter)), "{01A66DBC-266F-4638-AD0D-BCE5F4551534}")
             chapterCopyPath = Me.GetService(Of CvTempFileController)().GetTempFile(chapter.Extension, False)
 
-            chapter.CopyTo(chapterCopyPath)
+            Dim alreadyConverted As Boolean = False
+            Try
+                chapter.CopyTo(chapterCopyPath)
 
-            Dim validationStatus As VideoValidationStatus = VideoUtility.ValidateAudio(chapter, chapterCopyPath)
-            If validationStatus <> VideoValidationStatus.Normal Then
-                Dim ex2 As InvalidDataException = Nothing
+                Dim validationStatus As VideoValidationStatus = VideoUtility.ValidateAudio(chapter, chapterCopyPath)
+                If validationStatus <> VideoValidationStatus.Normal Then
+                    Dim ex2 As InvalidDataException = Nothing
 
-                If validationStatus = VideoValidationStatus.IncorrectFileSize Then
-                    ex2 = New InvalidDataException(String.Format("Wrong chapter file size in database. Error: The chapter '{0}' has mismatched file size between physical file and chapter metadata.", chapter.Title))
-                ElseIf validationStatus = VideoValidationStatus.IncorrectDuration Then
-                    ex2 = New InvalidDataException(String.Format("Wrong chapter duration in database. Error: The chapter '{0}' has mismatched duration between physical file and chapter metadata.", chapter.Title))
+                    If validationStatus = VideoValidationStatus.IncorrectFileSize Then
+                        ex2 = New InvalidDataException(String.Format("Wrong chapter file size in database. Error: The chapter '{0}' has mismatched file size between physical file and chapter metadata.", chapter.Title))
+                    ElseIf validationStatus = VideoValidationStatus.IncorrectDuration Then
+                        ex2 = New InvalidDataException(String.Format("Wrong chapter duration in database. Error: The chapter '{0}' has mismatched duration between physical file and chapter metadata.", chapter.Title))
+                    End If
+
+                    Me.RecordDvrError(chapter, ex2)
+
+                    FileAccess.CvFileController.DeleteFileIfExists(chapterCopyPath)
+                    Return True
                 End If
 
-                Me.RecordDvrError(chapter, ex2)
-
+                alreadyConverted = Me.TryToCopyConvertedAudioChapter(chapterCopyPath, chapter)
+            Catch ex As Exception
                 FileAccess.CvFileController.DeleteFileIfExists(chapterCopyPath)
-                Return True
-            End If
+                Throw
+            End Try
 
-            If Me.TryToCopyConvertedAudioChapter(chapterCopyPath, chapter) Then
+            If alreadyConverted Then
                 ServiceLog.RecordMessage(Nothing, String.Format("(Conversion Type: {0}) The audio chapter has already been converted: {1}", Me.ConversionType, Controller.DatabaseAccess.ClkPackageRead.GetInfo(chapter)), "{C70025B7-3250-4108-8E0D-D547C667376D}")
                 FileAccess.CvFileController.DeleteFileIfExists(chapterCopyPath)
             Else
@@ -679,9 +695,11 @@ Namespace Controller.Conversion
                 ' The checksum is marked broken both in storage and in memory, so every chapter
                 ' sharing this file is rejected by FileChecksumStatusValid from now on.
                 brokenDataMgr.SetDataStatus(chapter.Checksum, True)
-                If Not brokenFileList.Contains(chapter.Checksum) Then
-                    brokenFileList.Add(chapter.Checksum)
-                End If
+                SyncLock brokenFileList
+                    If Not brokenFileList.Contains(chapter.Checksum) Then
+                        brokenFileList.Add(chapter.Checksum)
+                    End If
+                End SyncLock
 
                 ' Only validation failures arrive as InvalidDataException, and only they send
                 ' their message as the record state. Converter failures get their record-state
@@ -704,9 +722,11 @@ Namespace Controller.Conversion
 
                 Dim brokenDataMgr As BrokenDataManager = Me.GetService(Of BrokenDataManager)()
                 brokenDataMgr.SetDataStatus(chapter.Checksum, True)
-                If Not brokenFileList.Contains(chapter.Checksum) Then
-                    brokenFileList.Add(chapter.Checksum)
-                End If
+                SyncLock brokenFileList
+                    If Not brokenFileList.Contains(chapter.Checksum) Then
+                        brokenFileList.Add(chapter.Checksum)
+                    End If
+                End SyncLock
 
                 If TypeOf exCnv Is InvalidDataException Then
                     RecordStateBroadcaster.SendRecordState(chapter.RecordID, exCnv.Message, True)
@@ -1140,7 +1160,11 @@ Namespace Controller.Conversion
 
             ' The in-memory list is checked first. BrokenDataManager is consulted only on a miss,
             ' and a hit there is copied into the list so later checks stay in memory.
-            If brokenFileList.Contains(chapter.Checksum) Then
+            Dim isKnownBroken As Boolean
+            SyncLock brokenFileList
+                isKnownBroken = brokenFileList.Contains(chapter.Checksum)
+            End SyncLock
+            If isKnownBroken Then
                 Me.TryCopyErrorStateWithSameIdentifier(chapter.ID, chapter.Checksum)
                 ClkPackageWrite.RecordConversionError(chapter)
 
@@ -1149,7 +1173,9 @@ Namespace Controller.Conversion
 
             Dim brokenDataMgr As BrokenDataManager = Me.GetService(Of BrokenDataManager)()
             If brokenDataMgr IsNot Nothing AndAlso brokenDataMgr.IsDataBroken(chapter.Checksum) Then
-                brokenFileList.Add(chapter.Checksum)
+                SyncLock brokenFileList
+                    brokenFileList.Add(chapter.Checksum)
+                End SyncLock
                 brokenDataMgr.SetDataStatus(chapter.Checksum, True)
 
                 Me.TryCopyErrorStateWithSameIdentifier(chapter.ID, chapter.Checksum)
@@ -1170,7 +1196,11 @@ Namespace Controller.Conversion
                 Return False
             End If
 
-            If brokenFileList.Contains(chapter.Checksum) Then
+            Dim isKnownBroken As Boolean
+            SyncLock brokenFileList
+                isKnownBroken = brokenFileList.Contains(chapter.Checksum)
+            End SyncLock
+            If isKnownBroken Then
                 Me.TryCopyErrorStateWithSameIdentifier(chapter.ID, chapter.Checksum)
                 ClkPackageWrite.RecordConversionError(chapter)
 
@@ -1180,7 +1210,9 @@ Namespace Controller.Conversion
             Dim brokenDataMgr As BrokenDataManager = Me.GetService(Of BrokenDataManager)()
 
             If brokenDataMgr IsNot Nothing AndAlso brokenDataMgr.IsDataBroken(chapter.Checksum) Then
-                brokenFileList.Add(chapter.Checksum)
+                SyncLock brokenFileList
+                    brokenFileList.Add(chapter.Checksum)
+                End SyncLock
                 brokenDataMgr.SetDataStatus(chapter.Checksum, True)
 
                 Me.TryCopyErrorStateWithSameIdentifier(chapter.ID, chapter.Checksum)
