@@ -719,6 +719,11 @@ Namespace Controller.Conversion
                 Throw
             Catch ex As Exception
                 ServiceLog.RecordMessage(ex, "An error occurred while copying the local cache file back to sync folder. Source Path: " & srcFilePath, "{13ED4EDC-BE4C-43b4-B5D6-6BA1490304BD}")
+                ' Remove any incomplete or still encrypted copy so it is not used as a converted file.
+                Try
+                    If dstFInfo IsNot Nothing AndAlso File.Exists(dstFInfo.FullName) Then File.Delete(dstFInfo.FullName)
+                Catch delEx As Exception
+                End Try
                 ' A failed copy returns False, so the caller treats the chapter as not copied.
                 Return False
             End Try
