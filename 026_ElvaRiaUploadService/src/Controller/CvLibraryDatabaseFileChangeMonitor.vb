@@ -99,7 +99,7 @@ Friend Class CvLibraryDatabaseFileChangeMonitor
             ' the due time.
             WaitForLibraryFileChangesCallbackOrTimeout(Nothing)
         Catch ex As Exception
-            If Not ex.GetType.IsAssignableFrom(GetType(Threading.ThreadAbortException)) Then
+            If Not TypeOf ex Is Threading.ThreadAbortException Then
                 ServiceLog.RecordMessage(ex, "An error occurred while starting to monitor database file changes.", "{EEEA0023-413E-4790-9222-0B2003259F34}")
             End If
         End Try
