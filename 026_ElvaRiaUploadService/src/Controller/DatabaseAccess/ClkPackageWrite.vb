@@ -69,7 +69,7 @@ Namespace Controller.DatabaseAccess
                 serviceError.ID = chapter.ID
                 serviceError.Message = "File missing. Could not find this file. Conversion failed."
                 serviceError.Object = ProcessError.ErrorObject.Chapter
-                serviceError.StackTrace = New System.IO.FileNotFoundException(String.Format("Couldn't find file at {0}", chapter.Path)).StackTrace
+                serviceError.StackTrace = New System.IO.FileNotFoundException(String.Format("Couldn't find file at {0}", chapter.Path)).ToString() & System.Environment.NewLine & System.Environment.StackTrace
                 ' Local time, not UTC.
                 serviceError.UpdateTime = Date.Now
                 ErrorStateBroadcaster.SendErrorMessage(serviceError)
@@ -91,7 +91,7 @@ Namespace Controller.DatabaseAccess
                 serviceError.ID = chapter.ID
                 serviceError.Message = "File missing. Could not find this file. Conversion failed."
                 serviceError.Object = ProcessError.ErrorObject.Audio
-                serviceError.StackTrace = New System.IO.FileNotFoundException(String.Format("Couldn't find file at {0}", chapter.Path)).StackTrace
+                serviceError.StackTrace = New System.IO.FileNotFoundException(String.Format("Couldn't find file at {0}", chapter.Path)).ToString() & System.Environment.NewLine & System.Environment.StackTrace
                 serviceError.UpdateTime = Date.Now
                 ErrorStateBroadcaster.SendErrorMessage(serviceError)
                 ProcessErrorStateWriter.Write(serviceError)
