@@ -609,7 +609,7 @@ Namespace Controller.DatabaseAccess
                 ' If the Fill fails, the error is logged and the loop below runs on whatever rows
                 ' were loaded, possibly none. The function still returns True in that case.
                 Try
-                    Dim strSQL As String = String.Format("SELECT DISTINCT a.* FROM CV_Videos a LEFT OUTER JOIN CV_VideoChapters b ON (a.ID = b.VideoID) WHERE b.VideoID = NULL AND a.SourceUrl NOT LIKE '{0}'ORDER BY a.ID ASC", "http://home.example/")
+                    Dim strSQL As String = String.Format("SELECT DISTINCT a.* FROM CV_Videos a LEFT OUTER JOIN CV_VideoChapters b ON (a.ID = b.VideoID) WHERE b.VideoID IS NULL AND a.SourceUrl NOT LIKE '{0}'ORDER BY a.ID ASC", "http://home.example/")
                     Me.hdlDbConn.Fill(setDatasets, cvVideoDS.CV_Videos.TableName, strSQL)
                 Catch ex1 As Threading.ThreadAbortException
                     Throw
