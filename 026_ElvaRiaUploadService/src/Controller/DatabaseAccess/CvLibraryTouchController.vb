@@ -161,6 +161,10 @@ Namespace Controller.DatabaseAccess
                         category = categoryList(categoryId)
                     End If
 
+                    If category Is Nothing Then
+                        Continue For
+                    End If
+
                     signatureBuilder += String.Format("{0}|{1}|{2}|{3}", category.ID, CategorySyncManager.GetCategoryPath(category), videoGuid.ToString(), Chr(13) + Chr(10))
                 Next
 
