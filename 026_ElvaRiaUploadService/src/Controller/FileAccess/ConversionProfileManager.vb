@@ -99,8 +99,8 @@ Namespace Controller.FileAccess
                 ' A .cache source is copied to a temp .wmv and decrypted there, so the source file
                 ' itself is never altered.
                 If String.Compare(IO.Path.GetExtension(lpSrcPath), ".cache", True) = 0 Then
-                    hdlCache = False
                     srcFilePath = Me.hdlCtrlTmpFile.GetTempFile(".wmv", False)
+                    hdlCache = False
                     Using hdlTmpFileCopier = New CvFileCopier()
                         hdlTmpFileCopier.CopyFile(lpSrcPath, srcFilePath, True)
                     End Using
@@ -118,12 +118,6 @@ Namespace Controller.FileAccess
                 ' The comparison ignores case, and two empty profiles compare as equal.
                 Dim result = String.Compare(currentLocalProfile, currentSyncProfile, True) = 0
 
-                ' hdlCache is False only when a temp copy was made, so only that copy is deleted.
-                If Not hdlCache Then
-                    CvFileController.DeleteFileIfExists(srcFilePath)
-                End If
-
-                Me.hdlCtrlTmpFile.ClearTempFiles()
                 Return result
             Catch ex0 As Threading.ThreadAbortException
                 Throw
@@ -132,6 +126,13 @@ Namespace Controller.FileAccess
                                          "File Path: " & lpSrcPath & vbCrLf & _
                                          "Controler: " & Me.GetType().FullName, "{4A2BECC0-7FB5-45c5-80EA-7E536C6CA7A2}")
                 Return False
+            Finally
+                ' hdlCache is False only when a temp copy was made, so only that copy is deleted.
+                If Not hdlCache Then
+                    CvFileController.DeleteFileIfExists(srcFilePath)
+                End If
+
+                Me.hdlCtrlTmpFile.ClearTempFiles()
             End Try
         End Function
 
