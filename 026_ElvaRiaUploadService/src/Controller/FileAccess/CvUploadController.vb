@@ -480,6 +480,7 @@ Namespace Controller.FileAccess
                 Return uploaded
             Catch ex As Exception
                 ServiceLog.RecordMessage(ex, $"An error occurred while uploading a chapter file to Online. Chpater ID: {chapterId}; Chapter Checksum: {chapterChecksum}", "{D0F93532-0A1B-4218-95EB-8C73D8C2BFBE}")
+                Throw
             End Try
         End Function
 
