@@ -81,8 +81,8 @@ Namespace Controller.LibraryStructureUpdate
                 ' Finished is raised before the time is written. If writing fails, the general
                 ' Catch also raises Aborted for the same run.
                 OnProcedureFinished(EventArgs.Empty)
-                ' SyncStructure swallows every error except a thread abort, so this time is
-                ' written even when every attempt failed.
+                ' SyncStructure rethrows the last error when every attempt fails, so this time is
+                ' written only after an attempt completes.
                 _syncData.WriteLastSyncDateTimeUTC(DateTime.UtcNow)
             Catch ex As ThreadAbortException
                 '(Process was Aborted.)
@@ -116,9 +116,10 @@ Namespace Controller.LibraryStructureUpdate
                     Throw
                 Catch ex As Exception
                     ServiceLog.RecordMessage(ex, , "{390812A9-F8E7-49EB-86FE-F867E58EE218}")
+                    If i + 1 >= MaxSyncRetry Then Throw
                 End Try
-                ' Example: attempts run with i at 0, 1 and 2; after the third exception i becomes
-                ' 3 and the loop ends.
+                ' Example: attempts run with i at 0, 1 and 2; the third exception is rethrown to
+                ' Run.
                 i = i + 1
 
             Loop While i < MaxSyncRetry
