@@ -29,6 +29,7 @@ Namespace Controller.LibraryStructureUpdate
                 Dim hdlDbChangeMonitor As New CvLibraryStructureChangeMonitor(BasicServiceProvider.Services)
                 hdlDbChangeMonitor.ScheduleConfig = Me.ScheduleConfig
                 hdlDbChangeMonitor.ProcessHost = Me.ProcessHost
+                Me._controllerList.Add(hdlDbChangeMonitor)
                 hdlDbChangeMonitor.StartMonitoring()
 
             Catch ex As ThreadAbortException
