@@ -41,13 +41,14 @@ Namespace Controller.LicensedRecordManagement
 
             Try
 
-                ' StopMonitoring disposes only invokers created through CreateScheduleInvoker. The
-                ' change monitor below is started directly.
+                ' StopMonitoring disposes the invokers recorded in controllerList. The change
+                ' monitor below is created directly and recorded there as well.
                 Dim scheduleCongfigMonitor = Me.CreateScheduleInvoker(Of CvScheduleConfigMonitor)()
                 scheduleCongfigMonitor.StartMonitoring()
 
                 Dim logChangeMonitor As New CvLicensedRecordChangeMonitor(BasicServiceProvider.Services) With {
                     .ProcessHost = Me.ProcessHost, .ScheduleConfig = Me.ScheduleConfig}
+                Me.controllerList.Add(logChangeMonitor)
                 logChangeMonitor.StartMonitoring()
 
 
