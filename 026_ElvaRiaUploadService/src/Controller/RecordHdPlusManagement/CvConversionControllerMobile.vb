@@ -383,9 +383,13 @@ Namespace Controller.RecordHdPlusManagement
                     AddHandler uploader.ProcedureAborted, AddressOf Uploader_OnUploadAborted
                     AddHandler uploader.ProcedureFinished, AddressOf Uploader_OnUploadFinished
 
-                    FileStateBroadcaster.SendFileState(chapterId, 0, "Upload started")
-                    ServiceLog.RecordMessage(Nothing, String.Format("Start uploading chapter. {0}.", ClkPackageRead.GetInfo(chapter)), "{5FD54F75-3873-4A9E-931D-B936A02482E7}")
-                    uploader.StartWithoutThread()
+                    Try
+                        FileStateBroadcaster.SendFileState(chapterId, 0, "Upload started")
+                        ServiceLog.RecordMessage(Nothing, String.Format("Start uploading chapter. {0}.", ClkPackageRead.GetInfo(chapter)), "{5FD54F75-3873-4A9E-931D-B936A02482E7}")
+                        uploader.StartWithoutThread()
+                    Finally
+                        DisposeUploader(uploader)
+                    End Try
                 End If
 
             Catch tae As Threading.ThreadAbortException
