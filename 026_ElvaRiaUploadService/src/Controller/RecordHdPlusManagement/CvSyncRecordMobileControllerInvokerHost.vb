@@ -34,11 +34,12 @@ Friend Class CvSyncRecordMobileControllerInvokerHost
     Public Sub StartMonitoring() Implements IScheduleInvoker.StartMonitoring
         Try
             Me.CreateScheduleInvoker(Of CvScheduleConfigMonitor).StartMonitoring()
-            ' This monitor is not added to controllerList, so StopMonitoring does not dispose it.
+            ' This monitor is added to controllerList, so StopMonitoring disposes it.
             Dim changeMonitor = New CvSyncRecordMobileChangeMonitor(BasicServiceProvider.Services) With {
                 .ProcessHost = Me.ProcessHost,
                 .ScheduleConfig = Me.ScheduleConfig
             }
+            controllerList.Add(changeMonitor)
             changeMonitor.StartMonitoring()
 
         Catch ex As ThreadAbortException
