@@ -112,6 +112,8 @@ Namespace Controller.SyncProcess
 					' Re-load sync record if the sync order is null, otherwise, there is no need to relaod record list
 					If syncState.SyncRecordOrder.Count = 0 Then
 						blnLoadRecordSuccessful = updater.PopulateRecordProcessingOrder(AccountType.Producer)
+					Else
+						blnLoadRecordSuccessful = True
 					End If
 					videoCount = syncState.SyncRecordOrder.Count
 				ElseIf (libInfo.HomeUser.CurrentUserType And AccountType.Consumer) > 0 Then
