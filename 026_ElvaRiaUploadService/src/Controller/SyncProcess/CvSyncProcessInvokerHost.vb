@@ -42,6 +42,7 @@ Namespace Controller.SyncProcess
 					.ProcessHost = Me.ProcessHost,
 					.ScheduleConfig = Me.ScheduleConfig
 				}
+				Me.controllerList.Add(recordMonitor)
 				recordMonitor.StartMonitoring()
 
 				Dim monitor As CvScheduleConfigMonitor = Me.CreateScheduleInvoker(Of CvScheduleConfigMonitor)()
