@@ -2,7 +2,7 @@ Public Class SimpleIntComparer
     Implements IComparer
 
     ''' <summary>
-    ''' Orders strings by the integer between the first "(" and the first ")". For example "B (2)"
+    ''' Orders strings by the integer between the last "(" and the last ")". For example "B (2)"
     ''' sorts before "A (10)". An entry without a readable number there compares as equal to
     ''' anything.
     ''' </summary>
@@ -13,13 +13,13 @@ Public Class SimpleIntComparer
             Dim i1, i2 As Integer
 
             text1 = CStr(x)
-            index1 = text1.IndexOf("(")
-            index2 = text1.IndexOf(")")
+            index1 = text1.LastIndexOf("(")
+            index2 = text1.LastIndexOf(")")
             text1 = text1.Substring(index1 + 1, index2 - index1 - 1)
 
             text2 = CStr(y)
-            index1 = text2.IndexOf("(")
-            index2 = text2.IndexOf(")")
+            index1 = text2.LastIndexOf("(")
+            index2 = text2.LastIndexOf(")")
             text2 = text2.Substring(index1 + 1, index2 - index1 - 1)
 
             i1 = CType(text1, Integer)
