@@ -169,4 +169,27 @@ Public Class DigitalVideoRecorderTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub ManualRecordingStillStopsAfterALowDiskSpaceWarning()
+        Dim control As New ScanResultControl(3)
+        ' The DVR window's disk monitor reports low space to every tuner control.
+        GetType(CDVRRecordControl).GetMethod("OnLowHDSpaceEvent", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(control, New Object() {CULng(1024)})
+        Dim shortMsg As String = Nothing
+        Dim longMsg As String = Nothing
+        ' What StopManualCapture asks before it stops the recording.
+        Assert.True(control.ContinueToTune(False, True, False, shortMsg, longMsg))
+        ' Tuning that asks for the disk check is still refused.
+        Assert.False(control.ContinueToTune(False, False, True, shortMsg, longMsg))
+        Assert.StartsWith("Hard drive space is less than", shortMsg)
+    End Sub
+
+    <Fact>
+    Public Sub NextChapterQueueFileNumberIsReadUnderABracketedCaptureFolder()
+        ' As autoChapterEdit picks the highest numbered .add file before adding one to it.
+        Dim folder As String = "C:\Program Files (x86)\ElvaRia\DVR\"
+        Dim files As String() = {folder & "show(1).add", folder & "show(10).add", folder & "show(2).add"}
+        Array.Sort(files, New SimpleIntComparer())
+        Assert.Equal(folder & "show(10).add", files(files.Length - 1))
+    End Sub
+
 End Class
