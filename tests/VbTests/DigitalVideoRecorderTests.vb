@@ -192,4 +192,28 @@ Public Class DigitalVideoRecorderTests
         Assert.Equal(folder & "show(10).add", files(files.Length - 1))
     End Sub
 
+    <Fact>
+    Public Sub TunerSettingsKeepADisconnectedTunerDisabled()
+        ' Tuner 2 was turned off in Tuner Settings and is not connected now, so only tuner 1 is listed.
+        Dim dvr = ElvaRia.Components.Configuration.CConfig.DVR
+        Dim stored As String = dvr.DisabledTuners
+        dvr.DisabledTuners = "WINTV_HVR_2200_2"
+        Try
+            Dim tuner1 As New XmlDVRTunerAction With {.TunerDisplayName = CV_TUNER.WINTV_HVR_2200.ToString(), .TunerFriendlyID = 1}
+            Using settings As New DevicesSettingsForm(New List(Of XmlDVRTunerAction) From {tuner1})
+                settings.Show()
+                Dim tuner1Box = DirectCast(settings.Controls.Find("CheckBox1", True)(0), System.Windows.Forms.CheckBox)
+                Dim okButton = DirectCast(settings.Controls.Find("OKBtn", True)(0), System.Windows.Forms.Button)
+                Dim saved As MethodInfo = GetType(DevicesSettingsForm).GetMethod("GetDisabledString", BindingFlags.Instance Or BindingFlags.NonPublic)
+
+                tuner1Box.Checked = False
+                Assert.Equal("WINTV_HVR_2200_2;WINTV_HVR_2200_1", saved.Invoke(settings, Nothing))
+                tuner1Box.Checked = True
+                Assert.False(okButton.Enabled)
+            End Using
+        Finally
+            dvr.DisabledTuners = stored
+        End Try
+    End Sub
+
 End Class
