@@ -216,4 +216,45 @@ Public Class DigitalVideoRecorderTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub ScheduleDialogTakesFreeviewWhenTheScanFoundNoVisibleChannel()
+        Const tuner As Byte = 3
+        Dim cv = CalbeVex.CalbeVex.Instance()
+        CaptureAndConvert.Utilities.DirectShowUtils.Instance().Init(ApplicationSource.DVR)
+        Dim tuningFile As FileInfo = CaptureAndConvert.Utilities.DirectShowUtils.Instance().GetFreeViewXMLFileInfo(ApplicationSource.ScheduleAdd, tuner)
+        Try
+            ' The scan found one multiplex whose only service is hidden.
+            Dim network As New CaptureAndConvert.Graphs.DvbNetwork With {.Frequency = 177500, .OriginalNetworkID = 4115, .TransportStreamID = 1, .IsValid = True}
+            network.DvbServices.Add(New CaptureAndConvert.Graphs.DvbService With {.ServiceName = "Hidden", .LCN = 99, .IsVisible = False, .Video = New CaptureAndConvert.Graphs.DvbVideo()})
+            Dim channel As New CaptureAndConvert.Graphs.DvbChannel()
+            channel.AddADVBNetwork(network)
+            tuningFile.Directory.Create()
+            Using stream As New FileStream(tuningFile.FullName, FileMode.Create)
+                Call New Xml.Serialization.XmlSerializer(GetType(CaptureAndConvert.Graphs.DvbChannel)).Serialize(stream, channel)
+            End Using
+            cv.GetALROTIAFileWatchDirectory().Create()
+            cv.WriteXmlDVRTunerAction(New XmlDVRTunerAction With {.TunerDisplayName = CV_TUNER.WINTV_HVR_2200.ToString(), .TunerFriendlyID = tuner}, DVR_STAKEHOLDER.NONE, tuner)
+            Dim registry = CaptureAndConvert.Utilities.RegistryEditor.Instance()
+            Microsoft.Win32.Registry.LocalMachine.CreateSubKey(registry.GetCVRegistryForTuner(tuner)).Close()
+            registry.Write(tuner, "DTTScanned", "1")
+            ActionQueue.Instance(tuner).OnStart()
+
+            ' As the tuner control's "New schedule item" button opens it; the user then picks Freeview.
+            Using dialog As addScheduleItemForManagedCPP = addScheduleItemForManagedCPP.Instance(tuner)
+                dialog.base = CDVRRecordControl.Instance(tuner)
+                dialog.previewPanelMode = TunerInput.Composite
+                dialog.channelName = String.Empty
+                dialog.Show()
+                Dim mode = DirectCast(dialog.Controls.Find("recordModeComboBox", True)(0), System.Windows.Forms.ComboBox)
+                mode.SelectedItem = "Freeview (DVBT)"
+                Assert.Equal("Freeview (DVBT)", mode.SelectedItem)
+                Assert.Empty(DirectCast(dialog.Controls.Find("channelComboBox", True)(0), System.Windows.Forms.ComboBox).Items)
+            End Using
+        Finally
+            If tuningFile.Exists Then tuningFile.Delete()
+            QueueFile(tuner).Refresh()
+            If QueueFile(tuner).Exists Then QueueFile(tuner).Delete()
+        End Try
+    End Sub
+
 End Class
