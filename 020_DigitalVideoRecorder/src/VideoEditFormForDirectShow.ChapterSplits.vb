@@ -537,11 +537,13 @@ Partial Public Class VideoEditFormForDirectShow
 		End Try
 
 		Try
-			' 0:00 would be a zero interval, so it falls back to 5 minutes. Example: 2 min 30 s
-			' gives 150 s.
-			If minutes = 0 And seconds = 0 Then
+			' A total of 0:00 or less would give no usable interval, so it falls back to 5 minutes.
+			' Example: 2 min 30 s gives 150 s.
+			If seconds + (minutes * 60) <= 0 Then
 				autoInsertMinutesTextBox.Text = "5"
 				minutes = 5
+				autoInsertSecondsTextBox.Text = "00"
+				seconds = 0
 			End If
 		Catch ex As Exception
 			autoInsertMinutesTextBox.Text = "5"
