@@ -337,6 +337,7 @@ Namespace Controller.SyncRecordUpdate
                 Dim contentChangeMonitor As New CvRecordContentChangeMonitor(BasicServiceProvider.Services)
                 contentChangeMonitor.ProcessHost = ProcessHost
                 contentChangeMonitor.ScheduleConfig = ScheduleConfig
+                controllerList.Add(contentChangeMonitor)
                 contentChangeMonitor.StartMonitoring()
             Catch ex2 As Threading.ThreadAbortException
                 Throw
