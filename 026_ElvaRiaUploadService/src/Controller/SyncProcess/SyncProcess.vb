@@ -187,6 +187,7 @@ Namespace Controller.SyncProcess
 					.ProcessHost = Me.ProcessHost,
 					.ScheduleConfig = Me.ScheduleConfig
 				}
+				controllerList.Add(fileChangeMonitor)
 				fileChangeMonitor.StartMonitoring()
 
 			Catch ex As ThreadAbortException
