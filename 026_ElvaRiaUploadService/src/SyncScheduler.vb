@@ -311,7 +311,7 @@ Friend Class SyncScheduler
 
       Catch ex As Exception
          ' Thread aborts are not logged as start-up errors.
-         If Not ex.GetType.IsAssignableFrom(GetType(System.Threading.ThreadAbortException)) Then
+         If Not TypeOf ex Is System.Threading.ThreadAbortException Then
             Log.ServiceLog.RecordMessage(ex, "An error occurred while starting sync scheduler. The scheduled tasks may not run properly.", "{8B53673D-114D-40f4-BEB2-F7D6E68F5D6E}")
          End If
       End Try
