@@ -182,4 +182,31 @@ Public Class ElvaRiaUploadServiceLoopsTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub ChapterUploadIsCancelledWhenTheServerCannotBeReached()
+        ' A loopback port that nothing listens on: every call to the Home service is a network error.
+        Dim probe As New Sockets.TcpListener(IPAddress.Loopback, 0)
+        probe.Start()
+        Dim port = CType(probe.LocalEndpoint, IPEndPoint).Port
+        probe.Stop()
+        Dim aborted As New Threading.ManualResetEvent(False)
+        Dim failure As Exception = Nothing
+        Using controller As New Controller.FileAccess.CvUploadController(New ServiceContainer())
+            controller.GetService(Of ElvaRia.Upload.Components.Net.CvHomeAdmin)().Url = String.Format("http://127.0.0.1:{0}/ElvaRiaHome/HomeService.asmx", port)
+            ' With nothing left to upload it would go on to the library database (Jet): keep looping instead.
+            AddHandler controller.ProcedureAborting, Sub(s, e) e.Cancelled = True
+            AddHandler controller.ProcedureAborted, Sub(s, e)
+                                                        failure = CType(e, FenviNor.CvEventArgs).Exception
+                                                        aborted.Set()
+                                                    End Sub
+            CvSyncState.GetSyncState.ConvertedFiles.Add("6C1F0E3A", New FenviNor.ClkPackage.AttachedFile With {.ID = 4, .RecordID = 2, .Path = "chapter.mp4"})
+
+            controller.Start(Nothing)
+
+            ' After its retries the upload gives up the run instead of counting the chapter as sent.
+            Assert.True(aborted.WaitOne(30000))
+            Assert.IsType(Of OperationCanceledException)(failure)
+        End Using
+    End Sub
+
 End Class
