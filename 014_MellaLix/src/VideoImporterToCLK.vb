@@ -126,7 +126,9 @@ Public Class VideoImporterToCLK
                 MsgBox(importError, MsgBoxStyle.Exclamation, "ElvaRia Publisher")
             End If
 
-            _progressForm.HasImportCompleted = True
+            If Not (_progressForm Is Nothing) Then
+                _progressForm.HasImportCompleted = True
+            End If
 
             ' Raised even when ImportVideo returned False. Chapters added before the failure
             ' remain in _clk, but the package file was not saved.
