@@ -108,7 +108,11 @@ Public Class VideoImporterToCLK
                 ' Measured again so that duration, extension and size come from the files
                 ' actually imported, not from their sources. The list is refilled in place, so
                 ' the caller's list object changes too.
-                _sourceValidatedFileList.Clear()
+                If _sourceValidatedFileList Is Nothing Then
+                    _sourceValidatedFileList = New List(Of ExternalVideoFile)
+                Else
+                    _sourceValidatedFileList.Clear()
+                End If
                 If Not (VideoImporter.VerifyVideoFiles(tempImportingFiles.Select(Function(tcf) tcf.FullPath).ToList(), _sourceValidatedFileList)) Then
                     MsgBox("Failed to validate the converted videos!", MsgBoxStyle.Exclamation, "ElvaRia Publisher")
                     Exit Sub
