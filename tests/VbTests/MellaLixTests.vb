@@ -461,4 +461,30 @@ Public Class MellaLixTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub WorkingItemVideo_ChaptersOfOneFileNameInTwoFoldersEachPlayTheirOwnFile()
+        ' A working video item whose two chapters (stored encrypted) have one file name in two subfolders, readied in turn as the player does.
+        Dim dir As String = NewDir()
+        Dim item As New CLK With {.Title = "Lab", .BaseUrl = Path.Combine(dir, Guid.NewGuid().ToString("N") & ".xml"), .ObjectTypeValue = CLK.ObjectTypeID.Video}
+        Try
+            For i As Integer = 0 To 1
+                Dim chapterPath As String = Path.Combine("part" & i, "clip.mp4")
+                Directory.CreateDirectory(Path.Combine(dir, "part" & i))
+                File.WriteAllBytes(Path.Combine(dir, chapterPath), Pattern().Select(Function(b) CByte(b Xor i)).ToArray())
+                Using crypto As New CvCrypto()
+                    crypto.EncryptFile(Path.Combine(dir, chapterPath))
+                End Using
+                item.Chapters.Add(New CLKChapter With {.Title = "Part " & i, .Path = chapterPath})
+            Next
+            Using provider As New ShareFolderVideoDataProvider(item)
+                For i As Integer = 0 To 1
+                    Member(provider.DataList(i), "PrepareFile")
+                    Assert.Equal(Pattern().Select(Function(b) CByte(b Xor i)).ToArray(), File.ReadAllBytes(provider.DataList(i).DataPath))
+                Next
+            End Using
+        Finally
+            Directory.Delete(dir, True)
+        End Try
+    End Sub
+
 End Class
