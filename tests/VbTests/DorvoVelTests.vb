@@ -131,4 +131,74 @@ Public Class DorvoVelTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub SrtTimesAreReadAlikeUnderACultureWithCommaDecimals()
+        Dim srcPath As String = Path.Combine(NewDir(), "in.srt")
+        File.WriteAllText(srcPath, "1" & vbCrLf & "00:00:01,500 --> 00:00:02,250" & vbCrLf & "One" & vbCrLf & vbCrLf)
+        Dim oldCulture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            Using ctrl As New FileController()
+                ctrl.SubtitleData = New CvSubtitleSet()
+                ctrl.SourceSubtitleFilePath = srcPath
+                ctrl.LoadCurrentSubtitleData()
+                Assert.Equal(TimeSpan.FromMilliseconds(1500).Ticks, ctrl.SubtitleData.CvSubtitleItem(0).StartTime)
+                Assert.Equal(TimeSpan.FromMilliseconds(2250).Ticks, ctrl.SubtitleData.CvSubtitleItem(0).EndTime)
+            End Using
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = oldCulture
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub TimeBoxStopsAtZeroAndRaisesOneUpdatePerTypedValue()
+        Using host As New Form()
+            Dim box As New TimeSelectionBox()
+            host.Controls.Add(box)
+            host.Show()
+            Application.DoEvents()
+            ' Up in the hour field takes an hour off; at zero the time stays zero.
+            CallPrivate(box, "txtHour_KeyDown", box, New KeyEventArgs(Keys.Up))
+            Assert.Equal(TimeSpan.Zero, box.Time)
+
+            Dim updates As Integer = 0
+            AddHandler box.TimeUpdated, Sub(sender, e) updates += 1
+            CallPrivate(box, "txtSecond_Enter", box, EventArgs.Empty)
+            CType(Field(box, "txtSecond"), MaskedTextBox).Text = "07"
+            CallPrivate(box, "txtSecond_KeyDown", box, New KeyEventArgs(Keys.Return))
+            Assert.Equal(TimeSpan.FromSeconds(7), box.Time)
+            Assert.Equal(1, updates)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub PlayingRequestOfThePlaybackControllerStartsAPausedPlayer()
+        Dim videoPath As String = Path.Combine(NewDir(), "v.mp4")
+        File.WriteAllBytes(videoPath, New Byte(1023) {})
+        Using frm As New ElvaRiaSubtitleEditForm()
+            Using player As New PlayerControl.CvPlayer()
+                player.SourceMovie = videoPath
+                player.Open()
+                player.Pause()
+                Assert.Equal(PlayerControl.CvPlayer.PlayerState.Paused, player.State)
+                frm.GetType().GetField("cntPlayer", BindingFlags.Instance Or BindingFlags.NonPublic).SetValue(frm, player)
+                ' As PlaybackController raises RequestPlayerStateUpdate after a slow-rate pause.
+                CallPrivate(frm, "OnRequestPlayerStateUpdate", frm, PlayerControl.CvPlayer.PlayerState.Playing)
+                Assert.Equal(PlayerControl.CvPlayer.PlayerState.Playing, player.State)
+            End Using
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub BadSpeedEntryOrScrollWithoutPlayerLeavesTheUiUpdating()
+        Using frm As New ElvaRiaSubtitleEditForm()
+            CType(Field(frm, "cmbPlaybackSpeed"), ComboBox).Text = "abc"
+            CallPrivate(frm, "cmbPlaybackSpeed_KeyDown", frm, New KeyEventArgs(Keys.Enter))
+            Assert.False(CBool(Field(frm, "blSuspendUiUpdate")))
+            ' No video loaded: the scroll handler fails on the missing player.
+            CallPrivate(frm, "trkProgress_Scroll", frm, EventArgs.Empty)
+            Assert.False(CBool(Field(frm, "blSuspendUiUpdate")))
+        End Using
+    End Sub
+
 End Class
