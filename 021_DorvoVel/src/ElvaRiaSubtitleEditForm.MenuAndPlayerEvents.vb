@@ -437,6 +437,7 @@ Partial Friend Class ElvaRiaSubtitleEditForm
             CvLog.RecordMessage(ex, _
                                 "Error occurred while creating new subtitle item.", _
                                 "{C4297C2D-FA18-4225-817B-2B354DEDCE0D}")
+            blSuspendUiUpdate = False
         End Try
     End Sub
 
