@@ -222,7 +222,7 @@ Partial Public Class SearchForm
 
     ''' <summary>
     ''' Same dispatch as the audio method: Nothing selects the database path, and errors are
-    ''' absorbed before the video group box is raised.
+    ''' reported before the video group box is raised.
     ''' </summary>
     Private Sub RefreshVideoDetails(ByVal videoID As Integer, ByVal datasource As FenviNor.ICvdbReader)
         Try
@@ -232,7 +232,7 @@ Partial Public Class SearchForm
                 RefreshVideoDetails_Cache(videoID, datasource)
             End If
         Catch ex As Exception
-
+            MsgBox(ex.Message, MsgBoxStyle.Exclamation, Me.Text)
         End Try
 
         videoDetailsGroupBox.BringToFront()
