@@ -487,4 +487,68 @@ Public Class MellaLixTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub SelectFolder_OkWithNoFolderChosenKeepsTheDialogOpen()
+        Using dialog As New SelectFolder(MainWindow.Value)
+            dialog.Show()
+            CType(Member(dialog, "folderTreeView"), TreeView).SelectedNode = Nothing
+            CType(Member(dialog, "okButton"), Button).PerformClick()
+            Assert.Equal(DialogResult.None, dialog.DialogResult)
+            Assert.Equal(0, dialog.folderID)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub SearchWorkingItem_WithoutAudienceShowsNoAgeGroupOfTheItemShownBefore()
+        Using search As New SearchForm(Nothing, Nothing)
+            search.Show()
+            Dim results = CType(Member(search, "searchListView"), ListView)
+            results.Items.Add(" ", 0).Tag = New CLK With {.Title = "Owls", .Audience = 1}
+            results.Items.Add(" ", 0).Tag = New CLK With {.Title = "Bats"}
+            Dim ageGroup = CType(Member(search, "ageGroupTextBox"), TextBox)
+            results.Items(0).Selected = True
+            Assert.NotEqual("", ageGroup.Text)
+            results.Items(0).Selected = False
+            results.Items(1).Selected = True
+            Assert.Equal("Bats", CType(Member(search, "videoTitleTextBox"), TextBox).Text)
+            Assert.Equal("", ageGroup.Text)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ExchangeSettings_FirstSaveWritesTheFolderTheNextLoadReads()
+        ' The settings file lies in the Exchange folder beside the program's working folder; there is none yet.
+        Dim dir As String = NewDir()
+        Dim workDir As String = Directory.CreateDirectory(Path.Combine(dir, "Publisher")).FullName
+        Directory.CreateDirectory(Path.Combine(dir, "ElvaRia Exchange"))
+        Dim previousWorkDir As String = Environment.CurrentDirectory
+        Dim panelType As Type = GetType(LibraryMain).Assembly.GetType("MellaLix.Options.Exchange.ExchangeSettingPanel")
+        Try
+            Environment.CurrentDirectory = workDir
+            Using panel = CType(Activator.CreateInstance(panelType, True), ElvaRia.Options.OptionPanelTemplate)
+                CType(Member(panel, "txtSaveClkDirPath"), TextBox).Text = Path.Combine(dir, "Downloads")
+                panel.SaveChanges()
+            End Using
+            Using panel = CType(Activator.CreateInstance(panelType, True), ElvaRia.Options.OptionPanelTemplate)
+                panel.LoadParameters(New Dictionary(Of String, String))
+                Assert.Equal(Path.Combine(dir, "Downloads"), CType(Member(panel, "txtSaveClkDirPath"), TextBox).Text)
+            End Using
+        Finally
+            Environment.CurrentDirectory = previousWorkDir
+            Directory.Delete(dir, True)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub SearchCriteria_LeavingNoWordAreSearchedAsBlankInput()
+        Dim converter As New SearchSQLConverter
+        Dim fields As New ArrayList From {SearchSQLConverter.CvSearchCriteria.Title}
+        Dim blank As String = converter.GenerateSqlStatement("", fields, SearchSQLConverter.CvTables.Videos)
+        Assert.Equal(blank, converter.GenerateSqlStatement("and", fields, SearchSQLConverter.CvTables.Videos))
+        Assert.Equal(blank, converter.GenerateSqlStatement("!?", fields, SearchSQLConverter.CvTables.Videos))
+        ' An empty quoted phrase adds no group beside the words.
+        Assert.Equal(converter.GenerateSqlStatement("owl", fields, SearchSQLConverter.CvTables.Videos),
+                     converter.GenerateSqlStatement("owl OR """"", fields, SearchSQLConverter.CvTables.Videos))
+    End Sub
+
 End Class
