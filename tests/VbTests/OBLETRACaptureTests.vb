@@ -191,4 +191,47 @@ Public Class OBLETRACaptureTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub AFailedDiskCheckIsNotRepeatedAtOnce()
+        Dim folder As String = Path.Combine(Path.GetTempPath(), "obletra_retry_" & Guid.NewGuid().ToString("N"))
+        ' Tuner 0 has no capture drive, so its disk check fails.
+        Dim capture As New WatchedCapture With {.TunerFriendlyID = 0, .CaptureFileInfo = New FileInfo(Path.Combine(folder, "t0.mpg")),
+                                                .ServerPipeName = "obletra_test_" & Guid.NewGuid().ToString("N").Substring(0, 8),
+                                                .LogFileName = Path.Combine(folder, "t0.log")}
+        capture.ClientPipeName = capture.ServerPipeName
+        capture.Init()
+        Dim detector As New HardDriveSpaceDetector(capture)
+        Try
+            detector.Start()
+            ' The first check runs after a second and fails; the next try waits, so the job goes on.
+            Dim deadline As DateTime = DateTime.Now.AddSeconds(30)
+            While Not File.ReadAllText(capture.LogFileName).Contains("will be fired in") AndAlso DateTime.Now < deadline
+                Thread.Sleep(200)
+            End While
+            Assert.False(capture.Stopped.WaitOne(2000))
+        Finally
+            detector.Dispose()
+            capture.ExitProcess()
+        End Try
+        Assert.DoesNotContain("will be fired in 0 seconds", File.ReadAllText(capture.LogFileName))
+    End Sub
+
+    <Fact>
+    Public Sub NoReceptionAlertNeedsThreeReadingsInARow()
+        Dim saved As Globalization.CultureInfo = Thread.CurrentThread.CurrentCulture
+        ' A month-first culture, as the logging thread has on such a machine.
+        Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-US")
+        Try
+            Dim receptionLog As New TunerReceptionLog(DateTime.Now)
+            Dim decide As Reflection.MethodInfo = GetType(TunerReceptionLog).GetMethod("ContinueToSendBadReceptionEmail", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+            Dim first As New DateTime(2026, 1, 13, 10, 0, 0)
+            Dim sent As Boolean() = {0, 5, 10, 15, 20, 35}.Select(Function(m) CBool(decide.Invoke(receptionLog, New Object() {
+                New OBLETRA.Utility.XmlDVBTReception.QItem With {.LogTime = first.AddMinutes(m).ToString("HH:mm:ss, ddd, dd/MM/yyyy")}}))).ToArray()
+            ' Five-minute passes alert on the third; a gap before the third holds it back.
+            Assert.Equal(New Boolean() {False, False, True, False, False, False}, sent)
+        Finally
+            Thread.CurrentThread.CurrentCulture = saved
+        End Try
+    End Sub
+
 End Class
