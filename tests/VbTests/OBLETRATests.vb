@@ -117,4 +117,35 @@ Public Class OBLETRATests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub ProxyDialogKeepsTheManualProxyWhileTheScriptIsUsed()
+        Dim keyName As String = "Software\ElvaRia\ElvaRia 24-7"
+        Using key As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.CreateSubKey(keyName)
+            key.SetValue("useProxyServer", "1")
+            key.SetValue("useAutoProxy", "1")
+            key.SetValue("autoProxyAddress", "http://proxy.school/old.pac")
+            key.SetValue("proxyAddress", "http://proxy.school")
+            key.SetValue("proxyPort", "8080")
+        End Using
+        Try
+            Using dialog As New frmServerOptions(False)
+                dialog.Show()
+                Dim control = Function(name As String) CType(GetType(frmServerOptions).GetProperty(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(dialog), Control)
+                control("autoProxyTxtBox").Text = "http://proxy.school/new.pac"
+                CType(control("btnOk"), Button).PerformClick()
+            End Using
+            Using key As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(keyName)
+                Assert.Equal("http://proxy.school/new.pac", key.GetValue("autoProxyAddress"))
+                Assert.Equal("http://proxy.school", key.GetValue("proxyAddress"))
+                Assert.Equal("8080", key.GetValue("proxyPort"))
+            End Using
+        Finally
+            Using key As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(keyName, True)
+                For Each name As String In {"useProxyServer", "useAutoProxy", "autoProxyAddress", "proxyAddress", "proxyPort", "proxyUser", "proxyPass"}
+                    key.DeleteValue(name, False)
+                Next
+            End Using
+        End Try
+    End Sub
+
 End Class
