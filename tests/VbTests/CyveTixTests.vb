@@ -137,4 +137,17 @@ Public Class CyveTixTests
         client.AuthorizationCode = Nothing
     End Sub
 
+    <Fact>
+    Public Sub ChannelIsNotSentOnceTheBroadcastIsUnticked()
+        Using details = DetailsOf(MainWindowWithLists())
+            Member(Of TextBox)(details, "txtVideoTitle").Text = "Own recording"
+            Member(Of CheckedListBox)(details, "lstCategory").SetItemChecked(0, True)
+            Member(Of ComboBox)(details, "cmbRating").SelectedIndex = 1
+            Member(Of ComboBox)(details, "cmbChannel").SelectedIndex = 1
+            Member(Of CheckBox)(details, "chkTvBroadcast").Checked = False
+            AnsweringDialogs(Sub() Member(Of Button)(details, "btnOk").PerformClick())
+            Assert.Null(Server.Videos.Single(Function(v) v.Name = "Own recording").Channel)
+        End Using
+    End Sub
+
 End Class
