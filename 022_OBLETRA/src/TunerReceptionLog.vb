@@ -231,6 +231,7 @@ Namespace OBLETRA
             ' Sets the culture of whichever thread raises StopCapturing, not the logging thread.
             Thread.CurrentThread.CurrentCulture = Utility.CalbeVex.Instance().CVCultureInfo.DotNetCultureInfo
             LnLog("StopLoggingTunerReception...")
+            RemoveHandler TunerCapture.StopCapturing, AddressOf StopLoggingTunerReception
             If Not IsNothing(_getTunerSignalStatisticsThread) Then
                 Try
                     _exitMainThread = True
