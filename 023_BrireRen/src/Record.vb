@@ -37,8 +37,8 @@ Public Class Record
 
         ' The leader is written first, then every control field, then every data field. Within
         ' each kind, fields keep the order they were added in.
-        Dim recordElem As XmlElement = doc.CreateElement("record")
-        Dim leaderElem As XmlElement = doc.CreateElement("leader")
+        Dim recordElem As XmlElement = doc.CreateElement("record", "http://www.loc.gov/MARC21/slim")
+        Dim leaderElem As XmlElement = doc.CreateElement("leader", "http://www.loc.gov/MARC21/slim")
         Dim currentControlField As ControlField
         Dim currentDataField As DataField
 
