@@ -33,7 +33,7 @@ Public Class DataField
         Dim dataFieldElem As XmlElement
         Dim currentSubField As SubField
 
-        dataFieldElem = doc.CreateElement("datafield")
+        dataFieldElem = doc.CreateElement("datafield", "http://www.loc.gov/MARC21/slim")
 
         Dim tagAttr As XmlAttribute = doc.CreateAttribute("tag")
         tagAttr.Value = tag
