@@ -30,7 +30,7 @@ Public Class SubField
 
     Function returnsubfieldElement(ByRef doc As System.Xml.XmlDocument) As XmlElement
 
-        Dim subfieldElem As XmlElement = doc.CreateElement("subfield")
+        Dim subfieldElem As XmlElement = doc.CreateElement("subfield", "http://www.loc.gov/MARC21/slim")
         Dim codeAttr As XmlAttribute = doc.CreateAttribute("code")
         codeAttr.Value = code
         subfieldElem.Attributes.Append(codeAttr)
