@@ -19,7 +19,7 @@ Public Class ControlField
     'Return XML
     Function returnControlFieldElement(ByRef doc As System.Xml.XmlDocument) As XmlElement
 
-        Dim controlFieldElem As XmlElement = doc.CreateElement("controlfield")
+        Dim controlFieldElem As XmlElement = doc.CreateElement("controlfield", "http://www.loc.gov/MARC21/slim")
 
         Dim tagAttr As XmlAttribute = doc.CreateAttribute("tag")
         tagAttr.Value = tagvalue
