@@ -186,4 +186,22 @@ Public Class BrireRenTests
         Assert.Equal({10}, result.Tables("Videos").Rows.Cast(Of DataRow)().Select(Function(r) CInt(r("ID"))).ToArray())
     End Sub
 
+    <Fact>
+    Public Sub Update_ClientWithTheNewerMinorVersionTen_IsToldItIsUpToDate()
+        Dim dir As String = IO.Path.Combine(IO.Path.GetTempPath(), "BrireRenTests_" & Guid.NewGuid().ToString("N")) & "/"
+        Dim update As String = GetType(Object).Assembly.Location ' stands in for the player; its file version is 4.6 here
+        IO.Directory.CreateDirectory(dir & "Updates")
+        IO.File.Copy(update, dir & "Updates/ElvaRia.exe")
+        Dim saved As String = LibraryInfo.BinaryDirPath
+        LibraryInfo.BinaryDirPath = dir
+        Dim state = StartServer()
+        Try
+            Assert.Equal("0", Decrypt(Ask(state, "Update|" & FileVersionInfo.GetVersionInfo(update).FileMajorPart & ".10")))
+        Finally
+            StopServer(state)
+            LibraryInfo.BinaryDirPath = saved
+            IO.Directory.Delete(dir, True)
+        End Try
+    End Sub
+
 End Class
