@@ -4,7 +4,7 @@ Imports ElvaRia.Data.Local
 
 ''' <summary>
 ''' Adds the lesson category table and columns. Errors are only logged, and StartUpgrade returns
-''' True either way.
+''' False after one.
 ''' </summary>
 Class CV12DBUpgrade
 
@@ -35,6 +35,7 @@ Class CV12DBUpgrade
 
         Catch ex As Exception
             Console.WriteLine(ex.ToString)
+            Return False
 
         Finally
             If dbConn IsNot Nothing Then
