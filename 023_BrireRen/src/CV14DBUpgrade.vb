@@ -65,12 +65,12 @@ Class CV14DBUpgrade
 
         Catch ex As Exception
             Console.WriteLine(ex.ToString())
+            Return False
         Finally
             dbConn.Close()
         End Try
 
-        ' The function returns True on every path, even after a caught exception. Failures show up
-        ' only on the console.
+        ' After a caught exception the function returns False. Failures show up only on the console.
         Return True
     End Function
 
