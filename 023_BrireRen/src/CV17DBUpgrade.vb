@@ -14,7 +14,7 @@ Class CV17DBUpgrade
 
     ''' <summary>
     ''' Missing tables and columns are reported to the console, not to the server log. Only the
-    ''' LocationRef change is written to ServerLog. The function returns True in every case.
+    ''' LocationRef change is written to ServerLog. The function returns False when a step throws.
     ''' </summary>
     Public Function StartUpgrade() As Boolean
 
@@ -64,6 +64,7 @@ Class CV17DBUpgrade
 
         Catch ex As Exception
             Console.WriteLine(ex.ToString())
+            Return False
         Finally
             tempDBConn.Close()
         End Try
