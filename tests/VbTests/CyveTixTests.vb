@@ -91,6 +91,7 @@ Public Class CyveTixTests
             Member(Of TextBox)(details, "txtVideoTitle").Text = "Cell division"
             Member(Of CheckedListBox)(details, "lstCategory").SetItemChecked(1, True)
             Member(Of ComboBox)(details, "cmbRating").SelectedIndex = 1
+            Member(Of ComboBox)(details, "cmbChannel").SelectedIndex = 1
             Member(Of CheckBox)(details, "chkTvBroadcast").Checked = False
             Member(Of TextBox)(details, "txtSeries").Text = "Life Up Close"
             Dim messages = AnsweringDialogs(Sub() Member(Of Button)(details, "btnOk").PerformClick())
@@ -135,19 +136,6 @@ Public Class CyveTixTests
             Assert.Equal(DialogResult.OK, form.DialogResult)
         End Using
         client.AuthorizationCode = Nothing
-    End Sub
-
-    <Fact>
-    Public Sub ChannelIsNotSentOnceTheBroadcastIsUnticked()
-        Using details = DetailsOf(MainWindowWithLists())
-            Member(Of TextBox)(details, "txtVideoTitle").Text = "Own recording"
-            Member(Of CheckedListBox)(details, "lstCategory").SetItemChecked(0, True)
-            Member(Of ComboBox)(details, "cmbRating").SelectedIndex = 1
-            Member(Of ComboBox)(details, "cmbChannel").SelectedIndex = 1
-            Member(Of CheckBox)(details, "chkTvBroadcast").Checked = False
-            AnsweringDialogs(Sub() Member(Of Button)(details, "btnOk").PerformClick())
-            Assert.Null(Server.Videos.Single(Function(v) v.Name = "Own recording").Channel)
-        End Using
     End Sub
 
 End Class

@@ -129,32 +129,38 @@ Public Class DigitalVideoRecorderTests
         End Function
     End Class
 
+    ''' <summary>
+    ''' Saves what the capture program's DVB-T scan leaves for a tuner: its tuning file with one multiplex of the given
+    ''' services, its action file and the scanned mark in its registry key; then starts its queue.
+    ''' </summary>
+    Private Shared Sub SaveScan(ByVal tuner As Byte, ByVal tuningFile As FileInfo, ByVal ParamArray services() As CaptureAndConvert.Graphs.DvbService)
+        Dim cv = CalbeVex.CalbeVex.Instance()
+        Dim network As New CaptureAndConvert.Graphs.DvbNetwork With {.Frequency = 177500, .OriginalNetworkID = 4115, .TransportStreamID = 1, .IsValid = True}
+        network.DvbServices.AddRange(services)
+        Dim channel As New CaptureAndConvert.Graphs.DvbChannel()
+        channel.AddADVBNetwork(network)
+        tuningFile.Directory.Create()
+        Using stream As New FileStream(tuningFile.FullName, FileMode.Create)
+            Call New Xml.Serialization.XmlSerializer(GetType(CaptureAndConvert.Graphs.DvbChannel)).Serialize(stream, channel)
+        End Using
+        cv.GetALROTIAFileWatchDirectory().Create()
+        cv.WriteXmlDVRTunerAction(New XmlDVRTunerAction With {.TunerDisplayName = CV_TUNER.WINTV_HVR_2200.ToString(), .TunerFriendlyID = tuner}, DVR_STAKEHOLDER.NONE, tuner)
+        Dim registry = CaptureAndConvert.Utilities.RegistryEditor.Instance()
+        Microsoft.Win32.Registry.LocalMachine.CreateSubKey(registry.GetCVRegistryForTuner(tuner)).Close()
+        registry.Write(tuner, "DTTScanned", "1")
+        ActionQueue.Instance(tuner).OnStart()
+    End Sub
+
     <Fact>
     Public Sub ChannelScanResultBecomesTheTunerChannelList()
         Const tuner As Byte = 4
-        Dim cv = CalbeVex.CalbeVex.Instance()
         ' As the DVR window's Load does.
         CaptureAndConvert.Utilities.DirectShowUtils.Instance().Init(ApplicationSource.DVR)
         Dim tuningFile As FileInfo = CaptureAndConvert.Utilities.DirectShowUtils.Instance().GetFreeViewXMLFileInfo(ApplicationSource.DVR, tuner)
         Try
             ' What the capture program's scan (DirectShow stand-in) saves: one multiplex, two services.
-            Dim network As New CaptureAndConvert.Graphs.DvbNetwork With {.Frequency = 177500, .OriginalNetworkID = 4115, .TransportStreamID = 1, .IsValid = True}
-            network.DvbServices.Add(New CaptureAndConvert.Graphs.DvbService With {.ServiceName = "ABC1", .LCN = 2, .IsVisible = True, .Video = New CaptureAndConvert.Graphs.DvbVideo()})
-            network.DvbServices.Add(New CaptureAndConvert.Graphs.DvbService With {.ServiceName = "Hidden", .LCN = 99, .IsVisible = False, .Video = New CaptureAndConvert.Graphs.DvbVideo()})
-            Dim channel As New CaptureAndConvert.Graphs.DvbChannel()
-            channel.AddADVBNetwork(network)
-            tuningFile.Directory.Create()
-            Using stream As New FileStream(tuningFile.FullName, FileMode.Create)
-                Dim serializer As New Xml.Serialization.XmlSerializer(GetType(CaptureAndConvert.Graphs.DvbChannel))
-                serializer.Serialize(stream, channel)
-            End Using
-            cv.GetALROTIAFileWatchDirectory().Create()
-            cv.WriteXmlDVRTunerAction(New XmlDVRTunerAction With {.TunerDisplayName = CV_TUNER.WINTV_HVR_2200.ToString(), .TunerFriendlyID = tuner}, DVR_STAKEHOLDER.NONE, tuner)
-            ' The scan marks the tuner scanned in its registry key.
-            Dim registry = CaptureAndConvert.Utilities.RegistryEditor.Instance()
-            Microsoft.Win32.Registry.LocalMachine.CreateSubKey(registry.GetCVRegistryForTuner(tuner)).Close()
-            registry.Write(tuner, "DTTScanned", "1")
-            ActionQueue.Instance(tuner).OnStart()
+            SaveScan(tuner, tuningFile, New CaptureAndConvert.Graphs.DvbService With {.ServiceName = "ABC1", .LCN = 2, .IsVisible = True, .Video = New CaptureAndConvert.Graphs.DvbVideo()},
+                New CaptureAndConvert.Graphs.DvbService With {.ServiceName = "Hidden", .LCN = 99, .IsVisible = False, .Video = New CaptureAndConvert.Graphs.DvbVideo()})
 
             Dim channels As List(Of ChannelToVideoInputMap) = New ScanResultControl(tuner).Channels()
             ' The tuner's composite input first, then the visible scanned services.
@@ -219,25 +225,11 @@ Public Class DigitalVideoRecorderTests
     <Fact>
     Public Sub ScheduleDialogTakesFreeviewWhenTheScanFoundNoVisibleChannel()
         Const tuner As Byte = 3
-        Dim cv = CalbeVex.CalbeVex.Instance()
         CaptureAndConvert.Utilities.DirectShowUtils.Instance().Init(ApplicationSource.DVR)
         Dim tuningFile As FileInfo = CaptureAndConvert.Utilities.DirectShowUtils.Instance().GetFreeViewXMLFileInfo(ApplicationSource.ScheduleAdd, tuner)
         Try
             ' The scan found one multiplex whose only service is hidden.
-            Dim network As New CaptureAndConvert.Graphs.DvbNetwork With {.Frequency = 177500, .OriginalNetworkID = 4115, .TransportStreamID = 1, .IsValid = True}
-            network.DvbServices.Add(New CaptureAndConvert.Graphs.DvbService With {.ServiceName = "Hidden", .LCN = 99, .IsVisible = False, .Video = New CaptureAndConvert.Graphs.DvbVideo()})
-            Dim channel As New CaptureAndConvert.Graphs.DvbChannel()
-            channel.AddADVBNetwork(network)
-            tuningFile.Directory.Create()
-            Using stream As New FileStream(tuningFile.FullName, FileMode.Create)
-                Call New Xml.Serialization.XmlSerializer(GetType(CaptureAndConvert.Graphs.DvbChannel)).Serialize(stream, channel)
-            End Using
-            cv.GetALROTIAFileWatchDirectory().Create()
-            cv.WriteXmlDVRTunerAction(New XmlDVRTunerAction With {.TunerDisplayName = CV_TUNER.WINTV_HVR_2200.ToString(), .TunerFriendlyID = tuner}, DVR_STAKEHOLDER.NONE, tuner)
-            Dim registry = CaptureAndConvert.Utilities.RegistryEditor.Instance()
-            Microsoft.Win32.Registry.LocalMachine.CreateSubKey(registry.GetCVRegistryForTuner(tuner)).Close()
-            registry.Write(tuner, "DTTScanned", "1")
-            ActionQueue.Instance(tuner).OnStart()
+            SaveScan(tuner, tuningFile, New CaptureAndConvert.Graphs.DvbService With {.ServiceName = "Hidden", .LCN = 99, .IsVisible = False, .Video = New CaptureAndConvert.Graphs.DvbVideo()})
 
             ' As the tuner control's "New schedule item" button opens it; the user then picks Freeview.
             Using dialog As addScheduleItemForManagedCPP = addScheduleItemForManagedCPP.Instance(tuner)
