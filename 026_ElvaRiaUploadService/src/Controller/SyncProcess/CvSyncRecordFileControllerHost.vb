@@ -61,8 +61,8 @@ Friend Class CvSyncRecordFileControllerHost
             End If
 
             Dim sortedRecordList As List(Of Integer) = GetSyncRecordList()
-            ' GetSyncRecordList returns Nothing after a load error. The run then uploads nothing
-            ' but still finishes normally.
+            ' GetSyncRecordList rethrows a load error, so the run then aborts and the last sync
+            ' time is not recorded.
             If (sortedRecordList IsNot Nothing AndAlso sortedRecordList.Count > 0) Then
                 SyncRecordFiles(sortedRecordList)
             End If
@@ -138,6 +138,7 @@ Friend Class CvSyncRecordFileControllerHost
             End Using
         Catch ex As Exception
             ServiceLog.RecordMessage(ex, Nothing, "{F9652682-F6E1-4CB9-8B46-47CFA12E2476}")
+            Throw
         End Try
 
         Return Nothing
