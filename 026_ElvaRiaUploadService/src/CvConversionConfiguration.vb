@@ -78,7 +78,7 @@ Friend Class CvConversionConfiguration
 
             ' This is a case-sensitive comparison of two hash strings. Any change in a hashed file
             ' gives a different current string.
-            If String.Compare(strPrevConfig, strCurConfig, False) = 0 Then
+            If strCurConfig.Length > 0 AndAlso String.Compare(strPrevConfig, strCurConfig, False) = 0 Then
                 blChanged = False
             End If
 
@@ -114,6 +114,7 @@ Friend Class CvConversionConfiguration
                 rkpCfg = Microsoft.Win32.Registry.LocalMachine.CreateSubKey("SOFTWARE\ElvaRia\ElvaRia Home")
                 If Not rkpCfg Is Nothing Then
                     rkpCfg.SetValue(Me.REG_CONVERSION_CONFIGURATION, strCurConfig)
+                    blSucceed = True
                 End If
             End If
 
@@ -179,7 +180,9 @@ Friend Class CvConversionConfiguration
             strCurConfig += Me.GetSystem32Configuration()
             ' The concatenated part hashes are hashed again, so only this single string is stored
             ' and compared.
-            strCurConfig = clsCalculator.Md5CalcStr(strCurConfig)
+            If strCurConfig.Length > 0 Then
+                strCurConfig = clsCalculator.Md5CalcStr(strCurConfig)
+            End If
 
             Return strCurConfig
         Catch exTA As Threading.ThreadAbortException
@@ -187,8 +190,8 @@ Friend Class CvConversionConfiguration
             Throw
         Catch ex As Exception
             ServiceLog.RecordMessage(ex, Nothing, "{E65E01FE-4B97-46d5-A4D0-51E15A57F2B4}")
-            ' On error this returns an empty string. That string is then compared against the
-            ' saved value like any other.
+            ' On error this returns an empty string. The comparison always treats that string as
+            ' a change.
             Return String.Empty
         Finally
             If Not clsCalculator Is Nothing Then
