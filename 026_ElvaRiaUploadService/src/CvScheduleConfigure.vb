@@ -394,6 +394,7 @@ Class CvScheduleConfigure
             Dim configFilePath As String = CreateConfigureFileIfNotExists()
             ' Stored so that the next check compares against this file.
             ConfigureFileInfo = New FileInfo(configFilePath)
+            ConfigureFileInfo.Refresh()
             reload = True
         End If
 
