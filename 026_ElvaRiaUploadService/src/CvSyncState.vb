@@ -319,22 +319,20 @@ Friend Class CvSyncState
                Return location
            End If
 
-           If hdlRecordCacheLocations.ContainsKey(id) = False Then
-               SyncLock hdlRecordCacheLocations
-                   ' Checked again under the lock so two threads cannot both Add the same ID,
-                   ' because Dictionary.Add throws on a duplicate key.
-                   If hdlRecordCacheLocations.ContainsKey(id) = False Then
-                       Dim resolver = BasicServiceProvider.Services.GetService(Of RecordResolutionResolver)()
-                       location = resolver.GetHighestQualityLocation(package)
-                       hdlRecordCacheLocations.Add(id, location)
-                       ' Also written to the persisted list, so the resolution survives a restart
-                       ' within the valid period.
-                       recordCacheLocationList.Add(id, location.ToString())
-                   End If
-               End SyncLock
-           End If
+           ' Checked, added and read under one lock: a Dictionary read while another thread adds
+           ' can fail, and Add throws on a duplicate key.
+           SyncLock hdlRecordCacheLocations
+               If hdlRecordCacheLocations.ContainsKey(id) = False Then
+                   Dim resolver = BasicServiceProvider.Services.GetService(Of RecordResolutionResolver)()
+                   location = resolver.GetHighestQualityLocation(package)
+                   hdlRecordCacheLocations.Add(id, location)
+                   ' Also written to the persisted list, so the resolution survives a restart
+                   ' within the valid period.
+                   recordCacheLocationList.Add(id, location.ToString())
+               End If
 
-           location = hdlRecordCacheLocations(id)
+               location = hdlRecordCacheLocations(id)
+           End SyncLock
            Return location
        End Function
 
@@ -358,7 +356,7 @@ Friend Class CvSyncState
                        Case 576
                            location = DataLocations.Q576
                        Case 720
-                           location = DataLocations.Q576
+                           location = DataLocations.Q720
                        Case 1080
                            location = DataLocations.Q1080
                        Case Else
