@@ -141,6 +141,7 @@ Namespace Files
             Try
                 ' Progress reports read FileId from this processor, so set FileId before starting.
                 Dim displayer As New AzureUploadDisplayer With {.AzureUploader = Me}
+                services.RemoveService(GetType(IProgressDisplayer))
                 services.AddService(GetType(IProgressDisplayer), displayer)
 
                 Using uploader As New AzureDataUploader(Me)
@@ -175,6 +176,7 @@ Namespace Files
                 Throw
             Catch x As Exception
                 FenviNor.Log.LoggerManager(Of ElvaRia.Upload.Components.CvLogger).RecordMessage(x, Nothing, "{60F85CA6-E841-4446-8214-72F483BA74F9}")
+                OnProcedureAborted(New FenviNor.CvEventArgs With {.Exception = x})
             End Try
         End Sub
 
