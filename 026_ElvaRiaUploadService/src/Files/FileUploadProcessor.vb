@@ -153,6 +153,7 @@ Namespace Files
                 Dim displayer As New FileUploadDisplayer
                 ' Messages from this displayer reach only the service log; nothing is broadcast to
                 ' clients.
+                services.RemoveService(GetType(IProgressDisplayer))
                 services.AddService(GetType(IProgressDisplayer), displayer)
 
                 Using uploader As New AzureNonVideoDataUploader(Me)
