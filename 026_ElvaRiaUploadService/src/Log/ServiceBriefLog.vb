@@ -74,16 +74,15 @@ Namespace Log
                             File.SetAttributes(lpStrDestFilePath, FileAttributes.Normal)
                             File.Delete(lpStrDestFilePath)
                         End If
-                        ' After a successful MoveTo, lpFiLog points at the archive, so
-                        ' ClearSingleLog below receives the archive path. If the move failed, it
-                        ' still receives the live log path.
+                        ' ClearSingleLog below receives the live log path, so its base name
+                        ' matches every dated archive of this log.
                         lpFiLog.MoveTo(lpStrDestFilePath)
 
                     Catch exAsk As Exception
                         Console.WriteLine(exAsk.ToString)
                     End Try
 
-                    ClearSingleLog(lpFiLog.FullName)
+                    ClearSingleLog(logFilePath)
 
                 End If
 
