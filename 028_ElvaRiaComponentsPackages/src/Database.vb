@@ -51,10 +51,12 @@ Public Class Database
         Command.Connection.Open()
 
         ' run query
-        Command.ExecuteNonQuery()
-
-        ' close connection
-        Command.Connection.Close()
+        Try
+            Command.ExecuteNonQuery()
+        Finally
+            ' close connection
+            Command.Connection.Close()
+        End Try
 
         Return True
     End Function
@@ -104,7 +106,12 @@ Public Class Database
             cmd.CommandTimeout = 30
             da.SelectCommand = cmd
 
-            da.Fill(ds, "Chapters")
+            Try
+                da.Fill(ds, "Chapters")
+            Catch
+                cn.Close()
+                Throw
+            End Try
             dt = ds.Tables("Chapters")
 
             Try
@@ -144,8 +151,11 @@ Public Class Database
             cmd.Parameters("@ID").Value = categoryID
 
             cmd.Connection.Open()
-            result = cmd.ExecuteScalar()
-            cmd.Connection.Close()
+            Try
+                result = cmd.ExecuteScalar()
+            Finally
+                cmd.Connection.Close()
+            End Try
 
             Return result
 
