@@ -42,23 +42,26 @@ Public Class SelectFolder
 
         cn.Open()
 
-        folderTreeView.BeginUpdate()
-        Dim nodeCategory As Object = New TreeNode
+        Try
+            folderTreeView.BeginUpdate()
+            Dim nodeCategory As Object = New TreeNode
 
-        ' add library root node
-        With nodeCategory
-            .ImageIndex = 2
-            .SelectedImageIndex = 2
-            .Text = "Video Library"
-            .Tag = 0
-        End With
-        folderTreeView.Nodes.Add(nodeCategory)
-        AddSubFolder(nodeCategory, 0, cn)
-        folderTreeView.Nodes(0).Expand()
-        folderTreeView.EndUpdate()
+            ' add library root node
+            With nodeCategory
+                .ImageIndex = 2
+                .SelectedImageIndex = 2
+                .Text = "Video Library"
+                .Tag = 0
+            End With
+            folderTreeView.Nodes.Add(nodeCategory)
+            AddSubFolder(nodeCategory, 0, cn)
+            folderTreeView.Nodes(0).Expand()
+            folderTreeView.EndUpdate()
 
-        cn.Close()
-        cn.Dispose()
+        Finally
+            cn.Close()
+            cn.Dispose()
+        End Try
 
     End Sub
 
@@ -125,7 +128,7 @@ Public Class SelectFolder
         Dim newFolderID As Integer
 
         ' check if a folder is selected
-        If Me.folderTreeView.SelectedNode.ImageIndex = "1" Then
+        If Not Me.folderTreeView.SelectedNode Is Nothing AndAlso Me.folderTreeView.SelectedNode.ImageIndex = "1" Then
 
             'set folder selected
 
