@@ -126,6 +126,15 @@ Public Class AccessManager
   End Function
 
   ''' <summary>
+  ''' Encodes backslashes, parentheses, asterisks and NUL so a value can be placed inside an LDAP
+  ''' search filter.
+  ''' </summary>
+  Private Shared Function EscapeFilterValue(ByVal value As String) As String
+    If value Is Nothing Then Return value
+    Return value.Replace("\", "\5c").Replace("(", "\28").Replace(")", "\29").Replace("*", "\2a").Replace(ChrW(0), "\00")
+  End Function
+
+  ''' <summary>
   ''' Current version used  parent entry that has member parameter, this version recursively collects the parent groups 
   ''' </summary>
   ''' <returns></returns>
@@ -144,7 +153,7 @@ Public Class AccessManager
       defaultDirectoryEntry.Password = password
       ' (member=dn) matches the groups that list dn as a member, that is, its direct parents. Each
       ' parent found is then searched in turn.
-      defaultDirectorySearcher.Filter = ("(member=" + (dn + ")"))
+      defaultDirectorySearcher.Filter = ("(member=" + (EscapeFilterValue(dn) + ")"))
       ' Setting a PageSize turns on paged results, so groups beyond the server's per-query size
       ' limit are still returned.
       defaultDirectorySearcher.PageSize = 900
@@ -214,7 +223,7 @@ Public Class AccessManager
       defaultDirectoryEntry.AuthenticationType = AuthenticationTypes.None
       defaultDirectoryEntry.Username = Username
       defaultDirectoryEntry.Password = Password
-      defaultDirectorySearcher.Filter = "(&(" & groupFilterString & ")(distinguishedName=" & dn & "))"
+      defaultDirectorySearcher.Filter = "(&(" & groupFilterString & ")(distinguishedName=" & EscapeFilterValue(dn) & "))"
       searchResults = defaultDirectorySearcher.FindAll()
       For Each searchResult In searchResults
         If searchResult.Properties.Contains(mappedInfo.Member) Then
@@ -293,7 +302,7 @@ Public Class AccessManager
       defaultDirectoryEntry.AuthenticationType = System.DirectoryServices.AuthenticationTypes.None
       defaultDirectoryEntry.Username = username
       defaultDirectoryEntry.Password = password
-      defaultDirectorySearcher.Filter = "(&(" & groupFilterString & ")(distinguishedName=" & dn & "))"
+      defaultDirectorySearcher.Filter = "(&(" & groupFilterString & ")(distinguishedName=" & EscapeFilterValue(dn) & "))"
       ' Only whether an entry matches matters, so attribute values are not fetched.
       defaultDirectorySearcher.PropertyNamesOnly = True
       searchResults = defaultDirectorySearcher.FindAll()
@@ -500,7 +509,7 @@ Public Class AccessManager
     Try
       ' Only Categories and a four-column Videos table are reloaded, so the other tables stay
       ' empty after Clear. Videos come only from categories whose ParentID is sourceCategoryId.
-      ' Errors are logged, not rethrown.
+      ' Errors are logged and rethrown.
       globalDataset.Clear()
       sqlstr = "SELECT * FROM CV_Categories ORDER BY CategoryTitle"
       DatabaseUtil.FillData("Categories", sqlstr, globalDataset, dbConn)
@@ -509,6 +518,7 @@ Public Class AccessManager
       DatabaseUtil.FillData("Videos", sqlstr, globalDataset, dbConn)
     Catch ex As Exception
       Call Log.LoggerManager(Of AccessManagerLogger).RecordMessage(ex, Nothing, "{7723DCEB-01C5-407C-8E68-1837BC1EE111}")
+      Throw ex
     End Try
   End Sub
 
@@ -528,6 +538,9 @@ Public Class AccessManager
     Try
       Dim serverList As List(Of LdapHostInfo) = AccessManagerConfigurationManager.ReadLDAPHostsListFromXML()
       For Each ldapHost As LdapHostInfo In serverList
+        If searchResults IsNot Nothing Then searchResults.Dispose()
+        If defaultDirectorySearcher IsNot Nothing Then defaultDirectorySearcher.Dispose()
+        If defaultDirectoryEntry IsNot Nothing Then defaultDirectoryEntry.Dispose()
         defaultDirectoryEntry = New DirectoryEntry(ldapHost.Address)
         defaultDirectorySearcher = New DirectorySearcher(defaultDirectoryEntry)
         defaultDirectorySearcher.CacheResults = True
@@ -541,6 +554,7 @@ Public Class AccessManager
         defaultDirectoryEntry.Password = ldapHost.Password
         ' Replaces the searcher built a few lines up. The PropertiesToLoad entries added there are
         ' not carried over, so this searcher returns all attributes of each result.
+        defaultDirectorySearcher.Dispose()
         defaultDirectorySearcher = New DirectorySearcher(defaultDirectoryEntry)
         'cache the groups
         Call AmLog.DetailedLog("Caching groups")
@@ -585,6 +599,7 @@ Public Class AccessManager
           defaultDirectorySearcher.PageSize = 900
         End If
         Call AmLog.DetailedLog("Caching users")
+        searchResults.Dispose()
         searchResults = defaultDirectorySearcher.FindAll
         For Each rs As SearchResult In searchResults
           ' Users with no memberOf value are still added to the cache, with permission 0.
@@ -598,9 +613,9 @@ Public Class AccessManager
                 End Try
                 ' Doubles single quotes so a DN containing an apostrophe stays a valid string
                 ' literal in the DataTable.Select expression.
-                groupStr = groupStr.Replace("'", "''")
+                Dim escapedGroupStr As String = groupStr.Replace("'", "''")
                 Try
-                  For Each globalRow As DataRow In globalDataset.Tables("AccessGroupEntity").Select("DNIdentifier='" & groupStr & "'")
+                  For Each globalRow As DataRow In globalDataset.Tables("AccessGroupEntity").Select("DNIdentifier='" & escapedGroupStr & "'")
                     'find out the first group of the user
                     For Each accessGroupRow As DataRow In globalDataset.Tables("AccessGroup").Select("ID='" & globalRow("AccessGroupID") & "'")
                       ' Permissions are combined with a bitwise Or, so every matched access group
@@ -624,6 +639,8 @@ Public Class AccessManager
                 Dim parentIdx As Integer = cgCache.ParentList.BinarySearch(New LdapGroupInfo(groupStr, New ArrayList), ldapGroupComparer)
                 If parentIdx >= 0 Then
                   parentgl = cgCache.ParentList(parentIdx).ChildList
+                Else
+                  parentgl = New ArrayList
                 End If
                 Dim curgroup As String = Nothing
                 Try
@@ -646,6 +663,8 @@ Public Class AccessManager
                   Dim childIdx As Integer = cgCache.ChildList.BinarySearch(New LdapGroupInfo(groupStr, New ArrayList), ldapGroupComparer)
                   If childIdx >= 0 Then
                     childGl = cgCache.ChildList(childIdx).ChildList
+                  Else
+                    childGl = New ArrayList
                   End If
                   For Each curgroup In childGl
                     curgroup = curgroup.Replace("'", "''")
@@ -1037,7 +1056,7 @@ Public Class AccessManager
       ' Table and key names come only from the literals in this method, never from a caller. Type
       ' 2 and any other value keep the defaults set here.
       Dim chaptertablename As String = "CV_VideoChapters"
-      Dim tablePrimaryKey As String = "ID"
+      Dim tablePrimaryKey As String = "VideoID"
       Select Case objectTypeID
         Case 1
           chaptertablename = "CV_VideoChapters"
