@@ -62,7 +62,7 @@ Public Class AccessManagerConfigurationManager
         Dim ldapHostTable As DataTable = CreateLdapHostTableIfNotExists()
 
         For Each dataRow As DataRow In ldapHostTable.Rows
-            If String.Compare(CStr(dataRow.Item("LDAPHostAddress")), oldHostInfo.Address, True) = 0 AndAlso String.Compare(CStr(dataRow.Item("Username")), oldHostInfo.UserName, True) = 0 AndAlso String.Compare(SimpleCrypt(CStr(dataRow.Item("Password"))), oldHostInfo.Password, True) = 0 Then
+            If String.Compare(CStr(dataRow.Item("LDAPHostAddress")), oldHostInfo.Address, True) = 0 AndAlso String.Compare(CStr(dataRow.Item("Username")), oldHostInfo.UserName, True) = 0 AndAlso String.Compare(SimpleCrypt(CStr(dataRow.Item("Password"))), oldHostInfo.Password, False) = 0 Then
                 dataRow.Item("LDAPHostAddress") = hostInfo.Address
                 dataRow.Item("Username") = hostInfo.UserName
                 dataRow.Item("Password") = SimpleCrypt(hostInfo.Password)
@@ -85,11 +85,7 @@ Public Class AccessManagerConfigurationManager
         Dim ldapHostTable As DataTable = Nothing
         ds = New DataSet()
         If File.Exists(CvLibraryServerInfo.HostConfigurationFilePath) Then
-            Try
-                ds.ReadXml(CvLibraryServerInfo.HostConfigurationFilePath)
-            Catch
-                needToCreateTable = True
-            End Try
+            ds.ReadXml(CvLibraryServerInfo.HostConfigurationFilePath)
 
             If Not ds.Tables.Contains("LDAPHost") Then
                 needToCreateTable = True
@@ -124,10 +120,10 @@ Public Class AccessManagerConfigurationManager
             bytAsc = AscW(Mid(Text, intLoop, 1))
             If bytAsc < 128 Then
                 strAnswer = CStr(bytAsc + 128)
-            ElseIf bytAsc > 128 Then
-                strAnswer = CStr(bytAsc - 128)
+            Else
+                strAnswer = CStr(bytAsc Xor 128)
             End If
-            Mid(Text, intLoop, 1) = Chr(CInt(strAnswer))
+            Mid(Text, intLoop, 1) = ChrW(CInt(strAnswer))
         Next
 
         Return Text

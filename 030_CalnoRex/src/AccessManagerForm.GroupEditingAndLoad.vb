@@ -404,7 +404,12 @@ Partial Public Class AccessManagerForm
         End If
 
         'LDAP Tab
-        InitialiseHostInfo()
+        Try
+            InitialiseHostInfo()
+        Catch ex As Exception
+            MsgBox("Access Manager could not read the LDAP host list" & vbCrLf & vbCrLf & ex.Message, MsgBoxStyle.Critical, Me.Text)
+            LoggerManager(Of AccessManagerLogger).RecordMessage(ex, Nothing, "{9E6B8E6B-A93A-4727-BBA4-4311CF9D4499}")
+        End Try
 
         RefreshCategoriesTree()
 

@@ -137,7 +137,13 @@ Partial Public Class AccessManagerForm
             newLdapHostInfo.UserName = userNameTextBox.Text.Trim
             newLdapHostInfo.Password = passwordTextBox.Text.Trim
 
-            AccessManagerConfigurationManager.AddLdapHostToXml(newLdapHostInfo)
+            Try
+                AccessManagerConfigurationManager.AddLdapHostToXml(newLdapHostInfo)
+            Catch ex As Exception
+                MsgBox("Access Manager encountered an error " + vbCrLf + vbCrLf + ex.Message, MsgBoxStyle.Critical, Me.Text)
+                Log.LoggerManager(Of AccessManagerLogger).RecordMessage(ex, Nothing, "{5B0E2F4C-8D7A-4E19-9C3B-2A6F1D8E4C70}")
+                Exit Sub
+            End Try
 
             RemoveHost_Click(RemoveHostButton, e)
             HostComboBox.SelectedIndex = HostComboBox.Items.Count - 1
@@ -273,7 +279,13 @@ Partial Public Class AccessManagerForm
             newLdapHostInfo.UserName = userNameTextBox.Text.Trim
             newLdapHostInfo.Password = passwordTextBox.Text.Trim
 
-            AccessManagerConfigurationManager.UpdateLdapHostFromXml(oldLdapHostInfo, newLdapHostInfo)
+            Try
+                AccessManagerConfigurationManager.UpdateLdapHostFromXml(oldLdapHostInfo, newLdapHostInfo)
+            Catch ex As Exception
+                MsgBox("Access Manager encountered an error " + vbCrLf + vbCrLf + ex.Message, MsgBoxStyle.Critical, Me.Text)
+                Log.LoggerManager(Of AccessManagerLogger).RecordMessage(ex, Nothing, "{A3C7D91E-6F24-4B58-B0E2-7D1C5F9A3E86}")
+                Exit Sub
+            End Try
 
             HostComboBox.DropDownStyle = ComboBoxStyle.DropDownList
             AddHostButton.Enabled = True
