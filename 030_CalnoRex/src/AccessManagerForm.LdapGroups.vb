@@ -256,10 +256,19 @@ Partial Public Class AccessManagerForm
             RemoveHostButton.Enabled = True
             refreshButton.Enabled = True
 
-            ProgressBar1.Value = 100
+            ProgressBar1.Value = ProgressBar1.Maximum
+
+        Catch taex As Threading.ThreadAbortException
+            ' The form is closing, as in the host loop.
 
         Catch ex As Exception
             Trace.WriteLine(ex.Message)
+            MsgBox("Access Manager was unable to retrieve a list of LDAP groups" & vbCrLf & vbCrLf & ex.Message, MsgBoxStyle.Critical, Text)
+            HostComboBox.Enabled = True
+            AddHostButton.Enabled = True
+            EditHostButton.Enabled = True
+            RemoveHostButton.Enabled = True
+            refreshButton.Enabled = True
         End Try
 
     End Sub 'GetLDAPGroups
@@ -278,7 +287,7 @@ Partial Public Class AccessManagerForm
     ''' message and returns False, so the member is left out of the tree.
     ''' </summary>
     Private Function IsGroup(ByVal dn As String, ByVal ldapAddress As String, ByVal username As String, ByVal password As String) As Boolean
-        Dim oResultsCollection As SearchResultCollection
+        Dim oResultsCollection As SearchResultCollection = Nothing
         Dim oDirectory As New DirectoryEntry(ldapAddress)
         Dim mySearcher As New DirectorySearcher(oDirectory)
 
@@ -312,6 +321,10 @@ Partial Public Class AccessManagerForm
         Catch ex As Exception
             MsgBox("Access Manager encountered an error accessing the LDAP server" & vbCrLf & vbCrLf & ex.Message, MsgBoxStyle.Critical, Text)
             FenviNor.Log.LoggerManager(Of AccessManagerLogger).RecordMessage(ex, Nothing, "{012EB976-AE2C-44DD-A54A-CEA626BEEFBE}")
+        Finally
+            If oResultsCollection IsNot Nothing Then oResultsCollection.Dispose()
+            mySearcher.Dispose()
+            oDirectory.Dispose()
         End Try
 
         Return False
@@ -323,7 +336,7 @@ Partial Public Class AccessManagerForm
     ''' fails.
     ''' </summary>
     Private Function GetGroupCommonName(ByVal dn As String, ByVal ldapAddress As String, ByVal username As String, ByVal password As String) As String
-        Dim oResultsCollection As SearchResultCollection
+        Dim oResultsCollection As SearchResultCollection = Nothing
         Dim oDirectory As New DirectoryEntry(ldapAddress)
         Dim mySearcher As New DirectorySearcher(oDirectory)
 
@@ -353,6 +366,10 @@ Partial Public Class AccessManagerForm
             MsgBox("Access Manager encountered an error accessing the LDAP server" & vbCrLf & vbCrLf & ex.Message, MsgBoxStyle.Critical, Text)
             FenviNor.Log.LoggerManager(Of AccessManagerLogger).RecordMessage(ex, Nothing, "{3FA0603F-AACE-49BF-85A0-1B7AF6F60563}")
             Return Nothing
+        Finally
+            If oResultsCollection IsNot Nothing Then oResultsCollection.Dispose()
+            mySearcher.Dispose()
+            oDirectory.Dispose()
         End Try
     End Function
 
@@ -361,7 +378,7 @@ Partial Public Class AccessManagerForm
     ''' each, and returns rootNode. Returns Nothing if a search fails.
     ''' </summary>
     Private Function AddChildrenGroups(ByVal dn As String, ByVal rootNode As TreeNode, ByVal existingGroups2 As ArrayList, ByVal ldapAddress As String, ByVal username As String, ByVal password As String) As TreeNode
-        Dim oResultsCollection As SearchResultCollection
+        Dim oResultsCollection As SearchResultCollection = Nothing
         Dim oDirectory As New DirectoryEntry(ldapAddress)
 
         ' filters out the CN entry addresses (LDAP limitation)
@@ -378,7 +395,7 @@ Partial Public Class AccessManagerForm
             mySearcher.Filter = "(&(" + groupFilter + ")(" + cn_mapped + "=" + EscapeLdapFilterValue(dn) + "))"
 
             'create a searchdirectory item
-            mySearcher.PropertiesToLoad.Add("member")
+            mySearcher.PropertiesToLoad.Add(member_mapped)
             oResultsCollection = mySearcher.FindAll()
 
             If oResultsCollection.Count > 0 Then
@@ -390,10 +407,14 @@ Partial Public Class AccessManagerForm
                             Dim tmpNode As New LDAPGroupNode()
 
                             If IsGroup(member.ToString(), ldapAddress, username, password) Then
-                                tmpNode.Text = GetGroupCommonName(convertDNtoCN(member.ToString()), ldapAddress, username, password)
+                                tmpNode.Text = GetGroupCommonName(member.ToString(), ldapAddress, username, password)
                                 tmpNode.setCommonName(tmpNode.Text)
-                                tmpNode.setDN(convertDNtoCN(member.ToString()))
+                                tmpNode.setDN(member.ToString())
 
+                                ' A group already met in this host's tree is shown but not expanded again.
+                                If existingGroups2.Contains(member.ToString()) Then
+                                    rootNode.Nodes.Add(tmpNode)
+                                Else
                                 existingGroups2.Add(member.ToString())
 
                                 ' recursion
@@ -403,6 +424,7 @@ Partial Public Class AccessManagerForm
                                                                                     ldapAddress,
                                                                                     username,
                                                                                     password))
+                                End If
 
                             End If
                         Next
@@ -414,6 +436,10 @@ Partial Public Class AccessManagerForm
             MsgBox("Access Manager encountered an error accessing the LDAP server" & vbCrLf & vbCrLf & ex.Message, MsgBoxStyle.Critical, Text)
             FenviNor.Log.LoggerManager(Of AccessManagerLogger).RecordMessage(ex, Nothing, "{7E67C048-407B-4F14-9CF3-681CA097F6B7}")
             Return Nothing
+        Finally
+            If oResultsCollection IsNot Nothing Then oResultsCollection.Dispose()
+            mySearcher.Dispose()
+            oDirectory.Dispose()
         End Try
 
     End Function
