@@ -284,6 +284,7 @@ Partial Public Class AccessManagerForm
                         e.Node.Remove()
                         pn.Nodes.Insert(tv.Index, e.Node)
                         e.Node.TreeView.SelectedNode = e.Node
+                        Exit For
                     End If
                 Next
             Catch ex As Exception
@@ -422,6 +423,7 @@ Partial Public Class AccessManagerForm
             refreshButton.Enabled = False
         End If
         Try
+            If registryKey IsNot Nothing Then registryKey.Close()
             registryKey = Registry.LocalMachine.OpenSubKey("Software\Elvaria\ElvaRia Library", True)
             ' A missing LDAPEnabled value compares equal to "" and so counts as disabled, the same
             ' as "0".
@@ -440,10 +442,11 @@ Partial Public Class AccessManagerForm
             LoggerManager(Of AccessManagerLogger).RecordMessage(ex, Nothing, "{626B9217-B9BF-4C52-8707-98FC266B371D}")
         End Try
 
-        If CvLibraryServerInfo.IsLibraryServer AndAlso Not (registryKey.GetValue("LDAPToolsEnabled") = "1") Then
+        If CvLibraryServerInfo.IsLibraryServer AndAlso (registryKey Is Nothing OrElse Not (registryKey.GetValue("LDAPToolsEnabled") = "1")) Then
             Me.tabControl.TabPages.RemoveAt(4)
             Me.tabControl.SelectedIndex = 0
         End If
+        If registryKey IsNot Nothing Then registryKey.Close()
         ' Six items are relabelled by index, so ratingListView needs at least six items and each
         ' image list at least six icons. The leading spaces are trimmed off again before the
         ' permission lookup.
@@ -567,11 +570,12 @@ Partial Public Class AccessManagerForm
             LoggerManager(Of AccessManagerLogger).RecordMessage(ex, Nothing, "{35DF5288-D519-422F-9464-86CB09CB11CD}")
         End Try
 
-        If registryKey.GetValue("LDAP_Profile") Is Nothing Then
+        If registryKey Is Nothing OrElse registryKey.GetValue("LDAP_Profile") Is Nothing Then
             currentProfileUsedLabel.Text = "Active Directory"
         ElseIf (registryKey.GetValue("LDAP_Profile").Equals("")) Then
             currentProfileUsedLabel.Text = "Active Directory"
         End If
+        If registryKey IsNot Nothing Then registryKey.Close()
 
         mappingDataset = New DataSet("Mappings")
         ' The file is read again here, so it must exist. AccessManagerForm_Load writes the default file before
