@@ -145,8 +145,8 @@ Partial Public Class AccessManagerForm
     ''' <returns>list of distinguished names that contain the user(dn)</returns>
     Private Function GetParentList(ByVal dn As String, ByVal al As ArrayList, ByVal ldapAddress As String, ByVal username As String, ByVal password As String) As ArrayList
         Try
-            Dim rootObj As New DirectoryEntry(ldapAddress)
-            Dim groupSearch As DirectorySearcher = New DirectorySearcher(rootObj)
+            Using rootObj As New DirectoryEntry(ldapAddress)
+            Using groupSearch As DirectorySearcher = New DirectorySearcher(rootObj)
             ' These are set before FindAll, where the bind happens, so the search runs with these
             ' credentials.
             rootObj.AuthenticationType = AuthenticationTypes.None
@@ -155,9 +155,10 @@ Partial Public Class AccessManagerForm
             ' The DN is escaped because DNs can hold parentheses, asterisks or backslashes that
             ' would otherwise change the filter.
             groupSearch.Filter = "(member=" & EscapeLdapFilterValue(dn) & ")"
-            Dim groupResults As SearchResultCollection = groupSearch.FindAll
+            Using groupResults As SearchResultCollection = groupSearch.FindAll
 
             For Each groupEntry As SearchResult In groupResults
+                If al.Contains(groupEntry.Properties("distinguishedName")(0)) Then Continue For
                 al.Add(groupEntry.Properties("distinguishedName")(0))
 
                 ' This recurses on each group found, so the list also collects nested membership.
@@ -166,14 +167,18 @@ Partial Public Class AccessManagerForm
 
             Next
 
+            End Using
+            End Using
+            End Using
+
             Return al
 
         Catch ex As Exception
             MsgBox("Access Manager was unable to update the database " & vbCrLf & vbCrLf & ex.Message & ex.StackTrace, MsgBoxStyle.Critical + MsgBoxStyle.OkOnly, Me.Text)
             Log.LoggerManager(Of AccessManagerLogger).RecordMessage(ex, Nothing, "{A4151C14-0236-4BD1-96CB-9089ED374BDE}")
-            ' This returns a new empty list rather than al. A failure in a nested call therefore
-            ' replaces everything the caller had gathered so far.
-            Return New ArrayList
+            ' This returns al, so a failure in a nested call keeps everything the caller had
+            ' gathered so far.
+            Return al
         End Try
     End Function
 
@@ -652,12 +657,15 @@ Partial Public Class AccessManagerForm
 
             elvariaCategoriesView.BeginUpdate()
             Dim libraryServiceNode As New CategoryNode(0, rootTitle, permissionValue)
+            Try
             libraryServiceNode.ImageIndex = 4
             libraryServiceNode.SelectedImageIndex = 4
             ' Nodes are added through Invoke so the change runs on the thread that owns the tree.
             Invoke(New addNodeDelegate(AddressOf AddNodeToNodes), elvariaCategoriesView.Nodes, libraryServiceNode)
             Dim tempCategoryNode As CategoryNode = AddCategoryNodes(0, libraryServiceNode, globalDataset)
-            elvariaCategoriesView.EndUpdate()
+            Finally
+                elvariaCategoriesView.EndUpdate()
+            End Try
 
             libraryServiceNode.Expand()
 
