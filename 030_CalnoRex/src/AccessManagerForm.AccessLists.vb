@@ -211,6 +211,7 @@ Partial Public Class AccessManagerForm
     Private Sub AccessAllowedListView_DragDrop(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles accessAllowedListView.DragDrop
         Me.Cursor = Cursors.WaitCursor
 
+        Try
         If TypeOf elvariaCategoriesView.SelectedNode Is CategoryNode Then
             'Update the category permission values
             Dim selectedCategory As CategoryNode = elvariaCategoriesView.SelectedNode
@@ -267,8 +268,8 @@ Partial Public Class AccessManagerForm
                 ' OpenSubKey returns Nothing when the key is missing, and writing under
                 ' LocalMachine needs write rights to that key. Either failure is only logged here,
                 ' after the database already holds the new value.
+                Dim regkey As Microsoft.Win32.RegistryKey = Nothing
                 Try
-                    Dim regkey As Microsoft.Win32.RegistryKey
                     Dim value As String
 
                     regkey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("Software\Elvaria\ElvaRia Library", True)
@@ -278,6 +279,8 @@ Partial Public Class AccessManagerForm
                     regkey.SetValue("LDAP_RootPermissionValue", value)
                 Catch ex As Exception
                     Log.LoggerManager(Of AccessManagerLogger).RecordMessage(ex, Nothing, "{9DECE372-2240-44E3-AE05-9C10737B7709}")
+                Finally
+                    If regkey IsNot Nothing Then regkey.Close()
                 End Try
             End If
         ElseIf TypeOf elvariaCategoriesView.SelectedNode Is LibraryObjectNode Then
@@ -378,10 +381,10 @@ Partial Public Class AccessManagerForm
                         End Try
                     End With
                 End Using
+                selectedChapter.PermissionValue = accessValue + selectedChapter.PermissionValue
             Catch ex As Exception
                 System.Diagnostics.Trace.WriteLine(ex.Message + ex.StackTrace)
             End Try
-            selectedChapter.PermissionValue = accessValue + selectedChapter.PermissionValue
 
         ElseIf TypeOf elvariaCategoriesView.SelectedNode Is LibraryObjectResourceNode Then
             Dim selectedResource As LibraryObjectResourceNode = elvariaCategoriesView.SelectedNode
@@ -413,6 +416,10 @@ Partial Public Class AccessManagerForm
 
             selectedResource.PermissionValue = accessValue + CInt(selectedResource.PermissionValue)
         End If
+        Catch ex As Exception
+            MsgBox("Access Manager was unable to update the database " + vbNewLine + vbNewLine + ex.Message, MsgBoxStyle.Critical, Me.Text)
+            Log.LoggerManager(Of AccessManagerLogger).RecordMessage(ex, Nothing, "{C9291DA0-AC0E-4AD2-83A0-3426DA0D8E35}")
+        End Try
 
         Try
             ' The tree is rebuilt after every drop, whichever node type was changed.
