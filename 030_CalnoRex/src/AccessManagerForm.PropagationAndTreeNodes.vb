@@ -58,9 +58,10 @@ Partial Public Class AccessManagerForm
                     cmd.ExecuteNonQuery()
             End Using
         Catch ex As Exception
-            ' The exception is written to Trace and swallowed, so the caller carries on with no
-            ' sign that the update failed.
+            ' The exception is written to Trace and passed on, so the caller learns that the
+            ' update failed.
             Trace.WriteLine(ex.Message + ex.StackTrace)
+            Throw
         End Try
     End Sub
 
@@ -206,7 +207,7 @@ Partial Public Class AccessManagerForm
         End Select
 
         ' Both statements share one Try with no transaction. If the chapter update throws, the
-        ' video update is skipped, nothing is undone, and the caller is not told.
+        ' video update is skipped, nothing is undone, and the exception is passed on to the caller.
         Try
 
 
@@ -242,6 +243,7 @@ Partial Public Class AccessManagerForm
             End Using
         Catch ex As Exception
             Trace.WriteLine(ex.Message + ex.StackTrace)
+            Throw
         End Try
 
     End Sub
@@ -302,6 +304,7 @@ Partial Public Class AccessManagerForm
             End Using
         Catch ex As Exception
             Trace.WriteLine(ex.Message + ex.StackTrace)
+            Throw
         End Try
     End Sub
 
