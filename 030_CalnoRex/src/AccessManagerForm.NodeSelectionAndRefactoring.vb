@@ -50,10 +50,9 @@ Partial Public Class AccessManagerForm
         Private Sub SelectLibraryObjectChapterNodes(ByVal currentNode As LibraryObjectPermissionNode, ByVal selectedNodeList As ArrayList)
             If (TypeOf currentNode Is LibraryObjectChapterNode) Then
                 Dim category As LibraryObjectChapterNode = DirectCast(currentNode, LibraryObjectChapterNode)
-                ' BinarySearch needs the list sorted by chapterComparer, and only a hit at index 0
-                ' counts; a hit at any other index is treated as no match. Once a node matches,
-                ' its children are not searched.
-                If selectedNodeList.BinarySearch(category, New chapterComparer()) = 0 Then
+                ' Any entry that chapterComparer rates equal counts as a match, whatever its
+                ' position in the list. Once a node matches, its children are not searched.
+                If ListHasComparerMatch(selectedNodeList, category, New chapterComparer()) Then
                     elvariaCategoriesView.SelectedNode = currentNode
                     elvariaCategoriesView.SelectedNode.EnsureVisible()
                 Else
@@ -116,9 +115,9 @@ Partial Public Class AccessManagerForm
         Private Sub SelectLibraryObjectResourceNodes(ByVal currentNode As LibraryObjectPermissionNode, ByVal selectedNodeList As ArrayList)
             If (TypeOf currentNode Is LibraryObjectResourceNode) Then
                 Dim category As LibraryObjectResourceNode = DirectCast(currentNode, LibraryObjectResourceNode)
-                ' Same rule as for chapters: the list must be sorted by resourceComparer, and only
-                ' a hit at index 0 selects the node.
-                If selectedNodeList.BinarySearch(category, New resourceComparer()) = 0 Then
+                ' Same rule as for chapters: any entry that resourceComparer rates equal selects
+                ' the node.
+                If ListHasComparerMatch(selectedNodeList, category, New resourceComparer()) Then
                     elvariaCategoriesView.SelectedNode = currentNode
                     elvariaCategoriesView.SelectedNode.EnsureVisible()
                 Else
@@ -136,10 +135,9 @@ Partial Public Class AccessManagerForm
         Private Sub ExpandLibraryObjectResourceNodes(ByVal currentNode As LibraryObjectPermissionNode, ByVal expandedNodeList As ArrayList)
             If (TypeOf currentNode Is LibraryObjectResourceNode) Then
                 Dim category As LibraryObjectResourceNode = DirectCast(currentNode, LibraryObjectResourceNode)
-                ' Only a hit at index 0 expands the node, and the list must be sorted by
-                ' resourceComparer for BinarySearch to work. Children are still visited after a
-                ' match.
-                If expandedNodeList.BinarySearch(category, New resourceComparer()) = 0 Then
+                ' Any entry that resourceComparer rates equal expands the node. Children are still
+                ' visited after a match.
+                If ListHasComparerMatch(expandedNodeList, category, New resourceComparer()) Then
                     currentNode.Expand()
                 End If
                 For Each childNode As LibraryObjectPermissionNode In currentNode.Nodes
@@ -178,6 +176,15 @@ Partial Public Class AccessManagerForm
             Return expandedNodeList
         End Function
 
+        Private Function ListHasComparerMatch(ByVal list As ArrayList, ByVal value As Object, ByVal comparer As System.Collections.IComparer) As Boolean
+            For Each item As Object In list
+                If comparer.Compare(item, value) = 0 Then
+                    Return True
+                End If
+            Next
+            Return False
+        End Function
+
 #End Region
 
 #End Region
@@ -207,8 +214,8 @@ Partial Public Class AccessManagerForm
                 dbConn.Fill(globalDataset, "LessonCategories", "SELECT * FROM CV_LessonCategories ORDER BY CategoryTitle")
                 dbConn.Fill(globalDataset, "Ratings", "SELECT * FROM CV_AccessRatings")
             Catch ex As System.Exception
-                ' Load errors are only logged here. No message is shown, unlike the update
-                ' methods.
+                ' Load errors are shown and logged here, like the update methods.
+                MsgBox("Access Manager was unable to load the database " & vbCrLf & vbCrLf & ex.Message, MsgBoxStyle.Critical, Text)
                 Log.LoggerManager(Of AccessManagerLogger).RecordMessage(ex, Nothing, "{CA04B58B-F7B9-460C-86F9-7F94EE5231EE}")
             End Try
         End Sub
@@ -290,7 +297,7 @@ Partial Public Class AccessManagerForm
         Private Sub RefactorAccessValues_DEPRACATED(ByVal startingValue As Integer)
             'refactors the access values in the access values and categories table
             Try
-                For Each accessGroupRow As DataRow In globalDataset.Tables("AccessGroup").Select("AccessValue>'" & startingValue & "'")
+                For Each accessGroupRow As DataRow In globalDataset.Tables("AccessGroup").Select("AccessValue>'" & startingValue & "'", "AccessValue ASC")
 
                     For Each categoryRow As DataRow In globalDataset.Tables("Categories").Rows
                         ' Subtracting v/2 is only right when bit v/2 is already clear in the
