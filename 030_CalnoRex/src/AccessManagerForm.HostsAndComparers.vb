@@ -382,6 +382,7 @@ Partial Public Class AccessManagerForm
                 regkey.SetValue("LDAPEnabled", "1")
                 LDAPEnableBtn.Text = "Disable Access Manager"
             End If
+            regkey.Close()
 
         Catch ex As Exception
             Log.LoggerManager(Of AccessManagerLogger).RecordMessage(ex, Nothing, "{824953EC-CB96-4597-AC7C-9DC58610AC06}")
@@ -403,6 +404,7 @@ Partial Public Class AccessManagerForm
                 ' A failed registry write is only logged. The label and profile variables are
                 ' still updated after it.
                 regkey.SetValue("LDAP_Profile", "Active Directory")
+                regkey.Close()
 
             Catch ex As Exception
                 Log.LoggerManager(Of AccessManagerLogger).RecordMessage(ex, Nothing, "{D6D14109-3724-4C64-87EA-398C2946ED26}")
@@ -425,6 +427,7 @@ Partial Public Class AccessManagerForm
                 regkey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("Software\Elvaria\ElvaRia Library", True)
 
                 regkey.SetValue("LDAP_Profile", "eDirectory")
+                regkey.Close()
 
 
             Catch ex As Exception
@@ -517,6 +520,8 @@ Partial Public Class AccessManagerForm
             dbDataReader.Close()
             dbConnection.Close()
         Catch ex As Exception
+            If dbDataReader IsNot Nothing Then dbDataReader.Close()
+            dbConnection.Close()
             currentAccessValue = -1
         End Try
 
@@ -551,8 +556,7 @@ Friend Class chapterComparer
     Implements System.Collections.IComparer
 
     ''' <summary>
-    ''' Orders by ChapterID alone. Zero is returned only when ParentVideoID matches too, so equal
-    ''' chapter IDs from different videos return -1 in both directions.
+    ''' Orders by ChapterID, then by ParentVideoID. Zero is returned only when both match.
     ''' </summary>
     Public Function Compare(ByVal x As Object, ByVal y As Object) As Integer Implements System.Collections.IComparer.Compare
 
@@ -561,6 +565,8 @@ Friend Class chapterComparer
                 Return 1
             ElseIf CType(x, LibraryObjectChapterNode).ChapterID = CType(y, LibraryObjectChapterNode).ChapterID And CType(x, LibraryObjectChapterNode).ParentVideoID = CType(y, LibraryObjectChapterNode).ParentVideoID Then
                 Return 0
+            ElseIf CType(x, LibraryObjectChapterNode).ChapterID = CType(y, LibraryObjectChapterNode).ChapterID And CType(x, LibraryObjectChapterNode).ParentVideoID > CType(y, LibraryObjectChapterNode).ParentVideoID Then
+                Return 1
             End If
             Return -1
         Catch ex As Exception
@@ -573,8 +579,7 @@ End Class
 Friend Class resourceComparer
     Implements System.Collections.IComparer
     ''' <summary>
-    ''' Orders by ResourceID alone. Zero is returned only when ParentVideoID matches too; equal IDs
-    ''' from different videos return -1.
+    ''' Orders by ResourceID, then by ParentVideoID. Zero is returned only when both match.
     ''' </summary>
     Public Function Compare(ByVal x As Object, ByVal y As Object) As Integer Implements System.Collections.IComparer.Compare
         Try
@@ -582,6 +587,8 @@ Friend Class resourceComparer
                 Return 1
             ElseIf CType(x, LibraryObjectResourceNode).ResourceID = CType(y, LibraryObjectResourceNode).ResourceID And CType(x, LibraryObjectResourceNode).ParentVideoID = CType(y, LibraryObjectResourceNode).ParentVideoID Then
                 Return 0
+            ElseIf CType(x, LibraryObjectResourceNode).ResourceID = CType(y, LibraryObjectResourceNode).ResourceID And CType(x, LibraryObjectResourceNode).ParentVideoID > CType(y, LibraryObjectResourceNode).ParentVideoID Then
+                Return 1
             End If
             Return -1
         Catch ex As Exception
