@@ -17,7 +17,7 @@ Public Class CvServiceStopper
         ' An unknown service name or denied access is caught here, so the result is then
         ' False.
         Try
-            Dim oService As ServiceController = New ServiceController(strServiceName)
+            Using oService As ServiceController = New ServiceController(strServiceName)
 
             Dim oServStatus As ServiceControllerStatus
             oServStatus = oService.Status
@@ -25,6 +25,7 @@ Public Class CvServiceStopper
                 Case ServiceControllerStatus.Running
                     blnReturn = True
             End Select
+            End Using
 
         Catch ex As Exception
 
@@ -39,7 +40,7 @@ Public Class CvServiceStopper
     ''' <remarks>When the service is running, calling IsServiceRunning(..) despite the result, it would not restart the service (which is good)</remarks>
     Public Shared Sub StartService(ByVal strServiceName As String)
         Try
-            Dim oService As ServiceController = New ServiceController(strServiceName)
+            Using oService As ServiceController = New ServiceController(strServiceName)
 
             Dim oServStatus As ServiceControllerStatus
             oServStatus = oService.Status
@@ -50,8 +51,10 @@ Public Class CvServiceStopper
                 Case ServiceControllerStatus.Stopped
                     oService.Start()
                 Case ServiceControllerStatus.StopPending
+                    oService.WaitForStatus(ServiceControllerStatus.Stopped, New TimeSpan(0, 0, 30))
                     oService.Start()
             End Select
+            End Using
 
         Catch ex As Exception
         End Try
