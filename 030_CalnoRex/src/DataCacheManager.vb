@@ -39,9 +39,13 @@ Class DataCacheManager
             Dim ldapHostInfos As List(Of LdapHostInfo) = AccessManagerConfigurationManager.ReadLDAPHostsListFromXML()
             For Each hostObject As LdapHostInfo In ldapHostInfos
 
-                ' There is no Try per host. An exception from one host ends the loop, later hosts
-                ' are skipped, and the partly filled collection is returned without the user sort.
-                CacheLdapHostInfo(mappedInfo, globalDataset, defaultProfile, groupFilterString, userFilterString, ldapGroupComparer, groupData, hostObject)
+                ' Each host has its own Try. An exception from one host is logged and the loop
+                ' moves on to the next host.
+                Try
+                    CacheLdapHostInfo(mappedInfo, globalDataset, defaultProfile, groupFilterString, userFilterString, ldapGroupComparer, groupData, hostObject)
+                Catch ex As Exception
+                    FenviNor.Log.LoggerManager(Of AccessManagerLogger).RecordMessage(ex, Nothing, "{D827AAFF-4C8A-4898-A3A5-71958E5D02DE}")
+                End Try
             Next
 
             ' sort user list
@@ -155,14 +159,14 @@ Class DataCacheManager
         End Try
 
         ' Doubling single quotes keeps the value a valid string literal in DataTable.Select
-        ' expressions. From here on group holds the quote-doubled form, which the lookups and log
-        ' lines below also use.
-        group = group.Replace("'", "''")
+        ' expressions. groupLiteral holds the quote-doubled form for those expressions, while
+        ' group keeps the stored DN for the list lookups and log lines below.
+        Dim groupLiteral As String = group.Replace("'", "''")
 
 
         Try
             ' 1) check if the current user is included in any of the access groups
-            For Each accessGroupEntityRow As DataRow In globalDataset.Tables("AccessGroupEntity").Select("DNIdentifier='" & group & "'")
+            For Each accessGroupEntityRow As DataRow In globalDataset.Tables("AccessGroupEntity").Select("DNIdentifier='" & groupLiteral & "'")
                 For Each accessGroupRow As DataRow In globalDataset.Tables("AccessGroup").Select("ID='" & accessGroupEntityRow("AccessGroupID") & "'")
                     ' Access values are combined with Or, so permissions only ever accumulate, and
                     ' matching the same access group twice changes nothing. For example, 1 Or 4
@@ -546,10 +550,10 @@ Class DataCacheManager
                     Using foundFldinBase As SearchResultCollection = objFldSearch.FindAll
                         userLst = New List(Of String)
                         For Each searchresult As SearchResult In foundFldinBase
-                            If Not searchresult.Properties("sAMAccountName") Is Nothing AndAlso Not searchresult.Properties("sAMAccountName")(0) Is Nothing Then
+                            If Not searchresult.Properties(mappedInfo.SAMAccountName) Is Nothing AndAlso Not searchresult.Properties(mappedInfo.SAMAccountName)(0) Is Nothing Then
                                 ' Lowercased and trimmed to match the userList keys built in
                                 ' CacheLdapUserInfo.
-                                userLst.Add(searchresult.Properties("sAMAccountName")(0).ToString.Trim.ToLower)
+                                userLst.Add(searchresult.Properties(mappedInfo.SAMAccountName)(0).ToString.Trim.ToLower)
                             End If
                         Next
                     End Using
@@ -616,7 +620,7 @@ Class DataCacheManager
                     searcher.CacheResults = True
                     Using src As SearchResultCollection = searcher.FindAll
                         For Each sr As SearchResult In src
-                            If Not al.Contains(dn) Then
+                            If Not al.Contains(sr.Properties("distinguishedName")(0)) Then
                                 ' The same ArrayList is shared through the whole recursion, so
                                 ' ancestors are appended depth first into one list.
                                 al.Add(sr.Properties("distinguishedName")(0))
@@ -672,7 +676,7 @@ Class DataCacheManager
                                     ' members are left out, and each member costs one extra
                                     ' directory search.
                                     If IsGroup(child, LdapAddress, Username, Password, groupFilterString) Then
-                                        If Not al.Contains(dn) Then
+                                        If Not al.Contains(child.ToString()) Then
                                             al.Add(child.ToString())
                                             al = GetChildrenList(child.ToString(), al, LdapAddress, Username, Password, IgnoreList, mappedInfo, groupFilterString)
                                         End If
