@@ -49,7 +49,7 @@ Friend Class DatabaseUtil
                 Dim obj As Object = cmd.ExecuteScalar()
                 ' When there is no result row, this returns the default of TRETURN, for
                 ' example 0 for Integer.
-                If obj Is Nothing Then
+                If obj Is Nothing OrElse obj Is DBNull.Value Then
                     Return Nothing
                 Else
                     Return CType(obj, TRETURN)
