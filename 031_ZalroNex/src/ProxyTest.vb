@@ -87,12 +87,11 @@ Public Class ProxyTest
                     ' Nothing and GetValue throws, which the catch below reports as a failed
                     ' auto-proxy test.
                     autoProxyAddressTextBox.Text = theRegistryStore.GetValue("autoProxyAddress", "")
-                    ' The script is evaluated for the text box address. That equals url only in
-                    ' Target URL mode.
-                    If (ZalroNexObject.GetAutoProxyAddress(destinationURLTextBox.Text, autoProxyAddressTextBox.Text) Is Nothing) Then
+                    ' The script is evaluated for the URL under test.
+                    If (ZalroNexObject.GetAutoProxyAddress(url, autoProxyAddressTextBox.Text) Is Nothing) Then
                         resultTextBox.Text &= "Auto proxy script did not return a proxy  (" & autoProxyAddressTextBox.Text & ") :" & Environment.NewLine
                     Else
-                        resultTextBox.Text &= "Using proxy : " & ZalroNexObject.GetAutoProxy(autoProxyAddressTextBox.Text, True).Address.ToString & " to connect to : " & destinationURLTextBox.Text & Environment.NewLine
+                        resultTextBox.Text &= "Using proxy : " & ZalroNexObject.GetAutoProxy(autoProxyAddressTextBox.Text, True).Address.ToString & " to connect to : " & url & Environment.NewLine
                     End If
                 Catch ex As Exception
                     resultTextBox.Text &= "Auto Proxy test failed :" & ex.Message & Environment.NewLine
@@ -355,6 +354,7 @@ Public Class ProxyTest
     Private Sub Button2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button2.Click
         Button2.Enabled = False
         Button1.Enabled = False
+        resultTextBox.Clear()
 
 
         Dim url As String
@@ -377,7 +377,7 @@ Public Class ProxyTest
         theResponse = Nothing
 
         Try
-            resultTextBox.Text = "Using proxy server to connect to " & url & Environment.NewLine
+            resultTextBox.Text &= "Using proxy server to connect to " & url & Environment.NewLine
             theHWR = CType(WebRequest.Create(url), HttpWebRequest)
             theHWR.Method = "GET"
             theHWR.Timeout = 30000
@@ -448,12 +448,15 @@ Public Class ProxyTest
             theRequest.GetRequestStream.Close()
 
             theResponse = theRequest.GetResponse()
-            ' A single Read may return fewer bytes than the body holds.
-            theResponse.GetResponseStream.Read(recData, 0, recData.Length)
-            ' With no Content-Length header, ContentLength is -1. A body longer than the buffer
-            ' also fails. In both cases GetString throws, and the generic handler shows the
-            ' message.
-            theResponseString = System.Text.Encoding.ASCII.GetString(recData, 0, CInt(theResponse.ContentLength))
+            ' Reads until the body ends or the buffer is full. Only the bytes read are decoded.
+            Dim responseStream As Stream = theResponse.GetResponseStream
+            Dim totalRead As Integer = 0
+            Dim bytesRead As Integer
+            Do
+                bytesRead = responseStream.Read(recData, totalRead, recData.Length - totalRead)
+                totalRead += bytesRead
+            Loop While bytesRead > 0 AndAlso totalRead < recData.Length
+            theResponseString = System.Text.Encoding.ASCII.GetString(recData, 0, totalRead)
             If (theResponseString = "OK") Then
                 resultTextBox.Text &= "Target URL was successfully contacted, returned Content-type: " & theResponse.ContentType & Environment.NewLine
             Else
