@@ -436,6 +436,7 @@ Public Class ProxyValidator
                     Dim rsp As HttpWebResponse = DirectCast(e.Response, HttpWebResponse)
 
                     statusCode = rsp.StatusCode
+                    rsp.Close()
                 End If
 
                 ' When an inner exception is present, its message is reported instead of the
