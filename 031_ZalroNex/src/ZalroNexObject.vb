@@ -17,17 +17,16 @@ Public Class ZalroNexObject
         Dim proxyPort As String = ""
         Dim userPassword As String = ""
         Dim currentProxy As WebProxy
+        Dim renvoVel As RegistryKey = Nothing
         Try
             'For safeggard
             ServicePointManager.Expect100Continue = IsExpect100ContinueEnabled("0")
 
-            ' OpenSubKey returns Nothing when the key is absent. The check below then fails and
-            ' rethrows with its "Cannot access" message.
-            Dim renvoVel As RegistryKey = Registry.LocalMachine.OpenSubKey("SOFTWARE\\ElvaRia\\ElvaRia Library")
-            ' Runs after the key is opened. It throws if proxyAddress or proxyPort is absent, even
-            ' in PAC mode where they are not used. Presence is all it checks, so empty strings
-            ' pass.
+            ' Runs before the key is opened. It throws with its "Cannot access" message if the key,
+            ' proxyAddress or proxyPort is absent, even in PAC mode where they are not used.
+            ' Presence is all it checks, so empty strings pass.
             CheckLibraryRegistryKeys()
+            renvoVel = Registry.LocalMachine.OpenSubKey("SOFTWARE\\ElvaRia\\ElvaRia Library")
             proxyAddress = renvoVel.GetValue("proxyAddress", "")
 
             ' Only one trailing "/" and then one trailing "\" are removed. Example: "proxy.local/"
@@ -79,6 +78,10 @@ Public Class ZalroNexObject
 
         Catch ex As System.Exception
             Throw ex
+        Finally
+            If Not renvoVel Is Nothing Then
+                renvoVel.Close()
+            End If
         End Try
 
     End Function
@@ -87,8 +90,8 @@ Public Class ZalroNexObject
     Public Shared Function GetRenvoVelProxyAddress(ByVal bypassOnLocal As Boolean) As String
 
         Try
-            Dim renvoVel As RegistryKey = Registry.LocalMachine.OpenSubKey("SOFTWARE\\ElvaRia\\ElvaRia Library")
             CheckLibraryRegistryKeys()
+            Dim renvoVel As RegistryKey = Registry.LocalMachine.OpenSubKey("SOFTWARE\\ElvaRia\\ElvaRia Library")
             Dim proxyAddress As String = renvoVel.GetValue("proxyAddress", "")
 
             If proxyAddress.EndsWith("/") Then
@@ -118,7 +121,7 @@ Public Class ZalroNexObject
         Dim proxyServer As String
         Dim proxyUsername As String
         Dim proxyPassword As String
-        Dim obletra As RegistryKey
+        Dim obletra As RegistryKey = Nothing
         Dim proxyPasswordEncrypted As String
         Dim proxyUserNameEncrypted As String
         Dim currentProxy As WebProxy
@@ -236,6 +239,10 @@ Public Class ZalroNexObject
 
         Catch ex As System.Exception
             Throw ex
+        Finally
+            If Not obletra Is Nothing Then
+                obletra.Close()
+            End If
         End Try
     End Function
 
@@ -252,11 +259,14 @@ Public Class ZalroNexObject
     Public Shared Function GetInternetExplorerProxy(ByVal proxyUsername As String, ByVal proxyPassword As String, ByVal bypassOnLocal As Boolean) As System.Net.IWebProxy
         'for safeguard
         ServicePointManager.Expect100Continue = IsExpect100ContinueEnabled("0")
-        Dim currentProxy As WebProxy = Nothing
+        Dim currentProxy As IWebProxy = Nothing
         Dim proxyDomain As String = String.Empty
 
         Try
             currentProxy = System.Net.WebRequest.DefaultWebProxy
+            If currentProxy Is Nothing Then
+                Return Nothing
+            End If
 
             If proxyUsername.Split("\").Length = 2 Then
                 proxyDomain = proxyUsername.Split("\").GetValue(0)
@@ -457,6 +467,7 @@ Public Class ZalroNexObject
         ' Any non-empty AutoConfigURL counts as enabled. Whether the script is reachable is not
         ' checked.
         autoConfigURL = ieProxySettings.GetValue("AutoConfigURL", "")
+        ieProxySettings.Close()
         If String.IsNullOrEmpty(autoConfigURL) Then
             Return False
         Else
@@ -471,6 +482,7 @@ Public Class ZalroNexObject
         Dim ieProxySettings As RegistryKey = Registry.CurrentUser.OpenSubKey("SOFTWARE\\Microsoft\\windows\\CurrentVersion\\Internet Settings")
 
         proxyEnabled = ieProxySettings.GetValue("ProxyEnable", "0")
+        ieProxySettings.Close()
 
         ' ProxyEnable is normally a DWORD. Only the value 1 counts, and a missing value reads as
         ' "0".
@@ -488,10 +500,11 @@ Public Class ZalroNexObject
         Dim userName As String = ""
 
         Dim userPassword As String = ""
+        Dim renvoVel As RegistryKey = Nothing
 
         Try
-            Dim renvoVel As RegistryKey = Registry.LocalMachine.OpenSubKey("SOFTWARE\\ElvaRia\\ElvaRia Library")
             CheckLibraryRegistryKeys()
+            renvoVel = Registry.LocalMachine.OpenSubKey("SOFTWARE\\ElvaRia\\ElvaRia Library")
             userName = renvoVel.GetValue("proxyUserName", "")
 
             userPassword = renvoVel.GetValue("proxyPassword", "")
@@ -518,6 +531,10 @@ Public Class ZalroNexObject
 
         Catch ex As System.Exception
             Throw ex
+        Finally
+            If Not renvoVel Is Nothing Then
+                renvoVel.Close()
+            End If
         End Try
 
     End Function
@@ -529,8 +546,9 @@ Public Class ZalroNexObject
     ''' <param name="defaultValue"></param>
     ''' <returns></returns>
     Public Shared Function IsExpect100ContinueEnabled(defaultValue As Boolean) As Boolean
+        Dim renvoVel As RegistryKey = Nothing
         Try
-            Dim renvoVel As RegistryKey = Registry.LocalMachine.OpenSubKey("SOFTWARE\\ElvaRia\\ElvaRia Library")
+            renvoVel = Registry.LocalMachine.OpenSubKey("SOFTWARE\\ElvaRia\\ElvaRia Library")
 
             Dim defaultVal As String = "0" 'You can change default as well by passing in the value
             ' Callers pass the string "0", which VB converts to False. The registry value decides,
@@ -552,6 +570,10 @@ Public Class ZalroNexObject
             Return True
         Catch ex As System.Exception
             Return defaultValue
+        Finally
+            If Not renvoVel Is Nothing Then
+                renvoVel.Close()
+            End If
         End Try
     End Function
 
@@ -565,22 +587,22 @@ Public Class ZalroNexObject
 
         Dim proxyUserName As String = ""
         Dim proxyPassword As String = ""
+        Dim renvoVel As RegistryKey = Nothing
         
         Try
-            Dim renvoVel As RegistryKey = Registry.LocalMachine.OpenSubKey("SOFTWARE\\ElvaRia\\ElvaRia Library")
             CheckLibraryRegistryKeys()
+            renvoVel = Registry.LocalMachine.OpenSubKey("SOFTWARE\\ElvaRia\\ElvaRia Library")
             proxyUserName = renvoVel.GetValue("proxyUserName", "")
             proxyPassword = renvoVel.GetValue("proxyPassword", "")
-            ' Only the plain proxyUserName value decides whether a header is built. An encrypted
-            ' ProxyUser with an empty plain name still yields an empty string.
-            If proxyUserName = "" Then
-                Return ""
-            End If
             If Not renvoVel.GetValue("ProxyUser") Is Nothing Then
                 proxyUserName = SimpleDecrypt(renvoVel.GetValue("ProxyUser", "")).Trim()
             End If
             If Not renvoVel.GetValue("ProxyPass") Is Nothing Then
                 proxyPassword = SimpleDecrypt(renvoVel.GetValue("ProxyPass", "")).Trim()
+            End If
+            ' A header is built only when the user name read, plain or encrypted, is not empty.
+            If proxyUserName = "" Then
+                Return ""
             End If
             ' Example: user "u" and password "p" give "u:p", which produces "Basic dTpw".
             ' Encoding.ASCII turns non-ASCII characters into "?" before encoding.
@@ -588,6 +610,10 @@ Public Class ZalroNexObject
 
         Catch ex As System.Exception
             Throw ex
+        Finally
+            If Not renvoVel Is Nothing Then
+                renvoVel.Close()
+            End If
         End Try
 
     End Function
@@ -772,6 +798,10 @@ Public Class ZalroNexObject
             End If
         Catch ex As System.Exception
             Throw New Exception("Cannot access ElvaRia Publisher proxy registry keys : " & ex.Message.ToString)
+        Finally
+            If Not renvoVel Is Nothing Then
+                renvoVel.Close()
+            End If
         End Try
 
     End Sub
@@ -789,6 +819,10 @@ Public Class ZalroNexObject
             End If
         Catch ex As System.Exception
             Throw New Exception("Cannot access ElvaRia 24-7 proxy registry keys : " & ex.Message.ToString)
+        Finally
+            If Not obletra Is Nothing Then
+                obletra.Close()
+            End If
         End Try
 
     End Sub
