@@ -200,8 +200,9 @@ Public Class ZalroNexObjectEx
 
         Catch ex As Exception
             ' Lookup failures are written to the application event log under the source
-            ' "ZalroNex" and are not raised to the caller.
+            ' "ZalroNex" and then raised to the caller.
             EventLog.WriteEntry("ZalroNex", ex.Message)
+            Throw
 
         Finally
             ' The session handle is opened on every call and is closed here on both success
@@ -545,6 +546,8 @@ Public Class ZalroNexObjectEx
             End If
 
         Catch ex As Exception
+            Throw ex
+        Finally
             If lpRegKey IsNot Nothing Then
                 lpRegKey.Close()
             End If
