@@ -649,7 +649,7 @@ Partial Public Class ClkPackage
 	Public Sub RemoveFromLibrary(intCntVideoID As Integer, ByVal lpDbPath As String, ByVal lpBiPath As String)
 		Dim mtvWriter As CvdbWriter = Nothing
 		' Files are deleted before the record is flagged in the database.
-		' RemoveFilesFromLibrary rethrows on any chapter or resource file it cannot delete,
+		' RemoveFilesFromLibrary rethrows on any chapter, resource or image file it cannot delete,
 		' and the database is then left unchanged.
 		Try
 			' Non-positive IDs are ignored without error.
@@ -770,8 +770,8 @@ Partial Public Class ClkPackage
 	''' <remarks></remarks>
 	Private Sub MoveCoverImageFilesToLibrary(ByVal binaryDirPath As String)
 		' The destination is binary folder + "CoverImages\" + record ID + extension. For
-		' example, "D:\Lib\", ID 42 and ".jpg" give "D:\Lib\CoverImages\42.jpg". binaryDirPath
-		' must end in a separator because this is plain concatenation.
+		' example, "D:\Lib\", ID 42 and ".jpg" give "D:\Lib\CoverImages\42.jpg". Path.Combine
+		' supplies the separator when binaryDirPath lacks one.
 		Try
 			Const CoverImagesFolderName As String = "CoverImages"
 			Dim coverImageFile As ClkPackage.AttachedFile = Me.CoverImage
@@ -784,7 +784,7 @@ Partial Public Class ClkPackage
 			Dim desFolderPath As String = Nothing
 			Dim desFilePath As String = Nothing
 
-			desFolderPath = String.Format("{0}{1}", binaryDirPath, CoverImagesFolderName & "\")
+			desFolderPath = IO.Path.Combine(binaryDirPath, CoverImagesFolderName & "\")
 			CreateDirectoryIfNotExists(desFolderPath)
 			desFilePath = String.Format("{0}{1}{2}", desFolderPath, Me.ID, coverImageFile.Extension)
 			' An existing destination is deleted first because File.Move throws when the
@@ -869,7 +869,7 @@ Partial Public Class ClkPackage
 		Try
 
 			'Make the directory if there is none
-			binaryImagesDirPath = String.Format("{0}{1}", binaryDirPath, ImagesFolderName & "\")
+			binaryImagesDirPath = IO.Path.Combine(binaryDirPath, ImagesFolderName & "\")
 			CreateDirectoryIfNotExists(binaryImagesDirPath)
 
 			encryptor = New CvCrypto
@@ -981,7 +981,7 @@ Partial Public Class ClkPackage
 	''' </summary>
 	Private Sub RemoveFilesFromLibrary()
 
-		' Unlike the move methods, any chapter or resource file that cannot be deleted
+		' Unlike the move methods, any chapter, resource or image file that cannot be deleted
 		' rethrows and stops the whole removal. Only cover image failures are swallowed.
 		Try
 			Const strFilesFolder As String = "Files"
@@ -1027,6 +1027,23 @@ Partial Public Class ClkPackage
 					Throw
 				Catch ex As Exception
 					LoggerManager(Of CvLogger).RecordMessage(ex, String.Format("Error occurred while deleting resource file. Resource ID: {0}, Resource Title: {1}", cvResource.ID, cvResource.Title), "{9B10FEEE-AB2D-414c-B6B5-0D82E97AD8B3}")
+					Throw
+				End Try
+			Next
+
+			For Each cvImage As ClkPackage.Image In Me.lstImages
+				Try
+					Const ImagesFolder As String = "Images"
+					Dim strFilePath As String = IO.Path.Combine(IO.Path.Combine(Me.hdlBiDirInfo.FullName, ImagesFolder & "\"), String.Format("{0}{1}", cvImage.ID, cvImage.Extension))
+					If Not String.IsNullOrEmpty(strFilePath) AndAlso File.Exists(strFilePath) Then
+						Dim hdlFileInfo As New FileInfo(strFilePath) With {.Attributes = FileAttributes.Normal}
+						hdlFileInfo.Delete()
+					End If
+
+				Catch ex As Threading.ThreadAbortException
+					Throw
+				Catch ex As Exception
+					LoggerManager(Of CvLogger).RecordMessage(ex, String.Format("Error occurred while deleting image file. Image ID: {0}", cvImage.ID), "{6A1F3C52-9D47-4B8E-A2C1-58E7D3B04F96}")
 					Throw
 				End Try
 			Next
