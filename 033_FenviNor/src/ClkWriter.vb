@@ -196,6 +196,7 @@ Friend Class ClkWriter
             If Not String.IsNullOrEmpty(c.Path) AndAlso File.Exists(c.Path) Then
                 Dim dr As ElvaRiaVideo.VideoChaptersRow = Nothing
                 Dim reader As ICvReader = Nothing
+                Dim entryWritten As Boolean = False
 
                 Try
                     dr = writerInfo.MetaData.VideoChapters.NewVideoChaptersRow
@@ -219,6 +220,7 @@ Friend Class ClkWriter
                     ' source file length.
                     writerInfo.Footer += String.Format("{0}|{1}|{2}|{3}|", "v", writerInfo.StreamStartPosition, dr.ChapterFile, reader.DataSize)
                     writerInfo.StreamStartPosition += reader.DataSize
+                    entryWritten = True
                     copier.CopyFile(reader, writerInfo.ClkFileWriter)
 
                     ' A subtitle failure is logged and the chapter stays in the package.
@@ -241,7 +243,8 @@ Friend Class ClkWriter
                                 Throw
                             Catch ex As Exception
                                 Log.LoggerManager(Of CvLogger).RecordMessage(ex, "Error occurred while packing subtitle file. Chapter Title: " & c.Title, "{93CE87E4-E6CD-4f16-8712-B1319D4E4718}")
-                                'Do nothing if an error occurs. Because this is not a fetal issue.
+                                If writerInfo.ClkFileStream.Position <> writerInfo.StreamStartPosition Then Throw
+                                'Skip the subtitle if an error occurs before its data is written. Because this is not a fetal issue.
                             Finally
                                 If subtitleFileStream IsNot Nothing Then subtitleFileStream.Close()
                             End Try
@@ -253,7 +256,9 @@ Friend Class ClkWriter
                     Throw
                 Catch ex As Exception
                     Log.LoggerManager(Of CvLogger).RecordMessage(ex, String.Format("Error occurred while packing chapter. File: {0}; Title: {1}", package.Title, c.Title), "{3C75B540-7645-4a2f-9111-78FB854A6913}")
-                    'Do nothing if an error occurs. Because this is not a fetal issue.
+                    If entryWritten Then Throw
+                    If dr IsNot Nothing AndAlso dr.RowState <> DataRowState.Detached Then dr.Table.Rows.Remove(dr)
+                    'Skip the chapter if an error occurs before its data is written. Because this is not a fetal issue.
                 Finally
                     If reader IsNot Nothing Then
                         reader.Dispose()
@@ -270,6 +275,7 @@ Friend Class ClkWriter
             If Not String.IsNullOrEmpty(img.Path) AndAlso File.Exists(img.Path) Then
                 Dim dr As ElvaRiaVideo.ImageFilesRow = Nothing
                 Dim reader As ICvReader = Nothing
+                Dim entryWritten As Boolean = False
 
                 Try
                     dr = writerInfo.MetaData.ImageFiles.NewImageFilesRow
@@ -286,13 +292,16 @@ Friend Class ClkWriter
                     End If
                     writerInfo.Footer += String.Format("{0}|{1}|{2}|{3}|", "ic", writerInfo.StreamStartPosition, fileName, reader.DataSize)
                     writerInfo.StreamStartPosition += reader.DataSize
+                    entryWritten = True
                     copier.CopyFile(reader, writerInfo.ClkFileWriter)
                     i += 1
                 Catch ex As ThreadAbortException
                     Throw
                 Catch ex As Exception
                     Log.LoggerManager(Of CvLogger).RecordMessage(ex, String.Format("Error occurred while packing image collection file. File: {0}; Title: {1}", package.Title, img.Title), "{4431E5C6-A881-48F8-9008-E758799BA94C}")
-                    'Do nothing if an error occurs. Because this is not a fetal issue.
+                    If entryWritten Then Throw
+                    If dr IsNot Nothing AndAlso dr.RowState <> DataRowState.Detached Then dr.Table.Rows.Remove(dr)
+                    'Skip the image if an error occurs before its data is written. Because this is not a fetal issue.
                 Finally
                     If reader IsNot Nothing Then
                         reader.Dispose()
@@ -335,7 +344,8 @@ Friend Class ClkWriter
                     Throw
                 Catch ex As Exception
                     Log.LoggerManager(Of CvLogger).RecordMessage(ex, "Error occurred while packing resource. Resource Title: " & res.Title, "{5C56D2BD-DDB3-4c1d-A6EF-9CF90D26DF36}")
-                    'Do nothing if an error occurs. Because this is not a fetal issue.
+                    If writerInfo.ClkFileStream.Position <> writerInfo.StreamStartPosition Then Throw
+                    'Skip the resource if an error occurs before its data is written. Because this is not a fetal issue.
                 Finally
                     If resFile IsNot Nothing Then resFile.Close()
                 End Try
@@ -359,7 +369,8 @@ Friend Class ClkWriter
                 Throw
             Catch ex As Exception
                 Log.LoggerManager(Of CvLogger).RecordMessage(ex, String.Format("Error occurred while packing cover image. Cover Image Path: {0}", package.CoverImage.Path), "{B59DA18A-2E61-430d-B1B1-4EB4409C655C}")
-                'Do nothing if an error occurs. Because this is not a fetal issue.
+                If writerInfo.ClkFileStream.Position <> writerInfo.StreamStartPosition Then Throw
+                'Skip the cover image if an error occurs before its data is written. Because this is not a fetal issue.
             Finally
                 If coverFile IsNot Nothing Then coverFile.Close()
             End Try
