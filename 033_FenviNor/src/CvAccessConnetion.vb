@@ -109,6 +109,7 @@ Public Class CvAccessConnetion
 		Catch err As Threading.ThreadAbortException
 			Throw
 		Catch ex As Exception
+			Throw
 		End Try
 	End Sub
 
