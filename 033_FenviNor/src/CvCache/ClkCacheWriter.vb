@@ -45,6 +45,7 @@ Namespace CvCache
         If lpHdlWriterInfo.Footer Is Nothing Then Throw New ArgumentException("Destination Clk file footer is missing.")
         If lpSrcClkPkg Is Nothing Then Throw New ArgumentException("Source clk package is missing.")
         If hdlDesignatedCtrlTmpFile Is Nothing Then Throw New NullReferenceException("No temp file controller is assigned.")
+        BuildCoverImageCachedData(lpHdlWriterInfo, lpSrcClkPkg.CoverImage)
         BuildChapterCachedData(lpHdlWriterInfo, lpSrcClkPkg)
 
       Catch ex As System.Threading.ThreadAbortException
@@ -210,7 +211,7 @@ Namespace CvCache
           Throw
 
         Catch ex As Exception
-          LoggerManager(Of CvLogger).RecordMessage(ex, String.Format("Error occurred while packing cache data. Record: {0}; Chapter: {1}; Type: {2}", cachedFile.Record.Title, cachedFile.Title, fileName, fileType), "{A37E46AD-9BB2-420d-83D8-CB90254235FB}")
+          LoggerManager(Of CvLogger).RecordMessage(ex, String.Format("Error occurred while packing cache data. Record: {0}; Chapter: {1}; File: {2}; Type: {3}", If(cachedFile.Record Is Nothing, String.Empty, cachedFile.Record.Title), cachedFile.Title, fileName, fileType), "{A37E46AD-9BB2-420d-83D8-CB90254235FB}")
         End Try
 
       Catch ex As System.Threading.ThreadAbortException
