@@ -116,13 +116,13 @@ Namespace CvCache
 					Exit Sub
 				End If
 
-				'Update record's home status
-				'-------------------------------------------------------------
-				Me.UpdateRecordHomeStatus(lpSrcClkPkg.ID, HomeStatus.Cached, True)
-
 				'Create cache link
 				'------------------------------------------------------------
 				Me.CreateCacheLink(lpSrcClkPkg.ID)
+
+				'Update record's home status
+				'-------------------------------------------------------------
+				Me.UpdateRecordHomeStatus(lpSrcClkPkg.ID, HomeStatus.Cached, True)
 			Catch ex As System.Threading.ThreadAbortException
 				Throw
 			Catch ex As Exception
@@ -352,7 +352,7 @@ Namespace CvCache
 						' even when only one was empty.
 						strSQL = "SELECT * FROM CV_Videos " & _
 							"WHERE ID = {0} AND ObjectTypeID = {1} AND (HomeStatus \ {2}) MOD 2 = 0 AND (HomeStatus \ {3}) MOD 2 = 1 " & _
-							"AND (HomeUrl = '' OR HomeUrl IS NULL OR HomeEmbeddedLink = '' OR HomeEmbeddedLink = NULL) "
+							"AND (HomeUrl = '' OR HomeUrl IS NULL OR HomeEmbeddedLink = '' OR HomeEmbeddedLink IS NULL) "
 						strSQL = String.Format(strSQL, intRecordId, _
 							CInt(ClkPackage.ObjectType.Video), CInt(HomeStatus.Cached), CInt(HomeStatus.ElvaRiaOnline))
 
