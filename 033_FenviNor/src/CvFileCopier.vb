@@ -37,7 +37,7 @@ Public Class CvFileCopier
             End If
         End If
 
-        If Not Directory.Exists(Path.GetDirectoryName(destFilePath)) Then
+        If Not String.IsNullOrEmpty(Path.GetDirectoryName(destFilePath)) AndAlso Not Directory.Exists(Path.GetDirectoryName(destFilePath)) Then
             Directory.CreateDirectory(Path.GetDirectoryName(destFilePath))
         End If
 
