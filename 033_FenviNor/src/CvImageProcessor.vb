@@ -112,7 +112,7 @@ Public Class CvImageProcessor
 
         Try
             ' Both null and blank paths raise NullReferenceException, which the outer handler
-            ' logs and swallows.
+            ' logs and rethrows.
             If lpStrDesImagePath Is Nothing Then
                 Throw New NullReferenceException("No destination file path provided")
             End If
@@ -167,6 +167,7 @@ Public Class CvImageProcessor
             Throw
         Catch ex As Exception
             LoggerManager(Of CvLogger).RecordMessage(ex, String.Format("Error occurred while converting current image to jpg format. Source: {0}; Width: {1}; Height: {2}", lpStrSrcImagePath, intCnvImageWidth, intCnvImageHeight), "{D0BF3DF4-880D-4f1c-B39D-7D9A75D61884}")
+            Throw
         Finally
             ' A Bitmap loaded from a path keeps that file locked until it is disposed, so
             ' srcImage must be released even on failure.
@@ -245,8 +246,8 @@ Public Class CvImageProcessor
             Throw
         Catch ex As Exception
             LoggerManager(Of CvLogger).RecordMessage(ex, String.Format("Error occurred while converting image to scale down format. Source: {0}; Destination: {1}", lpStrSrcImagePath, lpStrDesImagePath), "{BA7099A9-42E1-4c2d-A92E-F46ED1367ACA}")
-            ' Unlike ConvertToJpgImage, this method rethrows, but errors inside
-            ' ConvertToJpgImage have already been swallowed there.
+            ' Like ConvertToJpgImage, this method rethrows; errors inside
+            ' ConvertToJpgImage have already been logged there.
             Throw
         Finally
             If srcImage IsNot Nothing Then
@@ -372,14 +373,16 @@ Public Class CvImageProcessor
             FfmpegInfo.StartInfo = InfoStartInfo
             FfmpegInfo.Start()
             Dim output As String = String.Empty
-            ' ffmpeg prints its header, including the Duration line, on stderr, so stderr is
-            ' read only when stdout is empty.
-            output = FfmpegInfo.StandardOutput.ReadToEnd()
-            If String.IsNullOrEmpty(output) Then
-                output = FfmpegInfo.StandardError.ReadToEnd()
-            End If
+            ' ffmpeg prints its header, including the Duration line, on stderr, so stderr
+            ' output is used only when stdout is empty.
+            Dim outputTask = FfmpegInfo.StandardOutput.ReadToEndAsync()
+            Dim errorTask = FfmpegInfo.StandardError.ReadToEndAsync()
             ' The process is killed only if it has not exited within 30 minutes.
             If FfmpegInfo.WaitForExit(PROCESS_TIMEOUT_IN_MILLISECONDS) Then
+                output = outputTask.Result
+                If String.IsNullOrEmpty(output) Then
+                    output = errorTask.Result
+                End If
                 ' A header such as "Duration: 00:04:00.00, start" yields 00:04:00.00, which
                 ' parses to 240 s. A value like N/A fails to parse, and the function then
                 ' returns Nothing.
