@@ -81,15 +81,19 @@ Public Class CvdbCollectionReader
             Return True
         End If
 
-        If (childParentPairList.ContainsKey(id)) Then
+        ' A chain that reaches targetId does so within Count steps; a longer walk has
+        ' entered a cycle that does not contain targetId.
+        Dim steps As Integer = 0
+        Do While (childParentPairList.ContainsKey(id) AndAlso steps <= childParentPairList.Count)
             Dim pid As Integer = childParentPairList.Item(id)
 
             If (pid = targetId) Then
                 Return True
-            Else
-                Return IsCircularReferenced(pid, targetId, childParentPairList)
             End If
-        End If
+
+            id = pid
+            steps += 1
+        Loop
 
         Return False
     End Function
