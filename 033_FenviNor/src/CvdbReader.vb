@@ -1205,15 +1205,13 @@ Public Class CvdbReader
         Dim strSql As String = String.Empty
 
         Try
-            ' IsTagTableAvailable is Shared, so the first check is cached for the whole
-            ' process. Every CvdbReader instance reuses it, whichever database file that
-            ' instance opened. When the check is False, the method returns before opening a
-            ' connection, and the package gets no tags.
-            If IsTagTableAvailable Is Nothing Then
-                IsTagTableAvailable = Me.HasColumn("CV_Tags", "ID")
-            End If
+            ' The check runs against the database file this instance opened, since each
+            ' CvdbReader instance may use a different file. When the check is False, the
+            ' method returns before opening a connection, and the package gets no tags.
+            Dim blnTagTableAvailable As Boolean = Me.HasColumn("CV_Tags", "ID")
+            IsTagTableAvailable = blnTagTableAvailable
 
-            If Not IsTagTableAvailable Then
+            If Not blnTagTableAvailable Then
                 Return
             End If
 
