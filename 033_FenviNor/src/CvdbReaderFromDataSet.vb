@@ -568,6 +568,8 @@ Public Class CvdbReaderFromDataSet
                           Select podcastRow
                           )
 
+        clkPkg.PodcastEpisodes.Clear()
+
         Dim iPodcastEpisodeNumber As Integer
 
         iPodcastEpisodeNumber = 1
