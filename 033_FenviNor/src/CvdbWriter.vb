@@ -985,9 +985,9 @@ Public Class CvdbWriter : Inherits Database
     ''' <summary>
     ''' Decides the stored cover name from two files. fileContainer is the current cover, if it
     ''' exists on disk; fileIncoming is the new image, if it exists. New only: copied as
-    ''' "&lt;ID&gt;&lt;ext&gt;". Old only: the old file is deleted. Same full path: kept. Both
-    ''' present but different: the old file is deleted and the new one copied. Errors are logged and
-    ''' give False.
+    ''' "&lt;ID&gt;&lt;ext&gt;". Old only: the old file is deleted and CoverImageFile cleared. Same
+    ''' full path: kept. Both present but different: the old file is deleted and the new one copied.
+    ''' Errors are logged and give False.
     ''' </summary>
     Private Function UpdateRecordCoverImage(ByVal originalFileName As String, ByVal clkPkg As ClkPackage) As Boolean
 
@@ -1037,6 +1037,15 @@ Public Class CvdbWriter : Inherits Database
                     Dim myFile As New FileInfo(fileContainer)
                     myFile.Attributes = FileAttributes.Normal
                     myFile.Delete()
+                    Try
+                        Me.OpenConnection()
+                        Using L_oleCmd As New OleDb.OleDbCommand("UPDATE CV_Videos SET CoverImageFile = '' WHERE ID = ?", Me.hdlDataConn)
+                            L_oleCmd.Parameters.AddWithValue("@ID", clkPkg.ID)
+                            L_oleCmd.ExecuteNonQuery()
+                        End Using
+                    Finally
+                        Me.CloseConnection()
+                    End Try
                 ElseIf String.Compare(fileContainer, fileIncoming, True) = 0 Then
                     ' Both paths name the same file, compared without case. fileContainer is built
                     ' from the full binary path, so passing back the stored cover itself keeps it.
@@ -2880,8 +2889,8 @@ Public Class CvdbWriter : Inherits Database
     ''' <param name="chapters">The chapters to update</param>
     Public Function UpdateVideoChapterTimeChecksumAndSize(ByVal chapters As IEnumerable(Of ClkPackage.Chapter)) As Boolean
 
-        ' Copies Time, Checksum and Size from chapters matched by ID. Size is stored as given,
-        ' without the \ 1024 applied when chapters are inserted. Errors are logged and give False.
+        ' Copies Time, Checksum and Size from chapters matched by ID. Size is stored in kilobytes,
+        ' with the \ 1024 applied when chapters are inserted. Errors are logged and give False.
         Dim dsLib As ElvaRiaVideo = Nothing
         Dim dsFile As DataSet = Nothing
 
@@ -2900,7 +2909,7 @@ Public Class CvdbWriter : Inherits Database
                     If clkChapter IsNot Nothing Then
                         chapterRow.ChapterTime = clkChapter.Time
                         chapterRow.Checksum = clkChapter.Checksum
-                        chapterRow.FileSize = clkChapter.Size
+                        chapterRow.FileSize = clkChapter.Size \ 1024
                     End If
                 End If
             Next
@@ -2909,7 +2918,7 @@ Public Class CvdbWriter : Inherits Database
             Return True
 
         Catch ex As Exception
-            RecordMessage(ex, String.Format("An error occurred while updating chapter info, such as checksum and file size etc. VideoID: {0}", chapters.FirstOrDefault().RecordID), "{11B8817D-E26D-4632-943E-E526A581E9A4}")
+            RecordMessage(ex, String.Format("An error occurred while updating chapter info, such as checksum and file size etc. VideoID: {0}", chapters.Select(Function(c) c.RecordID).FirstOrDefault()), "{11B8817D-E26D-4632-943E-E526A581E9A4}")
 
         Finally
             If dsLib IsNot Nothing Then
