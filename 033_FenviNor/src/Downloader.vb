@@ -236,6 +236,7 @@ Public Class Downloader
     End Get
     Set(ByVal strValue As String)
       strUrl = strValue
+      lngTotalContentLength = -1
     End Set
   End Property
   ''' <summary>Path of the file in the client.</summary>
@@ -590,6 +591,7 @@ Public Class Downloader
 
       If ex.Response IsNot Nothing Then
         stStatus = CType(ex.Response, HttpWebResponse).StatusCode
+        ex.Response.Close()
         Log.LoggerManager(Of CvLogger).RecordMessage(ex, "Cannot get content length. File: " & strSavedFileName & ", Status: " & stStatus.ToString(), "{5D1CBB78-D276-47a6-BAB9-3B04E9CACFDF}")
       Else
         Log.LoggerManager(Of CvLogger).RecordMessage(ex, "Error occurred while getting content length from the web. File: " & strSavedFileName, "{59C237FA-9562-4d30-BF35-A5048DEFA7D9}")
@@ -631,8 +633,8 @@ Public Class Downloader
       ' once.
       hdlDownloadDone.Reset()
 
-      '/ Before start the downloading, check whether the Length of the file exists or not.
-      If lngTotalContentLength <> -1 AndAlso strUrl.Length = 0 Then
+      '/ Before start the downloading, check whether the url is given.
+      If strUrl.Length = 0 Then
         '/ No valid url address provided - the downloading is failure.
         Throw New ArgumentException("No download url provided, or the download url is not available.")
       End If
@@ -652,7 +654,7 @@ Public Class Downloader
           ' Reading ContentLength here may send a HEAD request and cache the result in
           ' lngTotalContentLength, which the resume checks below read directly. A local file
           ' longer than the remote length is treated as corrupt and deleted.
-          If lngDownloadedContentLength > ContentLength AndAlso File.Exists(strSavedFileName) Then
+          If ContentLength <> -1 AndAlso lngDownloadedContentLength > lngTotalContentLength AndAlso File.Exists(strSavedFileName) Then
             '/ Delete the corrupt file
             With New FileInfo(strSavedFileName)
               .Attributes = FileAttributes.Normal
@@ -873,6 +875,12 @@ Public Class Downloader
         ' EndGetResponse throws a WebException for error statuses and after Abort, including the
         ' timeout abort.
         objState.Response = CType(objState.Request.EndGetResponse(lpAsyncResult), HttpWebResponse)
+        If lngDownloadedContentLength > 0 AndAlso objState.Response.StatusCode <> HttpStatusCode.PartialContent Then
+          '/ The range was not honoured - the full content is sent, so start the file again
+          objState.DestinationStream.Close()
+          objState.DestinationStream = New FileStream(strSavedFileName, FileMode.Create, FileAccess.Write)
+          lngDownloadedContentLength = 0
+        End If
         objState.ResponseStream = objState.Response.GetResponseStream()
 
         '/ Ask the server for an asynchronous read
