@@ -55,6 +55,7 @@ Namespace Log
                 If Me.hdlMutexResetLog.WaitOne(CInt(Me.lngMaxResetLogWaitingTime), False) Then
                     Try
                         Me.StopLogging()
+                        Me.intDayOfYear = -1
                         Me.strLogCateName = value
                     Finally
                         Me.hdlMutexResetLog.ReleaseMutex()
@@ -71,6 +72,7 @@ Namespace Log
                 If Me.hdlMutexResetLog.WaitOne(CInt(Me.lngMaxResetLogWaitingTime), False) Then
                     Try
                         Me.StopLogging()
+                        Me.intDayOfYear = -1
                         ' Only the directory part of value is kept. "D:\Pkg\Logs\" gives
                         ' "D:\Pkg\Logs", and "D:\Pkg\Logs" gives "D:\Pkg".
                         Me.strLogDirPath = Path.GetDirectoryName(value)
@@ -90,6 +92,7 @@ Namespace Log
                 If Me.hdlMutexResetLog.WaitOne(CInt(Me.lngMaxResetLogWaitingTime), False) Then
                     Try
                         Me.StopLogging()
+                        Me.intDayOfYear = -1
                         Me.strLogFilePreFix = value
                     Finally
                         Me.hdlMutexResetLog.ReleaseMutex()
@@ -122,8 +125,8 @@ Namespace Log
                 Me.strLogCateName = "ElvaRia Log"
                 Me.strLogFileTimeStampFormat = "yyyyMMdd"
                 Me.strLogFileExtension = ".txt"
-                ' The trailing separator matters because StartLogging joins the directory and the
-                ' prefix with no separator between them.
+                ' StartLogging joins the directory and the prefix with Path.Combine, so a
+                ' trailing separator is optional.
                 Me.strLogDirPath = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Logs\")
                 Me.strLogFilePreFix = "LogFile"
                 Me.strLogFilePath = String.Empty
@@ -196,7 +199,11 @@ Namespace Log
         Public Overloads Shared Sub RecordMessage(ByVal lpEx As Exception, ByVal lpStrMsg As String, ByVal lpStrTraceCode As String)
             Try
                 If hdlLogger Is Nothing Then
-                    hdlLogger = New LogBase()
+                    SyncLock GetType(LogBase)
+                        If hdlLogger Is Nothing Then
+                            hdlLogger = New LogBase()
+                        End If
+                    End SyncLock
                 End If
 
                 hdlLogger.RecordLogMessage(lpEx, lpStrMsg, lpStrTraceCode)
@@ -229,7 +236,9 @@ Namespace Log
                 End If
                 ' The two-argument overload writes "category: message", so every entry begins with
                 ' the category name.
-                Me.hdlLogWriter.WriteLine(strLogMessageFormatted, Me.strLogCateName)
+                SyncLock Me
+                    Me.hdlLogWriter.WriteLine(strLogMessageFormatted, Me.strLogCateName)
+                End SyncLock
             Catch ex As ThreadAbortException
                 Throw
             Catch ex As Exception
@@ -255,9 +264,8 @@ Namespace Log
                     Me.CreateDirectoryIfNotExists(Me.strLogDirPath)
                     ' This produces "<dir><prefix> <stamp><ext>", with a space before the stamp.
                     ' The stamp is the eight-digit yyyyMMdd form, so each day gets its own file.
-                    Me.strLogFilePath = String.Format("{0}{1} {2}{3}", _
-                                                        Me.strLogDirPath, _
-                                                        Me.strLogFilePreFix, _
+                    Me.strLogFilePath = String.Format("{0} {1}{2}", _
+                                                        Path.Combine(Me.strLogDirPath, Me.strLogFilePreFix), _
                                                         DateTime.Now.ToString(Me.strLogFileTimeStampFormat), _
                                                         Me.strLogFileExtension)
                     Me.hdlLogWriter = New TextWriterTraceListener(Me.strLogFilePath)
@@ -281,14 +289,16 @@ Namespace Log
 
         Protected Sub StopLogging()
             Try
-                If Me.hdlLogWriter IsNot Nothing Then
-                    ' The writer is closed, disposed and then removed from Trace.Listeners, so
-                    ' Trace output no longer reaches it.
-                    Me.hdlLogWriter.Close()
-                    Me.hdlLogWriter.Dispose()
-                    Trace.Listeners.Remove(Me.hdlLogWriter)
-                    Me.hdlLogWriter = Nothing
-                End If
+                SyncLock Me
+                    If Me.hdlLogWriter IsNot Nothing Then
+                        ' The writer is closed, disposed and then removed from Trace.Listeners, so
+                        ' Trace output no longer reaches it.
+                        Me.hdlLogWriter.Close()
+                        Me.hdlLogWriter.Dispose()
+                        Trace.Listeners.Remove(Me.hdlLogWriter)
+                        Me.hdlLogWriter = Nothing
+                    End If
+                End SyncLock
             Catch ex As ThreadAbortException
                 Throw
             Catch ex As Exception
@@ -307,7 +317,9 @@ Namespace Log
                 strLogDirInfo = New DirectoryInfo(Me.strLogDirPath)
                 If strLogDirInfo.Exists Then
                     arrLogFiles = New ArrayList()
-                    For Each logFileInfo As FileInfo In strLogDirInfo.GetFiles("*" & Me.strLogFileExtension)
+                    Dim arrDirFiles As FileInfo() = strLogDirInfo.GetFiles("*" & Me.strLogFileExtension)
+                    Array.Sort(arrDirFiles, Function(a As FileInfo, b As FileInfo) String.Compare(a.Name, b.Name, StringComparison.OrdinalIgnoreCase))
+                    For Each logFileInfo As FileInfo In arrDirFiles
                         ' Only files that start with the prefix count toward the kept total. Files
                         ' that merely contain the prefix somewhere else are deleted outright.
                         If logFileInfo.Name.StartsWith(Me.strLogFilePreFix) Then
