@@ -12,12 +12,15 @@ Friend Class MutexCreator
     ''' under other accounts can open it.
     ''' </summary>
     Public Shared Function CreateMutex(ByVal mutexId As String) As Mutex
-        Dim m As New Mutex(False, mutexId)
         Dim allowEveryoneRule As New MutexAccessRule(New SecurityIdentifier(WellKnownSidType.WorldSid, Nothing), MutexRights.FullControl, AccessControlType.Allow)
         Dim securitySettings As New MutexSecurity()
         securitySettings.AddAccessRule(allowEveryoneRule)
+        Dim createdNew As Boolean
+        Dim m As New Mutex(False, mutexId, createdNew, securitySettings)
         Try
-            m.SetAccessControl(securitySettings)
+            If createdNew Then
+                m.SetAccessControl(securitySettings)
+            End If
         Catch
             m.Close()
             Throw
