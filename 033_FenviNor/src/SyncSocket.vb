@@ -76,6 +76,8 @@ Public Class SyncSocket
             Catch ex As Exception
                 thConnection.Abort()
                 Return False
+            Finally
+                cntClient.Close()
             End Try
 
         Catch ex As Exception
@@ -392,11 +394,13 @@ Public Class SyncSocket
             CloseConnection(client)
             Return False
         End If
-        Dim fstream As New FileStream(lpSrcFile, FileMode.CreateNew, FileAccess.Write)
-        Dim binWriter As New BinaryWriter(fstream)
+        Dim fstream As FileStream = Nothing
+        Dim binWriter As BinaryWriter = Nothing
         Dim mstream As New MemoryStream()
         Dim binReader As New BinaryReader(mstream)
         Try
+            fstream = New FileStream(lpSrcFile, FileMode.CreateNew, FileAccess.Write)
+            binWriter = New BinaryWriter(fstream)
             While ln > 0
                 mstream.Write(buf, 0, ln)
                 ln = client.Receive(buf)
@@ -437,7 +441,8 @@ Public Class SyncSocket
             Return cntClient
         Catch e As Exception
             LoggerManager(Of CvLogger).RecordMessage(e, "Error occurred while connecting to the remote server.", "{7BCA5DA4-01E2-419b-9524-C37E25292E76}")
-            Throw
+            If cntClient IsNot Nothing Then cntClient.Close()
+            Return Nothing
         Finally
             If Not thConnection Is Nothing Then thConnection.Abort()
         End Try
@@ -475,10 +480,10 @@ Public Class SyncSocket
     Private Sub CloseConnection(ByRef client As Socket)
         Try
             client.Shutdown(SocketShutdown.Both)
-            If Not IsNothing(client) Then client.Close()
         Catch e As Exception
             LoggerManager(Of CvLogger).RecordMessage(e, "Error occurred while closing the connection.", "{1187BE43-8386-4f00-8358-8EB478CBFB68}")
-            Throw
+        Finally
+            If Not IsNothing(client) Then client.Close()
         End Try
     End Sub
 
