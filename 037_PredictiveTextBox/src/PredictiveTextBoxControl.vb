@@ -55,6 +55,7 @@ Public Class PredictiveTextBoxControl
     Private Sub ListBox_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles ListBox.SelectedIndexChanged
         If ListBox.SelectedItem <> "" Then
             TextBox.Text = ListBox.SelectedItem
+            enteredText = TextBox.Text
             Invalidate()
         End If
     End Sub
@@ -66,7 +67,7 @@ Public Class PredictiveTextBoxControl
         If e.KeyCode = Keys.Enter Or e.KeyCode = Keys.Escape Then
             wordAutoCompleteMode = False
             wordRecoverMode = False
-            ' Enter and Escape drop the auto-filled tail and keep only what was typed.
+            ' Enter and Escape drop the auto-filled tail and keep only what was typed, picked or preset.
             TextBox.Text = enteredText
             ListBox.Visible = False
             TextBox.Select(TextBox.Text.Length, 0)
@@ -239,6 +240,7 @@ Public Class PredictiveTextBoxControl
         Try
             If txt IsNot Nothing Then
                 TextBox.Text = txt
+                enteredText = txt
             End If
         Catch ex As Exception
         End Try
