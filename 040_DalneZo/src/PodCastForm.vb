@@ -737,7 +737,7 @@ Public Class PodCastForm
 
     Private Function InsertIntoDatabase(ByVal categoryID As Integer, ByVal title As String, _
             ByVal Source As String, ByVal publisher As String, ByVal FileSize As Double) As Boolean
-        Dim Connections As OleDbConnection
+        Dim Connections As OleDbConnection = Nothing
         Dim Command As OleDbCommand
         Dim TranThree As OleDbTransaction
         Dim objCVCategoryBasicData As CvCategoryBasicInfo
@@ -795,6 +795,7 @@ Public Class PodCastForm
             objCVCategoryBasicData = GetCategoryBasicInfo(categoryID)
         Else
             Log.al("Category ID : " & CStr(categoryID) & "does not exist")
+            Connections.Close()
             Return False
         End If
 
@@ -903,7 +904,7 @@ Public Class PodCastForm
                 File.Delete(audioFileDirPath & "\" & insertedAudioID & ".mp3")
                 Log.al("insertIntoDatabase : Deleting a file from the ElvaRia Library - does not match database entry ")
             End If
-            ' The library copy is named after the new CV_Videos ID. Only that copy is passed to
+            ' The library copy is named after the new chapter ID. Only that copy is passed to
             ' EncryptFile; the hashed cache copy is left as downloaded, for later imports.
             File.Copy(cacheDirectory & "\" & audioFileName, audioFileDirPath & "\" & insertedAudioID & ".mp3")
         Catch ex As Exception
@@ -940,9 +941,17 @@ Public Class PodCastForm
             Connections.Close()
         Catch ex As Exception
             Log.al("insertIntoDatabase : " + ex.ToString())
+            Try
+                File.Delete(audioFileDirPath & "\" & insertedAudioID & ".mp3")
+            Catch ex1 As Exception
+                Log.al("insertIntoDatabase : " + ex1.ToString())
+            End Try
+            inserted = False
+            GoTo reurn
         End Try
         Return True
 reurn:
+        If Connections IsNot Nothing Then Connections.Close()
         Return inserted
 
     End Function
@@ -1269,7 +1278,9 @@ reurn:
         ' Attempt to load the feed as an XML Document.
         Try
             podCastXML.XmlResolver = Nothing
-            podCastXML.Load(feedRequest.GetResponse.GetResponseStream)
+            Using feedResponse As WebResponse = feedRequest.GetResponse()
+                podCastXML.Load(feedResponse.GetResponseStream)
+            End Using
         Catch ex As WebException
             If ex.Message.Contains("404") Then
                 MsgBox("The podcast feed could not be found.", MsgBoxStyle.Critical, Me.Text)
@@ -1466,7 +1477,7 @@ reurn:
         Catch ex As Exception
             Log.al("downloadPodcast : " & ex.ToString)
             MsgBox("Podcast Manager could not create a web proxy. Error : -5760 " & vbCrLf & vbCrLf & ex.Message, MsgBoxStyle.Exclamation, Me.Text)
-            Exit Sub
+            Throw New Exception
         End Try
 
         Try
@@ -1510,6 +1521,7 @@ reurn:
             ' throw OverflowException, which also counts as a failed attempt.
             If Convert.ToInt32(webResponseDownload.ContentLength) < 0 Then
                 writeStream.Close()
+                webResponseDownload.Close()
                 queueView.Items.Item(0).SubItems(4).Text = "Content Header is missing, Retrying.. (" & CStr(retryCount) & ")"
                 'look for other items to delete
                 If Not MyClass.continueDownload Then
@@ -1662,6 +1674,7 @@ reurn:
             ' timer always stops and the label loses its rate figure.
             tim.Enabled = False
             lblTransferQueue.Text = " Transfer Queue"
+            webResponseDownload.Close()
             writeStream.Close()
         End Try
         Try
@@ -1678,11 +1691,20 @@ reurn:
     ''' 100, 200, 100 and 200 KB give 600 / 4 = 150.0 KB/s.
     ''' </summary>
     Public Sub TimerFired(ByVal sender As Object, ByVal e As System.Timers.ElapsedEventArgs)
-        Me.lastTransferRate = Me.lastTransferRate + CDbl(Format(((totalBytesRead - lastBytesRead) / 1024), "0.0"))
-        secondsPassed += 1
-        lblTransferQueue.Text = " Transfer Queue : " & Format((lastTransferRate / secondsPassed), "0.0") & " KB/s"
-        Dim firstItem As ListViewItem = queueView.Items.Item(0)
-        lastBytesRead = totalBytesRead
+        If Me.InvokeRequired Then
+            Me.BeginInvoke(New System.Timers.ElapsedEventHandler(AddressOf TimerFired), sender, e)
+            Exit Sub
+        End If
+        Try
+            Dim currentBytesRead As Integer = totalBytesRead
+            Me.lastTransferRate = Me.lastTransferRate + CDbl(Format(((currentBytesRead - lastBytesRead) / 1024), "0.0"))
+            secondsPassed += 1
+            lblTransferQueue.Text = " Transfer Queue : " & Format((lastTransferRate / secondsPassed), "0.0") & " KB/s"
+            Dim firstItem As ListViewItem = queueView.Items.Item(0)
+            lastBytesRead = currentBytesRead
+        Catch ex As Exception
+            Log.al("TimerFired : " + ex.ToString)
+        End Try
     End Sub
 
     ''' <summary>
@@ -1915,7 +1937,9 @@ reurn:
                 ' With no resolver, the document does not fetch DTDs or external entities named in
                 ' the feed.
                 podCastXMLDocument.XmlResolver = Nothing
-                podCastXMLDocument.Load(WebRequests.GetResponse.GetResponseStream)
+                Using feedResponse As WebResponse = WebRequests.GetResponse()
+                    podCastXMLDocument.Load(feedResponse.GetResponseStream)
+                End Using
 
 
             Catch ex As System.Threading.ThreadInterruptedException
@@ -2585,7 +2609,7 @@ notFound:
                         queueView.Items.Item(0).Remove()
                         episodeQueue.RemoveAt(0)
                         ' Record the episode as downloaded
-                        If (retryCount < 2) Then
+                        If (retryCount < 3) Then
                             Dim audioFileName As String = Encryption.MD5Encrypt(retrieveEpisodeItem.SubItems(2).Text) & ".mp3"
                             ' Guards against a second row for the same link when an episode is
                             ' downloaded again.
