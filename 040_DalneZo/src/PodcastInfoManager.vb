@@ -213,7 +213,7 @@ Friend Class PodcastInfoManager
 
         strSQL = String.Format("DELETE FROM CV_Videos WHERE ID={0};", channelID)
 
-        dbConn.ExecuteNonQuery(strSQL)
+        Return dbConn.ExecuteNonQuery(strSQL)
     End Function
 
 	Public Function RemoveEpisode(ByVal episodeID As Integer) As Boolean
@@ -460,7 +460,9 @@ Friend Class PodcastInfoManager
         Dim feedDocument As New XmlDocument()
         ' With no resolver, DTDs and external entities named in the feed are not fetched.
         feedDocument.XmlResolver = Nothing
-		feedDocument.Load(request.GetResponse().GetResponseStream())
+		Using response = request.GetResponse()
+			feedDocument.Load(response.GetResponseStream())
+		End Using
 
 		Dim resultList As New List(Of TEPISODE)
 
