@@ -98,8 +98,9 @@ Module DriverModule
             End If
 
         Catch ex As Exception
-            ' Any failure in lookup or uninstall ends here, and only the message is shown.
+            ' Any failure in lookup or uninstall ends here; the message is shown and a non-zero exit code is set.
             Console.WriteLine("{0}Exception raised : {1}", vbCrLf, ex.Message)
+            Environment.ExitCode = 1
 
         End Try
 
