@@ -823,7 +823,7 @@ Class CvRequestDataAccess
         ' binary request contain binding id to corresponding structure table
         result = _
             From binaryRequest In GetFilteredBinaryRequest() _
-            Where binaryRequest.Command = supportRequest _
+            Where binaryRequest.Command = supportRequest AndAlso binaryRequest.ClientDetails IsNot Nothing _
             Join chapter In recordResult _
             On binaryRequest.BinaryFile.ID Equals chapter.ID _
             Select binaryRequest
