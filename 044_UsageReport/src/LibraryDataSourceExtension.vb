@@ -36,7 +36,7 @@ Friend Module LibraryDataSourceExtension
         tempResourceRowList = From resourceRow In datasource.RawData.CV_Resources Join recordId In recordList.Keys On resourceRow.VideoID Equals (recordId) Select resourceRow
         Dim resourceInfo As FenviNor.ClkPackage.Resource
         For Each row In tempResourceRowList
-            resourceInfo = FenviNor.CvdbReader.TransformResourceInfo(Of FenviNor.ClkPackage.Resource)(row)
+            resourceInfo = FenviNor.CvdbReader.TransformResourceInfo(Of TCvdbResource)(row)
             ' Rows that cannot be turned into a resource are skipped.
             If resourceInfo Is Nothing Then
                 Continue For
