@@ -72,6 +72,7 @@ Public Class UsageReportForm
     ''' </summary>
     Private Sub dtpDateLib_ValueChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles dtpDateFromLib.ValueChanged, dtpDateToLib.ValueChanged
         Try
+            If Me.tabMain.SelectedIndex = 1 Then CvRequestDataAccess.Criteria = GetCriteriaByContent()
             If Me.tabMain.SelectedIndex = 1 AndAlso Me.tvLibraryRecords.SelectedNode IsNot Nothing Then
                 UpdateItemInformation(Me.tvLibraryRecords.SelectedNode)
             End If
