@@ -138,9 +138,8 @@ Partial Public Class SelectFolder
 
     Private Function SetFolder() As Integer
         ' Only folder nodes carry image 1 (closed) or 3 (open), and the root keeps 2, so choosing
-        ' the root lands in the message branch. With no selected node this throws, and the handler
-        ' in okButton_Click absorbs it.
-        If Me.folderTreeView.SelectedNode.ImageIndex = 1 Or Me.folderTreeView.SelectedNode.ImageIndex = 3 Then
+        ' the root, or no node, lands in the message branch.
+        If Me.folderTreeView.SelectedNode IsNot Nothing AndAlso (Me.folderTreeView.SelectedNode.ImageIndex = 1 Or Me.folderTreeView.SelectedNode.ImageIndex = 3) Then
             Try
                 Return Me.folderTreeView.SelectedNode.Tag()
             Catch ex As Exception

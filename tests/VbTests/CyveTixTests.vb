@@ -40,7 +40,7 @@ Public Class CyveTixTests
     ''' <summary>
     ''' Runs action while message boxes it opens are answered; returns their texts.
     ''' </summary>
-    Private Shared Function AnsweringDialogs(ByVal action As Action) As List(Of String)
+    Friend Shared Function AnsweringDialogs(ByVal action As Action) As List(Of String)
         Dim texts As New List(Of String)
         Using timer As New Timer With {.Interval = 200}
             AddHandler timer.Tick, Sub()

@@ -492,7 +492,8 @@ Public Class MellaLixTests
         Using dialog As New SelectFolder(MainWindow.Value)
             dialog.Show()
             CType(Member(dialog, "folderTreeView"), TreeView).SelectedNode = Nothing
-            CType(Member(dialog, "okButton"), Button).PerformClick()
+            Dim told = CyveTixTests.AnsweringDialogs(Sub() CType(Member(dialog, "okButton"), Button).PerformClick())
+            Assert.Contains("Please select a folder", String.Join(" ", told))
             Assert.Equal(DialogResult.None, dialog.DialogResult)
             Assert.Equal(0, dialog.folderID)
         End Using
