@@ -209,4 +209,87 @@ Public Class ElvaRiaUploadServiceLoopsTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub RecordFilesRunWithoutItsDatabaseIsAbortedAndKeepsTheLastSyncTime()
+        Dim syncData As New ElvaRia.Upload.Components.Data.Sync.SyncData()
+        Dim lastSync = syncData.ReadLastSyncDateTimeUTC()
+        Dim databasePath = CvSyncState.LibraryInfo.DatabasePath
+        ' The library database is not there, so the record list cannot be loaded.
+        CvSyncState.LibraryInfo.DatabasePath = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"), "CVDB.mdb")
+        Try
+            Dim ended As New Threading.ManualResetEvent(False)
+            Dim aborted As Boolean = False
+            Using host As New Controller.SyncProcess.CvSyncRecordFileControllerHost(Nothing)
+                AddHandler host.ProcedureAborted, Sub(s, e)
+                                                      aborted = True
+                                                      ended.Set()
+                                                  End Sub
+                AddHandler host.ProcedureFinished, Sub(s, e) ended.Set()
+
+                host.Start(Nothing)
+
+                Assert.True(ended.WaitOne(30000))
+                Assert.True(aborted)
+            End Using
+            Assert.Equal(lastSync, syncData.ReadLastSyncDateTimeUTC())
+        Finally
+            CvSyncState.LibraryInfo.DatabasePath = databasePath
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ScheduleEditedAgainAfterAReloadIsReloaded()
+        Dim schedulePath = Path.Combine(Path.GetTempPath(), "ScheduleTest_" & Guid.NewGuid().ToString("N"), "Schedule.xml")
+        Dim manager As New ScheduleManager()
+        manager.SetScheduleSettings(New ScheduleSettings With {.Frequency = ScheduleFrequency.Never}, schedulePath)
+        Dim registeredPath = ScheduleManager.GetScheduleFilePath()
+        ScheduleManager.SetScheduleFilePath(schedulePath)
+        Try
+            Using configure As New CvScheduleConfigure()
+                Assert.Equal(ScheduleFrequency.Never, configure.ScheduleSettings.Frequency)
+                manager.SetScheduleSettings(New ScheduleSettings With {.Frequency = ScheduleFrequency.WeekDay}, schedulePath)
+                File.SetLastWriteTime(schedulePath, Date.Now.AddMinutes(-2))
+                configure.UpdateScheduleSettings()
+                Assert.Equal(ScheduleFrequency.WeekDay, configure.ScheduleSettings.Frequency)
+
+                ' A second edit before the next check.
+                manager.SetScheduleSettings(New ScheduleSettings With {.Frequency = ScheduleFrequency.DayOff}, schedulePath)
+                File.SetLastWriteTime(schedulePath, Date.Now.AddMinutes(-1))
+                configure.UpdateScheduleSettings()
+                Assert.Equal(ScheduleFrequency.DayOff, configure.ScheduleSettings.Frequency)
+            End Using
+        Finally
+            ScheduleManager.SetScheduleFilePath(registeredPath)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub VideoOf720LinesIsPlacedInThe720Tier()
+        Dim video = Path.Combine(Path.GetTempPath(), "Video720_" & Guid.NewGuid().ToString("N") & ".mp4")
+        Using ffmpeg = Process.Start(New ProcessStartInfo("ffmpeg", "-v error -f lavfi -i testsrc=size=1280x720:rate=25 -t 0.2 -c:v libx264 -preset ultrafast """ & video & """") With {.UseShellExecute = False})
+            ffmpeg.WaitForExit()
+        End Using
+
+        Assert.Equal(DataLocations.Q720, CvSyncState.GetSyncState().GetVideoFileDataLocation(video))
+    End Sub
+
+    <Fact>
+    Public Sub ChapterUploadWhoseSyncStatusCannotBeSavedIsReportedAborted()
+        Using server = StartServer()
+            Dim source = Path.Combine(server.StoreDirPath, "chapter.mp4")
+            File.WriteAllBytes(source, New Byte(1023) {})
+            ' No sync manager: the upload goes through, but its sync status cannot be saved.
+            Dim services As New ServiceContainer()
+            services.AddService(GetType(CvHomeUser), New CvHomeUser() With {.UserName = "adm1042", .Password = "secret", .Proxy = Nothing})
+            services.AddService(GetType(ElvaRia.Upload.Components.Net.CvHomeAdmin), New ElvaRia.Upload.Components.Net.CvHomeAdmin() With {.Url = server.Prefix & "HomeService.asmx"})
+            Dim aborted As Boolean = False
+            Dim processor As New Files.AzureUploadProcessor(services) With {.SourceFilePath = source, .FileChecksum = "5E0C17AA", .DataLocation = DataLocations.Azure}
+            AddHandler processor.ProcedureAborted, Sub(s, e) aborted = True
+
+            processor.StartWithoutThread()
+
+            Assert.True(aborted)
+        End Using
+    End Sub
+
 End Class
