@@ -30,6 +30,31 @@ Public Class ServiceInstallerTests
         Assert.Contains(serviceExe & " - Assembly file doesn't exist.", output)
     End Sub
 
+    <Fact>
+    Public Sub UninstallerThatFailsEndsWithAnErrorCode()
+        ' Beside its service assembly the uninstaller gets as far as the service lookup, which
+        ' Mono does not implement, so the uninstall fails.
+        Dim folder As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())).FullName
+        Dim root As String = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", ".."))
+        File.Copy(Path.Combine(root, "043_ElvaRiaUploadServiceSetupUninsta", "src", "bin", "Debug", "net48", "ElvaRiaUploadServiceSetupUninsta.exe"), Path.Combine(folder, "ElvaRiaUploadServiceSetupUninsta.exe"))
+        File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "ElvaRiaOnlineUploadService.exe"), Path.Combine(folder, "ElvaRiaOnlineUploadService.exe"))
+        Dim info As New ProcessStartInfo("mono", """" & Path.Combine(folder, "ElvaRiaUploadServiceSetupUninsta.exe") & """") With {
+            .UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardInput = True}
+        info.EnvironmentVariables("MONO_IOMAP") = "all"
+        Try
+            Using p As Process = Process.Start(info)
+                p.StandardInput.WriteLine()
+                Dim output As String = p.StandardOutput.ReadToEnd()
+                Assert.True(p.WaitForExit(30000))
+
+                Assert.Contains("Exception raised : ", output)
+                Assert.NotEqual(0, p.ExitCode)
+            End Using
+        Finally
+            Directory.Delete(folder, True)
+        End Try
+    End Sub
+
 End Class
 
 Public Class ComponentsPackagesTests
@@ -84,6 +109,38 @@ Public Class PredictiveTextBoxTests
         Dim onKeyDown = GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic)
         onKeyDown.Invoke(text, {New KeyEventArgs(Keys.A)})
         text.Text = typed
+    End Sub
+
+    <Fact>
+    Public Sub EnterKeepsThePresetText()
+        Using box As New PredictiveTextBox.PredictiveTextBoxControl()
+            box.AddListBoxItems({"Acme Films", "Beta Media"})
+            box.SetInitTextBoxValue("Acme Films")
+
+            PressKey(box.Controls.OfType(Of TextBox)().Single(), Keys.Enter)
+
+            Assert.Equal("Acme Films", box.GetTextBoxValue())
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub EnterKeepsTheItemPickedWithTheDownKey()
+        Using box As New PredictiveTextBox.PredictiveTextBoxControl()
+            box.AddListBoxItems({"Apple", "Apricot", "Banana"})
+            Dim text As TextBox = box.Controls.OfType(Of TextBox)().Single()
+            text.Focus()
+            SendTyped(text, "ap")
+
+            PressKey(text, Keys.Down)
+            PressKey(text, Keys.Enter)
+
+            Assert.Equal("Apple", box.GetTextBoxValue())
+        End Using
+    End Sub
+
+    Private Shared Sub PressKey(control As Control, key As Keys)
+        Dim onKeyDown = GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic)
+        onKeyDown.Invoke(control, {New KeyEventArgs(key)})
     End Sub
 
 End Class
