@@ -39,6 +39,7 @@ Module DriverModule
 
         Catch ex As Exception
             Console.WriteLine("Exception raised : {0}", ex.Message)
+            Environment.ExitCode = 1
         End Try
 
     End Sub
