@@ -111,6 +111,7 @@ Module Module1
 
         Catch ex As Exception
             Console.WriteLine(vbCrLf & "Exception raised : {0}", ex.Message)
+            Environment.ExitCode = 1
         End Try
     End Sub
 
