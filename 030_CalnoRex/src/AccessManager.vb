@@ -961,7 +961,7 @@ Public Class AccessManager
   End Function
 
   ''' <summary>
-  ''' Moves each character below code 128 up by 128 and each above 128 down by 128, so a second call
+  ''' Moves each character below code 128 up by 128 and each from 128 up down by 128, so a second call
   ''' on the result gives back those characters. "A" (65) becomes Chr(193). Asc and Chr use the
   ''' current ANSI code page.
   ''' </summary>
@@ -972,7 +972,7 @@ Public Class AccessManager
     For i = 1 To Len(Text)
       If Asc(Mid(Text, i, 1)) < 128 Then
         n = Asc(Mid(Text, i, 1)) + 128
-      ElseIf Asc(Mid(Text, i, 1)) > 128 Then
+      Else
         n = Asc(Mid(Text, i, 1)) - 128
       End If
       Mid(Text, i, 1) = Chr(n)
