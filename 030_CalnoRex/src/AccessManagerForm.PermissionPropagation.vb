@@ -18,6 +18,7 @@ Partial Public Class AccessManagerForm
         ' the change down; chapters and resources update only their own row.
         Me.Cursor = System.Windows.Forms.Cursors.WaitCursor
 
+        Try
         If TypeOf elvariaCategoriesView.SelectedNode Is CategoryNode Then
 
             Dim elvariaCategorySelectedNode As CategoryNode = CType(elvariaCategoriesView.SelectedNode, CategoryNode)
@@ -153,14 +154,12 @@ Partial Public Class AccessManagerForm
                     dbConn.DataConnection.Close()
                     command.Dispose()
                 End Try
+                ' Chapters have nothing below them, so no propagation follows.
+                elvariaObjectSelectedNode.PermissionValue = CDbl(elvariaObjectSelectedNode.PermissionValue) - draggedAccessAmount
             Catch ex As Exception
-                ' Errors here are only traced, so the node below is lowered even when its row was
-                ' not updated.
+                ' Errors here are only traced, and the node keeps its value.
                 Trace.WriteLine(ex.Message & ex.StackTrace)
             End Try
-
-            ' Chapters have nothing below them, so no propagation follows.
-            elvariaObjectSelectedNode.PermissionValue = CDbl(elvariaObjectSelectedNode.PermissionValue) - draggedAccessAmount
 
         ElseIf TypeOf elvariaCategoriesView.SelectedNode Is LibraryObjectResourceNode Then
             Dim elvariaResourceSelectedNode As LibraryObjectResourceNode = CType(elvariaCategoriesView.SelectedNode, LibraryObjectResourceNode)
@@ -192,6 +191,10 @@ Partial Public Class AccessManagerForm
             elvariaResourceSelectedNode.PermissionValue = CInt(elvariaResourceSelectedNode.PermissionValue) - draggedAccessAmount
 
         End If
+        Catch ex As Exception
+            MsgBox("Access Manager was unable to update the database " & vbCrLf & vbCrLf & ex.Message, MsgBoxStyle.Critical, Me.Text)
+            FenviNor.Log.LoggerManager(Of AccessManagerLogger).RecordMessage(ex, Nothing, "{F6AF57C0-0E31-42A6-B6C1-114395D874FD}")
+        End Try
 
         Try
             ' Rebuilding the tree shows the new values. Failures here are reported and logged
