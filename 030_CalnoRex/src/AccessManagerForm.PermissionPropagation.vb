@@ -378,7 +378,7 @@ Partial Public Class AccessManagerForm
 
         Try
             Dim tablename As String = "CV_VideoChapters"
-            Dim chaptercolumntoconnectwith As String = "ID"
+            Dim chaptercolumntoconnectwith As String = "VideoID"
             Select Case objectTypeID
                 Case CInt(1)
                     tablename = "CV_VideoChapters"
@@ -397,7 +397,7 @@ Partial Public Class AccessManagerForm
                     chaptercolumntoconnectwith = "VideoID"
             End Select
             ' The table choice mirrors the drop handler, but ObjectTypeID is an Integer here. A
-            ' type that is not listed updates CV_VideoChapters by its ID column.
+            ' type that is not listed updates CV_VideoChapters by its VideoID column.
             Dim command As OleDbCommand = New OleDbCommand("UPDATE " & tablename & " SET PermissionValue = PermissionValue BOR @PermissionValue WHERE " & chaptercolumntoconnectwith & " = @ID", dbConn.DataConnection)
             Try
 
