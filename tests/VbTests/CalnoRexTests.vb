@@ -53,4 +53,62 @@ Public Class CalnoRexTests
         Assert.DoesNotContain("n3w", File.ReadAllText(hostsFile))
     End Sub
 
+    <Fact>
+    Public Sub AFailedRefreshOfTheCachedTablesIsRaisedToTheCaller()
+        ' 014 moves a folder and then propagates its permissions from these tables; it must hear that they are empty.
+        Using manager As New AccessManager(Nothing)
+            Assert.ThrowsAny(Of Exception)(Sub() manager.RefreshDatasetConnectionless(1))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AHostsXmlThatFailsToParseIsLeftAsItIs()
+        Dim hostsFile As String = HostsXmlPath()
+        Dim kept As Byte() = If(File.Exists(hostsFile), File.ReadAllBytes(hostsFile), Nothing)
+        Dim halfWritten As String = "<NewDataSet><LDAPHost><LDAPHostAddress>LDAP://dc1/DC=school"
+        Try
+            File.WriteAllText(hostsFile, halfWritten)
+            Assert.ThrowsAny(Of Exception)(Sub() AccessManagerConfigurationManager.ReadLDAPHostsListFromXML())
+            Assert.Equal(halfWritten, File.ReadAllText(hostsFile))
+        Finally
+            If kept Is Nothing Then File.Delete(hostsFile) Else File.WriteAllBytes(hostsFile, kept)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub AnUpdateFindsTheHostWhosePasswordMatchesInCase()
+        HostsXmlPath()
+        Dim address As String = "LDAP://dc" & Guid.NewGuid().ToString("N") & ".school.test/DC=school,DC=test"
+        AccessManagerConfigurationManager.AddLdapHostToXml(New LdapHostInfo With {.Address = address, .UserName = "CN=Reader", .Password = "Secret"})
+        AccessManagerConfigurationManager.AddLdapHostToXml(New LdapHostInfo With {.Address = address, .UserName = "CN=Reader", .Password = "secret"})
+
+        Dim old As New LdapHostInfo With {.Address = address, .UserName = "CN=Reader", .Password = "secret"}
+        Assert.True(AccessManagerConfigurationManager.UpdateLdapHostFromXml(old, New LdapHostInfo With {.Address = address, .UserName = "CN=Reader", .Password = "n3w"}))
+        Dim passwords As String() = AccessManagerConfigurationManager.ReadLDAPHostsListFromXML().Where(Function(h) h.Address = address).Select(Function(h) h.Password).ToArray()
+        Assert.Equal({"Secret", "n3w"}, passwords)
+    End Sub
+
+    <Fact>
+    Public Sub APasswordWithNonLatinLettersIsReadBackUnchanged()
+        HostsXmlPath()
+        Dim address As String = "LDAP://dc" & Guid.NewGuid().ToString("N") & ".school.test/DC=school,DC=test"
+        AccessManagerConfigurationManager.AddLdapHostToXml(New LdapHostInfo With {.Address = address, .UserName = "CN=Reader", .Password = "Пароль€1"})
+        Assert.Equal("Пароль€1", AccessManagerConfigurationManager.ReadLDAPHostsListFromXML().Single(Function(h) h.Address = address).Password)
+    End Sub
+
+    ''' <summary>
+    ''' hosts.xml beside the library database, which is read once (remoteDatabasePath here).
+    ''' </summary>
+    Private Shared Function HostsXmlPath() As String
+        Dim key As RegistryKey = Registry.LocalMachine.CreateSubKey("SOFTWARE\ElvaRia\ElvaRia Library")
+        Dim setHere As Boolean = String.IsNullOrEmpty(CStr(key.GetValue("remoteDatabasePath")))
+        If setHere Then key.SetValue("remoteDatabasePath", Path.Combine(Path.GetTempPath(), "CalnoRexTests", "CVDB.mdb"))
+        Try
+            Return CvLibraryServerInfo.HostConfigurationFilePath
+        Finally
+            If setHere Then key.DeleteValue("remoteDatabasePath", False)
+            key.Close()
+        End Try
+    End Function
+
 End Class
