@@ -503,9 +503,9 @@ Partial Public Class AccessManagerForm
     Private Sub setDefaultButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles setDefaultButton.Click
         Try
             Try
-                Dim regkey As Microsoft.Win32.RegistryKey
-                regkey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("Software\Elvaria\ElvaRia Library", True)
-                regkey.SetValue("LDAP_Profile", profileBox.SelectedItem)
+                Using regkey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("Software\Elvaria\ElvaRia Library", True)
+                    regkey.SetValue("LDAP_Profile", profileBox.SelectedItem)
+                End Using
             Catch ex As Exception
                 Log.LoggerManager(Of AccessManagerLogger).RecordMessage(ex, Nothing, "{2C7F9A13-5E8B-4D60-B1A4-9F3E7D2C8B05}")
             End Try
