@@ -414,6 +414,7 @@ Partial Public Class AccessManagerForm
             End Try
         Catch ex As Exception
             Trace.WriteLine(ex.Message & ex.StackTrace)
+            Throw
         End Try
 
     End Sub
