@@ -111,4 +111,23 @@ Public Class CalnoRexTests
         End Try
     End Function
 
+    <Fact>
+    Public Sub ChaptersAndResourcesOfTwoTitlesWithOneIdAreOrderedButNotEqual()
+        ' A saved tree selection is matched by these comparers, and the chapter and resource IDs of
+        ' two titles can be the same (an audio chapter and a video chapter, say).
+        Dim chapters As New chapterComparer()
+        Dim videoChapter As New LibraryObjectChapterNode(7, "Intro", 12, 5, 1)
+        Dim audioChapter As New LibraryObjectChapterNode(7, "Intro", 30, 5, 3)
+        Assert.Equal(0, chapters.Compare(videoChapter, New LibraryObjectChapterNode(7, "Intro", 12, 5, 1)))
+        Assert.NotEqual(0, chapters.Compare(videoChapter, audioChapter))
+        Assert.Equal(-chapters.Compare(videoChapter, audioChapter), chapters.Compare(audioChapter, videoChapter))
+
+        Dim resources As New resourceComparer()
+        Dim first As New LibraryObjectResourceNode(4, "Notes", 12, 5)
+        Dim second As New LibraryObjectResourceNode(4, "Notes", 30, 5)
+        Assert.Equal(0, resources.Compare(first, New LibraryObjectResourceNode(4, "Notes", 12, 5)))
+        Assert.NotEqual(0, resources.Compare(first, second))
+        Assert.Equal(-resources.Compare(first, second), resources.Compare(second, first))
+    End Sub
+
 End Class
