@@ -155,4 +155,61 @@ Public Class FenviNorTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub ChapterThatCannotBeOpenedIsLeftOutOfThePackageAndTheNextKeepsItsEntry()
+        Dim dirPath As String = NewDir()
+        Dim data As Byte() = Pattern(1000)
+        Dim pkg As ClkPackage = NewRecord(dirPath, data)
+        Dim lockedPath As String = Path.Combine(dirPath, "2.mp4")
+        File.WriteAllBytes(lockedPath, Pattern(10))
+        pkg.Chapters.Insert(0, New ClkPackage.Chapter() With {.Title = "Locked", .Path = lockedPath})
+        Dim clkPath As String = Path.Combine(dirPath, "rivers.clk")
+        Using lock As New FileStream(lockedPath, FileMode.Open, FileAccess.ReadWrite, FileShare.None)
+            pkg.WriteClk(clkPath)
+        End Using
+
+        Dim back As New ClkPackage()
+        back.ReadClk(clkPath, Path.Combine(dirPath, "read"))
+        Assert.Equal("Intro", Assert.Single(back.Chapters).Title)
+        Assert.Equal(data, File.ReadAllBytes(back.Chapters(0).Path))
+    End Sub
+
+    <Fact>
+    Public Sub ExportedPackageCarriesTheCachedCoverImage()
+        Dim dirPath As String = NewDir()
+        Dim pkg As ClkPackage = NewRecord(dirPath, Pattern(1000))
+        Dim coverPath As String = Path.Combine(dirPath, "cover.png")
+        Dim cachedPath As String = Path.Combine(dirPath, "CVCI_7.jpg")
+        File.WriteAllText(coverPath, "cover")
+        File.WriteAllText(cachedPath, "cached cover")
+        pkg.CoverImage = New ClkPackage.AttachedFile() With {.Title = "cover", .Path = coverPath}
+        pkg.CoverImage.CachedData = New ClkPackage.AttachedFile() With {.Path = cachedPath}
+        Dim clkPath As String = Path.Combine(dirPath, "rivers.clk")
+        pkg.WriteClk(clkPath)
+
+        Dim back As New ClkPackage()
+        back.ReadClk(clkPath, False)
+        Assert.NotNull(back.CoverImage.CachedData)
+        Assert.Equal("cached cover", File.ReadAllText(back.CoverImage.CachedData.Extract()))
+    End Sub
+
+    <Fact>
+    Public Sub ImportedCoverAndImagesGoIntoTheLibraryFoldersWhenTheBinaryPathHasNoTrailingSeparator()
+        Dim dirPath As String = NewDir()
+        Dim libPath As String = Path.Combine(dirPath, "Lib")
+        Dim coverPath As String = Path.Combine(dirPath, "cover.jpg")
+        Dim imagePath As String = Path.Combine(dirPath, "photo.jpg")
+        File.WriteAllText(coverPath, "cover")
+        File.WriteAllBytes(imagePath, Pattern(100))
+        Dim pkg As New ClkPackage() With {.Title = "Album", .ID = 7, .Package_Type = ClkPackage.ObjectType.ImageCollection}
+        pkg.CoverImage = New ClkPackage.AttachedFile() With {.Path = coverPath}
+        pkg.Images.Add(New ClkPackage.Image() With {.ID = 3, .Path = imagePath})
+
+        pkg.MoveFilesToLibrary(Path.Combine(dirPath, "CVDB.mdb"), libPath, Nothing)
+        Assert.Equal("cover", File.ReadAllText(Path.Combine(libPath, "CoverImages", "7.jpg")))
+        Using reader As New CvReader.CvEncryptedFileReader(Path.Combine(libPath, "Images", "3.jpg"))
+            Assert.Equal(Pattern(100), reader.ReadBytes(reader.DataSize))
+        End Using
+    End Sub
+
 End Class
