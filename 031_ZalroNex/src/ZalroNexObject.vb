@@ -89,9 +89,10 @@ Public Class ZalroNexObject
     'gets the proxy server address and port specified as an address:port pair
     Public Shared Function GetRenvoVelProxyAddress(ByVal bypassOnLocal As Boolean) As String
 
+        Dim renvoVel As RegistryKey = Nothing
         Try
             CheckLibraryRegistryKeys()
-            Dim renvoVel As RegistryKey = Registry.LocalMachine.OpenSubKey("SOFTWARE\\ElvaRia\\ElvaRia Library")
+            renvoVel = Registry.LocalMachine.OpenSubKey("SOFTWARE\\ElvaRia\\ElvaRia Library")
             Dim proxyAddress As String = renvoVel.GetValue("proxyAddress", "")
 
             If proxyAddress.EndsWith("/") Then
@@ -108,6 +109,10 @@ Public Class ZalroNexObject
 
         Catch ex As System.Exception
             Throw ex
+        Finally
+            If Not renvoVel Is Nothing Then
+                renvoVel.Close()
+            End If
         End Try
 
     End Function
