@@ -50,4 +50,25 @@ Public Class ZalroNexTests
         Assert.Equal("(unknown error)", WinHttpErrors.GetErrorMessage(1))
     End Sub
 
+    <Fact>
+    Public Sub LoginSavedEncryptedOnlyGivesTheProxyAuthorisationHeader()
+        Dim names As String() = {"useProxyServer", "proxyAddress", "proxyPort", "ProxyUser", "ProxyPass", "proxyUserName", "proxyPassword"}
+        Dim key As RegistryKey = Registry.LocalMachine.CreateSubKey(LibraryKey)
+        Dim saved As Object() = names.Select(Function(n) key.GetValue(n)).ToArray()
+        Try
+            key.DeleteValue("proxyUserName", False)
+            key.DeleteValue("proxyPassword", False)
+            key.Flush()
+            ZalroNexObject.SetRenvoVelProxySettings("proxy.local", "3128", "kim", "s3cret", True)
+            Assert.Equal("Basic " & Convert.ToBase64String(Text.Encoding.ASCII.GetBytes("kim:s3cret")), ZalroNexObject.GetProxyAuthorisationHeader())
+            ZalroNexObject.SetRenvoVelProxySettings("proxy.local", "3128", "", "", True)
+            Assert.Equal("", ZalroNexObject.GetProxyAuthorisationHeader())
+        Finally
+            For i As Integer = 0 To names.Length - 1
+                If saved(i) Is Nothing Then key.DeleteValue(names(i), False) Else key.SetValue(names(i), saved(i))
+            Next
+            key.Close()
+        End Try
+    End Sub
+
 End Class
