@@ -212,4 +212,75 @@ Public Class FenviNorTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub ResumedDownloadFromServerIgnoringTheRangeSavesTheFileOnce()
+        Dim data As Byte() = Pattern(5000)
+        Dim filePath As String = Path.Combine(NewDir(), "movie.bin")
+        File.WriteAllBytes(filePath, data.Take(1200).ToArray())
+        Dim port As Integer
+        Dim probe As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        probe.Start()
+        port = CType(probe.LocalEndpoint, Net.IPEndPoint).Port
+        probe.Stop()
+        Using server As New Net.HttpListener()
+            server.Prefixes.Add(String.Format("http://127.0.0.1:{0}/", port))
+            server.Start()
+            ' The server answers every request, the ranged one too, with the whole file and 200.
+            Dim serving As New Threading.Thread(
+                Sub()
+                    Try
+                        Do
+                            Dim context As Net.HttpListenerContext = server.GetContext()
+                            context.Response.ContentLength64 = data.Length
+                            If context.Request.HttpMethod <> "HEAD" Then context.Response.OutputStream.Write(data, 0, data.Length)
+                            context.Response.Close()
+                        Loop
+                    Catch ex As Exception
+                    End Try
+                End Sub) With {.IsBackground = True}
+            serving.Start()
+            Using loader As New Downloader()
+                loader.StartDownload(String.Format("http://127.0.0.1:{0}/movie.bin", port), filePath)
+                loader.WaitForDownloadFinish(30000)
+            End Using
+        End Using
+        Assert.Equal(data, File.ReadAllBytes(filePath))
+    End Sub
+
+    <Fact>
+    Public Sub LibraryServerRefusingTheConnectionGivesTheEmptyAnswer()
+        ' Nothing listens on the loopback address at the protocol's port 9053.
+        Assert.Equal("", New FenviNor.SyncSocket("127.0.0.1").StartConnection20())
+    End Sub
+
+    <Fact>
+    Public Sub PodcastRecordReadTwiceKeepsEachEpisodeOnce()
+        Using reader As New CvdbReaderFromDataSet() With {.BinaryDirPath = NewDir(), .LocalCacheDirPath = NewDir()}
+            Dim library As ElvaRiaVideo = reader.RawData
+            Dim fillRow = Function(row As DataRow) As DataRow
+                              For Each column As DataColumn In row.Table.Columns
+                                  row(column) = If(column.DataType Is GetType(String), CObj(""), Activator.CreateInstance(column.DataType))
+                              Next
+                              Return row
+                          End Function
+            Dim record = CType(fillRow(library.CV_Videos.NewRow()), ElvaRiaVideo.CV_VideosRow)
+            record.ID = 5
+            record.VideoTitle = "River talks"
+            record.ObjectTypeID = ClkPackage.ObjectType.PodcastEpisodes
+            library.CV_Videos.Rows.Add(record)
+            For id As Integer = 1 To 2
+                Dim episode = CType(fillRow(library.CV_PodcastEpisodes.NewRow()), ElvaRiaVideo.CV_PodcastEpisodesRow)
+                episode.ID = id
+                episode.VideoID = 5
+                episode.Title = "Episode " & id
+                library.CV_PodcastEpisodes.Rows.Add(episode)
+            Next
+
+            Dim pkg As New ClkPackage()
+            pkg.ReadLibraryRecord(5, reader)
+            pkg.ReadLibraryRecord(5, reader)
+            Assert.Equal({"Episode 1", "Episode 2"}, pkg.PodcastEpisodes.Select(Function(e) e.Title))
+        End Using
+    End Sub
+
 End Class
