@@ -52,9 +52,9 @@ Public Class CvdbReaderFromDataSet
 
     ''' <summary>
     ''' Builds the category and its whole ancestor chain by recursing on the parent ID found in
-    ''' childParentPair, with 0 when there is no entry. The top of the chain, or a parent whose
-    ''' lookup returns Nothing, gets a bare New T carrying only that ID, so Parent is set on
-    ''' every category returned here.
+    ''' childParentPair, with 0 when there is no entry. The top of the chain, a parent whose
+    ''' lookup returns Nothing, or a parent already met on the chain (a parent cycle), gets a bare
+    ''' New T carrying only that ID, so Parent is set on every category returned here.
     ''' </summary>
     Private Function GetLinkedCategoryInfo(Of T As {ICvCategory, New})(intCateId As Integer, childParentPair As Dictionary(Of Integer, Integer)) As T
 
@@ -73,7 +73,7 @@ Public Class CvdbReaderFromDataSet
 
             Dim parentCategory As T = Nothing
 
-            If objParentId > 0 Then
+            If objParentId > 0 AndAlso Not childParentPair.ContainsKey(objParentId) Then
                 parentCategory = GetLinkedCategoryInfo(Of T)(objParentId, childParentPair)
             End If
             If parentCategory Is Nothing Then
