@@ -308,8 +308,8 @@ Public Class CvdbReader
 
     ''' <summary>
     ''' This walks up the chain one query per level. For example, 7 → 3 → 0 gives 7.Parent = 3
-    ''' (fully loaded) and 3.Parent = a stub with ID 0. The chain always ends in a stub, either
-    ''' ID 0 or an ID with no matching row.
+    ''' (fully loaded) and 3.Parent = a stub with ID 0. The chain always ends in a stub: ID 0,
+    ''' an ID with no matching row, or an ID met earlier on the chain (a parent cycle).
     ''' </summary>
     Private Function GetLinkedCategoryInfo(Of T As {ICvCategory, New})(ByVal categoryID As Integer,
                                                                        ByVal childParentPair As Dictionary(Of Integer, Integer)) As T
@@ -325,7 +325,7 @@ Public Class CvdbReader
             End If
 
             Dim parentCategory As T = Nothing
-            If intParentID > 0 Then
+            If intParentID > 0 AndAlso Not childParentPair.ContainsKey(intParentID) Then
                 parentCategory = GetLinkedCategoryInfo(Of T)(intParentID, childParentPair)
             End If
 
