@@ -253,23 +253,26 @@ Public Class FenviNorTests
         Assert.Equal("", New FenviNor.SyncSocket("127.0.0.1").StartConnection20())
     End Sub
 
+    ''' <summary>A row of table with every column at its type's empty value.</summary>
+    Private Shared Function EmptyRow(table As DataTable) As DataRow
+        Dim row As DataRow = table.NewRow()
+        For Each column As DataColumn In table.Columns
+            row(column) = If(column.DataType Is GetType(String), CObj(""), Activator.CreateInstance(column.DataType))
+        Next
+        Return row
+    End Function
+
     <Fact>
     Public Sub PodcastRecordReadTwiceKeepsEachEpisodeOnce()
         Using reader As New CvdbReaderFromDataSet() With {.BinaryDirPath = NewDir(), .LocalCacheDirPath = NewDir()}
             Dim library As ElvaRiaVideo = reader.RawData
-            Dim fillRow = Function(row As DataRow) As DataRow
-                              For Each column As DataColumn In row.Table.Columns
-                                  row(column) = If(column.DataType Is GetType(String), CObj(""), Activator.CreateInstance(column.DataType))
-                              Next
-                              Return row
-                          End Function
-            Dim record = CType(fillRow(library.CV_Videos.NewRow()), ElvaRiaVideo.CV_VideosRow)
+            Dim record = CType(EmptyRow(library.CV_Videos), ElvaRiaVideo.CV_VideosRow)
             record.ID = 5
             record.VideoTitle = "River talks"
             record.ObjectTypeID = ClkPackage.ObjectType.PodcastEpisodes
             library.CV_Videos.Rows.Add(record)
             For id As Integer = 1 To 2
-                Dim episode = CType(fillRow(library.CV_PodcastEpisodes.NewRow()), ElvaRiaVideo.CV_PodcastEpisodesRow)
+                Dim episode = CType(EmptyRow(library.CV_PodcastEpisodes), ElvaRiaVideo.CV_PodcastEpisodesRow)
                 episode.ID = id
                 episode.VideoID = 5
                 episode.Title = "Episode " & id
@@ -280,6 +283,31 @@ Public Class FenviNorTests
             pkg.ReadLibraryRecord(5, reader)
             pkg.ReadLibraryRecord(5, reader)
             Assert.Equal({"Episode 1", "Episode 2"}, pkg.PodcastEpisodes.Select(Function(e) e.Title))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub RecordInCategoryBelowAParentCycleIsRead()
+        Using reader As New CvdbReaderFromDataSet() With {.BinaryDirPath = NewDir(), .LocalCacheDirPath = NewDir()}
+            Dim library As ElvaRiaVideo = reader.RawData
+            ' Category 3 sits under 5; 5 and 7 are each other's parent.
+            For Each pair As Integer() In {New Integer() {3, 5}, New Integer() {5, 7}, New Integer() {7, 5}}
+                Dim category = CType(EmptyRow(library.CV_Categories), ElvaRiaVideo.CV_CategoriesRow)
+                category.ID = pair(0)
+                category.ParentID = pair(1)
+                library.CV_Categories.Rows.Add(category)
+            Next
+            Dim record = CType(EmptyRow(library.CV_Videos), ElvaRiaVideo.CV_VideosRow)
+            record.ID = 9
+            record.CategoryID = 3
+            record.ObjectTypeID = ClkPackage.ObjectType.Video
+            library.CV_Videos.Rows.Add(record)
+
+            Dim pkg As New ClkPackage()
+            pkg.ReadLibraryRecord(9, reader)
+            Assert.Equal(3, pkg.Category.ID)
+            Assert.Equal(5, pkg.Category.Parent.ID)
+            Assert.Equal(7, pkg.Category.Parent.Parent.ID)
         End Using
     End Sub
 
