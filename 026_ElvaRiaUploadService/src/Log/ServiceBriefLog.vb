@@ -127,6 +127,7 @@ Namespace Log
                 lpHdlArrLogFiles = New ArrayList()
                 ' Only .txt files are considered.
                 Dim lpAryFiInfs() As FileInfo = lpCtrDirInfo.GetFiles("*.txt")
+                Array.Sort(lpAryFiInfs, Function(a As FileInfo, b As FileInfo) String.Compare(a.Name, b.Name, StringComparison.OrdinalIgnoreCase))
                 For Each lpCtrFileInfo As FileInfo In lpAryFiInfs
                     Try
                         ' Files whose names start with the base name are kept as candidates. Files
