@@ -14,11 +14,10 @@ Partial Public Class AccessManagerForm
             Dim cmd As OleDbCommand
 
             Dim tableName As String = "CV_VideoChapters"
-            Dim columnName As String = "ID"
+            Dim columnName As String = "VideoID"
 
-            ' Type 2, or any ID not listed, keeps the defaults. The update then matches a chapter
-            ' row by its own ID instead of a parent key. Podcast episodes (6) are keyed on VideoID
-            ' too.
+            ' Type 2, or any ID not listed, keeps the defaults: CV_VideoChapters by its VideoID.
+            ' Podcast episodes (6) are keyed on VideoID too.
             Select Case objectTypeID
                 Case 1
                     tableName = "CV_VideoChapters"
