@@ -39,12 +39,13 @@ Partial Public Class AccessManagerForm
                 Dim datasetLDAP As DataSet = Nothing
                 Dim datatableLDAP As DataTable = Nothing
                 Try
-                    ' The DataSet is created before ReadXml, so if the file is missing or
-                    ' unreadable the catch can still add an empty LDAPHost table and write a fresh
-                    ' file.
+                    ' The DataSet is created before ReadXml, so if the file is missing the catch
+                    ' can still add an empty LDAPHost table and write a fresh file. A file that
+                    ' fails to parse is left as it is and the error is passed on.
                     datasetLDAP = New DataSet("LDAPHosts")
                     datasetLDAP.ReadXml(CvLibraryServerInfo.HostConfigurationFilePath)
                 Catch ex As Exception
+                    If File.Exists(CvLibraryServerInfo.HostConfigurationFilePath) Then Throw
                     datasetLDAP.Tables.Add("LDAPHost")
                     datatableLDAP = datasetLDAP.Tables("LDAPHost")
                     datatableLDAP.Columns.Add("LDAPHostAddress")
