@@ -191,8 +191,8 @@ Class DataCacheManager
         ' this lookup.
         Dim i As Integer = groupData.ParentList.BinarySearch(New LdapGroupInfo(group, New ArrayList), ldapGroupComparer)
         If i >= 0 Then
-            ' In ParentList entries the second LdapGroupInfo list holds the ancestor DNs. It is
-            ' Nothing when GetParentList failed for that group.
+            ' In ParentList entries the second LdapGroupInfo list holds the ancestor DNs. After a
+            ' failed lookup it keeps the ancestors found before it.
             parentList = groupData.ParentList.Item(i).ChildList
         End If
 
@@ -326,14 +326,14 @@ Class DataCacheManager
         ' get parent in filter
         If defaultProfile = "Active Directory" Then
             groupParentList = New ArrayList
-            ' Collects all ancestors of the group. The result is Nothing if any lookup failed, and
-            ' CacheUsersResult skips a Nothing list.
+            ' Collects all ancestors of the group. If a lookup fails, the result keeps the
+            ' ancestors found so far.
             groupParentList = Me.GetParentList(oResult.Properties("distinguishedName")(0), groupParentList, hostObject.Address, hostObject.UserName, hostObject.Password, hostObject.ExcludeGroups)
             groupData.ParentList.Add(New LdapGroupInfo(oResult.Properties("distinguishedName")(0), groupParentList))
 
             groupChildList = New ArrayList
-            ' Collects all descendant groups. As with parents, the result is Nothing after an
-            ' error.
+            ' Collects all descendant groups. As with parents, the result keeps those found
+            ' before an error.
             groupChildList = Me.GetChildrenList(oResult.Properties("distinguishedName")(0), groupChildList, hostObject.Address, hostObject.UserName, hostObject.Password, hostObject.ExcludeGroups, mappedInfo, groupFilterString)
             groupData.ChildList.Add(New LdapGroupInfo(oResult.Properties("distinguishedName")(0), groupChildList))
 
@@ -633,8 +633,8 @@ Class DataCacheManager
             End Using
         Catch ex As Exception
             FenviNor.Log.LoggerManager(Of AccessManagerLogger).RecordMessage(ex, Nothing, "{F2FC8881-6B2A-48A8-809D-BC62BD136076}")
-            ' Any failure at any depth discards everything collected and returns Nothing.
-            Return Nothing
+            ' A failure at any depth keeps everything collected so far.
+            Return al
         End Try
     End Function
 
@@ -690,8 +690,8 @@ Class DataCacheManager
             End Using
         Catch ex As Exception
             FenviNor.Log.LoggerManager(Of AccessManagerLogger).RecordMessage(ex, Nothing, "{48081039-0705-4D0C-A354-27106F3D56C1}")
-            ' As in GetParentList, an error anywhere discards the collected list.
-            Return Nothing
+            ' As in GetParentList, an error anywhere keeps the collected list.
+            Return al
         End Try
     End Function
 
