@@ -172,7 +172,7 @@ Public Class AccessManager
       Return al
     Catch ex As Exception
       Call Log.LoggerManager(Of AccessManagerLogger).RecordMessage(ex, Nothing, "{594B6916-46EE-423F-A0F8-11BE66D01259}")
-      Return Nothing
+      Return al
     Finally
       If (searchResults Is Nothing) Then
       Else
@@ -244,7 +244,7 @@ Public Class AccessManager
       Return al
     Catch ex As Exception
       Call Log.LoggerManager(Of AccessManagerLogger).RecordMessage(ex, Nothing, "{316AC876-E944-4C19-9A23-3E6FBD476D50}")
-      Return Nothing
+      Return al
     Finally
       If (searchResults Is Nothing) Then
       Else
