@@ -178,7 +178,9 @@ Public Class PodcastChannelManager
                         request.Timeout = 10000
                         request.AllowAutoRedirect = True
                         request.UserAgent = CvPodcastInfo.HttpUserAgentString
-                        pcmDocument.Load(request.GetResponse().GetResponseStream())
+                        Using response As WebResponse = request.GetResponse()
+                            pcmDocument.Load(response.GetResponseStream())
+                        End Using
 
                         itemList = pcmDocument.SelectNodes("//channel/item")
 
@@ -336,7 +338,9 @@ Public Class PodcastChannelManager
             request.UserAgent = CvPodcastInfo.HttpUserAgentString
             request.Proxy = GetCurrentProxy()
             'Try Catch block added for nonexistent channel errors
-            pcmDocument.Load(request.GetResponse().GetResponseStream())
+            Using response As WebResponse = request.GetResponse()
+                pcmDocument.Load(response.GetResponseStream())
+            End Using
 
         Catch ex As System.Xml.XmlException
             MsgBox(String.Format("There was a problem with reading the podcast. Please make sure that the entered podcast URL is correct and the proxy settings are correct.{0}{0}{1}", vbCrLf, ex.Message), MsgBoxStyle.Exclamation, Me.Text)
