@@ -99,4 +99,52 @@ Public Class DalneZoTests
         Directory.Delete(root, True)
     End Sub
 
+    <Fact>
+    Public Sub EpisodeDownloadedOnItsThirdAttemptIsRecordedAsDownloaded()
+        Dim baseUrl As String = Nothing
+        Dim root As String = Path.Combine(Path.GetTempPath(), "DalneZoTests" & Guid.NewGuid().ToString("N"))
+        Dim cacheDir As String = Path.Combine(root, "cache")
+        Directory.CreateDirectory(cacheDir)
+        File.WriteAllText(cacheDir & "\Channels.xml", "<Channels />")
+        File.WriteAllText(cacheDir & "\Downloadedepisodes.xml", "<downloadedEpisodesList />")
+
+        Using listener As HttpListener = ServeFeed(baseUrl), form As New PodCastForm(root, Path.Combine(root, "CVDB.mdb"), cacheDir)
+            Control(Of TextBox)(form, "txtFeedUrl").Text = baseUrl & "feed.xml"
+            Run(form, "addFeed_Click", Nothing, EventArgs.Empty)
+            Dim channelView As ListView = Control(Of ListView)(form, "channelView")
+            Assert.NotEqual(IntPtr.Zero, channelView.Handle)
+            channelView.Items(0).Selected = True
+            Run(form, "refreshEpisodeView2")
+            Dim episodeView As ListView = Control(Of ListView)(form, "episodeView")
+            Assert.NotEqual(IntPtr.Zero, episodeView.Handle)
+            episodeView.Items(0).Selected = True
+            Run(form, "download_Click", Nothing, EventArgs.Empty)
+
+            ' Two attempts at this episode have failed; the queue's worker makes the third.
+            form.GetType().GetField("retryCount", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(form, 2)
+            Assert.NotEqual(IntPtr.Zero, form.Handle)
+            Dim worker As New Thread(Sub() Run(form, "downloadQueue"))
+            worker.IsBackground = True
+            worker.Start()
+            Dim listFile As String = cacheDir & "\Downloadedepisodes.xml"
+            Dim deadline As Date = Date.Now.AddSeconds(15)
+            While Not File.ReadAllText(listFile).Contains(baseUrl & "ep1.mp3") AndAlso Date.Now < deadline
+                Application.DoEvents()
+                Thread.Sleep(20)
+            End While
+            ' The worker ends at its next wait; what it left for the form's thread runs before the form goes.
+            worker.Interrupt()
+            While worker.IsAlive AndAlso Date.Now < deadline.AddSeconds(5)
+                Application.DoEvents()
+                Thread.Sleep(20)
+            End While
+            Application.DoEvents()
+
+            Assert.Equal(0, Control(Of ListView)(form, "queueView").Items.Count)
+            Assert.Contains(baseUrl & "ep1.mp3", File.ReadAllText(listFile))
+            listener.Stop()
+        End Using
+        Directory.Delete(root, True)
+    End Sub
+
 End Class
