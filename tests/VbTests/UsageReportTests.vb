@@ -145,4 +145,42 @@ Public Class UsageReportTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub ByLibraryObjectReportSkipsADownloadWithoutClientDetails()
+        ParseLog()
+        LoadLibrary()
+        ' A log line with an empty client field: "1|101.mp4||2026-03-15|10:05".
+        CvRequestData.BinaryRequest.Add(New CvBinaryRequest With {.Command = BinaryRequests.VideoChapter, .BinaryFile = New CvBinaryFileInfo With {.ID = 101}, .RequestDate = New Date(2026, 3, 15)})
+        SetCriteria(CvConstants.FILTER_ALL_USERS)
+        Dim users = CvRequestDataAccess.GetRecordBinaryRequestGroupByUser(10).ToList()
+        Assert.Equal({"amy", "bob"}, users.Select(Function(u) u.User.User))
+        Assert.Equal({2, 1}, users.Select(Function(u) u.RequestInfoList.Count))
+    End Sub
+
+    Private Shared Function FormControl(Of T)(ByVal form As UsageReportForm, ByVal name As String) As T
+        Return CType(GetType(UsageReportForm).GetProperty(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(form), T)
+    End Function
+
+    <Fact>
+    Public Sub LibraryTabListsTheUsersOfTheDatesChosenThere()
+        ParseLog()
+        LoadLibrary()
+        CvLibraryData.CategoryList = New Dictionary(Of Integer, CvCategory)
+        Using form As New UsageReportForm()
+            ' The tab raises its change (which builds the tree) once it has its window.
+            Assert.NotEqual(IntPtr.Zero, FormControl(Of TabControl)(form, "tabMain").Handle)
+            FormControl(Of TabControl)(form, "tabMain").SelectedIndex = 1
+            ' The dates are set before a record is picked, then changed with it picked.
+            FormControl(Of DateTimePicker)(form, "dtpDateToLib").Value = New Date(2026, 12, 31)
+            FormControl(Of DateTimePicker)(form, "dtpDateFromLib").Value = New Date(2026, 3, 16)
+            Dim tree = FormControl(Of TreeView)(form, "tvLibraryRecords")
+            tree.SelectedNode = tree.Nodes(0).Nodes.Cast(Of TreeNode).Single(Function(n) n.Text = "Planets")
+            Dim users = FormControl(Of ListView)(form, "lvVideoAccessedLib")
+            Assert.Equal({"SCHOOL\amy", "SCHOOL\bob"}, users.Items.Cast(Of ListViewItem).Take(2).Select(Function(i) i.Text))
+            Assert.Equal({"1", "1", "2"}, users.Items.Cast(Of ListViewItem).Select(Function(i) i.SubItems(1).Text))
+            FormControl(Of DateTimePicker)(form, "dtpDateFromLib").Value = New Date(2026, 3, 1)
+            Assert.Equal({"2", "1", "3"}, users.Items.Cast(Of ListViewItem).Select(Function(i) i.SubItems(1).Text))
+        End Using
+    End Sub
+
 End Class
