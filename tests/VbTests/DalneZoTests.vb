@@ -27,9 +27,6 @@ Public Class DalneZoTests
         Dim listener As New HttpListener()
         listener.Prefixes.Add(baseUrl)
         listener.Start()
-        ' The form reads its feed responses to the end without closing them; Mono keeps such connections,
-        ' so this one host gets more than the default two.
-        ServicePointManager.FindServicePoint(New Uri(baseUrl)).ConnectionLimit = 8
         Dim server As New Thread(
             Sub()
                 Try
