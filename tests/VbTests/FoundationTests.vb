@@ -9,7 +9,7 @@ Public Class ServiceInstallerTests
     ''' </summary>
     Private Shared Function RunConsoleProgram(part As String, exeName As String) As String
         Dim root As String = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", ".."))
-        Dim exePath As String = Path.Combine(root, part, "src", "bin", "Debug", "net48", exeName)
+        Dim exePath As String = Path.Combine(root, part, "bin", "Debug", "net48", exeName)
         Dim info As New ProcessStartInfo("mono", """" & exePath & """") With {
             .UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardInput = True}
         Using p As Process = Process.Start(info)
@@ -21,9 +21,9 @@ Public Class ServiceInstallerTests
     End Function
 
     <Theory>
-    <InlineData("024_InstallElvaRiaService", "InstallElvaRiaService.exe", "ElvaRia Library Server Service Installation", "BrireRen.exe")>
-    <InlineData("038_ElvaRiaUploadServiceSetupInstall", "ElvaRiaUploadServiceSetupInstall.exe", "ElvaRia Online Upload Service Installation", "ElvaRiaOnlineUploadService.exe")>
-    <InlineData("043_ElvaRiaUploadServiceSetupUninsta", "ElvaRiaUploadServiceSetupUninsta.exe", "ElvaRia Online Upload Service Installation", "ElvaRiaOnlineUploadService.exe")>
+    <InlineData("InstallElvaRiaService", "InstallElvaRiaService.exe", "ElvaRia Library Server Service Installation", "BrireRen.exe")>
+    <InlineData("ElvaRia.Upload.Service.Setup.Installer", "ElvaRiaUploadServiceSetupInstall.exe", "ElvaRia Online Upload Service Installation", "ElvaRiaOnlineUploadService.exe")>
+    <InlineData("ElvaRia.Upload.Service.Setup.Uninstaller", "ElvaRiaUploadServiceSetupUninsta.exe", "ElvaRia Online Upload Service Installation", "ElvaRiaOnlineUploadService.exe")>
     Public Sub InstallerReportsMissingServiceAssembly(part As String, exeName As String, banner As String, serviceExe As String)
         Dim output As String = RunConsoleProgram(part, exeName)
         Assert.Contains(banner, output)
@@ -36,7 +36,7 @@ Public Class ServiceInstallerTests
         ' Mono does not implement, so the uninstall fails.
         Dim folder As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())).FullName
         Dim root As String = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", ".."))
-        File.Copy(Path.Combine(root, "043_ElvaRiaUploadServiceSetupUninsta", "src", "bin", "Debug", "net48", "ElvaRiaUploadServiceSetupUninsta.exe"), Path.Combine(folder, "ElvaRiaUploadServiceSetupUninsta.exe"))
+        File.Copy(Path.Combine(root, "ElvaRia.Upload.Service.Setup.Uninstaller", "bin", "Debug", "net48", "ElvaRiaUploadServiceSetupUninsta.exe"), Path.Combine(folder, "ElvaRiaUploadServiceSetupUninsta.exe"))
         File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "ElvaRiaOnlineUploadService.exe"), Path.Combine(folder, "ElvaRiaOnlineUploadService.exe"))
         Dim info As New ProcessStartInfo("mono", """" & Path.Combine(folder, "ElvaRiaUploadServiceSetupUninsta.exe") & """") With {
             .UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardInput = True}
