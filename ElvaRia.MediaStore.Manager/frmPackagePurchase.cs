@@ -200,29 +200,29 @@ namespace ElvaRia.MediaStore.Manager
                 // Lock-free add, as a field-like event does it. Read the delegate, combine, and
                 // swap only if the field is unchanged. If another thread changed it in between,
                 // retry with the newer value.
-                PackagePurchaseConfirmationHandler handler = PackagePurchaseConfirmationHandlerEvent;
-                PackagePurchaseConfirmationHandler handler2;
+                PackagePurchaseConfirmationHandler current = PackagePurchaseConfirmationHandlerEvent;
+                PackagePurchaseConfirmationHandler expected;
                 do
                 {
-                    handler2 = handler;
-                    var handler3 = (PackagePurchaseConfirmationHandler)System.Delegate.Combine(handler2, value);
-                    handler = System.Threading.Interlocked.CompareExchange<PackagePurchaseConfirmationHandler>(
-                        ref PackagePurchaseConfirmationHandlerEvent, handler3, handler2);
-                } while ((object)handler != (object)handler2);
+                    expected = current;
+                    var combined = (PackagePurchaseConfirmationHandler)System.Delegate.Combine(expected, value);
+                    current = System.Threading.Interlocked.CompareExchange<PackagePurchaseConfirmationHandler>(
+                        ref PackagePurchaseConfirmationHandlerEvent, combined, expected);
+                } while ((object)current != (object)expected);
             }
             remove
             {
                 // Same compare-and-swap retry loop as add, using Delegate.Remove. Removing a
                 // handler that is not subscribed leaves the list as it was.
-                PackagePurchaseConfirmationHandler handler = PackagePurchaseConfirmationHandlerEvent;
-                PackagePurchaseConfirmationHandler handler2;
+                PackagePurchaseConfirmationHandler current = PackagePurchaseConfirmationHandlerEvent;
+                PackagePurchaseConfirmationHandler expected;
                 do
                 {
-                    handler2 = handler;
-                    var handler3 = (PackagePurchaseConfirmationHandler)System.Delegate.Remove(handler2, value);
-                    handler = System.Threading.Interlocked.CompareExchange<PackagePurchaseConfirmationHandler>(
-                        ref PackagePurchaseConfirmationHandlerEvent, handler3, handler2);
-                } while ((object)handler != (object)handler2);
+                    expected = current;
+                    var remaining = (PackagePurchaseConfirmationHandler)System.Delegate.Remove(expected, value);
+                    current = System.Threading.Interlocked.CompareExchange<PackagePurchaseConfirmationHandler>(
+                        ref PackagePurchaseConfirmationHandlerEvent, remaining, expected);
+                } while ((object)current != (object)expected);
             }
         }
 
