@@ -40,9 +40,9 @@ namespace ElvaRia.MediaStore.Manager
             // The row uses these icons by index, so the order spacer, warning, tick must be kept.
             // Each name must match an embedded resource name exactly.
             imgXPTableIcons = new Image[3];
-            imgXPTableIcons[0] = Image.FromStream(currentAssembly.GetManifestResourceStream("ElvaRia.MediaStore.Manager.Views.spacer.gif"));
-            imgXPTableIcons[1] = Image.FromStream(currentAssembly.GetManifestResourceStream("ElvaRia.MediaStore.Manager.Views.warning.gif"));
-            imgXPTableIcons[2] = Image.FromStream(currentAssembly.GetManifestResourceStream("ElvaRia.MediaStore.Manager.Views.tick.gif"));
+            imgXPTableIcons[DownloadTableRow.SPACER_ICON_INDEX] = Image.FromStream(currentAssembly.GetManifestResourceStream("ElvaRia.MediaStore.Manager.Views.spacer.gif"));
+            imgXPTableIcons[DownloadTableRow.WARNING_ICON_INDEX] = Image.FromStream(currentAssembly.GetManifestResourceStream("ElvaRia.MediaStore.Manager.Views.warning.gif"));
+            imgXPTableIcons[DownloadTableRow.TICK_ICON_INDEX] = Image.FromStream(currentAssembly.GetManifestResourceStream("ElvaRia.MediaStore.Manager.Views.tick.gif"));
 		}
 
 		/// <summary>
