@@ -731,7 +731,7 @@ namespace ElvaRia.MediaStore.Manager
                 {
                     asset = msService.GetDetailedAsset(assetGuid);
                 }
-                // added to fix the carriage return issue on import
+                // Each "\n" in the service text becomes Environment.NewLine before import.
                 asset.Description = StringHelper.FormatNewline(asset.Description);
                 asset.Title = StringHelper.FormatNewline(asset.Title);
                 string updateSql = "\r\nUpdate CV_Videos\r\nSET CategoryID = [categoryIdParam]\r\n    , VideoTitle = [titleParam]\r\n    , Duration = [durationParam]\r\n    , ProdYear = [yearParam]\r\n    , ItemCode = [itemCodeParam]\r\n    , Publisher = [publisherParam]\r\n    , AudienceRatingID = [classificationParam]\r\n    , Description = [descriptionParam]\r\nWHERE ID = [videoIdParam];\r\n                ";

@@ -784,7 +784,7 @@ namespace ElvaRia.MediaStore.Manager
         /// </summary>
         private void UpdateUserAgent()
         {
-            // Fix for issue: add proxy credential to user-agent string.
+            // The proxy credential goes into the user-agent string.
             string encodedProxyAuthorization = GetEncodedProxyAuthorization();
 
             // Get with Manager version number.
