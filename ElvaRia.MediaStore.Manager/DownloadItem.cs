@@ -654,10 +654,9 @@ namespace ElvaRia.MediaStore.Manager
                     // int the package.
                     //
                     pkg.ReadClk(filePath, extractContent: false);
-                    string assetId = AssetId;
                     // This throws when the service returns no asset, which fails the whole import
                     // before anything is copied.
-                    DetailedAsset asset = GetMediaStoreAsset(assetId);
+                    DetailedAsset asset = GetMediaStoreAsset(AssetId);
                     UpdatePackageDetails(asset, pkg);
 
                     //

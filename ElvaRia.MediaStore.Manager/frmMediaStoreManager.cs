@@ -760,8 +760,7 @@ namespace ElvaRia.MediaStore.Manager
         {
             // Use the service to returns all assets in the package
             Asset[] assets = this.StoreService.GetAssetsByPackage(ManagerConfigurationData.StoreServiceAccessKey, packageGuid);
-            List<Asset> newAssets = new List<Asset>(assets);
-            return newAssets;
+            return new List<Asset>(assets);
         }
 
         /// <summary>
@@ -772,8 +771,7 @@ namespace ElvaRia.MediaStore.Manager
         {
             // Use the service to return all not downloaded assets..
             Asset[] assets = this.StoreService.GetPurchaseNotDownloadedAssets(ManagerConfigurationData.StoreServiceAccessKey, ManagerPersistentData.CustomerCrmId);
-            List<Asset> newAssets = new List<Asset>(assets);
-            return newAssets;
+            return new List<Asset>(assets);
         }
         #endregion
 
@@ -895,8 +893,7 @@ namespace ElvaRia.MediaStore.Manager
                 byte[] asciiEncoding = Encoding.ASCII.GetBytes(authorization);
 
                 // Produce 64-based string and return it as the result of this method.
-                string base64EncodedAuthorization = Convert.ToBase64String(asciiEncoding);
-                return base64EncodedAuthorization;
+                return Convert.ToBase64String(asciiEncoding);
             }
 
             return string.Empty;

@@ -14,8 +14,7 @@ namespace ElvaRia.MediaStore.Manager.Helpers
             if(String.IsNullOrEmpty(source))
                 return String.Empty;
 
-            string copy = source.Replace("\n", Environment.NewLine);
-            return copy;
+            return source.Replace("\n", Environment.NewLine);
         }
 
         /// <summary>
