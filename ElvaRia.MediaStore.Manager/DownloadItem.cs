@@ -893,7 +893,7 @@ namespace ElvaRia.MediaStore.Manager
             }
 
             // The list is materialised before the write so the deferred query is evaluated once.
-            IEnumerable<CvTag> tagList = tags.Distinct().Cast<string>()
+            IEnumerable<CvTag> tagList = tags.Distinct()
                 .OrderBy(tag => tag).Select(tag => new CvTag() { Name = tag });
 
             try
