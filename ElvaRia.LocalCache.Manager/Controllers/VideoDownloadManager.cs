@@ -526,7 +526,7 @@ namespace ElvaRia.LocalCache.Manager.Controllers
                 }
 
                 var vmController = (this as IServiceProvider).GetService<LibraryContentViewModelController>();
-                ((LibraryContentViewModelController)vmController).UpdateControlPanelView(false, totalJobs);
+                vmController.UpdateControlPanelView(false, totalJobs);
 
                 // Update PM display
                 string displayText = string.Empty;
@@ -536,7 +536,7 @@ namespace ElvaRia.LocalCache.Manager.Controllers
                     // successfully processed".
                     displayText = string.Format("Downloads in progress - {0}/{1} successfully processed", _successfulDownloads, _totalDownloads);
                 }
-                ((LibraryContentViewModelController)vmController).UpdateControlPanelSummaryMessage(displayText);
+                vmController.UpdateControlPanelSummaryMessage(displayText);
             }
             catch (Exception ex)
             {

@@ -28,7 +28,7 @@ namespace ElvaRia.LocalCache.Manager.Views
         private void InitializeDataContext()
         {
             var services = BasicServiceProvider.Services;
-            var modelController = (LibraryCategoryController)services.GetService<LibraryCategoryController>();
+            var modelController = services.GetService<LibraryCategoryController>();
             var model = (LibraryCategory)modelController.CreateModel(new LibraryCategoryController.Parameter { Id = 0, ParentId = -1 }); //Root folder node. Use dummy id.          
             
             var errorMessage = new ErrorMessage();
@@ -48,7 +48,7 @@ namespace ElvaRia.LocalCache.Manager.Views
             var param = new LibraryDataManagerParameter { RootLibraryCategoryModel = model };
             // The loader receives the same root model that was passed as Category, so loaded data
             // lands under the tree's root.
-            var libraryDataManager = (ILibraryDataManager)services.GetService<ILibraryDataManager>();
+            var libraryDataManager = services.GetService<ILibraryDataManager>();
             libraryDataManager.ProcessAborted += (sender, e) =>
             {
                 Logger.Log(e.Exception, "Unable to load the library.", "{5C0D8E2A-7B41-4E6F-9A3D-2F1B6C8E4A17}");
@@ -57,7 +57,7 @@ namespace ElvaRia.LocalCache.Manager.Views
             libraryDataManager.LoadLibraryData(param);
 
             //! Force refresh view model, since data are laoded after the data context is set.
-            var libraryContentViewModelController = (LibraryContentViewModelController)services.GetService<LibraryContentViewModelController>();
+            var libraryContentViewModelController = services.GetService<LibraryContentViewModelController>();
             libraryContentViewModelController.UpdateControlPanelView(true, -1);           
 
             chkNightlySchedule.IsChecked = services.GetService<VideoDownloadManager>().GetCurrentScheduleType() == ScheduleType.Nightly;
