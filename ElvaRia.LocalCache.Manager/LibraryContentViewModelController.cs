@@ -81,8 +81,7 @@ namespace ElvaRia.LocalCache.Manager
             ViewModelBase IViewModelController.GetViewModel(object parameter)
             {
                 var para = (Parameter) parameter;
-                LibraryContentViewModel model = GetViewModel(para);
-                return model;
+                return GetViewModel(para);
             }
 
             void IViewModelController.RemoveViewModel(object parameter)

@@ -95,9 +95,7 @@ namespace ElvaRia.LocalCache.Manager.ViewModelControllers
         {
             var para = (Parameter)parameter;
 
-            var viewModel = GetViewModel(para);
-
-            return viewModel;
+            return GetViewModel(para);
         }
 
         void IViewModelController.RemoveViewModel(object parameter)
@@ -438,12 +436,10 @@ namespace ElvaRia.LocalCache.Manager.ViewModelControllers
                     Id = parentId
                 });
 
-            var pCnViewModel = GetViewModel(new Parameter()
+            return GetViewModel(new Parameter()
             {
                 Category = pCategory,
             });
-
-            return pCnViewModel;
         }
 
         /// <summary>

@@ -106,8 +106,7 @@ namespace ElvaRia.LocalCache.Manager.ViewModelControllers
         ViewModelBase IViewModelController.GetViewModel(object parameter)
         {
             Parameter para = (Parameter)parameter;
-            var vnViewModel = GetViewModel(para);
-            return vnViewModel;
+            return GetViewModel(para);
         }
 
         /// <summary>

@@ -135,10 +135,7 @@ namespace ElvaRia.LocalCache.Manager.ViewModelControllers
                 DownloadCommand = para.DownloadSelectedVideosCommand                                
             };
 
-            LibraryContentViewModel viewModel = null;
-            viewModel = (LibraryContentViewModel)controller.CreateViewModel(parameter);
-            
-            return viewModel;
+            return (LibraryContentViewModel)controller.CreateViewModel(parameter);
         }
 
         #region Notification Message View Model

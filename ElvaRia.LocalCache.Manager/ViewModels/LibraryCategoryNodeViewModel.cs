@@ -80,8 +80,7 @@ namespace ElvaRia.LocalCache.Manager.ViewModels
         {
             var id = LibraryTreeNodeBaseData == null ? 0 : this.LibraryTreeNodeBaseData.Id;
             var title = Title == null ? string.Empty : Title.Trim();
-            var tag = string.Format("{0}{1}_{2}", "1_", title, id);
-            return tag;
+            return string.Format("{0}{1}_{2}", "1_", title, id);
         }
 
         #region TreeNodeViewModelCollection Item-Added/-Remove Handlers
@@ -93,20 +92,17 @@ namespace ElvaRia.LocalCache.Manager.ViewModels
         private IEnumerable<LibraryVideo> GetLibraryVideos(IList items)
         {
             var videoNodeViewModels = items.Cast<LibraryTreeNodeViewModel>().Where(ltnvm => ltnvm is LibraryVideoNodeViewModel).Cast<LibraryVideoNodeViewModel>();
-            var videos = videoNodeViewModels.Select(lvnvm => lvnvm.LibraryTreeNodeBaseData).Cast<LibraryVideo>();
-            return videos;
+            return videoNodeViewModels.Select(lvnvm => lvnvm.LibraryTreeNodeBaseData).Cast<LibraryVideo>();
         }
 
         private IEnumerable<LibraryCategoryNodeViewModel> GetLibraryCategoryNodeViewModels(IList items)
         {
-            var libraryCategoryNodeVMs = items.Cast<LibraryTreeNodeViewModel>().Where(ltnvm => ltnvm is LibraryCategoryNodeViewModel).Cast<LibraryCategoryNodeViewModel>();
-            return libraryCategoryNodeVMs;
+            return items.Cast<LibraryTreeNodeViewModel>().Where(ltnvm => ltnvm is LibraryCategoryNodeViewModel).Cast<LibraryCategoryNodeViewModel>();
         }
 
         private IEnumerable<LibraryVideoNodeViewModel> GetLibraryVideoNodeViewModels(IList items)
         {
-            var videoNodeViewModels = items.Cast<LibraryTreeNodeViewModel>().Where(ltnvm => ltnvm is LibraryVideoNodeViewModel).Cast<LibraryVideoNodeViewModel>();
-            return videoNodeViewModels;
+            return items.Cast<LibraryTreeNodeViewModel>().Where(ltnvm => ltnvm is LibraryVideoNodeViewModel).Cast<LibraryVideoNodeViewModel>();
         }
 
         /// <summary>

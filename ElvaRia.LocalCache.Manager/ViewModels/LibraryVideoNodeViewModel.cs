@@ -162,8 +162,7 @@ namespace ElvaRia.LocalCache.Manager.ViewModels
         {
             var id = LibraryTreeNodeBaseData == null ? 0 : this.LibraryTreeNodeBaseData.Id;
             var title = Title == null ? string.Empty : Title.Trim();
-            var tag = string.Format("{0}{1}_{2}", "2_", title, id);
-            return tag;
+            return string.Format("{0}{1}_{2}", "2_", title, id);
         }
 
         /// <summary>
