@@ -147,15 +147,15 @@ namespace ElvaRia.LocalCache.Manager.ViewModelControllers
             var video = para.Video;
 
             var displayController = this.GetService<ILibraryTreeNodeDisplayController>();
-            var isChecked = displayController.IsCheckable(video);
+            var isCheckable = displayController.IsCheckable(video);
 
             // Only an explicit true from the display controller makes the node checkable. The
             // checkbox starts unchecked whatever video.Selected holds; later Selected changes
             // reach it through VideoModel_PropertyChanged.
             var viewModel = new LibraryVideoNodeViewModel {
-                CheckboxVisibility = TextUtil.GetCheckboxVisibility(isChecked),
+                CheckboxVisibility = TextUtil.GetCheckboxVisibility(isCheckable),
                 ErrorMessage = string.Empty,
-                IsCheckable = isChecked == true,
+                IsCheckable = isCheckable == true,
                 IsChecked = false,
                 IsEnabled = displayController.IsEnabled(video),
                 IsVideo = video.IsVideoObject,            
@@ -291,8 +291,8 @@ namespace ElvaRia.LocalCache.Manager.ViewModelControllers
         private void VideoNodeViewModelHandler_IsCheckableChanged(LibraryVideoNodeViewModel vnViewModel)
         {
             // Widened to bool? to match GetCheckboxVisibility.
-            bool? isChecked = vnViewModel.IsCheckable;
-            vnViewModel.CheckboxVisibility = TextUtil.GetCheckboxVisibility(isChecked);
+            bool? isCheckable = vnViewModel.IsCheckable;
+            vnViewModel.CheckboxVisibility = TextUtil.GetCheckboxVisibility(isCheckable);
 
             int categoryId = ((LibraryVideo)vnViewModel.LibraryTreeNodeBaseData).ParentId;
             var libraryNodeVMController = this.GetService<LibraryCategoryNodeViewModelController>();

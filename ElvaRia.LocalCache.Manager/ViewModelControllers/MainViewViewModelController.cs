@@ -172,12 +172,12 @@ namespace ElvaRia.LocalCache.Manager.ViewModelControllers
 
         private void NotificationMessage_PropertyChanged(object sender, PropertyChangedEventArgs e)
         {
-            var error = (NotificationMessage)sender;
+            var notification = (NotificationMessage)sender;
             // Only Message changes are displayed.
             switch (e.PropertyName)
             {
                 case "Message":
-                    NotificationMessageViewModelHandler_MessageChanged(error);
+                    NotificationMessageViewModelHandler_MessageChanged(notification);
                     break;
                 default:
                     break;
