@@ -16,7 +16,7 @@ namespace CVEACLib
             // This is the interface ID of the event interface to connect to. The bytes are in Guid
             // byte-array order and must keep this order.
             Guid tmpIID = new Guid(new byte[] { 75, 76, 24, 14, 106, 203, 88, 64, 148, 56, 5, 74, 46, 156, 232, 28 });
-            m_ConnectionPointContainer.FindConnectionPoint(ref tmpIID, out tmpConnectionPoint); m_ConnectionPoint = (UCOMIConnectionPoint)tmpConnectionPoint;
+            m_ConnectionPointContainer.FindConnectionPoint(ref tmpIID, out tmpConnectionPoint); m_ConnectionPoint = tmpConnectionPoint;
             m_aEventSinkHelpers = new ArrayList();
         }
         
