@@ -551,10 +551,8 @@ namespace ElvaRia.Components.Net
             }
             catch (Exception exception)
             {
-                ElvaRiaWebBrowserState browserState = ElvaRiaWebBrowserState.WindowsWebBrowserEventError;
-
                 ElvaRiaWebBrowserErrorEventArgs e = new ElvaRiaWebBrowserErrorEventArgs();
-                e.BrowserState = browserState;
+                e.BrowserState = ElvaRiaWebBrowserState.WindowsWebBrowserEventError;
                 e.CustomMessage = exception.Message;
                 e.ErrorException = exception;
             }
@@ -574,10 +572,8 @@ namespace ElvaRia.Components.Net
             }
             catch (Exception exception)
             {
-                ElvaRiaWebBrowserState browserState = ElvaRiaWebBrowserState.WindowsWebBrowserEventError;
-
                 ElvaRiaWebBrowserErrorEventArgs e = new ElvaRiaWebBrowserErrorEventArgs();
-                e.BrowserState = browserState;
+                e.BrowserState = ElvaRiaWebBrowserState.WindowsWebBrowserEventError;
                 e.CustomMessage = exception.Message;
                 e.ErrorException = exception;
             }
