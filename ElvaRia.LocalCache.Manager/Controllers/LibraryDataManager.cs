@@ -139,7 +139,7 @@ namespace ElvaRia.LocalCache.Manager.Controllers {
 				Selected = false,  // By default.
 				Title = videoData.Title,
 				TrackingCode = videoData.TrackingCode,
-				IsVideoObject = (videoData.ObjectType == 1 ? true : false)
+				IsVideoObject = (videoData.ObjectType == (int)FenviNor.CvDbConstants.CvObjectTypes.Videos ? true : false)
 			});
 
 			return libraryVideo;

@@ -66,7 +66,7 @@ namespace ElvaRia.LocalCache.Manager.DataAccess
                 _audioChapters = audioChapters.GroupBy(c => c.ParentId).ToDictionary(g => g.Key, g => g.ToArray());
                 foreach (var video in videos)
                 {
-                    video.Chapters = (video.ObjectType == 1 ? GetVideoChapters(video.Id) : GetAudioChapters(video.Id));
+                    video.Chapters = (video.ObjectType == (int)FenviNor.CvDbConstants.CvObjectTypes.Videos ? GetVideoChapters(video.Id) : GetAudioChapters(video.Id));
                 }
                 foreach (var category in categories)
                 {
