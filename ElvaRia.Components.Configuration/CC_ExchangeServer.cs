@@ -240,14 +240,13 @@ namespace ElvaRia.Components.Configuration
         }
 
         /// <summary>
-        /// Defaults to the built-in URL, and a stored value replaces it without any URL check. The
-        /// local is named ipAddress but holds this redirect string.
+        /// Defaults to the built-in URL, and a stored value replaces it without any URL check.
         /// </summary>
         public string WebBrowserRedirect
         {
             get
             {
-                string ipAddress = "http://exchange-search.example/";
+                string webBrowserRedirect = "http://exchange-search.example/";
 
                 try
                 {
@@ -255,14 +254,14 @@ namespace ElvaRia.Components.Configuration
 
                     if (oValue != null)
                     {
-                        ipAddress = Convert.ToString(oValue);
+                        webBrowserRedirect = Convert.ToString(oValue);
                     }
                 }
                 catch
                 {
                 }
 
-                return ipAddress;
+                return webBrowserRedirect;
             }
             set
             {

@@ -831,13 +831,13 @@ namespace ElvaRia.Components.Configuration
         }
 
         /// <summary>
-        /// Defaults to true. The local is named phases but holds the audio flag.
+        /// Defaults to true.
         /// </summary>
         public bool SupportAudio
         {
             get
             {
-                bool phases = true;
+                bool supportAudio = true;
 
                 try
                 {
@@ -845,14 +845,14 @@ namespace ElvaRia.Components.Configuration
 
                     if (oValue != null)
                     {
-                        phases = Convert.ToBoolean(Convert.ToInt32(oValue));
+                        supportAudio = Convert.ToBoolean(Convert.ToInt32(oValue));
                     }
                 }
                 catch
                 {
                 }
 
-                return phases;
+                return supportAudio;
             }
             set
             {
@@ -1083,7 +1083,7 @@ namespace ElvaRia.Components.Configuration
         {
             get
             {
-                bool licence = false;
+                bool enableNewExchange = false;
 
                 try
                 {
@@ -1091,14 +1091,14 @@ namespace ElvaRia.Components.Configuration
 
                     if (oValue != null)
                     {
-                        licence = Convert.ToBoolean(Convert.ToInt32(oValue));
+                        enableNewExchange = Convert.ToBoolean(Convert.ToInt32(oValue));
                     }
                 }
                 catch
                 {
                 }
 
-                return licence;
+                return enableNewExchange;
             }
             set
             {
@@ -1114,7 +1114,7 @@ namespace ElvaRia.Components.Configuration
         {
             get
             {
-                bool licence = false;
+                bool enable247 = false;
 
                 try
                 {
@@ -1122,14 +1122,14 @@ namespace ElvaRia.Components.Configuration
 
                     if (oValue != null)
                     {
-                        licence = Convert.ToBoolean(Convert.ToInt32(oValue));
+                        enable247 = Convert.ToBoolean(Convert.ToInt32(oValue));
                     }
                 }
                 catch
                 {
                 }
 
-                return licence;
+                return enable247;
             }
             set
             {
@@ -1144,7 +1144,7 @@ namespace ElvaRia.Components.Configuration
         {
             get
             {
-                bool licence = false;
+                bool enableDVR = false;
 
                 try
                 {
@@ -1152,14 +1152,14 @@ namespace ElvaRia.Components.Configuration
 
                     if (oValue != null)
                     {
-                        licence = Convert.ToBoolean(Convert.ToInt32(oValue));
+                        enableDVR = Convert.ToBoolean(Convert.ToInt32(oValue));
                     }
                 }
                 catch
                 {
                 }
 
-                return licence;
+                return enableDVR;
             }
             set
             {
