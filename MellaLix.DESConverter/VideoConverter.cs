@@ -251,8 +251,7 @@ namespace MellaLix.DESConverter
 		{
 			if(clipEntries==null)  
 			{
-				// 0x80004005 is the generic COM failure HRESULT (E_FAIL).
-				throw new VideoConverterException(unchecked((int)0x80004005), VideoConverterMessages.NULLClipEntryList);
+				throw new VideoConverterException(E_FAIL, VideoConverterMessages.NULLClipEntryList);
 			}
 	
 			ClipEntry firstClip = null;
@@ -268,14 +267,14 @@ namespace MellaLix.DESConverter
 			}
 			if(firstClip == null)
 			{
-				throw new VideoConverterException(unchecked((int)0x80004005), VideoConverterMessages.NULLFirstVideoClipPointer);
+				throw new VideoConverterException(E_FAIL, VideoConverterMessages.NULLFirstVideoClipPointer);
 			}
 
 			int index = firstClip.GetAudioStreamIndex();
 
 			if(index < 0)
 			{
-				throw new VideoConverterException(unchecked((int)0x80004005), VideoConverterMessages.InvalidAudioStreamIndex);
+				throw new VideoConverterException(E_FAIL, VideoConverterMessages.InvalidAudioStreamIndex);
 			}
 			return index;
 		}
