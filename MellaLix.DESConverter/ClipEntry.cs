@@ -70,7 +70,7 @@ namespace MellaLix.DESConverter
 		{
 			// Reference time counts 100-nanosecond units, so seconds are multiplied by 10,000,000;
 			// 2.5 s gives 25,000,000. The cast truncates any fraction of a unit.
-			return ((long)(this.clipDuration * 10000000.0));
+			return ((long)(this.clipDuration * Constants.ONE_HUNDRED_NANO_SECS));
 		}
 
 		/// <summary>
