@@ -10,7 +10,7 @@ Namespace OBLETRA.Configuration
 
         Public Function Create(ByVal parent As Object, ByVal configContext As Object, ByVal section As System.Xml.XmlNode) As Object Implements System.Configuration.IConfigurationSectionHandler.Create
             Dim element As XmlElement = CType(section, XmlElement)
-            Return XmlSerializeHelper.Deserialize(ConfigurationType, CType(element, XmlElement))
+            Return XmlSerializeHelper.Deserialize(ConfigurationType, element)
         End Function
 
     End Class
