@@ -672,7 +672,7 @@ Public Class TunerCaptureDVB
     End Sub
 
     Protected Overridable Function GetEPGTimeoutValue() As Integer
-        Return 300000
+        Return CV247Constants.WAIT_FOR_EPG_SCAN_TIME_OUT
     End Function
 
 #End Region 'Capture Graph
