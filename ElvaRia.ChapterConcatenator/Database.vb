@@ -150,8 +150,7 @@ Public Class Database
 
     Public Function ExecuteQueryOC(ByVal sql As String) As Integer
 		Using existing = New CvAccessConnetion(MainForm.LibraryDatabasePath)
-				Dim result As Integer = existing.ExecuteScalar(Of Integer)(sql)
-				Return result
+				Return existing.ExecuteScalar(Of Integer)(sql)
 		End Using
 	End Function
 

@@ -251,12 +251,10 @@ Friend Class LibraryServerVersionVerifier
     End Function
 
     Private Function GetLibraryManagerVersion() As System.Version
-        Dim libMgrVer As System.Version
         Dim myAsmbly As System.Reflection.Assembly = System.Reflection.Assembly.GetEntryAssembly()
         Dim myFileVerInfo As System.Diagnostics.FileVersionInfo = System.Diagnostics.FileVersionInfo.GetVersionInfo(myAsmbly.Location)
 
-        libMgrVer = New System.Version(myFileVerInfo.ProductVersion)
-        Return libMgrVer
+        Return New System.Version(myFileVerInfo.ProductVersion)
     End Function
 
     Public Enum LibraryManagerVersionStatus
