@@ -320,9 +320,9 @@ Friend Class frmNavigation
         Try
             ' Defaults are accuracy 3 (milliseconds), a step of 30,000,000 (3 seconds) and a scale
             ' of 10, so Ctrl+Shift moves 30 seconds.
-            Me.cntPlayer.PlaybackControl.NaviSpeed.NavigationAccuracy = 3
-            Me.cntPlayer.PlaybackControl.NaviSpeed.d = 1 * 30000000
-            Me.cntPlayer.PlaybackControl.NaviSpeed.NavigationSpeedScale = 10
+            Me.cntPlayer.PlaybackControl.NaviSpeed.NavigationAccuracy = CvConstants.NORMAL_NAVIGATION_SPEED_ACCURACY
+            Me.cntPlayer.PlaybackControl.NaviSpeed.d = CvConstants.NORMAL_NAVIGATION_SPEED
+            Me.cntPlayer.PlaybackControl.NaviSpeed.NavigationSpeedScale = CvConstants.NORMAL_NAVIGATION_SPEED_SCALE
         Catch ex As Exception
             CvLog.RecordMessage(ex, "Error occurred while reset navigation speed.", "{32F88ECD-7451-428e-9D46-0BFE25DEE8E1}")
         End Try

@@ -9,14 +9,14 @@ Friend Class CvPlaybackControl
         Friend Event PlaybackNavigationSpeedChanged(ByVal sender As Object, ByVal e As EventArgs)
         Friend Event PlaybackNavigationSpeedScaleChanged(ByVal sender As Object, ByVal e As EventArgs)
         Private intNaviAccuracy As Int32
-        Private lngNavigationSpeed As Long = 30000000
-        Private intNavigationSpeedScale As Int32 = 10
+        Private lngNavigationSpeed As Long = CvConstants.NORMAL_NAVIGATION_SPEED
+        Private intNavigationSpeedScale As Int32 = CvConstants.NORMAL_NAVIGATION_SPEED_SCALE
 
         ''' <summary>
         ''' Starts at 3, the same value ResetNavigationAccuracy restores.
         ''' </summary>
         Friend Sub New()
-            intNaviAccuracy = 3
+            intNaviAccuracy = CvConstants.NORMAL_NAVIGATION_SPEED_ACCURACY
         End Sub
 
         Friend Property d() As Long
@@ -53,20 +53,20 @@ Friend Class CvPlaybackControl
         End Sub
 
         Friend Sub ResetNavigationAccuracy()
-            SetNavigationAccuracy(3)
+            SetNavigationAccuracy(CvConstants.NORMAL_NAVIGATION_SPEED_ACCURACY)
         End Sub
 
         Friend Sub ResetNavigationSpeed()
-            SetNavigationSpeed(30000000)
+            SetNavigationSpeed(CvConstants.NORMAL_NAVIGATION_SPEED)
         End Sub
 
         Friend Sub ResetNavigationSpeedScale()
-            SetNavigationSpeedScale(10)
+            SetNavigationSpeedScale(CvConstants.NORMAL_NAVIGATION_SPEED_SCALE)
         End Sub
 
         Private Sub SetNavigationSpeed(ByVal lngNewSpeed As Long)
             ' Values outside 10000 to 100000000 are dropped without raising an event.
-            If lngNewSpeed >= 10000 And lngNewSpeed <= 100000000 Then
+            If lngNewSpeed >= CvConstants.MIN_NAVIGATION_SPEED And lngNewSpeed <= CvConstants.MAX_NAVIGATION_SPEED Then
                 lngNavigationSpeed = lngNewSpeed
                 RaiseEvent PlaybackNavigationSpeedChanged(Me, EventArgs.Empty)
             End If
@@ -93,7 +93,7 @@ Friend Class CvPlaybackControl
 
         Private Sub SetNavigationAccuracy(ByVal intNewAccuracy As Int32)
             ' Accuracy is kept in 0 to 5; other values are dropped without raising an event.
-            If intNewAccuracy >= 0 And intNewAccuracy <= 5 Then
+            If intNewAccuracy >= CvConstants.MIN_NAVIGATION_SPEED_ACCURACY And intNewAccuracy <= CvConstants.MAX_NAVIGATION_SPEED_ACCURACY Then
                 intNaviAccuracy = intNewAccuracy
                 RaiseEvent PlaybackNavigationAccuracyChanged(Me, EventArgs.Empty)
             End If

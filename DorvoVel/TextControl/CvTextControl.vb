@@ -9,7 +9,7 @@ Namespace TextControl
 #End Region
 
 #Region "Declarations"
-        Private dcmInputDelay As Decimal = -300
+        Private dcmInputDelay As Decimal = CvConstants.NORMAL_INPUT_DELAY
 #End Region
 
 #Region "Properties"
@@ -25,7 +25,7 @@ Namespace TextControl
 
 #Region "Routines"
         Friend Sub Reset()
-            Me.SetInputDelay(-300)
+            Me.SetInputDelay(CvConstants.NORMAL_INPUT_DELAY)
         End Sub
         ''' <summary>
         ''' Values outside -5000 to 0 are dropped silently, with no event. Accepted values raise
@@ -33,7 +33,7 @@ Namespace TextControl
         ''' </summary>
         Private Sub SetInputDelay(ByVal dcmNewDelay As Decimal)
             Try
-                If dcmNewDelay >= -5000 And dcmNewDelay <= 0 Then
+                If dcmNewDelay >= CvConstants.MIN_INPUT_DELAY And dcmNewDelay <= CvConstants.MAX_INPUT_DELAY Then
                     Me.dcmInputDelay = dcmNewDelay
                     RaiseEvent InputDelayChanged(Me, EventArgs.Empty)
                 End If
