@@ -555,7 +555,7 @@ Partial Class ElvaRiaSubtitleEditForm
                 'Register call back
                 ctrlSubtitlePreview.RegisteredWaitHandle = ThreadPool.RegisterWaitForSingleObject( _
                     ctrlSubtitlePreview.SignalHandle, New WaitOrTimerCallback(AddressOf WaitForSubtitleBarCallbackOrTimeout), _
-                    ctrlSubtitlePreview.State, 1800000, False)
+                    ctrlSubtitlePreview.State, CvConstants.MAX_CONTROL_UPDATE_FREQUENCY, False)
                 ' Player and data are set before monitoring starts.
                 ctrlSubtitlePreview.MainPlayer = cntPlayer
                 ctrlSubtitlePreview.Data = dsSubtitle
@@ -609,7 +609,7 @@ Partial Class ElvaRiaSubtitleEditForm
                 ' stops the repeats.
                 cntTrkRegHandle = ThreadPool.RegisterWaitForSingleObject( _
                     cntTrkSigHandle, New WaitOrTimerCallback(AddressOf WaitForTrackBarCallbackOrTimeout), _
-                    cntTrkState, 61, False)
+                    cntTrkState, CvConstants.TRACKBAR_UPDATE_FREQUENCY, False)
             End If
 
         Catch ex As System.Threading.ThreadAbortException

@@ -69,7 +69,7 @@ Partial Friend Class ElvaRiaSubtitleEditForm
                                                     cntDgvSigHandle, _
                                                     AddressOf WaitForDataGridViewCallbackOrTimeout, _
                                                     Me.cntDgvState, _
-                                                    61, _
+                                                    CvConstants.DATAGRIDVIEW_UPDATE_FREQUENCY, _
                                                     False)
             End If
 

@@ -465,7 +465,7 @@ Partial Friend Class ElvaRiaSubtitleEditForm
                 lpCtrlRichTextBox.SelectionStart = intStartPoint
                 lpCtrlRichTextBox.SelectionLength = lpStrText.Length
                 lpCtrlRichTextBox.SelectionAlignment = HorizontalAlignment.Center
-                lpCtrlRichTextBox.SelectionFont = New Font(FontFamily.GenericSansSerif, 11.25F, intFontStyle)
+                lpCtrlRichTextBox.SelectionFont = New Font(FontFamily.GenericSansSerif, CvConstants.SUBTITLE_TEXT_PREVIEW_FONT_SIZE, intFontStyle)
             End If
 
         Catch threadEx As ThreadAbortException

@@ -886,7 +886,7 @@ Friend Class FileController
             Me.cntAutoSaveRegWaitHandle = _
                 System.Threading.ThreadPool.RegisterWaitForSingleObject(Me.cntAutoSaveSignalHandle, _
                 New System.Threading.WaitOrTimerCallback(AddressOf Me.WaitForAutoSaveSignalOrTimeout), _
-                Me.cntAutoSaveState, 60000L, False)          'Autosave every 60 seconds
+                Me.cntAutoSaveState, CvConstants.DEFAULT_AUTO_SAVE_INTERVAL, False)          'Autosave every 60 seconds
         Catch ex As System.Threading.ThreadAbortException
             Throw ex
         Catch ex As Exception
