@@ -232,7 +232,7 @@ Partial Class ElvaRiaSubtitleEditForm
 
             If cntPlayer IsNot Nothing Then
                 ' Update properties' values
-                My.Settings.PlaybackNavigationSpeed = cntPlayer.PlaybackControl.NaviSpeed.d
+                My.Settings.PlaybackNavigationSpeed = cntPlayer.PlaybackControl.NaviSpeed.Speed
                 My.Settings.PlaybackNavigationSpeedScale = cntPlayer.PlaybackControl.NaviSpeed.NavigationSpeedScale
                 My.Settings.PlaybackNavigationAccuracy = cntPlayer.PlaybackControl.NaviSpeed.NavigationAccuracy
                 If cntPlayer IsNot Nothing Then cntPlayer.Dispose()
@@ -275,7 +275,7 @@ Partial Class ElvaRiaSubtitleEditForm
             cntPlayer.SourceMovie = lpSrcFilePath
             ' Applies last saved settings/properties
             speed = New PlayerControl.CvPlaybackControl.NavigationSpeed()
-            speed.d = My.Settings.PlaybackNavigationSpeed
+            speed.Speed = My.Settings.PlaybackNavigationSpeed
             speed.NavigationSpeedScale = My.Settings.PlaybackNavigationSpeedScale
             speed.NavigationAccuracy = My.Settings.PlaybackNavigationAccuracy
             cntPlayer.PlaybackControl.NaviSpeed = speed

@@ -252,21 +252,21 @@ Partial Friend Class ElvaRiaSubtitleEditForm
                         ' Right, period and C are alternate keys for a forward step, and Left,
                         ' comma and X for a backward step. Holding Alt disables all of them.
                         If cntPlayer IsNot Nothing Then
-                            cntPlayer.CurrentPositionIn100NanoSec += cntPlayer.PlaybackControl.NaviSpeed.d
+                            cntPlayer.CurrentPositionIn100NanoSec += cntPlayer.PlaybackControl.NaviSpeed.Speed
                         End If
                     ElseIf e.Control And e.Shift And Not e.Alt And (e.KeyCode = Keys.Right Or e.KeyCode = Keys.OemPeriod Or e.KeyCode = Keys.C) Then
                         If cntPlayer IsNot Nothing Then
                             ' Shift multiplies the step by NavigationSpeedScale. With a scale of
                             ' 10, each Shift step moves ten times as far as a plain step.
-                            cntPlayer.CurrentPositionIn100NanoSec += cntPlayer.PlaybackControl.NaviSpeed.d * cntPlayer.PlaybackControl.NaviSpeed.NavigationSpeedScale
+                            cntPlayer.CurrentPositionIn100NanoSec += cntPlayer.PlaybackControl.NaviSpeed.Speed * cntPlayer.PlaybackControl.NaviSpeed.NavigationSpeedScale
                         End If
                     ElseIf e.Control And Not e.Shift And Not e.Alt And (e.KeyCode = Keys.Left Or e.KeyCode = Keys.Oemcomma Or e.KeyCode = Keys.X) Then
                         If cntPlayer IsNot Nothing Then
-                            cntPlayer.CurrentPositionIn100NanoSec -= cntPlayer.PlaybackControl.NaviSpeed.d
+                            cntPlayer.CurrentPositionIn100NanoSec -= cntPlayer.PlaybackControl.NaviSpeed.Speed
                         End If
                     ElseIf e.Control And e.Shift And Not e.Alt And (e.KeyCode = Keys.Left Or e.KeyCode = Keys.Oemcomma Or e.KeyCode = Keys.X) Then
                         If cntPlayer IsNot Nothing Then
-                            cntPlayer.CurrentPositionIn100NanoSec -= cntPlayer.PlaybackControl.NaviSpeed.d * cntPlayer.PlaybackControl.NaviSpeed.NavigationSpeedScale
+                            cntPlayer.CurrentPositionIn100NanoSec -= cntPlayer.PlaybackControl.NaviSpeed.Speed * cntPlayer.PlaybackControl.NaviSpeed.NavigationSpeedScale
                         End If
                     ElseIf Not e.Control And Not e.Shift And Not e.Alt And e.KeyCode = Keys.Delete Then
                         ' Delete removes the selected subtitle items only when no modifier keys

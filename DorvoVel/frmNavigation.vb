@@ -74,17 +74,17 @@ Friend Class frmNavigation
                 ' be up, and Ctrl alone gives a single step. The key set here must match the text
                 ' built in UpdateDescription.
                 If e.Control = True And e.Shift = False And e.Alt = False AndAlso (e.KeyCode = Keys.Right Or e.KeyCode = Keys.OemPeriod Or e.KeyCode = Keys.C) Then
-                    ' Positions and NaviSpeed.d are in 100-nanosecond units, 10^7 per second, so d
-                    ' = 30,000,000 moves 3 seconds.
-                    Me.cntPlayer.CurrentPositionIn100NanoSec += Me.cntPlayer.PlaybackControl.NaviSpeed.d
+                    ' Positions and NaviSpeed.Speed are in 100-nanosecond units, 10^7 per second, so a
+                    ' speed of 30,000,000 moves 3 seconds.
+                    Me.cntPlayer.CurrentPositionIn100NanoSec += Me.cntPlayer.PlaybackControl.NaviSpeed.Speed
                 ElseIf e.Control = True And e.Shift = True And e.Alt = False AndAlso (e.KeyCode = Keys.Right Or e.KeyCode = Keys.OemPeriod Or e.KeyCode = Keys.C) Then
                     ' With Shift the step is multiplied by the scale; d = 30,000,000 and scale 10
                     ' move 300,000,000, which is 30 seconds.
-                    Me.cntPlayer.CurrentPositionIn100NanoSec += Me.cntPlayer.PlaybackControl.NaviSpeed.d * Me.cntPlayer.PlaybackControl.NaviSpeed.NavigationSpeedScale
+                    Me.cntPlayer.CurrentPositionIn100NanoSec += Me.cntPlayer.PlaybackControl.NaviSpeed.Speed * Me.cntPlayer.PlaybackControl.NaviSpeed.NavigationSpeedScale
                 ElseIf e.Control = True And e.Shift = False And e.Alt = False AndAlso (e.KeyCode = Keys.Left Or e.KeyCode = Keys.Oemcomma Or e.KeyCode = Keys.X) Then
-                    Me.cntPlayer.CurrentPositionIn100NanoSec -= Me.cntPlayer.PlaybackControl.NaviSpeed.d
+                    Me.cntPlayer.CurrentPositionIn100NanoSec -= Me.cntPlayer.PlaybackControl.NaviSpeed.Speed
                 ElseIf e.Control = True And e.Shift = True And e.Alt = False AndAlso (e.KeyCode = Keys.Left Or e.KeyCode = Keys.Oemcomma Or e.KeyCode = Keys.X) Then
-                    Me.cntPlayer.CurrentPositionIn100NanoSec -= Me.cntPlayer.PlaybackControl.NaviSpeed.d * Me.cntPlayer.PlaybackControl.NaviSpeed.NavigationSpeedScale
+                    Me.cntPlayer.CurrentPositionIn100NanoSec -= Me.cntPlayer.PlaybackControl.NaviSpeed.Speed * Me.cntPlayer.PlaybackControl.NaviSpeed.NavigationSpeedScale
                 End If
             End If
         Catch ex As Exception
@@ -150,7 +150,7 @@ Friend Class frmNavigation
 
             ' A track bar value counts units of 10^-accuracy seconds. With accuracy 3 and value
             ' 500, d = 10^4 * 500 = 5,000,000, which is 0.5 seconds.
-            Me.cntPlayer.PlaybackControl.NaviSpeed.d = (10 ^ 7 / (10 ^ Me.cntPlayer.PlaybackControl.NaviSpeed.NavigationAccuracy)) * Me.trkNavigationSpeed.Value
+            Me.cntPlayer.PlaybackControl.NaviSpeed.Speed = (10 ^ 7 / (10 ^ Me.cntPlayer.PlaybackControl.NaviSpeed.NavigationAccuracy)) * Me.trkNavigationSpeed.Value
         Catch ex As Exception
             CvLog.RecordMessage(ex, "Error occurred while changing the navigation speed.", "{612E733B-65A9-419a-BDFF-2962754D95CD}")
         End Try
@@ -220,7 +220,7 @@ Friend Class frmNavigation
 
             If e.KeyCode = Keys.Enter Then
                 If Double.TryParse(Me.cmbNaviSpeed.Text, ldSpeed) = True Then
-                    Me.cntPlayer.PlaybackControl.NaviSpeed.d = ldSpeed * 10 ^ 7
+                    Me.cntPlayer.PlaybackControl.NaviSpeed.Speed = ldSpeed * 10 ^ 7
                 End If
             End If
 
@@ -240,7 +240,7 @@ Friend Class frmNavigation
             If Me.blUpdating = True Then Exit Sub
 
             If Double.TryParse(Me.cmbNaviSpeed.Text, ldSpeed) = True Then
-                Me.cntPlayer.PlaybackControl.NaviSpeed.d = ldSpeed * 10 ^ 7
+                Me.cntPlayer.PlaybackControl.NaviSpeed.Speed = ldSpeed * 10 ^ 7
             End If
 
         Catch ex As Exception
@@ -321,7 +321,7 @@ Friend Class frmNavigation
             ' Defaults are accuracy 3 (milliseconds), a step of 30,000,000 (3 seconds) and a scale
             ' of 10, so Ctrl+Shift moves 30 seconds.
             Me.cntPlayer.PlaybackControl.NaviSpeed.NavigationAccuracy = CvConstants.NORMAL_NAVIGATION_SPEED_ACCURACY
-            Me.cntPlayer.PlaybackControl.NaviSpeed.d = CvConstants.NORMAL_NAVIGATION_SPEED
+            Me.cntPlayer.PlaybackControl.NaviSpeed.Speed = CvConstants.NORMAL_NAVIGATION_SPEED
             Me.cntPlayer.PlaybackControl.NaviSpeed.NavigationSpeedScale = CvConstants.NORMAL_NAVIGATION_SPEED_SCALE
         Catch ex As Exception
             CvLog.RecordMessage(ex, "Error occurred while reset navigation speed.", "{32F88ECD-7451-428e-9D46-0BFE25DEE8E1}")
@@ -595,7 +595,7 @@ Friend Class frmNavigation
                 Me.blUpdating = True
 
                 'Calculate and update track bar.
-                lnSpeed = CInt(Me.cntPlayer.PlaybackControl.NaviSpeed.d / (10 ^ 7) * (10 ^ Me.cntPlayer.PlaybackControl.NaviSpeed.NavigationAccuracy))
+                lnSpeed = CInt(Me.cntPlayer.PlaybackControl.NaviSpeed.Speed / (10 ^ 7) * (10 ^ Me.cntPlayer.PlaybackControl.NaviSpeed.NavigationAccuracy))
                 ' lnSpeed is the step in track bar units; d = 30,000,000 at accuracy 3 gives
                 ' 3,000. Value is clamped because TrackBar.Value throws when outside Minimum to
                 ' Maximum.
@@ -608,7 +608,7 @@ Friend Class frmNavigation
                 End If
 
                 'Update accuracy and unit display.
-                ldSpeed = Math.Round(Me.cntPlayer.PlaybackControl.NaviSpeed.d / (10 ^ 7), Me.cntPlayer.PlaybackControl.NaviSpeed.NavigationAccuracy)
+                ldSpeed = Math.Round(Me.cntPlayer.PlaybackControl.NaviSpeed.Speed / (10 ^ 7), Me.cntPlayer.PlaybackControl.NaviSpeed.NavigationAccuracy)
 
                 ' ldSpeed is rounded to the accuracy's decimal places, so d = 12,345,678 at
                 ' accuracy 2 shows 1.23.
@@ -715,7 +715,7 @@ Friend Class frmNavigation
                 'Disable update lock.
                 Me.blUpdating = True
 
-                ldSpeed = Math.Round(Me.cntPlayer.PlaybackControl.NaviSpeed.d / (10 ^ 7), Me.cntPlayer.PlaybackControl.NaviSpeed.NavigationAccuracy)
+                ldSpeed = Math.Round(Me.cntPlayer.PlaybackControl.NaviSpeed.Speed / (10 ^ 7), Me.cntPlayer.PlaybackControl.NaviSpeed.NavigationAccuracy)
                 ' Uses the rounded speed, so the text can differ from the real move. For d =
                 ' 12,345,678, accuracy 2 and scale 10, the text says 12.3 while Ctrl+Shift moves
                 ' 12.345678 seconds.

@@ -154,7 +154,7 @@ Friend Class pnlNavigation
                 Try
                     blUpdating = True
                     'Initialize
-                    intIndex = cntPlayer.PlaybackControl.NaviSpeed.d / 10000000 * (10 ^ cntPlayer.PlaybackControl.NaviSpeed.NavigationAccuracy)
+                    intIndex = cntPlayer.PlaybackControl.NaviSpeed.Speed / 10000000 * (10 ^ cntPlayer.PlaybackControl.NaviSpeed.NavigationAccuracy)
                     ' d is in 100-nanosecond units, so 10000000 is one second. With d = 15000000
                     ' and accuracy 2, the index is 150. The value is clamped because
                     ' TrackBar.Value throws outside Minimum..Maximum.
@@ -169,7 +169,7 @@ Friend Class pnlNavigation
                     ' The displayed speed is rounded to the accuracy digits. With d = 15000000 and
                     ' accuracy 2, it shows 1.5. Only values above 1 take the plural, so exactly 1
                     ' reads "second".
-                    dblNavigationSpeed = Math.Round(cntPlayer.PlaybackControl.NaviSpeed.d / 10000000, cntPlayer.PlaybackControl.NaviSpeed.NavigationAccuracy)
+                    dblNavigationSpeed = Math.Round(cntPlayer.PlaybackControl.NaviSpeed.Speed / 10000000, cntPlayer.PlaybackControl.NaviSpeed.NavigationAccuracy)
                     cmbNaviSpeed.Text = dblNavigationSpeed
                     If dblNavigationSpeed > 1 Then
                         strMeasurement = "seconds"
@@ -260,7 +260,7 @@ Friend Class pnlNavigation
                 Try
                     blUpdating = True
 
-                    dblNavigationSpeed = Math.Round(cntPlayer.PlaybackControl.NaviSpeed.d / 10000000, cntPlayer.PlaybackControl.NaviSpeed.NavigationAccuracy)
+                    dblNavigationSpeed = Math.Round(cntPlayer.PlaybackControl.NaviSpeed.Speed / 10000000, cntPlayer.PlaybackControl.NaviSpeed.NavigationAccuracy)
                     ' With 1.5 seconds and scale 10, Ctrl+Shift moves 15 seconds. This text must
                     ' stay in line with the key handling in pnlNavigation_KeyDown.
                     dblSkipBySpeed = dblNavigationSpeed * cntPlayer.PlaybackControl.NaviSpeed.NavigationSpeedScale
@@ -314,25 +314,25 @@ Friend Class pnlNavigation
                         e.KeyCode = Keys.OemPeriod Or _
                         e.KeyCode = Keys.C) Then
                     'Forward
-                    cntPlayer.CurrentPositionIn100NanoSec += cntPlayer.PlaybackControl.NaviSpeed.d
+                    cntPlayer.CurrentPositionIn100NanoSec += cntPlayer.PlaybackControl.NaviSpeed.Speed
                 ElseIf e.Control And e.Shift And e.Alt = False And _
                     (e.KeyCode = Keys.Right Or _
                         e.KeyCode = Keys.OemPeriod Or _
                         e.KeyCode = Keys.C) Then
                     'Forward
-                    cntPlayer.CurrentPositionIn100NanoSec += cntPlayer.PlaybackControl.NaviSpeed.d * cntPlayer.PlaybackControl.NaviSpeed.NavigationSpeedScale
+                    cntPlayer.CurrentPositionIn100NanoSec += cntPlayer.PlaybackControl.NaviSpeed.Speed * cntPlayer.PlaybackControl.NaviSpeed.NavigationSpeedScale
                 ElseIf e.Control And e.Shift = False And e.Alt = False And _
                     (e.KeyCode = Keys.Left Or _
                         e.KeyCode = Keys.Oemcomma Or _
                         e.KeyCode = Keys.X) Then
                     'Backward
-                    cntPlayer.CurrentPositionIn100NanoSec -= cntPlayer.PlaybackControl.NaviSpeed.d
+                    cntPlayer.CurrentPositionIn100NanoSec -= cntPlayer.PlaybackControl.NaviSpeed.Speed
                 ElseIf e.Control And e.Shift And e.Alt = False And _
                     (e.KeyCode = Keys.Left Or _
                         e.KeyCode = Keys.Oemcomma Or _
                         e.KeyCode = Keys.X) Then
                     'Backward
-                    cntPlayer.CurrentPositionIn100NanoSec -= cntPlayer.PlaybackControl.NaviSpeed.d * cntPlayer.PlaybackControl.NaviSpeed.NavigationSpeedScale
+                    cntPlayer.CurrentPositionIn100NanoSec -= cntPlayer.PlaybackControl.NaviSpeed.Speed * cntPlayer.PlaybackControl.NaviSpeed.NavigationSpeedScale
                 End If
             End If
         Catch ex As Exception
@@ -385,7 +385,7 @@ Friend Class pnlNavigation
             End If
             ' This is the reverse of the display mapping. With accuracy 2 and value 150, the
             ' result is 100000 * 150 = 15000000 units, which is 1.5 seconds.
-            cntPlayer.PlaybackControl.NaviSpeed.d = (10000000 / (10 ^ cntPlayer.PlaybackControl.NaviSpeed.NavigationAccuracy)) * trkNavigationSpeed.Value
+            cntPlayer.PlaybackControl.NaviSpeed.Speed = (10000000 / (10 ^ cntPlayer.PlaybackControl.NaviSpeed.NavigationAccuracy)) * trkNavigationSpeed.Value
         Catch ex As Exception
             Call CvLog.RecordMessage(ex, "Error occurred while changing the navigation speed.", "{612E733B-65A9-419a-BDFF-2962754D95CD}")
         End Try
@@ -436,7 +436,7 @@ Friend Class pnlNavigation
             ' The text is read in seconds and stored in 100-nanosecond units, so 2.5 becomes
             ' 25000000.
             If e.KeyCode = Keys.Enter AndAlso Double.TryParse(cmbNaviSpeed.Text, dblNavigationSpeed) Then
-                cntPlayer.PlaybackControl.NaviSpeed.d = 10000000 * dblNavigationSpeed
+                cntPlayer.PlaybackControl.NaviSpeed.Speed = 10000000 * dblNavigationSpeed
             End If
         Catch ex As Exception
             Call CvLog.RecordMessage(ex, "Error occurred while handling navigation speed combobox key down event.", "{A40EE3ED-AEE7-4d3f-8CE2-E2DF2C8EE616}")
@@ -450,7 +450,7 @@ Friend Class pnlNavigation
                 Return
             End If
             If Double.TryParse(cmbNaviSpeed.Text, dblNavigationSpeed) Then
-                cntPlayer.PlaybackControl.NaviSpeed.d = 10000000 * dblNavigationSpeed
+                cntPlayer.PlaybackControl.NaviSpeed.Speed = 10000000 * dblNavigationSpeed
             End If
         Catch ex As Exception
             Call CvLog.RecordMessage(ex, "Error occurred while handling navigation speed combobox selected index changed event.", "{8BD901ED-0B1F-444c-9D70-F9608D05B325}")

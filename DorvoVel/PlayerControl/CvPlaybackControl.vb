@@ -19,7 +19,7 @@ Friend Class CvPlaybackControl
             intNaviAccuracy = CvConstants.NORMAL_NAVIGATION_SPEED_ACCURACY
         End Sub
 
-        Friend Property d() As Long
+        Friend Property Speed() As Long
             Get
                 Return lngNavigationSpeed
             End Get
