@@ -119,7 +119,7 @@ Friend Class CvExportController
 
         excelFilePath = GenerateExcelFilePath()
 
-        excelFileName = CType(System.IO.Path.GetFileName(excelFilePath), String)
+        excelFileName = System.IO.Path.GetFileName(excelFilePath)
 
         Return excelFileName
 

@@ -399,14 +399,13 @@ Class CvRequestDataAccess
         filteredResult = GetFilteredBinaryRequest()
 
         If requestType = DetailRequests.Audio Then
-            ' DirectCast throws InvalidCastException if a list value is not an AttachedFile. A
-            ' file downloaded several times may show up more than once, which does no harm because
-            ' the group join below only tests Count > 0.
+            ' A file downloaded several times may show up more than once, which does no harm
+            ' because the group join below only tests Count > 0.
             structureResult = _
                 From binaryDataRequest In filteredResult _
                 Where binaryDataRequest.Command = BinaryRequests.AudioChapter AndAlso binaryDataRequest.BinaryFile IsNot Nothing _
                 Join clkAudio In CvLibraryData.AudioChapterList.Values _
-                On binaryDataRequest.BinaryFile.ID Equals DirectCast(clkAudio, FenviNor.ClkPackage.AttachedFile).ID _
+                On binaryDataRequest.BinaryFile.ID Equals clkAudio.ID _
                 Distinct _
                 Select clkAudio
 

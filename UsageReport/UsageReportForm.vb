@@ -1038,8 +1038,8 @@ Public Class UsageReportForm
             (From resourcePair As KeyValuePair(Of Integer, ClkPackage.Resource) In CvLibraryData.ResourceList
              Join resourceID As Integer In resourceIDList
              On resourcePair.Key Equals resourceID
-             Order By DirectCast(resourcePair.Value, ClkPackage.AttachedFile).RecordID
-             Select DirectCast(resourcePair.Value, ClkPackage.AttachedFile).RecordID).Distinct
+             Order By resourcePair.Value.RecordID
+             Select resourcePair.Value.RecordID).Distinct
 
         Return recordWithResourceAccessList.ToList()
     End Function
@@ -1352,21 +1352,21 @@ Public Class UsageReportForm
         Catch ex As System.IO.FileNotFoundException
             ' FileNotFoundException derives from IOException, so this Catch must stay before the
             ' IOException one.
-            Log.LoggerManager(Of CvLogger).RecordMessage(CType(ex, Exception), Nothing,
+            Log.LoggerManager(Of CvLogger).RecordMessage(ex, Nothing,
                                                          "{82D3E0BF-87B0-4495-87F7-06BE466830C6}")
 
             Dim strError As String = Nothing
             strError = String.Format("ElvaRia database file could not be found:{0}{0}{1}{0}{0}Please contact your system administrator.", ControlChars.NewLine, CvLibraryServerInfo.DatabaseFilePath)
             MessageBox.Show(Me, strError, "ElvaRia Publisher", MessageBoxButtons.OK, MessageBoxIcon.Warning)
         Catch ex As System.IO.IOException
-            Log.LoggerManager(Of CvLogger).RecordMessage(CType(ex, Exception), Nothing,
+            Log.LoggerManager(Of CvLogger).RecordMessage(ex, Nothing,
                                                          "{D3A732F0-E389-4093-8F28-0E15024E1BC3}")
 
             Dim strError As String = Nothing
             strError = String.Format("An error has occurred whilst accessing ElvaRia database.{0}{0}{1}{0}{0}Error: {2}", ControlChars.NewLine, CvLibraryServerInfo.DatabaseFilePath, ex.Message)
             MessageBox.Show(Me, strError, "ElvaRia Publisher", MessageBoxButtons.OK, MessageBoxIcon.Warning)
         Catch ex As Exception
-            Log.LoggerManager(Of CvLogger).RecordMessage(CType(ex, Exception), Nothing,
+            Log.LoggerManager(Of CvLogger).RecordMessage(ex, Nothing,
                                                          "{F561313D-E178-4673-A0EB-29A28BB656A7}")
 
             Dim strError As String = Nothing
@@ -1383,21 +1383,21 @@ Public Class UsageReportForm
         Catch ex As System.IO.FileNotFoundException
             ' FileNotFoundException derives from IOException, so this Catch must stay before the
             ' IOException one.
-            Log.LoggerManager(Of CvLogger).RecordMessage(CType(ex, Exception), Nothing,
+            Log.LoggerManager(Of CvLogger).RecordMessage(ex, Nothing,
                                                          "{9501E808-2770-4858-9E59-DED0D2613CE7}")
 
             Dim strError As String = Nothing
             strError = String.Format("ElvaRia Publisher Service request log could not be found:{0}{0}{1}{0}{0}Error: -1320{0}{0}Please contact your system administrator.", ControlChars.NewLine, CvLibraryServerInfo.RequestLogFilePath)
             MessageBox.Show(Me, strError, "ElvaRia Publisher", MessageBoxButtons.OK, MessageBoxIcon.Warning)
         Catch ex As System.IO.IOException
-            Log.LoggerManager(Of CvLogger).RecordMessage(CType(ex, Exception), Nothing,
+            Log.LoggerManager(Of CvLogger).RecordMessage(ex, Nothing,
                                                          "{041E8B17-E3A0-4FDD-B1C4-8B3E671712CC}")
 
             Dim strError As String = Nothing
             strError = String.Format("An error has occurred whilst processing ElvaRia Publisher Service request log.{0}{0}{1}{0}{0}Error: {2}", ControlChars.NewLine, CvLibraryServerInfo.RequestLogFilePath, ex.Message)
             MessageBox.Show(Me, strError, "ElvaRia Publisher", MessageBoxButtons.OK, MessageBoxIcon.Warning)
         Catch ex As Exception
-            Log.LoggerManager(Of CvLogger).RecordMessage(CType(ex, Exception), Nothing,
+            Log.LoggerManager(Of CvLogger).RecordMessage(ex, Nothing,
                                                          "{739B8B7B-AA97-48F1-A99D-B476D3B24C4D}")
 
             Dim strError As String = Nothing
@@ -1471,7 +1471,7 @@ Public Class UsageReportForm
         Catch ex As Threading.ThreadAbortException
             Return Nothing
         Catch ex As Exception
-            Log.LoggerManager(Of CvLogger).RecordMessage(CType(ex, Exception), Nothing,
+            Log.LoggerManager(Of CvLogger).RecordMessage(ex, Nothing,
                                                          "{B7C0B460-6485-4f83-921F-4EE753F13DBB}")
 
             Return New CvReportCriteria()
