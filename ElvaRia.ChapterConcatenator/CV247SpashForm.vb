@@ -109,7 +109,7 @@ Public Class CV247SpashForm
     End Sub
 
     Private Sub CVBasicLoadScreen_Closing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
-        CalbeVex.Instance.UpdateComponentOpacityFadeOut(CType(Me, Form))
+        CalbeVex.Instance.UpdateComponentOpacityFadeOut(Me)
     End Sub
 
     Public Overloads Sub Close()

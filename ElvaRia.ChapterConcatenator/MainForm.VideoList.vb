@@ -53,16 +53,16 @@ Partial Public Class MainForm
     Private Function GetSelectedChapterIds(clkPkg As FenviNor.ClkPackage) As List(Of Integer)
         Dim selectedChapterIds As New List(Of Integer)()
         ' Default is all.
-        If DirectCast(clkPkg, FenviNor.CvdbRecord).Package_Type = FenviNor.ClkPackage.ObjectType.Video Then
+        If clkPkg.Package_Type = FenviNor.ClkPackage.ObjectType.Video Then
             clkPkg.Chapters.ForEach(
                 Sub(chapter)
-                    selectedChapterIds.Add(DirectCast(chapter, FenviNor.ClkPackage.AttachedFile).ID)
+                    selectedChapterIds.Add(chapter.ID)
                 End Sub
             )
-        ElseIf DirectCast(clkPkg, FenviNor.CvdbRecord).Package_Type = FenviNor.ClkPackage.ObjectType.AudioObject Then
+        ElseIf clkPkg.Package_Type = FenviNor.ClkPackage.ObjectType.AudioObject Then
             clkPkg.Audios.ForEach(
                 Sub(audio)
-                    selectedChapterIds.Add(DirectCast(audio, FenviNor.ClkPackage.AttachedFile).Number)
+                    selectedChapterIds.Add(audio.Number)
                 End Sub
             )
         End If
