@@ -54,11 +54,13 @@ Class CvRequestDataParser
             ' Commands 2, 6, 22, 23 and 24 are detail requests, 1, 3, 25, 26 and 27 are file
             ' downloads, and 11 and 16 are searches.
             Select Case command
-                Case 2, 6, 22, 23, 24
+                Case CvConstants.SVC_REQUEST_VIDEO_DETAILS_CMD, CvConstants.SVC_REQUEST_LESSON_DETAILS_CMD, CvConstants.SVC_REQUEST_AUDIO_DETAILS_CMD,
+                     CvConstants.SVC_REQUEST_IMAGE_COLLECTION_CMD, CvConstants.SVC_REQUEST_LEARNING_OBJECT_CMD
                     AnalyseDetailsRequestContent(splits)
-                Case 1, 3, 25, 26, 27
+                Case CvConstants.SVC_REQUEST_VIDEO_CHAPTER_BINARY_CMD, CvConstants.SVC_REQUEST_RESOURCE_BNIARY_CMD, CvConstants.SVC_REQUEST_AUDIO_CHAPTER_BINARY_CMD,
+                     CvConstants.SVC_REQUEST_IMAGE_BINARY_CMD, CvConstants.SVC_REQUEST_LEARNING_OBJECT_BINARY_CMD
                     AnalyseBinaryRequestContent(splits)
-                Case 11, 16
+                Case CvConstants.SVC_REQUEST_SEARCH_CMD, CvConstants.SVC_REQUEST_SEARCH_ADVANCED_CMD
                     AnalyseSearchRequestContent(splits)
                 Case Else
                     ' Do nothing.
