@@ -8,9 +8,9 @@ Public Class FrequencyComparer
 	Public Shared Function IsEquals(ByVal countryCode As Short, ByVal freq1 As UInt32, ByVal freq2 As UInt32) As Boolean
 		Dim fDiff As Integer
 		Select Case countryCode
-			Case 61 'AU
+			Case CV247Constants.AUS_COUNTRY_CODE
 				fDiff = 125
-			Case 44 'UK
+			Case CV247Constants.GBR_COUNTRY_CODE
 				fDiff = 167
 			Case Else 'US, NZ, CA,...
 				fDiff = 0
@@ -31,9 +31,9 @@ Public Class FrequencyComparer
 	Public Shared Function GetAcceptableFrequencies(ByVal countryCode As Short, ByVal freq1 As UInt32) As Integer()
 		Dim fDiff As Integer
 		Select Case countryCode
-			Case 61 'AU
+			Case CV247Constants.AUS_COUNTRY_CODE
 				fDiff = 125
-			Case 44 'UK
+			Case CV247Constants.GBR_COUNTRY_CODE
 				fDiff = 167
 			Case Else 'US, NZ, CA,...
 				fDiff = 0
