@@ -36,7 +36,7 @@ Public Class BrireRenTests
     ''' <summary>Sends one request as a client does and reads the reply until the server closes.</summary>
     Private Shared Function Ask(ByVal state As SyncServerState, ByVal request As String) As Byte()
         Using client As New TcpClient()
-            client.Connect(state.Address, 9053)
+            client.Connect(state.Address, FenviNor.CvWebConstants.LIBRARY_SERVER_SERVICE_PORT)
             client.ReceiveTimeout = 5000
             Dim stream = client.GetStream()
             Dim bytes = Encoding.ASCII.GetBytes(request)
@@ -77,7 +77,7 @@ Public Class BrireRenTests
     Private Shared Function IsListening() As Boolean
         Using client As New TcpClient()
             Try
-                client.Connect(SyncServer.GetInterNetworkAddressList()(0), 9053)
+                client.Connect(SyncServer.GetInterNetworkAddressList()(0), FenviNor.CvWebConstants.LIBRARY_SERVER_SERVICE_PORT)
                 Return True
             Catch ex As SocketException
                 Return False
