@@ -1,4 +1,4 @@
-' DVR (020) services of the media editor: status/progress fan-out, MPEG index, SRT chapter cuts, and the
+' DVR (DigitalVideoRecorder) services of the media editor: status/progress fan-out, MPEG index, SRT chapter cuts, and the
 ' chapterization XML form of MediaInfo/MediaChapter (Partial parts of the classes in MediaEdit.vb).
 Imports System.IO
 Imports System.Text

@@ -1,6 +1,6 @@
 ' The DVD ripping library ElvaRia.DVDRIP: lists the CD-ROM drives (System.IO.DriveInfo) and copies
 ' the main title of an unencrypted DVD (its VIDEO_TS VOB files) into one MPEG file. Only the members
-' the DVR (020) calls.
+' the DVR (DigitalVideoRecorder) calls.
 Imports System.IO
 Imports System.Windows.Forms
 Imports ElvaRia.Components.MediaEditor

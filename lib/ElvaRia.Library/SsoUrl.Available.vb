@@ -1,6 +1,6 @@
 Namespace ElvaRia.Library.Components
 
-    ''' <summary>014 SsoSettingPanel: whether the SSO login URL set on ElvaRia Online may be used (False: set but disabled).</summary>
+    ''' <summary>MellaLix's SsoSettingPanel: whether the SSO login URL set on ElvaRia Online may be used (False: set but disabled).</summary>
     Partial Public Class SsoUrl
         Public Property Available As Boolean
     End Class

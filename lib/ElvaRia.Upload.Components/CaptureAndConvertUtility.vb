@@ -6,7 +6,7 @@ Imports System.Threading
 Imports System.Web.Services.Protocols
 Imports ElvaRia.Upload.Components.Controller.Database
 
-' The types below are the ones the capture-and-convert worker (004) calls; no other part uses them.
+' The types below are the ones the capture-and-convert worker (CaptureAndConvertUtility) calls; nothing else uses them.
 
 Namespace ElvaRia.Upload.Components.Conversion
 

@@ -453,8 +453,8 @@ End Namespace
 Namespace ElvaRia.Upload.Components
 
     ''' <summary>
-    ''' 014 (LocalCacheServerInfoPanel): the account's local cache server address kept on the Home service.
-    ''' The web method names are this part's reading of the panel's texts; without a Home service both calls fail.
+    ''' MellaLix's LocalCacheServerInfoPanel: the account's local cache server address kept on the Home service.
+    ''' The web method names follow the panel's texts; without a Home service both calls fail.
     ''' </summary>
     Partial Public Class CvHomeUser
 
@@ -500,7 +500,7 @@ End Namespace
 
 Namespace ElvaRia.Upload.Components.Net.Download
 
-    ''' <summary>014 AsyncVideoDownloader: the error of the last Execute (Nothing when it finished or was cancelled).</summary>
+    ''' <summary>MellaLix's AsyncVideoDownloader: the error of the last Execute (Nothing when it finished or was cancelled).</summary>
     Partial Public Class VideoDownloader
         Private _error As Exception
 
@@ -520,7 +520,7 @@ End Namespace
 Namespace ElvaRia.Upload.Components.Data
 
     Partial Public Class CacheFileUtility
-        ''' <summary>014: True when the local cache under rootDirPath holds a video file of this chapter checksum (any line).</summary>
+        ''' <summary>For MellaLix: True when the local cache under rootDirPath holds a video file of this chapter checksum (any line).</summary>
         Public Shared Function IsVideoLocalCacheFileExisted(ByVal rootDirPath As String, ByVal checksum As String) As Boolean
             Return EnumerateLocalCacheVideoFiles(rootDirPath, checksum).Any()
         End Function
@@ -532,7 +532,7 @@ Namespace ElvaRia.Upload.Components.Controller.Database
 
     Partial Public Class RecordSyncManager
         ''' <summary>
-        ''' 014 UiController (tablet sync menu): a record's files at a location can be synced when it has chapter
+        ''' MellaLix's UiController (tablet sync menu): a record's files at a location can be synced when it has chapter
         ''' checksums and the location is a real one (not Invalid/Original).
         ''' </summary>
         Public Function IsRecordFileEligibleForSync(ByVal recordId As Integer, ByVal checksums As IEnumerable(Of String), ByVal location As DataLocations) As Boolean

@@ -1,4 +1,4 @@
-' Stands in for the maker's servers the online upload service (026) talks to: the "Home" SOAP web
+' Stands in for the maker's servers the online upload service (ElvaRiaUploadService) talks to: the "Home" SOAP web
 ' service (HomeService.asmx), the blob storage it hands upload addresses for, and the subtitle REST
 ' API (api/). A small working replacement on loopback: it keeps what is uploaded under its store
 ' folder and answers the service's questions and lists from what it holds. Only the accounts the

@@ -1,5 +1,5 @@
 // Stands in for the maker's Media Store SOAP web service (MediaStoreService) and the store's
-// download page, which cannot be reached from here, for the Media Store Manager (009). It listens
+// download page, which cannot be reached from here, for the Media Store Manager. It listens
 // on loopback and answers only the operations the Manager calls, from what the run gives it: the
 // accounts it adds (any other name or password answers as an expired user, which the Manager
 // refuses) and the .clk packages it serves, which together form one library package. Every
