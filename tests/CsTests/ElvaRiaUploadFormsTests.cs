@@ -8,7 +8,7 @@ namespace CsTests
         [Fact]
         public void ErrorDialogLinksToTheCustomersKnowledgeBasePage()
         {
-            // 014 sets CustomerId from the home user; the dialog's link is the area's address plus that number.
+            // MellaLix sets CustomerId from the home user; the dialog's link is the area's address plus that number.
             ErrorConfigs.CustomerId = 42;
             ErrorConfig config = ErrorConfigs.IOErrorConfig;
             using (var form = new ErrorDialogForm(config.Code, config.Title, "Access denied", ErrorDialogFormTypes.Critical, config.KnowledgeBaseURL, "ElvaRia Publisher"))
@@ -16,7 +16,7 @@ namespace CsTests
                 Assert.Equal("http://localhost/knowledgebase/io/42", form.KnowledgeBasePage);
                 Assert.Equal("ElvaRia Publisher", form.Text);
             }
-            // 015 opens the activation page with "0" appended.
+            // ElvaRiaInstallCLS opens the activation page with "0" appended.
             Assert.Equal("http://localhost/knowledgebase/activation/", ErrorConfigs.ActivationErrorConfig.KnowledgeBaseURL);
         }
     }

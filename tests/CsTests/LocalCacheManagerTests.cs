@@ -11,7 +11,7 @@ using ElvaRia.LocalCache.Manager.ViewModelControllers;
 using ElvaRia.Upload.Components;
 using Xunit;
 
-// 016's view models hold WPF types (Visibility), which Mono cannot load: these tests drive the
+// ElvaRiaLocalCacheManager's view models hold WPF types (Visibility), which Mono cannot load: these tests drive the
 // model side of its jobs (library tree load, selection, checkable rules) as BasicServiceProvider wires it.
 public class LocalCacheManagerTests
 {

@@ -217,8 +217,8 @@ namespace CsTests
             Assert.Null(end.Error);
             Assert.Equal(DownloadItemState.ImportComplete, end.State);
 
-            // The catalogue 014 lists, beside the folder of its files, in the item's folder named for the asset
-            // (where 014's import looks for the asset ID): Shared\MediaStore\<asset>\<asset>.xml.
+            // The catalogue MellaLix lists, beside the folder of its files, in the item's folder named for the asset
+            // (where MellaLix's import looks for the asset ID): Shared\MediaStore\<asset>\<asset>.xml.
             string baseName = ShareDataImporter.GetFileName(assetGuid);
             string itemDir = Path.Combine(dir, "Shared", MediaStoreFolder.Instance.Path, baseName);
             CLK item = CLK.LoadXml(Path.Combine(itemDir, baseName + ".xml"));

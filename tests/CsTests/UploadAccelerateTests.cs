@@ -9,7 +9,7 @@ using ElvaRia.Upload.Accelerate.Wpf.ViewModels;
 using ElvaRia.Upload.Components;
 using Xunit;
 
-// 029's controllers hand every update to the WPF dispatcher, which Mono cannot load: these tests drive
+// ElvaRiaUploadAccelerateWpf's controllers hand every update to the WPF dispatcher, which Mono cannot load: these tests drive
 // the engine its controllers listen to, and the view models' own texts.
 public class UploadAccelerateTests
 {

@@ -55,7 +55,7 @@ Public Class CalnoRexTests
 
     <Fact>
     Public Sub AFailedRefreshOfTheCachedTablesIsRaisedToTheCaller()
-        ' 014 moves a folder and then propagates its permissions from these tables; it must hear that they are empty.
+        ' MellaLix moves a folder and then propagates its permissions from these tables; it must hear that they are empty.
         Using manager As New AccessManager(Nothing)
             Assert.ThrowsAny(Of Exception)(Sub() manager.RefreshDatasetConnectionless(1))
         End Using

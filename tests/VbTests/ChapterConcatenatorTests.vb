@@ -5,7 +5,7 @@ Imports ElvaRia.ChapterConcatenator
 Imports FenviNor
 Imports Xunit
 
-' 012's chapter merge (ElvaRiaChapterConcatenator.exe): its own merge steps below the library database
+' The chapter merge (ElvaRiaChapterConcatenator.exe): its own merge steps below the library database
 ' (Jet can't run here), driven in the order StartMergeNewVideo/ExecuteVideoMergingProcess call them.
 Public Class ChapterConcatenatorTests
 

@@ -7,7 +7,7 @@ Imports ElvaRiaExchangeServer
 Imports Xunit
 
 ''' <summary>
-''' 025 CyveTix against the loopback exchange stand-in: sign-in, master lists, contribution.
+''' CyveTix against the loopback exchange stand-in: sign-in, master lists, contribution.
 ''' </summary>
 Public Class CyveTixTests
 

@@ -7,7 +7,7 @@ Imports OBLETRA
 Imports OBLETRA.TunerConfig
 Imports Xunit
 
-' 020's DVR (DigitalVideoRecorder.dll): the tuner action queue, the chapter-split subtitle cut, the scanned channel list.
+' The DVR (DigitalVideoRecorder.dll): the tuner action queue, the chapter-split subtitle cut, the scanned channel list.
 Public Class DigitalVideoRecorderTests
 
     ''' <summary>

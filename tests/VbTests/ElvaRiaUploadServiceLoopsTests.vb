@@ -11,7 +11,7 @@ Imports ElvaRia.Upload.Components.DataStore
 Imports ElvaRia.Upload.Components.DataStore.Models
 
 ''' <summary>
-''' The work loops of the online upload service (026) against the loopback replacement of the
+''' The work loops of the online upload service (ElvaRiaUploadService) against the loopback replacement of the
 ''' Home service, its blob storage and API (stubs/ElvaRiaHomeServer).
 ''' </summary>
 Public Class ElvaRiaUploadServiceLoopsTests

@@ -24,7 +24,7 @@ Public Class MellaLixTests
         Return Enumerable.Range(0, 200000).Select(Function(i) CByte(i Mod 251)).ToArray()
     End Function
 
-    ''' <summary>A record ("Cells", one chapter stored encrypted) written to a package as Extract does (033's ClkPackage.WriteClk).</summary>
+    ''' <summary>A record ("Cells", one chapter stored encrypted) written to a package as Extract does (FenviNor's ClkPackage.WriteClk).</summary>
     Private Shared Function ExportPackage(ByVal dir As String) As String
         Dim chapterPath As String = Path.Combine(dir, "3.mp4")
         File.WriteAllBytes(chapterPath, Pattern())
@@ -105,7 +105,7 @@ Public Class MellaLixTests
         Dim workspace As String = Directory.CreateDirectory(Path.Combine(dir, "Shared", "Workspace")).FullName
         Dim titles = {"Big Cat Safari", "Dogs", "Big dog"}
         Dim descriptions = {"", "a big cat show", "one cat"}
-        ' Saved as 010 and 020 save theirs: the catalogue "<name>.xml" beside the folder "<name>" of its files.
+        ' Saved as the 24-7 Manager and the DVR save theirs: the catalogue "<name>.xml" beside the folder "<name>" of its files.
         For i As Integer = 0 To 2
             Dim item As New CLK With {.Title = titles(i), .Description = descriptions(i)}
             Directory.CreateDirectory(Path.Combine(workspace, CStr(i)))
@@ -167,7 +167,7 @@ Public Class MellaLixTests
 
     <Fact>
     Public Sub DvrTranscode_SavedPackageShowsOnceInTheDvrFolder()
-        ' 020's last step saves the package into Shared\DVR and hands it to the library window (late bound AddCLK), while
+        ' The DVR's last step saves the package into Shared\DVR and hands it to the library window (late bound AddCLK), while
         ' the library's watcher reports the same catalogue.
         Dim dir As String = NewDir()
         Dim part As String = Path.Combine(NewDir(), "part1.mp4")
@@ -222,7 +222,7 @@ Public Class MellaLixTests
 
     <Fact>
     Public Sub RemoteManager_GetsTheLibraryPathsFromTheLibraryServer()
-        ' 023 runs as the service with its own registry and answers on NIC #0, port 9053 (fixed on both sides).
+        ' BrireRen runs as the service with its own registry and answers on NIC #0, port 9053 (fixed on both sides).
         Dim dir As String = NewDir()
         Dim keyDir As String = Directory.CreateDirectory(Path.Combine(dir, "LocalMachine", "software", "elvaria", "elvaria library")).FullName
         File.WriteAllText(Path.Combine(keyDir, "values.xml"), "<values><value name=""allowRemoteAdmin"" type=""string"">1</value>" &

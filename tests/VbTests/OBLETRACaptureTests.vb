@@ -5,7 +5,7 @@ Imports CaptureAndConvert
 Imports OBLETRA
 Imports Xunit
 
-' 022's capture program (CV247CaptureCMD.exe) and 032's record service engine.
+' The capture program (CV247CaptureCMD.exe) and the DVR recording service's engine.
 Public Class OBLETRACaptureTests
 
     ''' <summary>

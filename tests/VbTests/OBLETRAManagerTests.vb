@@ -5,7 +5,7 @@ Imports OBLETRA.Manager
 Imports XPTable.Models
 Imports Xunit
 
-' 010's 24-7 Manager against a folder standing for a recorder's shares (two recordings, one with
+' The 24-7 Manager against a folder standing for a recorder's shares (two recordings, one with
 ' subtitles): the start-up chain's listing, a show cut by splice points, the subtitle search,
 ' the conversion queue, a show's export to MP4, Remove Show and the channel pick.
 Public Class OBLETRAManagerTests
