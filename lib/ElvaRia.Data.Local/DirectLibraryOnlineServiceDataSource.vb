@@ -39,7 +39,7 @@ Namespace ElvaRia.Data.Local
             RawData.CV_Videos.Clear()
             RawData.CV_Categories.Clear()
             Db.Fill(RawData, RawData.CV_Categories.TableName, "SELECT * FROM CV_Categories ORDER BY ID")
-            Db.Fill(RawData, RawData.CV_Videos.TableName, String.Format("SELECT * FROM CV_Videos WHERE ObjectTypeID = ?{0} ORDER BY ID", If(activeOnly, " AND (Exists IS NULL OR Exists <> 0)", String.Empty)), CInt(objectType))
+            Db.Fill(RawData, RawData.CV_Videos.TableName, String.Format("SELECT * FROM CV_Videos WHERE ObjectTypeID = ?{0} ORDER BY ID", If(activeOnly, " AND (Exists IS NULL OR Exists <> 0)", String.Empty)), objectType)
         End Sub
 
         ''' <summary>
