@@ -35,7 +35,7 @@ Namespace ElvaRia.Data.Local
         ''' Loads the categories and the records of one object type (1 = videos); activeOnly
         ''' leaves out records marked as not existing.
         ''' </summary>
-        Public Sub LoadAllLibraryVideos(Optional ByVal objectType As Integer = 1, Optional ByVal activeOnly As Boolean = True)
+        Public Sub LoadAllLibraryVideos(Optional ByVal objectType As Integer = ClkPackage.ObjectType.Video, Optional ByVal activeOnly As Boolean = True)
             RawData.CV_Videos.Clear()
             RawData.CV_Categories.Clear()
             Db.Fill(RawData, RawData.CV_Categories.TableName, "SELECT * FROM CV_Categories ORDER BY ID")
