@@ -98,7 +98,7 @@ Namespace ElvaRia.Library.Components.Client
         End Function
 
         ''' <summary>
-        ''' Asks the library server on its sync port (jobs 38 and 39) and reads the SsoUrl/OnlineUrl it
+        ''' Asks the library server on its sync port (commands 38 and 39) and reads the SsoUrl/OnlineUrl it
         ''' writes with XmlFormatter; Nothing when it sends none. A server that cannot be reached throws.
         ''' </summary>
         Private Class RemoteOnlineInfoManager

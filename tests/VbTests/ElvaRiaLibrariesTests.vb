@@ -141,7 +141,7 @@ Public Class ElvaRiaLibrariesTests
 
     <Fact>
     Public Sub SsoPanel_ShowsTheLoginUrlTheLibraryServerKnows()
-        ' The panel asks the client services the publisher registered, which ask a library server (job 38) started as BrireRen starts it.
+        ' The panel asks the client services the publisher registered, which ask a library server (command 38) started as BrireRen starts it.
         PublisherWindow()
         Dim testStep = Function(name As String, args As Object()) GetType(BrireRenTests).GetMethod(name, BindingFlags.NonPublic Or BindingFlags.Static).Invoke(Nothing, args)
         Dim server = CType(testStep("StartServer", Nothing), BrireRen.SyncServerState)
