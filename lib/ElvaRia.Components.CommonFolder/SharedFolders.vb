@@ -65,7 +65,7 @@ Namespace ElvaRia.Components.CommonFolder
         Private Function ToSingle(provider As IFormatProvider) As Single Implements IConvertible.ToSingle
             Return FolderId
         End Function
-        Private Function ToString1(provider As IFormatProvider) As String Implements IConvertible.ToString
+        Private Function IConvertible_ToString(provider As IFormatProvider) As String Implements IConvertible.ToString
             Return FolderName
         End Function
         Private Function ToBoolean(provider As IFormatProvider) As Boolean Implements IConvertible.ToBoolean
