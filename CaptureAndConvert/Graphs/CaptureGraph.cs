@@ -379,8 +379,7 @@ namespace CaptureAndConvert.Graphs
       }
       get
       {
-        nint result = new IntPtr((int)previewWindow);
-        return result;
+        return new IntPtr((int)previewWindow);
       }
     }
 
@@ -497,8 +496,7 @@ namespace CaptureAndConvert.Graphs
     {
       get
       {
-        int result = this.GetAudioRendererVolume();
-        return result;
+        return this.GetAudioRendererVolume();
       }
       set
       {
@@ -619,10 +617,9 @@ namespace CaptureAndConvert.Graphs
       // starts as wtv.
       this.captureFilename = pDShowFactory.DShowUtility.GetFullPathToDefaultCaptureFile("capture" + recordFileExt);
       fullPathToArchivingFolder = Constants.CV_LIVE_DEFAULT_PATH_TO_ARCHIVING_FOLDER;
-      string lFullPathToCVLiveConfigFile = Constants.CV_LIVE_DEFAULT_PATH_TO_CONFIG_FILE;
       // Sets the instance field and the shared static to the same default config path in one
       // assignment.
-      DirectShowUtils.fullPathToCVLiveConfigXMLFile = (fullPathToCVLiveConfigFile = lFullPathToCVLiveConfigFile);
+      DirectShowUtils.fullPathToCVLiveConfigXMLFile = (fullPathToCVLiveConfigFile = Constants.CV_LIVE_DEFAULT_PATH_TO_CONFIG_FILE);
       fullPathToCVLiveASXFolder = Constants.CV_LIVE_DEFAULT_PATH_TO_ASX_FOLDER;
     }
 
@@ -649,8 +646,7 @@ namespace CaptureAndConvert.Graphs
     {
       LnLog("CaptureGraph::StopCapture...");
       this.StopGraph();
-      System.DateTime now = System.DateTime.Now;
-      this.stopRecordingTimeTick = now.Ticks;
+      this.stopRecordingTimeTick = System.DateTime.Now.Ticks;
       this.isCapturing = false;
       LogLn("CaptureGraph::StopCapture done.");
     }
@@ -669,8 +665,7 @@ namespace CaptureAndConvert.Graphs
     public void RepaintRenderer()
     {
       // Passes false while a TV scan is running and true otherwise.
-      byte b = (byte)(this.isScanningTv ? 0 : 1);
-      this.pDShowFactory.RepaintVMR(b != 0, (int)this.previewWindow);
+      this.pDShowFactory.RepaintVMR(!this.isScanningTv, (int)this.previewWindow);
     }
 
     /// <summary>
@@ -724,8 +719,7 @@ namespace CaptureAndConvert.Graphs
     [return: MarshalAs(UnmanagedType.U1)]
     public virtual bool TuneToTunerService()
     {
-      bool result = true;
-      return result;
+      return true;
     }
 
     /// <summary>
@@ -734,14 +728,12 @@ namespace CaptureAndConvert.Graphs
     [MethodImpl(MethodImplOptions.Synchronized)]
     public virtual TunerReception GetTunerReception(ICVTunerInput tunerInput, [MarshalAs(UnmanagedType.U1)] bool submitTuneRequest)
     {
-      TunerReception result = new TunerReception();
-      return result;
+      return new TunerReception();
     }
 
     public virtual AudioMixerProperty GetAudioMasterVolume()
     {
-      AudioMixerProperty aC3MasterAudioVolume = this.pDShowFactory.GetAC3MasterAudioVolume();
-      return aC3MasterAudioVolume;
+      return this.pDShowFactory.GetAC3MasterAudioVolume();
     }
 
     /// <summary>
@@ -770,8 +762,7 @@ namespace CaptureAndConvert.Graphs
       // leaves out setup time.
       this.pDShowFactory.CreateSBERecorder(false, captureFilename);
       this.pDShowFactory.StartSBERecord();
-      System.DateTime now = System.DateTime.Now;
-      this.startRecordingTimeTick = now.Ticks;
+      this.startRecordingTimeTick = System.DateTime.Now.Ticks;
       isCapturing = true;
       LogLn("StartContentRecording DONE.");
     }
@@ -786,8 +777,7 @@ namespace CaptureAndConvert.Graphs
       // The stop tick and isCapturing are updated even when stopping the recorder fails; the
       // result is only handed back.
       bool result = this.pDShowFactory.StopSBERecord();
-      System.DateTime now = System.DateTime.Now;
-      this.stopRecordingTimeTick = now.Ticks;
+      this.stopRecordingTimeTick = System.DateTime.Now.Ticks;
       this.isCapturing = false;
       LogLn("StopContentRecording DONE.");
       return result;
@@ -799,8 +789,7 @@ namespace CaptureAndConvert.Graphs
     /// </summary>
     public int FramesDraw()
     {
-      int result = this.pDShowFactory.FramesDraw();
-      return result;
+      return this.pDShowFactory.FramesDraw();
     }
 
     /// <summary>
@@ -925,8 +914,7 @@ namespace CaptureAndConvert.Graphs
     /// </summary>
     protected virtual int GetAudioRendererVolume()
     {
-      int result = this.pDShowFactory.GetAudioRendererVolume();
-      return result;
+      return this.pDShowFactory.GetAudioRendererVolume();
     }
 
     /// <summary>
@@ -1033,8 +1021,7 @@ namespace CaptureAndConvert.Graphs
       CaptureDevice device = this.captureDevice;
       if (device != null)
       {
-        byte b = device.FriendlyID;
-        parts[1] = b.ToString();
+        parts[1] = device.FriendlyID.ToString();
       }
       else
       {
