@@ -877,18 +877,18 @@ namespace CaptureAndConvert.Graphs
     {
       LnLog("IsCaptureWhilePreviewingEnabled...");
       bool captureWhilePreviewingEnabled = true;
-      string value = RegistryEditor.Instance().Read(Constants.REG_RECORDWHILEPREVIEWING);
-      string value2 = RegistryEditor.Instance().Read(this.captureDevice.FriendlyID, Constants.REG_RECORDINGMODE);
+      string recordWhilePreviewing = RegistryEditor.Instance().Read(Constants.REG_RECORDWHILEPREVIEWING);
+      string recordingMode = RegistryEditor.Instance().Read(this.captureDevice.FriendlyID, Constants.REG_RECORDINGMODE);
       // RecordingMode "1" (manual recording) always enables it and skips both the global registry
       // value and the per-device preview-disabled check.
-      if (value2 != null && value2.Equals("1"))
+      if (recordingMode != null && recordingMode.Equals("1"))
       {
         captureWhilePreviewingEnabled = true;
         Log("RecordingMode is set to 1 (Manual recording).");
       }
       else
       {
-        if (value != null && value.Equals("0"))
+        if (recordWhilePreviewing != null && recordWhilePreviewing.Equals("0"))
         {
           captureWhilePreviewingEnabled = false;
         }
@@ -1132,12 +1132,12 @@ namespace CaptureAndConvert.Graphs
     {
       if (this.recordFormat == DTTRecordFormat.wtv)
       {
-        string text = this.fullPathToSBEProfileDirectory;
-        if (text != null)
+        string sbeProfileDirectory = this.fullPathToSBEProfileDirectory;
+        if (sbeProfileDirectory != null)
         {
           // Uses the SBE profile directory when one is set, otherwise the folder that holds the
           // capture file.
-          this.pDShowFactory.ConfigSBEConfigInfo(tunerFriendlyID, new DirectoryInfo(text));
+          this.pDShowFactory.ConfigSBEConfigInfo(tunerFriendlyID, new DirectoryInfo(sbeProfileDirectory));
         }
         else
         {
