@@ -816,9 +816,7 @@ namespace CaptureAndConvert.Graphs
           Log("Time out to wait for run thread to start!");
         }
         if (!this.runThread.IsAlive) {
-          // The code -2147467259 is passed on with a message saying the graph could not be run in
-          // a thread.
-          this.HandleRecorderException(-2147467259, "Could not start to run DirectShow filter graph in a thread!");
+          this.HandleRecorderException(Constants.E_FAIL, "Could not start to run DirectShow filter graph in a thread!");
         }
       }
       // graphState is set to Running even when StartGraph reported a failure, unless
@@ -1149,7 +1147,7 @@ namespace CaptureAndConvert.Graphs
       {
         // Only WTV is accepted; any other format is reported as a recorder error and no sink is
         // added.
-        this.HandleRecorderException(-2147467259, "Detected unsupported recrod format!");
+        this.HandleRecorderException(Constants.E_FAIL, "Detected unsupported recrod format!");
       }
     }
 

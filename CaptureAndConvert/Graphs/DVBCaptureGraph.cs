@@ -1256,7 +1256,7 @@ namespace CaptureAndConvert.Graphs
                 case ApplicationSource.CVLive:
                     break;
                 default:
-                    HandleRecorderException(-2147467259,
+                    HandleRecorderException(E_FAIL,
                         "Detected invalid ApplicationSource value whilst building the graph!");
                     break;
             }
@@ -1274,7 +1274,7 @@ namespace CaptureAndConvert.Graphs
             }
             else
             {
-                HandleRecorderException(-2147467259, "Detected invalid video encoding type!");
+                HandleRecorderException(E_FAIL, "Detected invalid video encoding type!");
             }
 
             pDShowFactory.ConnectMPEG2DemuxToNullRenderer(captureDevice, vidOutPinType);

@@ -79,9 +79,7 @@ namespace CaptureAndConvert.Graphs
 				filterDLLString = DirectShowUtils.stockDirectShowPath + filterDLLString;
 				if (!File.Exists(filterDLLString))
 				{
-					// -2147467259 is the HRESULT E_FAIL (0x80004005), used for every missing .ax
-					// file in these graphs.
-					DirectShowUtils.HandleMissingComponentException(-2147467259, "Could not find .ax file!", filterDLLString);
+					DirectShowUtils.HandleMissingComponentException(Constants.E_FAIL, "Could not find .ax file!", filterDLLString);
 				}
 			} // End for all filters
 
@@ -93,7 +91,7 @@ namespace CaptureAndConvert.Graphs
 				filterFileString = System.IO.Path.Combine(DirectShowUtils.cvDirectShowPath, filterFileString);
 				if (!File.Exists(filterFileString))
 				{
-					DirectShowUtils.HandleMissingComponentException(-2147467259, "Could not find .ax file!", filterFileString);
+					DirectShowUtils.HandleMissingComponentException(Constants.E_FAIL, "Could not find .ax file!", filterFileString);
 				}
 			} // End for all filters
 

@@ -69,7 +69,7 @@ namespace CaptureAndConvert.Graphs
 		            LnLog(string.Format("Checking '{0}'...", filterDLLString));
 		            if (!File.Exists(filterDLLString))
 		            {
-		                DirectShowUtils.HandleMissingComponentException(-2147467259, "Could not find .ax file!", filterDLLString);
+		                DirectShowUtils.HandleMissingComponentException(Constants.E_FAIL, "Could not find .ax file!", filterDLLString);
 		            }
 		        } // End for all filters
 
@@ -84,7 +84,7 @@ namespace CaptureAndConvert.Graphs
 		            LnLog(string.Format("Checking '{0}'...", filterDLLString));
 		            if (!File.Exists(filterDLLString))
 		            {
-		                DirectShowUtils.HandleMissingComponentException(-2147467259, "Could not find .ax file!", filterDLLString);
+		                DirectShowUtils.HandleMissingComponentException(Constants.E_FAIL, "Could not find .ax file!", filterDLLString);
 		            }
 		        } // End for all filters
 		    }
@@ -96,7 +96,7 @@ namespace CaptureAndConvert.Graphs
 				filterFileString = System.IO.Path.Combine(DirectShowUtils.cvDirectShowPath, filterFileString);
 				if (!File.Exists(filterFileString))
 				{
-					DirectShowUtils.HandleMissingComponentException(-2147467259, "Could not find .ax file!", filterFileString);
+					DirectShowUtils.HandleMissingComponentException(Constants.E_FAIL, "Could not find .ax file!", filterFileString);
 				}
 			} // End for all filters
 

@@ -68,7 +68,7 @@ namespace CaptureAndConvert.Graphs
                 stockFilterPath = DirectShowUtils.stockDirectShowPath + aFile;
                 if (!System.IO.File.Exists(stockFilterPath))
                 {
-                    DirectShowUtils.HandleMissingComponentException(-2147467259,
+                    DirectShowUtils.HandleMissingComponentException(Constants.E_FAIL,
                                         "Could not find .ax file!", stockFilterPath); 
                 }
             }
@@ -95,7 +95,7 @@ namespace CaptureAndConvert.Graphs
                     elecardFilterPath = Path.Combine(DirectShowUtils.cvDirectShowPath, aFile);
                     if (!System.IO.File.Exists(elecardFilterPath))
                     {
-                        DirectShowUtils.HandleMissingComponentException(-2147467259,
+                        DirectShowUtils.HandleMissingComponentException(Constants.E_FAIL,
                                             "Could not find .ax file!", elecardFilterPath);
                     }
                 }

@@ -134,10 +134,9 @@ namespace CaptureAndConvert.Utilities
                 case H264EncoderRateControlMode.ABR:
                     return 3;                    
             }
-            // Any value outside the four known modes is reported through the recorder error path
-            // (the argument is the HRESULT E_FAIL), and 0 is still returned so the caller gets a
-            // usable mode code.
-            DirectShowUtils.HandleRecorderException(-2147467259, "Unsupported encoder rate control enumeration value!");
+            // Any value outside the four known modes is reported through the recorder error path,
+            // and 0 is still returned so the caller gets a usable mode code.
+            DirectShowUtils.HandleRecorderException(Constants.E_FAIL, "Unsupported encoder rate control enumeration value!");
             return 0;
         }
 
