@@ -598,7 +598,7 @@ namespace CaptureAndConvertUtility.Conversion
                                 string.Format("Conversion failed. This video doesn't have a valid audio stream.{0}",
                                 recEx.Message);
                         }
-                        else if (recEx.HResult == -2147467259 ||
+                        else if (recEx.HResult == Constants.E_FAIL ||
                             (exMsgLower.Contains("output") && exMsgLower.Contains("pin") && exMsgLower.Contains("avi splitter")))
                         {
                             recoverMsg =
