@@ -64,7 +64,7 @@ namespace CaptureAndConvert.Graphs
             {
                 string err = "Invalid frame size detected!";
                 DirectShowUtils.Instance();
-                DirectShowUtils.HandleRecorderException((int)Consts.E_INVALIDARG, err);   
+                DirectShowUtils.HandleRecorderException(Consts.E_INVALIDARG, err);   
             }
 
             this.ReadPARFromDUESamples();
@@ -150,7 +150,7 @@ namespace CaptureAndConvert.Graphs
             {
                 string err = "Inalid parameters!";
                 DirectShowUtils.Instance();
-                DirectShowUtils.HandleRecorderException((int)Consts.E_INVALIDARG, err);
+                DirectShowUtils.HandleRecorderException(Consts.E_INVALIDARG, err);
             }
 
 

@@ -1454,7 +1454,7 @@ namespace CaptureAndConvert.Graphs
                     // Channel tuning fills the first 70% of the progress bar, and HD detection
                     // fills the rest. For example, after frequency index 9 of 20 the value is (10
                     // / 20) * 70 = 35.
-                    currentPercentageDone = Convert.ToInt16((double)((double)(i + 1) / (double) totalFrequencies) * 70);
+                    currentPercentageDone = Convert.ToInt16((double)(i + 1) / (double) totalFrequencies * 70);
                     this.OnEvent(CaptureGraph.DIGITALTV_SCANNING_PROGRESS, currentPercentageDone, this.numScannedChannel);
                 }
 
