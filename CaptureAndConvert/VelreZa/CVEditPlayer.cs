@@ -199,8 +199,7 @@ namespace CaptureAndConvert.VelreZa
             this.playbackGraph.IndexPath = str;
           // Owner is a window handle stored as an int; zero leaves the graph with no preview
           // window.
-          IntPtr owner = new IntPtr(this.owner);
-          this.playbackGraph.PreviewWindow = owner;
+          this.playbackGraph.PreviewWindow = new IntPtr(this.owner);
 
           try
           {
@@ -257,8 +256,7 @@ namespace CaptureAndConvert.VelreZa
           wmvPlaybackGraph.IsSourceDataURL = true;
           this.playbackGraph.UsePitchShift = false;
           this.playbackGraph.SourceVideoFullPath = this.videoPath;
-          IntPtr owner = new IntPtr(this.owner);
-          this.playbackGraph.PreviewWindow = owner;
+          this.playbackGraph.PreviewWindow = new IntPtr(this.owner);
 
           Exception ex = null;
           try
@@ -831,8 +829,7 @@ namespace CaptureAndConvert.VelreZa
         this.playbackGraph.IndexPath = Path.GetDirectoryName(this.videoPath) + "\\";
       else
         this.playbackGraph.IndexPath = str;
-      IntPtr owner = new IntPtr(this.owner);
-      this.playbackGraph.PreviewWindow = owner;
+      this.playbackGraph.PreviewWindow = new IntPtr(this.owner);
 
       try
       {

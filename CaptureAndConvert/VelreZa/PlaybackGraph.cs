@@ -133,8 +133,7 @@ namespace CaptureAndConvert.VelreZa
 
             get
             {
-                IntPtr t = new IntPtr(this.previewWindow);
-                return t;
+                return new IntPtr(this.previewWindow);
             }
         }
 
@@ -418,8 +417,7 @@ namespace CaptureAndConvert.VelreZa
                 this.HandleRecorderException(Constants.E_FAIL, "Could not set runThreadMREvent to nonsignaled.");
             }
 
-            Thread t = ThreadFactory.CreateThread(this.Run);
-            this.runThread = t;
+            this.runThread = ThreadFactory.CreateThread(this.Run);
             // A foreground thread keeps the process alive until Run returns. Dispose sets exitApp
             // and joins the thread to end it.
             this.runThread.IsBackground = false;
