@@ -74,10 +74,10 @@ namespace CaptureAndConvert.VelreZa
                 // removes the same handler.
                 this.pDShowFactory.TSIndexingProgressCallback += new TSIndexingProgress(OnEventTSIndexingProgress);
 
-                bool b = DirectShowUtils.IsAudioRendererSupported();
+                bool audioRendererSupported = DirectShowUtils.IsAudioRendererSupported();
                 // Records whether an audio renderer exists on this system.
-                this.foundAudioRenderer = b;
-                this.Log(string.Format("Is audio renderer availableL {0}", b.ToString()));
+                this.foundAudioRenderer = audioRendererSupported;
+                this.Log(string.Format("Is audio renderer availableL {0}", audioRendererSupported.ToString()));
 
                 ok = true;
             }
