@@ -34,18 +34,18 @@ namespace CaptureAndConvert.Graphs
         {
             // Each label is padded to 25 characters so the values line up in a column, one setting
             // per line with CRLF endings.
-            var text = ("Frequency:".PadRight(25) + frequency) + "\r\n";
-            var text2 = ("SymbolRate:".PadRight(25) + symbolRate) + "\r\n";
-            var text3 =
+            var frequencyLine = ("Frequency:".PadRight(25) + frequency) + "\r\n";
+            var symbolRateLine = ("SymbolRate:".PadRight(25) + symbolRate) + "\r\n";
+            var polarisationLine =
                 "SignalPolarisation:".PadRight(25)
                 + Enum.GetName(typeof(Polarisation_CV), signalPolarisation)
                 + "\r\n";
-            var text4 = "ModulationType:".PadRight(25) + Enum.GetName(typeof(ModulationType_CV), modulation) + "\r\n";
-            var text5 =
+            var modulationLine = "ModulationType:".PadRight(25) + Enum.GetName(typeof(ModulationType_CV), modulation) + "\r\n";
+            var innerFECRateLine =
                 "InnerFECRate:".PadRight(25)
                 + Enum.GetName(typeof(BinaryConvolutionCodeRate_CV), innerFECRate)
                 + "\r\n";
-            return string.Format("{0}{1}{2}{3}{4}", new[] { text, text2, text3, text4, text5 });
+            return string.Format("{0}{1}{2}{3}{4}", new[] { frequencyLine, symbolRateLine, polarisationLine, modulationLine, innerFECRateLine });
         }
 
         /// <summary>
