@@ -433,7 +433,7 @@ namespace CaptureAndConvertUtility.Net
         {
             // Set only after Serialize succeeds. On success the stream passes to the caller, which
             // closes it. On failure it is closed here and null is returned.
-            bool flag = false;
+            bool serialized = false;
             BinaryFormatter serializer = null;
             MemoryStream ms = null;
 
@@ -442,7 +442,7 @@ namespace CaptureAndConvertUtility.Net
                 serializer = new BinaryFormatter();
                 ms = new MemoryStream();
                 serializer.Serialize(ms, lpHdlObj);
-                flag = true;
+                serialized = true;
 
                 return ms;
             }
@@ -457,7 +457,7 @@ namespace CaptureAndConvertUtility.Net
             }
             finally
             {
-                if (flag == false)
+                if (serialized == false)
                 {
                     if (ms != null)
                     {
