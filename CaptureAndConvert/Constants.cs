@@ -1927,7 +1927,7 @@ namespace CaptureAndConvert
     public const int lnbOscillatorHighFreq = 10600;
     #endregion
   
-    #region Added for the graph classes
+    #region Graph error codes, tuner categories and filter files
     public const int E_FAIL = unchecked((int)0x80004005);
 
     public enum HRESULTCode

@@ -1,4 +1,4 @@
-// The product's DirectShow graph builder, written from its callers in the graph classes: every Add*
+// The product's DirectShow graph builder used by the graph classes: every Add*
 // puts the named filter into the filter graph, every TryConnect*A*To*B* connects filter A to B, and the
 // graph is run, paused and stopped through it. The filter graph itself is the DirectShow stand-in.
 // These were native classes of the C++/CLI assembly, so they stand in the global namespace.

@@ -1,4 +1,4 @@
-// The product's DirectShow helper singleton, written from its callers: application identity and
+// The product's DirectShow helper singleton: application identity and
 // paths, tuner capability queries, filter checks, time and XML helpers, and the exception helpers.
 using System;
 using System.Collections.Generic;
