@@ -97,8 +97,8 @@ namespace CaptureAndConvert.Graphs
 
     public override string ToString()
     {
-      string[] array = new string[5];
-      array[0] = frequency.ToString();
+      string[] fields = new string[5];
+      fields[0] = frequency.ToString();
       string lockedText;
       if (locked)
       {
@@ -108,7 +108,7 @@ namespace CaptureAndConvert.Graphs
       {
         lockedText = "0";
       }
-      array[1] = lockedText;
+      fields[1] = lockedText;
       string presentedText;
       if (presented)
       {
@@ -118,12 +118,12 @@ namespace CaptureAndConvert.Graphs
       {
         presentedText = "0";
       }
-      array[2] = presentedText;
-      array[3] = strength.ToString();
-      array[4] = quality.ToString();
+      fields[2] = presentedText;
+      fields[3] = strength.ToString();
+      fields[4] = quality.ToString();
       // The format uses indexes 1 to 4 only, so the frequency is never printed: a locked, present
       // signal with strength 80 and quality 70 gives "1,1,80,70".
-      return string.Format("{1},{2},{3},{4}", array);
+      return string.Format("{1},{2},{3},{4}", fields);
     }
   }
 }
