@@ -31,11 +31,11 @@ namespace CaptureAndConvertUtility
                     compare = committed;
                     // Delegates are immutable, so Combine builds a new invocation list. When
                     // compare is null, the result is just value.
-                    EventHandler value2 = (EventHandler)Delegate.Combine(compare, value);
+                    EventHandler updated = (EventHandler)Delegate.Combine(compare, value);
                     // CompareExchange stores the new list only if the field still holds compare,
                     // and returns what it held. If another thread changed it meanwhile, the loop
                     // retries with that newer list, so no subscription is lost.
-                    committed = System.Threading.Interlocked.CompareExchange<EventHandler>(ref _processStarted, value2, compare);
+                    committed = System.Threading.Interlocked.CompareExchange<EventHandler>(ref _processStarted, updated, compare);
                 }
                 while (committed != compare);
             }
@@ -49,8 +49,8 @@ namespace CaptureAndConvertUtility
                     // Remove drops the last matching occurrence of value. Removing the only
                     // handler leaves the field null, and removing one never added leaves the list
                     // unchanged.
-                    EventHandler value2 = (EventHandler)Delegate.Remove(compare, value);
-                    committed = System.Threading.Interlocked.CompareExchange<EventHandler>(ref _processStarted, value2, compare);
+                    EventHandler updated = (EventHandler)Delegate.Remove(compare, value);
+                    committed = System.Threading.Interlocked.CompareExchange<EventHandler>(ref _processStarted, updated, compare);
                 }
                 while (committed != compare);
             }
@@ -70,10 +70,10 @@ namespace CaptureAndConvertUtility
                 do
                 {
                     compare = committed;
-                    EventHandler value2 = (EventHandler)Delegate.Combine(compare, value);
+                    EventHandler updated = (EventHandler)Delegate.Combine(compare, value);
                     // Same retry-on-change pattern as ProcedureStarted, applied to the aborted
                     // list.
-                    committed = System.Threading.Interlocked.CompareExchange<EventHandler>(ref _processAborted, value2, compare);
+                    committed = System.Threading.Interlocked.CompareExchange<EventHandler>(ref _processAborted, updated, compare);
                 }
                 while (committed != compare);
             }
@@ -84,8 +84,8 @@ namespace CaptureAndConvertUtility
                 do
                 {
                     compare = committed;
-                    EventHandler value2 = (EventHandler)Delegate.Remove(compare, value);
-                    committed = System.Threading.Interlocked.CompareExchange<EventHandler>(ref _processAborted, value2, compare);
+                    EventHandler updated = (EventHandler)Delegate.Remove(compare, value);
+                    committed = System.Threading.Interlocked.CompareExchange<EventHandler>(ref _processAborted, updated, compare);
                 }
                 while (committed != compare);
             }
@@ -105,10 +105,10 @@ namespace CaptureAndConvertUtility
                 do
                 {
                     compare = committed;
-                    EventHandler value2 = (EventHandler)Delegate.Combine(compare, value);
+                    EventHandler updated = (EventHandler)Delegate.Combine(compare, value);
                     // Same retry-on-change pattern as ProcedureStarted, applied to the finished
                     // list.
-                    committed = System.Threading.Interlocked.CompareExchange<EventHandler>(ref _processFinished, value2, compare);
+                    committed = System.Threading.Interlocked.CompareExchange<EventHandler>(ref _processFinished, updated, compare);
                 }
                 while (committed != compare);
             }
@@ -119,8 +119,8 @@ namespace CaptureAndConvertUtility
                 do
                 {
                     compare = committed;
-                    EventHandler value2 = (EventHandler)Delegate.Remove(compare, value);
-                    committed = System.Threading.Interlocked.CompareExchange<EventHandler>(ref _processFinished, value2, compare);
+                    EventHandler updated = (EventHandler)Delegate.Remove(compare, value);
+                    committed = System.Threading.Interlocked.CompareExchange<EventHandler>(ref _processFinished, updated, compare);
                 }
                 while (committed != compare);
             }
