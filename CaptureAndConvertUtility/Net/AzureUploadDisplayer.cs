@@ -62,7 +62,7 @@ namespace CaptureAndConvertUtility.Net
             if (IpcManager == null || String.IsNullOrEmpty(IpcManager.NamedPipePath))
                 return;
 
-            CvUploadMessage cm = new CvUploadMessage() { Progress = progress, Tag = new CvEventArgs(message, (Exception)null) };
+            CvUploadMessage cm = new CvUploadMessage() { Progress = progress, Tag = new CvEventArgs(message, null) };
 
             IpcManager.SendMessageToPipe(cm);
         }
