@@ -116,8 +116,7 @@ namespace CaptureAndConvert.Graphs
     {
       // Lists min, max, stepping delta, default and current value, one per line, each label padded
       // to 25 characters and the text starting with a line break. IsAuto is left out.
-      string result = new StringBuilder("\r\n").Append("Min value:".PadRight(25)).Append(minVal.ToString()).Append("\r\n").Append("Max value:".PadRight(25)).Append(maxVal.ToString()).Append("\r\n").Append("Stepping delta:".PadRight(25)).Append(steppingDelta.ToString()).Append("\r\n").Append("Default value:".PadRight(25)).Append(defaultVal.ToString()).Append("\r\n").Append("Current value:".PadRight(25)).Append(currentVal.ToString()).ToString();
-      return result;
+      return new StringBuilder("\r\n").Append("Min value:".PadRight(25)).Append(minVal.ToString()).Append("\r\n").Append("Max value:".PadRight(25)).Append(maxVal.ToString()).Append("\r\n").Append("Stepping delta:".PadRight(25)).Append(steppingDelta.ToString()).Append("\r\n").Append("Default value:".PadRight(25)).Append(defaultVal.ToString()).Append("\r\n").Append("Current value:".PadRight(25)).Append(currentVal.ToString()).ToString();
     }
   }
 #pragma warning restore 1591
