@@ -172,8 +172,8 @@ namespace CaptureAndConvert.Utilities
 		
 		public bool IsMSDTVDVDDecoderInUse()
 		{
-			bool elecard = this.videoDecoder ==  MPEGVideoDecoder.MS_MPEG_NATIVE ? true : false;
-			return elecard;
+			bool msDecoder = this.videoDecoder ==  MPEGVideoDecoder.MS_MPEG_NATIVE ? true : false;
+			return msDecoder;
 		}
 		
 		public bool IsElecardMPEG2DecoderInUse()
