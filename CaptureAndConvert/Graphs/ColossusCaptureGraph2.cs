@@ -88,10 +88,10 @@ namespace CaptureAndConvert.Graphs
                 //
                 // set default capture values for the graph
                 //
-                this.previewWidth = 720;
+                this.previewWidth = Constants.PAL_CaptureFrameWidth;
                 // The preview defaults to 720x576. The input defaults to HDMI with 3.5mm stereo
                 // audio, both of which appear in the lists of available inputs below.
-                this.previewHeight = 576;
+                this.previewHeight = Constants.PAL_CaptureFrameHeight;
                 this.videoInput = TunerInput.HDMI;
                 this.audioInput = AudioInput.Stereo35mm;
 

@@ -77,8 +77,8 @@ namespace CaptureAndConvert.Graphs
                 captureFilename = pDShowFactory.DShowUtility.GetFullPathToDefaultCaptureFile(
                     captureDevice.Name.ToString() + "[" + captureDevice.FriendlyID.ToString() + "]" + ext);
 
-                previewWidth = 720;
-                previewHeight = 576;
+                previewWidth = Constants.PAL_CaptureFrameWidth;
+                previewHeight = Constants.PAL_CaptureFrameHeight;
 
                 // detect subtitle format
                 subtitleFormat = DirectShowUtils.Instance().CVCultureInfo.SubtitleFormat;

@@ -74,8 +74,8 @@ namespace CaptureAndConvert.Graphs
                     byte i = captureDevice.FriendlyID;
                     captureFilename = pDShowFactory.DShowUtility.GetFullPathToDefaultCaptureFile(@"capture[" + i.ToString() + "]" + Constants.FILE_EXTENSION_MPG);
 
-                    previewWidth = 720;
-                    previewHeight = 576;
+                    previewWidth = Constants.PAL_CaptureFrameWidth;
+                    previewHeight = Constants.PAL_CaptureFrameHeight;
                     inputType = 1;
                     audioInput = AudioInput.Stereo35mm;
                     // Marked as tuned from the start, so StartCapture works for composite and
