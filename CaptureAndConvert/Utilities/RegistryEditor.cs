@@ -1404,8 +1404,7 @@ namespace CaptureAndConvert.Utilities
                         "Detected unsupported application source!");
                     break;
             }
-            byte value = tunerFriendlyID;
-            subkey = DirectShowUtils.appRegistryKey + subkey + value.ToString();
+            subkey = DirectShowUtils.appRegistryKey + subkey + tunerFriendlyID.ToString();
             return subkey;
 
         }
@@ -1564,8 +1563,7 @@ namespace CaptureAndConvert.Utilities
             string value;
             // The bitrate is stored as the enum's numeric value written in decimal, not as its
             // name.
-            int iTemp = (int)newValue;
-            value = iTemp.ToString();
+            value = ((int)newValue).ToString();
             string regKey = Constants.REG_MP3_OUTPUT_BITRATE;
             this.Write(regKey, value, RegistryValueKind.String);
             Logger.LogLn("WriteMP3OutputBitrate DONE.");
@@ -2006,13 +2004,11 @@ namespace CaptureAndConvert.Utilities
                 }
                 else   // no registry available, write the default
                 {
-                    UInt16 tempDefaultVal = defaultPort;
                     // A missing value is replaced with the default port. Later reads then return
                     // the stored value.
-                    this.Write(tunerFriendlyID, Constants.REG_LIVE_STREAMING_PORT, tempDefaultVal.ToString());
+                    this.Write(tunerFriendlyID, Constants.REG_LIVE_STREAMING_PORT, defaultPort.ToString());
                 }
-                UInt16 tempRetVal = retVal;
-                Log(string.Format("{0} value: {1}", Constants.REG_LIVE_STREAMING_PORT, tempRetVal.ToString()));
+                Log(string.Format("{0} value: {1}", Constants.REG_LIVE_STREAMING_PORT, retVal.ToString()));
                 LogLn("ReadLiveStreamingPort DONE.");
                 return retVal;
             }
@@ -2041,8 +2037,7 @@ namespace CaptureAndConvert.Utilities
                     // written for the legacy name.
                     UInt16.TryParse(str, out retVal);
                 }
-                UInt16 tempRetVal = retVal;
-                Log(string.Format("{0} value: {1}", Constants.REG_LIVE_STREAMING_PORT_legacy, tempRetVal.ToString()));
+                Log(string.Format("{0} value: {1}", Constants.REG_LIVE_STREAMING_PORT_legacy, retVal.ToString()));
                 LogLn("ReadLiveStreamingPort_legacy DONE.");
                 return retVal;
             }
@@ -2126,9 +2121,8 @@ namespace CaptureAndConvert.Utilities
             Logger.LnLog("WriteLiveStreamingPort...");            
             string valueStr;
             Logger.Log(string.Format("Tuner: {0}", tunerFriendlyID.ToString()));
-            UInt16 tempVal = value;
-            Logger.Log(string.Format("port: {0}", tempVal.ToString()));
-            valueStr = tempVal.ToString();
+            Logger.Log(string.Format("port: {0}", value.ToString()));
+            valueStr = value.ToString();
             string key = Constants.REG_LIVE_STREAMING_PORT;
             this.Write(tunerFriendlyID, key, valueStr, RegistryValueKind.String);
             Logger.LogLn("WriteLiveStreamingPort DONE.");
