@@ -71,8 +71,8 @@ namespace CaptureAndConvert.Graphs
 				isDisposed = false;
                     // The device's FriendlyID keeps default file names apart between cards, e.g.
                     // ID 2 gives "capture[2]" with the MPG extension.
-                    byte i = captureDevice.FriendlyID;
-                    captureFilename = pDShowFactory.DShowUtility.GetFullPathToDefaultCaptureFile(@"capture[" + i.ToString() + "]" + Constants.FILE_EXTENSION_MPG);
+                    byte friendlyId = captureDevice.FriendlyID;
+                    captureFilename = pDShowFactory.DShowUtility.GetFullPathToDefaultCaptureFile(@"capture[" + friendlyId.ToString() + "]" + Constants.FILE_EXTENSION_MPG);
 
                     previewWidth = Constants.PAL_CaptureFrameWidth;
                     previewHeight = Constants.PAL_CaptureFrameHeight;

@@ -75,8 +75,8 @@ namespace CaptureAndConvert.Graphs
 				isDisposed = false;
                 // FriendlyID is put into the default file name, e.g. "capture[0]", so each device
                 // writes to its own file.
-                byte i = captureDevice.FriendlyID;
-                captureFilename = pDShowFactory.DShowUtility.GetFullPathToDefaultCaptureFile(@"capture[" + i.ToString() + "]" + Constants.FILE_EXTENSION_MPG);
+                byte friendlyId = captureDevice.FriendlyID;
+                captureFilename = pDShowFactory.DShowUtility.GetFullPathToDefaultCaptureFile(@"capture[" + friendlyId.ToString() + "]" + Constants.FILE_EXTENSION_MPG);
 
                 previewWidth = Constants.PAL_CaptureFrameWidth;
                 previewHeight = Constants.PAL_CaptureFrameHeight;

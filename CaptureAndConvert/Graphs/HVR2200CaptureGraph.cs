@@ -84,8 +84,8 @@ namespace CaptureAndConvert.Graphs
 			{
 				isDisposed = false;
                 useCSC = false;
-                byte i = captureDevice.FriendlyID;
-                captureFilename = pDShowFactory.DShowUtility.GetFullPathToDefaultCaptureFile(@"capture[" + i.ToString() + "]" + Constants.FILE_EXTENSION_MPG);
+                byte friendlyId = captureDevice.FriendlyID;
+                captureFilename = pDShowFactory.DShowUtility.GetFullPathToDefaultCaptureFile(@"capture[" + friendlyId.ToString() + "]" + Constants.FILE_EXTENSION_MPG);
 
                 previewWidth = Constants.PAL_CaptureFrameWidth;
                 previewHeight = Constants.PAL_CaptureFrameHeight;
