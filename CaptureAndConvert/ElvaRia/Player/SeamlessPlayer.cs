@@ -1018,8 +1018,7 @@ namespace ElvaRia.Player
                 // already in flight acts on a disposed player.
                 forwardTimer.Elapsed -= new ElapsedEventHandler(this.OnFastForward);
                 forwardTimer.Stop();
-                DateTime st = DateTime.Now;
-                forwardTimerStopTime = st;
+                forwardTimerStopTime = DateTime.Now;
                 forwardTimer.Dispose();
                 forwardTimer = null;
                 CaptureAndConvert.Utilities.Logger.Log("DisposeSeekingTimer(): Fast-forwarding timer is disposed");
@@ -1029,8 +1028,7 @@ namespace ElvaRia.Player
             {
                 rewindTimer.Elapsed -= new ElapsedEventHandler(this.OnRewind);
                 rewindTimer.Stop();
-                DateTime st = DateTime.Now;
-                rewindTimerStopTime = st;
+                rewindTimerStopTime = DateTime.Now;
                 rewindTimer.Dispose();
                 rewindTimer = null;
                 CaptureAndConvert.Utilities.Logger.Log("DisposeSeekingTimer(): Rewinding timer is disposed");
@@ -1062,8 +1060,7 @@ namespace ElvaRia.Player
                     Logger.Log("forwardTimer is running.");
 
                     forwardTimer.Stop();
-                    DateTime st = DateTime.Now;
-                    forwardTimerStopTime = st;
+                    forwardTimerStopTime = DateTime.Now;
 
                     Logger.Log("Stopping forwardTimer. Wait for it to stop...");
                 }
@@ -1086,8 +1083,7 @@ namespace ElvaRia.Player
                     Logger.Log("rewindTimer is running.");
 
                     rewindTimer.Stop();
-                    DateTime st = DateTime.Now;
-                    rewindTimerStopTime = st;
+                    rewindTimerStopTime = DateTime.Now;
                     
                     Logger.Log("Stopping rewindTimer. Wait for it to stop...");
                 }
