@@ -214,8 +214,7 @@ namespace CaptureAndConvert.Graphs
 
                 // The start tick and the file name written to the registry let other code locate
                 // and time this recording.
-                DateTime start = DateTime.Now;
-				startRecordingTimeTick = start.Ticks;
+				startRecordingTimeTick = DateTime.Now.Ticks;
 
                 // Store the capture filename information
                 RegistryEditor.Instance().Write(captureDevice.FriendlyID, Constants.REG_CaptureFileFullName, captureFilename);
@@ -244,8 +243,7 @@ namespace CaptureAndConvert.Graphs
 				}
 			}
 
-            DateTime stop = DateTime.Now;
-            stopRecordingTimeTick = stop.Ticks;
+            stopRecordingTimeTick = DateTime.Now.Ticks;
 
             // A short pause before the graph stops gives the recorder time to finish after the
             // stop request.

@@ -258,8 +258,7 @@ namespace CaptureAndConvert.Graphs
 
 			StopGraph();
 
-            DateTime stop = DateTime.Now;
-            stopRecordingTimeTick = stop.Ticks;
+            stopRecordingTimeTick = DateTime.Now.Ticks;
 			isCapturing = false;
 
             LogLn("StopCapture done.");
