@@ -251,8 +251,7 @@ namespace CaptureAndConvert.Graphs
                     {
                         // The temporary list file is deleted only on explicit disposal;
                         // finalisation leaves it in place.
-                        string _concatFilename = this.concatFilename;
-                        if (_concatFilename != null && File.Exists(this.concatFilename))
+                        if (this.concatFilename != null && File.Exists(this.concatFilename))
                         {
                             File.Delete(this.concatFilename);
                         }
