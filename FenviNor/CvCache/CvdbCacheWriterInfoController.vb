@@ -153,11 +153,11 @@ Namespace CvCache
 
 					If lpCacheLuDb.HasColumn( _
 						lpDbTransferCopy.CV_Videos.TableName, _
-						lpDbTransferCopy.CV_Videos.HomeURLColumn.ColumnName) = False Then Return CBool(False)
+						lpDbTransferCopy.CV_Videos.HomeURLColumn.ColumnName) = False Then Return False
 
 					If lpCacheLuDb.HasColumn( _
 						lpDbTransferCopy.CV_VideoChapters.TableName, _
-						lpDbTransferCopy.CV_VideoChapters.ChecksumColumn.ColumnName) = False Then Return CBool(False)
+						lpDbTransferCopy.CV_VideoChapters.ChecksumColumn.ColumnName) = False Then Return False
 
 					Return True
 				Else
@@ -170,7 +170,7 @@ Namespace CvCache
 				Throw
 			Catch ex As Exception
 				LoggerManager(Of CvLogger).RecordMessage(ex, , "{2920823B-02EB-4425-8CB1-2D552C69CADE}")
-				Return CBool(False)
+				Return False
 			Finally
 				' Runs on every path, including the early returns above.
 				If lpCacheLuDb Is Nothing = False Then lpCacheLuDb.Dispose()
@@ -185,7 +185,7 @@ Namespace CvCache
 			' Needs the upload service. It then needs a cache server address when the local cache
 			' is on, or else a wireless licence. Any error counts as disabled.
 			Try
-				If Me.IsHomeServiceInstalled = False Then Return CBool(False)
+				If Me.IsHomeServiceInstalled = False Then Return False
 				If Me.IsLocalCacheEnabled = True Then
 					Return (Me.GetCacheHostServerAddress.Length > 0)
 				Else
@@ -195,7 +195,7 @@ Namespace CvCache
 				Throw
 			Catch ex As Exception
 				LoggerManager(Of CvLogger).RecordMessage(ex, , "{2B0ACBEA-2B4A-4205-810B-1559DC15F5A1}")
-				Return CBool(False)
+				Return False
 			End Try
 		End Function
 
@@ -210,7 +210,7 @@ Namespace CvCache
 
 			Catch ex As Exception
 				LoggerManager(Of CvLogger).RecordMessage(ex, , "{3C526465-4F10-43E4-8B3C-AE2FFF1AFF27}")
-				Return CBool(False)
+				Return False
 			End Try
 		End Function
 
@@ -227,17 +227,17 @@ Namespace CvCache
 						Dim intCacheEnabled As Integer = 1
 
 						Integer.TryParse( _
-							CStr(lpRegKey.GetValue("LocalCacheEnabled", CInt(1))), _
+							CStr(lpRegKey.GetValue("LocalCacheEnabled", 1)), _
 							intCacheEnabled)
 
 						If intCacheEnabled > 0 Then Return True
 					End If
 				End Using
 
-				Return CBool(False)
+				Return False
 			Catch ex As Exception
 				LoggerManager(Of CvLogger).RecordMessage(ex, , "{00DEEC04-2512-4E10-9D04-B02C0F4D404B}")
-				Return CBool(False)
+				Return False
 			End Try
 		End Function
 
@@ -319,7 +319,7 @@ Namespace CvCache
 				LoggerManager(Of CvLogger).RecordMessage(ex, String.Format( _
 					"Error occurred while updating a record's status.  ID: {0}; Status: {1}; Set: {2}", _
 					recordId, recordHomeStatus, isSet), "{97320529-C94E-4108-B49C-F4B707596B25}")
-				Return CBool(False)
+				Return False
 			Finally
 				If lpDataProc Is Nothing = False Then
 					lpDataProc.Dispose()
@@ -338,7 +338,7 @@ Namespace CvCache
 
 			Try
 				lpLibraryAddress = Me.GetCacheHostServerAddress
-				If lpLibraryAddress.Length = 0 Then Return CBool(False)
+				If lpLibraryAddress.Length = 0 Then Return False
 
 				lpDbTransferCopy = New ElvaRiaVideo
 				lpDbTransferCopy.EnforceConstraints = False
@@ -368,7 +368,7 @@ Namespace CvCache
 						Throw
 					End Try
 
-					If .CV_Videos.Rows.Count = 0 Then Return CBool(False)
+					If .CV_Videos.Rows.Count = 0 Then Return False
 
 					With DirectCast(.CV_Videos.Rows(0), ElvaRiaVideo.CV_VideosRow)
 						'Create cache link
@@ -413,7 +413,7 @@ Namespace CvCache
 				LoggerManager(Of CvLogger).RecordMessage(ex, String.Format( _
 					"Error occurred while creating cache link. ID: {0}", intRecordId), _
 					"{BF1059F2-F4FE-40cf-A5C5-22C22B7D6491}")
-				Return CBool(False)
+				Return False
 			Finally
 				If lpDataProc Is Nothing = False Then
 					lpDataProc.Dispose()
