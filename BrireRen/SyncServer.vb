@@ -454,7 +454,7 @@ Class SyncServer
         Dim selectedAddress As IPAddress = addressList(nicIndex)
         serverState.Address = selectedAddress
 
-        Dim localEndPoint As New IPEndPoint(selectedAddress, 9053)
+        Dim localEndPoint As New IPEndPoint(selectedAddress, CvWebConstants.LIBRARY_SERVER_SERVICE_PORT)
         serverState.EndPoint = localEndPoint
     End Sub
 

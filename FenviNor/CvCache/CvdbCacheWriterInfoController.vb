@@ -377,7 +377,7 @@ Namespace CvCache
 						' The three brace tokens are placeholders for the address, the port and
 						' the record ID, replaced in that order.
 						lpUrl = lpUrl.Replace("{93618D1C-71E3-4119-8AF7-4F62B78DF099}", lpLibraryAddress)
-						lpUrl = lpUrl.Replace("{92C528F7-4190-4d7c-B76D-5564655F02B4}", CStr(9053))
+						lpUrl = lpUrl.Replace("{92C528F7-4190-4d7c-B76D-5564655F02B4}", CStr(CvWebConstants.LIBRARY_SERVER_SERVICE_PORT))
 						lpUrl = lpUrl.Replace("{A1778BA9-72A9-4a71-85BC-7F16F52BD470}", intRecordId.ToString)
 
 						.HomeURL = lpUrl
@@ -386,7 +386,7 @@ Namespace CvCache
 						'---------------------------------------------------------------
 						lpEmbeddedLink = "<script src=""http://{93618D1C-71E3-4119-8AF7-4F62B78DF099}:{92C528F7-4190-4d7c-B76D-5564655F02B4}/e.js?{A1778BA9-72A9-4a71-85BC-7F16F52BD470}""></script>"
 						lpEmbeddedLink = lpEmbeddedLink.Replace("{93618D1C-71E3-4119-8AF7-4F62B78DF099}", lpLibraryAddress)
-						lpEmbeddedLink = lpEmbeddedLink.Replace("{92C528F7-4190-4d7c-B76D-5564655F02B4}", CStr(9053))
+						lpEmbeddedLink = lpEmbeddedLink.Replace("{92C528F7-4190-4d7c-B76D-5564655F02B4}", CStr(CvWebConstants.LIBRARY_SERVER_SERVICE_PORT))
 						lpEmbeddedLink = lpEmbeddedLink.Replace("{A1778BA9-72A9-4a71-85BC-7F16F52BD470}", intRecordId.ToString)
 
 						.HomeEmbeddedLink = lpEmbeddedLink
