@@ -249,7 +249,7 @@ Friend Class CvFileRequestHandler
             numOfChildVideos = 0
             ' Integer division by 32 and then MOD 2 tests the bit of value 32 in HomeStatus.
             ' For example, 40\32=1 is odd and the video is listed, while 8\32=0 excludes it.
-            sqlCategory = String.Format("SELECT * FROM CV_Videos WHERE CategoryID={0} AND (HomeStatus\{1}) MOD 2 = 1 ORDER BY VideoTitle ASC", categoryID, 32)
+            sqlCategory = String.Format("SELECT * FROM CV_Videos WHERE CategoryID={0} AND (HomeStatus\{1}) MOD 2 = 1 ORDER BY VideoTitle ASC", categoryID, CInt(FenviNor.CvDbConstants.HomeStatus.Cached))
 
             Using oleCmd As New OleDbCommand(sqlCategory, oleConn)
                 oleConn.Open()

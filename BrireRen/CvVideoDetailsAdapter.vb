@@ -176,7 +176,7 @@ Class CvVideoDetailsAdapter
                     If Integer.TryParse(hdlDr("ID").ToString(), intVideoID) AndAlso
                         Integer.TryParse(hdlDr(CVDB_VIDEO_COL_HOME_STATUS).ToString(), intHomeStatus) Then
                         ' Bit &H4 of HomeStatus marks a video as published to the home site.
-                        If (intHomeStatus And &H4) > 0 Then
+                        If (intHomeStatus And FenviNor.CvDbConstants.HomeStatus.Uploaded) > 0 Then
                             strHomeUrl = hdlDr(CVDB_VIDEO_COL_URL).ToString()
                             strHomeEmbeddedLink = hdlDr(COL_HOME_EMBEDDED_LINK_NAME).ToString()
                         End If
@@ -235,9 +235,9 @@ Class CvVideoDetailsAdapter
             ' Flag bits are tested in SQL as (HomeStatus \ bit) MOD 2 = 1. E.g. 36 \ 4 = 9 is odd,
             ' so bit 4 is set, and 36 \ 32 = 1, so bit 32 is set.
             If ElvaRia.Settings.Default.EnableWirelessGenerator Then
-                strSql = String.Format("SELECT * FROM CV_Videos WHERE ObjectTypeID=1 AND (((HomeStatus \ {0}) MOD 2 = 1 AND (HomeStatus \ {1}) MOD 2 = 1) OR (HomeStatus \ {2}) MOD 2 = 1) ", CInt(1), 4, 32)
+                strSql = String.Format("SELECT * FROM CV_Videos WHERE ObjectTypeID=1 AND (((HomeStatus \ {0}) MOD 2 = 1 AND (HomeStatus \ {1}) MOD 2 = 1) OR (HomeStatus \ {2}) MOD 2 = 1) ", CInt(FenviNor.CvDbConstants.HomeStatus.Synchronized), CInt(FenviNor.CvDbConstants.HomeStatus.Uploaded), CInt(FenviNor.CvDbConstants.HomeStatus.Cached))
             Else
-                strSql = String.Format("SELECT * FROM CV_Videos WHERE ObjectTypeID=1 AND (HomeStatus \ {0}) MOD 2 = 1 AND (HomeStatus \ {1}) MOD 2 = 1 ", CInt(1), 4)
+                strSql = String.Format("SELECT * FROM CV_Videos WHERE ObjectTypeID=1 AND (HomeStatus \ {0}) MOD 2 = 1 AND (HomeStatus \ {1}) MOD 2 = 1 ", CInt(FenviNor.CvDbConstants.HomeStatus.Synchronized), CInt(FenviNor.CvDbConstants.HomeStatus.Uploaded))
             End If
 
 

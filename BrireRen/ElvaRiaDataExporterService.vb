@@ -366,7 +366,7 @@ Public Class ElvaRiaDataExporterService
                                     ' Bit 32 of HomeStatus allows the network player links. For
                                     ' example, 33 And 32 = 32 allows them, while 17 And 32 = 0
                                     ' does not. If the conversion fails, the links stay off.
-                                    canViewWireless = ((dr("HomeStatus") And 32) > 0)
+                                    canViewWireless = ((dr("HomeStatus") And CInt(FenviNor.CvDbConstants.HomeStatus.Cached)) > 0)
                                 Catch
 
                                 End Try

@@ -119,7 +119,7 @@ Namespace Data
             Dim wireless As Boolean = ElvaRia.Settings.Default.EnableWirelessGenerator
             Dim rows = (From r In datasource.RawData.CV_Videos
                         Where r.ObjectTypeID = ObjectType.Video AndAlso
-                              (hasBits(r.HomeStatus, 1 Or 4) OrElse (wireless AndAlso hasBits(r.HomeStatus, 32)))
+                              (hasBits(r.HomeStatus, CvDbConstants.HomeStatus.Synchronized Or CvDbConstants.HomeStatus.Uploaded) OrElse (wireless AndAlso hasBits(r.HomeStatus, CvDbConstants.HomeStatus.Cached)))
                         Select r).ToArray()
 
             Dim result As New DataSet()
