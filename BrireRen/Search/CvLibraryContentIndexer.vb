@@ -249,7 +249,7 @@ Friend Class CvLibraryContentIndexer
         Dim rowList =
             From audioRow In datasource.RawData.CV_AudioChapters
             Join recordRow In datasource.RawData.CV_Videos On audioRow.AudioID Equals recordRow.ID
-            Where recordRow.ObjectTypeID = 3
+            Where recordRow.ObjectTypeID = ClkPackage.ObjectType.Audio
             Order By audioRow.ID
             Select audioRow
         For Each audioRow In rowList
@@ -262,7 +262,7 @@ Friend Class CvLibraryContentIndexer
         Dim rowList =
             From imageRow In datasource.RawData.CV_ImageFiles
             Join recordRow In datasource.RawData.CV_Videos On imageRow.ImageID Equals recordRow.ID
-            Where recordRow.ObjectTypeID = 4
+            Where recordRow.ObjectTypeID = ClkPackage.ObjectType.ImageCollection
             Order By imageRow.ID
             Select imageRow
         For Each imageRow In rowList
@@ -275,7 +275,7 @@ Friend Class CvLibraryContentIndexer
         Dim rowList =
             From podcastRow In datasource.RawData.CV_PodcastEpisodes
             Join recordRow In datasource.RawData.CV_Videos On podcastRow.VideoID Equals recordRow.ID
-            Where recordRow.ObjectTypeID = 6
+            Where recordRow.ObjectTypeID = ClkPackage.ObjectType.PodcastEpisodes
             Order By podcastRow.ID
             Select podcastRow
         For Each podcastRow In rowList
@@ -288,7 +288,7 @@ Friend Class CvLibraryContentIndexer
         Dim rowList =
             From videoRow In datasource.RawData.CV_VideoChapters
             Join recordRow In datasource.RawData.CV_Videos On videoRow.VideoID Equals recordRow.ID
-            Where recordRow.ObjectTypeID = 1
+            Where recordRow.ObjectTypeID = ClkPackage.ObjectType.Video
             Order By videoRow.ID
             Select videoRow
         For Each videoRow In rowList
