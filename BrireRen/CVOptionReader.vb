@@ -103,11 +103,11 @@ Friend Class CVOptionReader
             Using key As RegistryKey = Registry.LocalMachine.OpenSubKey(LIBRARY_KEY_NAME, False)
                 ' A numeric string such as "5" converts to 5. Text that cannot convert throws,
                 ' and 0 is returned.
-                Return CInt(key.GetValue(valueName, CInt(0)))
+                Return CInt(key.GetValue(valueName, 0))
             End Using
         Catch
         End Try
 
-        Return CInt(0)
+        Return 0
     End Function
 End Class
