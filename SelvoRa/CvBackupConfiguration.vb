@@ -156,8 +156,7 @@ Public Class CvBackupConfiguration
 
     Shared Function GetConfigurationFilePath() As String
         Dim di As New FileInfo(System.Windows.Forms.Application.ExecutablePath)
-        Dim result As String = Path.Combine(di.DirectoryName, CONFIGURATION_FILE_NAME)
-        Return result
+        Return Path.Combine(di.DirectoryName, CONFIGURATION_FILE_NAME)
     End Function
 
     Shared Function DoesConfigurationFileExist() As Boolean

@@ -24,10 +24,7 @@ Public Class Database
             Throw New FileNotFoundException(String.Format("Cannot find library database {0}", databasePath))
         End If
 
-        Dim cn As OleDbConnection = New OleDbConnection(getConnectionString())
-
-
-        Return cn
+        Return New OleDbConnection(getConnectionString())
     End Function
 
     Public Function getConnectionString() As String
