@@ -24,16 +24,12 @@ Public Class Database
         End If
 
         ' setup connection with the library database
-        Dim cn As New OleDbConnection(GetConnectionString)
-
-        Return cn
+        Return New OleDbConnection(GetConnectionString)
     End Function
 
     Function GetConnectionString() As String
 
-        Dim connectionString As String = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & databasePath & ";Persist Security Info=False"
-
-        Return connectionString
+        Return "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & databasePath & ";Persist Security Info=False"
     End Function
 
     Function Execute(ByVal query As String) As Boolean

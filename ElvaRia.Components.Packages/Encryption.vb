@@ -67,9 +67,7 @@ Public Class Encryption
 
     Private Function OpenFile(ByVal fileName As String) As FileStream
 
-        Dim fileStream As New FileStream(fileName, FileMode.Open, FileAccess.ReadWrite)
-
-        Return fileStream
+        Return New FileStream(fileName, FileMode.Open, FileAccess.ReadWrite)
 
     End Function
 
