@@ -55,9 +55,7 @@ Public Class DbUtilities
         ' False covers both a missing column and a failed lookup.
         Try
             Dim tableSchema As DataTable = SchemaInfo(connectionString, tableName)
-            Dim columnSchema As Boolean = tableSchema.Rows.Cast(Of DataRow).Any(Function(r) [String].Compare(CStr(r("ColumnName")), columnName, True) = 0)
-
-            Return columnSchema
+            Return tableSchema.Rows.Cast(Of DataRow).Any(Function(r) [String].Compare(CStr(r("ColumnName")), columnName, True) = 0)
         Catch ex As Exception
             LoggerManager(Of CvLogger).RecordMessage(ex, String.Format("Failed to check if the column exists or not. Table Name: {0}; Column Name: {1}", tableName, columnName), "{BF39B37E-07B3-4046-87D5-49EE6D0C5387}")
         End Try
