@@ -137,13 +137,13 @@ Public Class Encryption
     Public Function EncryptString(ByVal data() As Byte) As Byte()
 
         Dim memoryStream As New MemoryStream()
-        Dim rijndaelManaged As New DESCryptoServiceProvider
-        rijndaelManaged.Padding = PaddingMode.None
+        Dim desProvider As New DESCryptoServiceProvider
+        desProvider.Padding = PaddingMode.None
         Dim testKey() As Byte = Encoding.ASCII.GetBytes("KEY_HERE")
         Dim testIV() As Byte = {65, 93, 7, 43, 155, 63, 154, 80}
-        rijndaelManaged.Padding = PaddingMode.Zeros
+        desProvider.Padding = PaddingMode.Zeros
 
-        Dim cryptoStream As New CryptoStream(memoryStream, rijndaelManaged.CreateEncryptor(testKey, testIV), CryptoStreamMode.Write)
+        Dim cryptoStream As New CryptoStream(memoryStream, desProvider.CreateEncryptor(testKey, testIV), CryptoStreamMode.Write)
         Dim binaryWriter As New BinaryWriter(cryptoStream)
         binaryWriter.Write(data)
         binaryWriter.Close()
@@ -159,13 +159,13 @@ Public Class Encryption
 
         Dim decryptCount As Integer = 0
         Dim memoryStream As New MemoryStream(data)
-        Dim rijndaelManaged As New DESCryptoServiceProvider
-        rijndaelManaged.Padding = PaddingMode.None
+        Dim desProvider As New DESCryptoServiceProvider
+        desProvider.Padding = PaddingMode.None
         Dim testKey() As Byte = Encoding.ASCII.GetBytes("KEY_HERE")
         Dim testIV() As Byte = {65, 93, 7, 43, 155, 63, 154, 80}
 
-        rijndaelManaged.Padding = PaddingMode.Zeros
-        Dim cryptoStream As New CryptoStream(memoryStream, rijndaelManaged.CreateDecryptor(testKey, testIV), CryptoStreamMode.Read)
+        desProvider.Padding = PaddingMode.Zeros
+        Dim cryptoStream As New CryptoStream(memoryStream, desProvider.CreateDecryptor(testKey, testIV), CryptoStreamMode.Read)
         Dim binaryReader As New BinaryReader(cryptoStream)
         data = binaryReader.ReadBytes(data.Length)
 
