@@ -112,17 +112,17 @@ Public Class PredictiveTextBoxControl
     ''' Event handler for TextBox text changed
     ''' </summary>
     Private Sub TextBox_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles TextBox.TextChanged
-        Dim enteredStr As String
+        Dim matchedItem As String
         If wordAutoCompleteMode Then
             enteredText = TextBox.Text
-            enteredStr = FindStringInInitialListBoxItems(enteredText)
-            If enteredStr <> "" Then
+            matchedItem = FindStringInInitialListBoxItems(enteredText)
+            If matchedItem <> "" Then
                 ' Clear the flag before writing Text, because the write raises TextChanged again
                 ' and would otherwise re-run completion on the filled-in text.
                 wordAutoCompleteMode = False
                 ' The typed part keeps the user's casing and only the tail comes from the entry,
                 ' e.g. "ap" matching "Apple" gives "apple".
-                TextBox.Text = enteredText + enteredStr.Substring(enteredText.Length)
+                TextBox.Text = enteredText + matchedItem.Substring(enteredText.Length)
                 Dim ctr As Integer = 0
                 Dim itmRemoved As Boolean
                 Try
@@ -146,7 +146,7 @@ Public Class PredictiveTextBoxControl
                 ' are done.
                 wordAutoCompleteMode = True
                 ' Highlight the filled-in tail so the next keystroke replaces it.
-                TextBox.Select(enteredText.Length, enteredStr.Length)
+                TextBox.Select(enteredText.Length, matchedItem.Length)
             Else
                 ' erase contents of ListBox
                 ListBox.Items.Clear()
@@ -155,8 +155,8 @@ Public Class PredictiveTextBoxControl
         Else
             If wordRecoverMode Then
                 enteredText = TextBox.Text
-                enteredStr = FindStringInInitialListBoxItems(enteredText)
-                If enteredStr <> "" Then
+                matchedItem = FindStringInInitialListBoxItems(enteredText)
+                If matchedItem <> "" Then
                     wordRecoverMode = False
                     ' Matching entries are re-added at the end, so the order can differ from the
                     ' original; Contains prevents duplicates.
