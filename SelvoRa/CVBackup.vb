@@ -944,8 +944,8 @@ Public Class CVBackup
             Dim connect As New Database
             Dim ds As DataSet = connect.GetData("SELECT * FROM CV_Videos WHERE ObjectTypeID=1;", "Videos", cn)
             Dim dsVideos As DataTable = ds.Tables("Videos")
-            Dim pl As Integer = 0 ' video chapter counter
-            Dim ql As Integer = 0 ' subtitle counter
+            Dim videoChapterCount As Integer = 0
+            Dim subtitleCount As Integer = 0
             For Each dr As DataRow In dsVideos.Rows
                 Try
                     ' An empty CoverImageFile makes this path the folder itself, for which
@@ -1016,8 +1016,8 @@ Public Class CVBackup
                                         End If
                                     End If
 
-                                    pl += 1
-                                    ProgressDisplayer.SetTotalNumberOfVideoChapters(pl)
+                                    videoChapterCount += 1
+                                    ProgressDisplayer.SetTotalNumberOfVideoChapters(videoChapterCount)
                                     UpdateTotals()
                                 End If
 
@@ -1052,8 +1052,8 @@ Public Class CVBackup
                                         End If
                                     End If
 
-                                    ql += 1
-                                    ProgressDisplayer.SetTotalNumberOfSubtitleFiles(ql)
+                                    subtitleCount += 1
+                                    ProgressDisplayer.SetTotalNumberOfSubtitleFiles(subtitleCount)
                                     UpdateTotals()
 
                                 End If
