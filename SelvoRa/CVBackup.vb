@@ -961,9 +961,9 @@ Public Class CVBackup
                             totaldiskspace += fl.Length
                             ProgressDisplayer.SetSpaceRequiredInGB(totaldiskspace)
                         Else
-                            Dim fl1 As New FileInfo(dataPath & "\CoverImages\" & dr("CoverImageFile"))
-                            Dim fl2 As New FileInfo(config.TargetDirPath & "\CoverImages\" & dr("CoverImageFile"))
-                            If fl1.Length <> fl2.Length Then
+                            Dim sourceFile As New FileInfo(dataPath & "\CoverImages\" & dr("CoverImageFile"))
+                            Dim targetFile As New FileInfo(config.TargetDirPath & "\CoverImages\" & dr("CoverImageFile"))
+                            If sourceFile.Length <> targetFile.Length Then
                                 coverImageFilesForBackUp.Add(dr("CoverImageFile"))
                                 ProgressDisplayer.SetNumberOfCoverImagesToBackup(coverImageFilesForBackUp.Count)
                                 Dim fl As New FileInfo(dataPath & "\CoverImages\" & dr("CoverImageFile"))
@@ -1005,9 +1005,9 @@ Public Class CVBackup
                                         ProgressDisplayer.SetSpaceRequiredInGB(totaldiskspace)
                                     Else
 
-                                        Dim fl1 As New FileInfo(dataPath & "\Files\" & filename)
-                                        Dim fl2 As New FileInfo(config.TargetDirPath & "\Files\" & filename)
-                                        If fl1.Length <> fl2.Length Then
+                                        Dim sourceFile As New FileInfo(dataPath & "\Files\" & filename)
+                                        Dim targetFile As New FileInfo(config.TargetDirPath & "\Files\" & filename)
+                                        If sourceFile.Length <> targetFile.Length Then
                                             chapterFilesForBackUp.Add(filename)
                                             ProgressDisplayer.SetNumberOfVideoChaptersToBackup(chapterFilesForBackUp.Count)
                                             Dim fl As New FileInfo(dataPath & "\Files\" & filename)
@@ -1041,9 +1041,9 @@ Public Class CVBackup
                                         totaldiskspace += fl.Length
                                         ProgressDisplayer.SetSpaceRequiredInGB(totaldiskspace)
                                     Else
-                                        Dim fl1 As New FileInfo(dataPath & "\Subtitles\" & dr3("ID") & ".srt")
-                                        Dim fl2 As New FileInfo(config.TargetDirPath & "\Subtitles\" & dr3("ID") & ".srt")
-                                        If fl1.Length <> fl2.Length Then
+                                        Dim sourceFile As New FileInfo(dataPath & "\Subtitles\" & dr3("ID") & ".srt")
+                                        Dim targetFile As New FileInfo(config.TargetDirPath & "\Subtitles\" & dr3("ID") & ".srt")
+                                        If sourceFile.Length <> targetFile.Length Then
                                             subtitleFilesForBackUp.Add(dr3("ID") & ".srt")
                                             ProgressDisplayer.SetNumberOfSubtitleFilesToBackup(subtitleFilesForBackUp.Count)
                                             Dim fl As New FileInfo(dataPath & "\Subtitles\" & dr3("ID") & ".srt")
@@ -1088,9 +1088,9 @@ Public Class CVBackup
                                         totaldiskspace += fl.Length
                                         ProgressDisplayer.SetSpaceRequiredInGB(totaldiskspace)
                                     Else
-                                        Dim fl1 As New FileInfo(dataPath & "\Resources\" & filename)
-                                        Dim fl2 As New FileInfo(config.TargetDirPath & "\Resources\" & filename)
-                                        If fl1.Length <> fl2.Length Then
+                                        Dim sourceFile As New FileInfo(dataPath & "\Resources\" & filename)
+                                        Dim targetFile As New FileInfo(config.TargetDirPath & "\Resources\" & filename)
+                                        If sourceFile.Length <> targetFile.Length Then
                                             resourceFilesForBackUp.Add(filename)
                                             ProgressDisplayer.SetNumberOfResourceFilesToBackup(resourceFilesForBackUp.Count)
                                             Dim fl As New FileInfo(dataPath & "\Resources\" & filename)
@@ -1164,9 +1164,9 @@ Public Class CVBackup
                             totaldiskspace += fl.Length
                             ProgressDisplayer.SetSpaceRequiredInGB(totaldiskspace)
                         Else
-                            Dim fl1 As New FileInfo(dataPath & "\CoverImages\" & dr("CoverImageFile"))
-                            Dim fl2 As New FileInfo(config.TargetDirPath & "\CoverImages\" & dr("CoverImageFile"))
-                            If fl1.Length <> fl2.Length Then
+                            Dim sourceFile As New FileInfo(dataPath & "\CoverImages\" & dr("CoverImageFile"))
+                            Dim targetFile As New FileInfo(config.TargetDirPath & "\CoverImages\" & dr("CoverImageFile"))
+                            If sourceFile.Length <> targetFile.Length Then
                                 coverImageFilesForBackUp.Add(dr("CoverImageFile"))
                                 ProgressDisplayer.SetNumberOfCoverImagesToBackup(coverImageFilesForBackUp.Count)
                                 Dim fl As New FileInfo(dataPath & "\CoverImages\" & dr("CoverImageFile"))
@@ -1204,9 +1204,9 @@ Public Class CVBackup
                                         totaldiskspace += fl.Length
                                         ProgressDisplayer.SetSpaceRequiredInGB(totaldiskspace)
                                     Else
-                                        Dim fl1 As New FileInfo(dataPath & "\Audio\" & filename)
-                                        Dim fl2 As New FileInfo(config.TargetDirPath & "\Audio\" & filename)
-                                        If fl1.Length <> fl2.Length Then
+                                        Dim sourceFile As New FileInfo(dataPath & "\Audio\" & filename)
+                                        Dim targetFile As New FileInfo(config.TargetDirPath & "\Audio\" & filename)
+                                        If sourceFile.Length <> targetFile.Length Then
                                             audioFilesForBackUp.Add(filename)
 
                                             ProgressDisplayer.SetNumberOfAudioChaptersToBackup(audioFilesForBackUp.Count)
@@ -1250,9 +1250,9 @@ Public Class CVBackup
                                         totaldiskspace += fl.Length
                                         ProgressDisplayer.SetSpaceRequiredInGB(totaldiskspace)
                                     Else
-                                        Dim fl1 As New FileInfo(dataPath & "\Resources\" & filename)
-                                        Dim fl2 As New FileInfo(config.TargetDirPath & "\Resources\" & filename)
-                                        If fl1.Length <> fl2.Length Then
+                                        Dim sourceFile As New FileInfo(dataPath & "\Resources\" & filename)
+                                        Dim targetFile As New FileInfo(config.TargetDirPath & "\Resources\" & filename)
+                                        If sourceFile.Length <> targetFile.Length Then
                                             resourceFilesForBackUp.Add(filename)
                                             ProgressDisplayer.SetNumberOfResourceFilesToBackup(resourceFilesForBackUp.Count)
                                             Dim fl As New FileInfo(dataPath & "\Resources\" & filename)
@@ -1315,9 +1315,9 @@ Public Class CVBackup
                                     totaldiskspace += fl.Length
                                     ProgressDisplayer.SetSpaceRequiredInGB(totaldiskspace)
                                 Else
-                                    Dim fl1 As New FileInfo(dataPath & "\Images\" & filename)
-                                    Dim fl2 As New FileInfo(config.TargetDirPath & "\Images\" & filename)
-                                    If fl1.Length <> fl2.Length Then
+                                    Dim sourceFile As New FileInfo(dataPath & "\Images\" & filename)
+                                    Dim targetFile As New FileInfo(config.TargetDirPath & "\Images\" & filename)
+                                    If sourceFile.Length <> targetFile.Length Then
                                         imageFilesForBackUp.Add(filename)
                                         ProgressDisplayer.SetNumberOfImageCollectionFilesToBackup(imageFilesForBackUp.Count)
                                         Dim fl As New FileInfo(dataPath & "\Images\" & filename)
@@ -1358,9 +1358,9 @@ Public Class CVBackup
                                     ProgressDisplayer.SetSpaceRequiredInGB(totaldiskspace)
 
                                 Else
-                                    Dim fl1 As New FileInfo(dataPath & "\Resources\" & filename)
-                                    Dim fl2 As New FileInfo(config.TargetDirPath & "\Resources\" & filename)
-                                    If fl1.Length <> fl2.Length Then
+                                    Dim sourceFile As New FileInfo(dataPath & "\Resources\" & filename)
+                                    Dim targetFile As New FileInfo(config.TargetDirPath & "\Resources\" & filename)
+                                    If sourceFile.Length <> targetFile.Length Then
                                         resourceFilesForBackUp.Add(filename)
                                         ProgressDisplayer.SetNumberOfResourceFilesToBackup(resourceFilesForBackUp.Count)
                                         Dim fl As New FileInfo(dataPath & "\Resources\" & filename)
@@ -1420,9 +1420,9 @@ Public Class CVBackup
                                     totaldiskspace += fl.Length
                                     ProgressDisplayer.SetSpaceRequiredInGB(totaldiskspace)
                                 Else
-                                    Dim fl1 As New FileInfo(dataPath & "\LearningObjects\" & filename)
-                                    Dim fl2 As New FileInfo(config.TargetDirPath & "\LearningObjects\" & filename)
-                                    If fl1.Length <> fl2.Length Then
+                                    Dim sourceFile As New FileInfo(dataPath & "\LearningObjects\" & filename)
+                                    Dim targetFile As New FileInfo(config.TargetDirPath & "\LearningObjects\" & filename)
+                                    If sourceFile.Length <> targetFile.Length Then
                                         loFilesForBackUp.Add(filename)
                                         ProgressDisplayer.SetNumberOfLearningObjectsToBackup(loFilesForBackUp.Count)
                                         Dim fl As New FileInfo(dataPath & "\LearningObjects\" & filename)
@@ -1462,9 +1462,9 @@ Public Class CVBackup
                                     ProgressDisplayer.SetSpaceRequiredInGB(totaldiskspace)
 
                                 Else
-                                    Dim fl1 As New FileInfo(dataPath & "\Resources\" & filename)
-                                    Dim fl2 As New FileInfo(config.TargetDirPath & "\Resources\" & filename)
-                                    If fl1.Length <> fl2.Length Then
+                                    Dim sourceFile As New FileInfo(dataPath & "\Resources\" & filename)
+                                    Dim targetFile As New FileInfo(config.TargetDirPath & "\Resources\" & filename)
+                                    If sourceFile.Length <> targetFile.Length Then
                                         resourceFilesForBackUp.Add(filename)
                                         ProgressDisplayer.SetNumberOfResourceFilesToBackup(resourceFilesForBackUp.Count)
                                         Dim fl As New FileInfo(dataPath & "\Resources\" & filename)
@@ -1533,9 +1533,9 @@ Public Class CVBackup
                             ProgressDisplayer.SetSpaceRequiredInGB(totaldiskspace)
 
                         Else
-                            Dim fl1 As New FileInfo(sourceDir & filename)
-                            Dim fl2 As New FileInfo(targetDir & filename)
-                            If fl1.Length <> fl2.Length Then
+                            Dim sourceFile As New FileInfo(sourceDir & filename)
+                            Dim targetFile As New FileInfo(targetDir & filename)
+                            If sourceFile.Length <> targetFile.Length Then
                                 cacheHomeCoverImageFilesForBackup.Add(filename)
                                 Dim fl As New FileInfo(sourceDir & filename)
                                 totaldiskspace += fl.Length
@@ -1586,9 +1586,9 @@ Public Class CVBackup
                             totaldiskspace += fl.Length
                             ProgressDisplayer.SetSpaceRequiredInGB(totaldiskspace)
                         Else
-                            Dim fl1 As New FileInfo(sourceDir & filename)
-                            Dim fl2 As New FileInfo(targetDir & filename)
-                            If fl1.Length <> fl2.Length Then
+                            Dim sourceFile As New FileInfo(sourceDir & filename)
+                            Dim targetFile As New FileInfo(targetDir & filename)
+                            If sourceFile.Length <> targetFile.Length Then
                                 cacheHomeMediaFilesForBackup.Add(filename)
                                 ProgressDisplayer.SetNumberOfLocalCacheChaptersToBackup(cacheHomeMediaFilesForBackup.Count)
                                 Dim fl As New FileInfo(sourceDir & filename)
@@ -1641,9 +1641,9 @@ Public Class CVBackup
                             totaldiskspace += fl.Length
                             ProgressDisplayer.SetSpaceRequiredInGB(totaldiskspace)
                         Else
-                            Dim fl1 As New FileInfo(sourceDir & filename)
-                            Dim fl2 As New FileInfo(targetDir & filename)
-                            If fl1.Length <> fl2.Length Then
+                            Dim sourceFile As New FileInfo(sourceDir & filename)
+                            Dim targetFile As New FileInfo(targetDir & filename)
+                            If sourceFile.Length <> targetFile.Length Then
                                 cacheHomeThumbnailFilesForBackup.Add(filename)
                                 Dim fl As New FileInfo(sourceDir & filename)
                                 totaldiskspace += fl.Length
