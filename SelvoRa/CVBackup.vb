@@ -1071,10 +1071,10 @@ Public Class CVBackup
                     ' Resources are linked by VideoID for every object type, so each Prepare list
                     ' also scans CV_Resources with its own row IDs. Each resource is queued under
                     ' the name ID followed by Filename.
-                    Dim dsChapters3 As DataTable = ds3.Tables("Resources")
+                    Dim dsResources As DataTable = ds3.Tables("Resources")
 
                     Try
-                        For Each dr3 As DataRow In dsChapters3.Rows
+                        For Each dr3 As DataRow In dsResources.Rows
                             ' resources also need to be prepared
                             Try
                                 ' filename is reused from the chapter loop and is reassigned
@@ -1235,10 +1235,10 @@ Public Class CVBackup
                     ' need to check files for resources and then prepare the list for copy
 
                     Dim ds3 As DataSet = connect.GetData("SELECT * FROM CV_Resources WHERE VideoID = " & dr("ID") & ";", "Resources", cn)
-                    Dim dsChapters3 As DataTable = ds3.Tables("Resources")
+                    Dim dsResources As DataTable = ds3.Tables("Resources")
 
                     Try
-                        For Each dr3 As DataRow In dsChapters3.Rows
+                        For Each dr3 As DataRow In dsResources.Rows
 
                             Try
                                 filename = dr3("ID") & dr3("Filename")
@@ -1341,10 +1341,10 @@ Public Class CVBackup
 
 
                 Dim ds3 As DataSet = connect.GetData("SELECT * FROM CV_Resources WHERE VideoID = " & dr("ID") & ";", "Resources", cn)
-                Dim dsChapters3 As DataTable = ds3.Tables("Resources")
+                Dim dsResources As DataTable = ds3.Tables("Resources")
 
                 Try
-                    For Each dr3 As DataRow In dsChapters3.Rows
+                    For Each dr3 As DataRow In dsResources.Rows
 
                         Try
                             filename = dr3("ID") & dr3("Filename")
@@ -1446,10 +1446,10 @@ Public Class CVBackup
                 End Try
                 ' resources
                 Dim ds3 As DataSet = connect.GetData("SELECT * FROM CV_Resources WHERE VideoID = " & dr("ID") & ";", "Resources", cn)
-                Dim dsChapters3 As DataTable = ds3.Tables("Resources")
+                Dim dsResources As DataTable = ds3.Tables("Resources")
 
                 Try
-                    For Each dr3 As DataRow In dsChapters3.Rows
+                    For Each dr3 As DataRow In dsResources.Rows
 
                         Try
                             filename = dr3("ID") & dr3("Filename")
