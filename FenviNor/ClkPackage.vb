@@ -617,12 +617,12 @@ Partial Public Class ClkPackage
 			' ImportError before being rethrown, so handlers see it even when the caller does
 			' not catch it.
 			LoggerManager(Of CvLogger).RecordMessage(ex, String.Format("Error occurred while saving clk package to library. Source: {0}", clkFilePath), "{7B996CBF-8CB8-4f6b-AC7C-FCE4C5A1C877}")
-			Dim ieKM As ElvaRiaPackageImportErrorEventArgs = New ElvaRiaPackageImportErrorEventArgs()
-			ieKM.Exception = ex
-			ieKM.Filename = clkFilePath
-			ieKM.CustomMessage = String.Empty
+			Dim errorArgs As ElvaRiaPackageImportErrorEventArgs = New ElvaRiaPackageImportErrorEventArgs()
+			errorArgs.Exception = ex
+			errorArgs.Filename = clkFilePath
+			errorArgs.CustomMessage = String.Empty
 
-			FireImportErrorEvent(ieKM)
+			FireImportErrorEvent(errorArgs)
 
 			Throw
 		End Try
