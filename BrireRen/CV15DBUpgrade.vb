@@ -123,8 +123,7 @@ Friend Class CV15DBUpgrade
     ''' </summary>
     Private Function EnsurePermissionValueExistsInCategories(ByVal dbConn As OleDbConnection) As Boolean
         Dim testQuery = "SELECT PermissionValue FROM CV_Categories;"
-        Dim val = DbUpgradeUtilities.ExecuteNonQueryUnsafe(dbConn, testQuery)
-        Return val >= 0
+        Return DbUpgradeUtilities.ExecuteNonQueryUnsafe(dbConn, testQuery) >= 0
     End Function
 
     ''' <summary>
@@ -147,8 +146,7 @@ Friend Class CV15DBUpgrade
 
     Private Function EnsurePermissionValueExistsInVideos(ByVal dbConn As OleDbConnection) As Boolean
         Dim testQuery = "SELECT PermissionValue FROM CV_Videos;"
-        Dim val = DbUpgradeUtilities.ExecuteNonQueryUnsafe(dbConn, testQuery)
-        Return val >= 0
+        Return DbUpgradeUtilities.ExecuteNonQueryUnsafe(dbConn, testQuery) >= 0
     End Function
 
     Private Function AddPermissionValueColumnToVideos(ByVal dbConn As OleDbConnection) As Boolean
@@ -164,8 +162,7 @@ Friend Class CV15DBUpgrade
 
     Private Function EnsurePermissionValueExistsInVideoChapters(ByVal dbConn As OleDbConnection) As Boolean
         Dim testQuery = "SELECT PermissionValue FROM CV_VideoChapters;"
-        Dim val = DbUpgradeUtilities.ExecuteNonQueryUnsafe(dbConn, testQuery)
-        Return val >= 0
+        Return DbUpgradeUtilities.ExecuteNonQueryUnsafe(dbConn, testQuery) >= 0
     End Function
 
     Private Function AddPermissionValueColumnToVideoChapters(ByVal dbConn As OleDbConnection) As Boolean
@@ -181,8 +178,7 @@ Friend Class CV15DBUpgrade
 
     Private Function EnsurePermissionValueExistsInAudioChapters(ByVal dbConn As OleDbConnection) As Boolean
         Dim testQuery = "SELECT PermissionValue FROM CV_AudioChapters;"
-        Dim val = DbUpgradeUtilities.ExecuteNonQueryUnsafe(dbConn, testQuery)
-        Return val >= 0
+        Return DbUpgradeUtilities.ExecuteNonQueryUnsafe(dbConn, testQuery) >= 0
     End Function
 
     Private Function AddPermissionValueColumnToAudioChapters(ByVal dbConn As OleDbConnection) As Boolean
@@ -198,8 +194,7 @@ Friend Class CV15DBUpgrade
 
     Private Function EnsurePermissionValueExistsInImageFiles(ByVal dbConn As OleDbConnection) As Boolean
         Dim testQuery = "SELECT PermissionValue FROM CV_ImageFiles;"
-        Dim val = DbUpgradeUtilities.ExecuteNonQueryUnsafe(dbConn, testQuery)
-        Return val >= 0
+        Return DbUpgradeUtilities.ExecuteNonQueryUnsafe(dbConn, testQuery) >= 0
     End Function
 
     Private Function AddPermissionValueColumnToImageFiles(ByVal dbConn As OleDbConnection) As Boolean
@@ -215,8 +210,7 @@ Friend Class CV15DBUpgrade
 
     Private Function EnsurePermissionValueExistsInLearningObjectFiles(ByVal dbConn As OleDbConnection) As Boolean
         Dim testQuery = "SELECT PermissionValue FROM CV_LearningObjectFiles;"
-        Dim val = DbUpgradeUtilities.ExecuteNonQueryUnsafe(dbConn, testQuery)
-        Return val >= 0
+        Return DbUpgradeUtilities.ExecuteNonQueryUnsafe(dbConn, testQuery) >= 0
     End Function
 
     Private Function AddPermissionValueColumnToLearningObjectFiles(ByVal dbConn As OleDbConnection) As Boolean
@@ -232,8 +226,7 @@ Friend Class CV15DBUpgrade
 
     Private Function EnsurePermissionValueExistsInResources(ByVal dbConn As OleDbConnection) As Boolean
         Dim testQuery = "SELECT PermissionValue FROM CV_Resources;"
-        Dim val = DbUpgradeUtilities.ExecuteNonQueryUnsafe(dbConn, testQuery)
-        Return val >= 0
+        Return DbUpgradeUtilities.ExecuteNonQueryUnsafe(dbConn, testQuery) >= 0
     End Function
 
     Private Function AddPermissionValueColumnToResources(ByVal dbConn As OleDbConnection) As Boolean
@@ -249,8 +242,7 @@ Friend Class CV15DBUpgrade
 
     Private Function EnsurePermissionValueExistsInLessons(ByVal dbConn As OleDbConnection) As Boolean
         Dim testQuery = "SELECT PermissionValue FROM CV_Lessons;"
-        Dim val = DbUpgradeUtilities.ExecuteNonQueryUnsafe(dbConn, testQuery)
-        Return val >= 0
+        Return DbUpgradeUtilities.ExecuteNonQueryUnsafe(dbConn, testQuery) >= 0
     End Function
 
     Private Function AddPermissionValueColumnToLessons(ByVal dbConn As OleDbConnection) As Boolean
@@ -266,8 +258,7 @@ Friend Class CV15DBUpgrade
 
     Private Function EnsurePermissionValueExistsInLessonCategories(ByVal dbConn As OleDbConnection) As Boolean
         Dim testQuery = "SELECT PermissionValue FROM CV_LessonCategories;"
-        Dim val = DbUpgradeUtilities.ExecuteNonQueryUnsafe(dbConn, testQuery)
-        Return val >= 0
+        Return DbUpgradeUtilities.ExecuteNonQueryUnsafe(dbConn, testQuery) >= 0
     End Function
 
     Private Function AddPermissionValueColumnToLessonCategories(ByVal dbConn As OleDbConnection) As Boolean
@@ -283,8 +274,7 @@ Friend Class CV15DBUpgrade
 
     Private Function EnsureSourceURLExistsInVideos(ByVal dbConn As OleDbConnection) As Boolean
         Dim testQuery = "SELECT SourceURL FROM CV_Videos;"
-        Dim val = DbUpgradeUtilities.ExecuteNonQueryUnsafe(dbConn, testQuery)
-        Return val >= 0
+        Return DbUpgradeUtilities.ExecuteNonQueryUnsafe(dbConn, testQuery) >= 0
     End Function
 
     Private Function AddSourceURLColumnToVideos(ByVal dbConn As OleDbConnection) As Boolean
@@ -302,8 +292,7 @@ Friend Class CV15DBUpgrade
 
     Private Function EnsureCopyrightNoticeExistsInVideos(ByVal dbConn As OleDbConnection) As Boolean
         Dim testQuery = "SELECT CopyrightNotice FROM CV_Videos;"
-        Dim val = DbUpgradeUtilities.ExecuteNonQueryUnsafe(dbConn, testQuery)
-        Return val >= 0
+        Return DbUpgradeUtilities.ExecuteNonQueryUnsafe(dbConn, testQuery) >= 0
     End Function
 
     Private Function AddCopyrightNoticeColumnToVideos(ByVal dbConn As OleDbConnection) As Boolean
@@ -323,41 +312,35 @@ Friend Class CV15DBUpgrade
     ''' </summary>
     Private Function EnsureCV_AccessGroupExistsInDatabase(ByVal dbConn As OleDbConnection) As Boolean
         Dim testQuery = "SELECT * FROM CV_AccessGroup;"
-        Dim val = DbUpgradeUtilities.ExecuteNonQueryUnsafe(dbConn, testQuery)
-        Return val >= 0
+        Return DbUpgradeUtilities.ExecuteNonQueryUnsafe(dbConn, testQuery) >= 0
     End Function
 
     Private Function AddCV_AccessGroupToDatabase(ByVal dbConn As OleDbConnection) As Boolean
         ' The identity starts at 1 and steps by 1, so the first group created gets ID 1.
         Dim createTableQuery = "CREATE TABLE CV_AccessGroup (ID Integer IDENTITY (1, 1) PRIMARY KEY, AccessValue INT NOT NULL DEFAULT '0', AccessGroupName VARCHAR(255) NOT NULL DEFAULT '');"
-        Dim val = DbUpgradeUtilities.ExecuteNonQueryUnsafe(dbConn, createTableQuery)
-        Return val >= 0
+        Return DbUpgradeUtilities.ExecuteNonQueryUnsafe(dbConn, createTableQuery) >= 0
     End Function
 
     Private Function EnsureCV_AccessGroupEntityExistsInDatabase(ByVal dbConn As OleDbConnection) As Boolean
         Dim testQuery = "SELECT * FROM CV_AccessGroupEntity;"
-        Dim val = DbUpgradeUtilities.ExecuteNonQueryUnsafe(dbConn, testQuery)
-        Return val >= 0
+        Return DbUpgradeUtilities.ExecuteNonQueryUnsafe(dbConn, testQuery) >= 0
     End Function
 
     Private Function AddCV_AccessGroupEntityToDatabase(ByVal dbConn As OleDbConnection) As Boolean
         ' AccessGroupID defaults to 0, which matches no CV_AccessGroup row because that table's
         ' identity starts at 1. No foreign key ties the two tables together.
         Dim createTableQuery = "CREATE TABLE CV_AccessGroupEntity (ID INT IDENTITY (1, 1) PRIMARY KEY, DNIdentifier TEXT, Name TEXT, AccessGroupID INT NOT NULL DEFAULT '0');"
-        Dim val = DbUpgradeUtilities.ExecuteNonQueryUnsafe(dbConn, createTableQuery)
-        Return val >= 0
+        Return DbUpgradeUtilities.ExecuteNonQueryUnsafe(dbConn, createTableQuery) >= 0
     End Function
 
     Private Function EnsureCV_AccessRatingsExistsInDatabase(ByVal dbConn As OleDbConnection) As Boolean
         Dim testQuery = "SELECT * FROM CV_AccessRatings;"
-        Dim val = DbUpgradeUtilities.ExecuteNonQueryUnsafe(dbConn, testQuery)
-        Return val >= 0
+        Return DbUpgradeUtilities.ExecuteNonQueryUnsafe(dbConn, testQuery) >= 0
     End Function
 
     Private Function AddCV_AccessRatingsToDatabase(ByVal dbConn As OleDbConnection) As Boolean
         Dim createTableQuery = "CREATE TABLE CV_AccessRatings (ID INT IDENTITY (1, 1) PRIMARY KEY, Title VARCHAR(255) NOT NULL DEFAULT '', PermissionValue INT NOT NULL DEFAULT '0');"
-        Dim val = DbUpgradeUtilities.ExecuteNonQueryUnsafe(dbConn, createTableQuery)
-        Return val >= 0
+        Return DbUpgradeUtilities.ExecuteNonQueryUnsafe(dbConn, createTableQuery) >= 0
     End Function
 
     ''' <summary>
@@ -379,8 +362,7 @@ Friend Class CV15DBUpgrade
 
     Private Function EnsureCV_PodcastEpisodesExistsInDatabase(ByVal dbConn As OleDbConnection) As Boolean
         Dim testQuery = "SELECT * FROM CV_PodcastEpisodes;"
-        Dim val = DbUpgradeUtilities.ExecuteNonQueryUnsafe(dbConn, testQuery)
-        Return val >= 0
+        Return DbUpgradeUtilities.ExecuteNonQueryUnsafe(dbConn, testQuery) >= 0
     End Function
 
     Private Function AddCV_PodcastEpisodesToDatabase(ByVal dbConn As OleDbConnection) As Boolean
@@ -388,8 +370,7 @@ Friend Class CV15DBUpgrade
         ' exactly ten characters long. VideoID, Enabled, Status and PermissionValue all default to
         ' 0.
         Dim createTableQuery = "CREATE TABLE CV_PodcastEpisodes (ID Integer IDENTITY (1, 1) PRIMARY KEY, VideoID INT NOT NULL DEFAULT '0', SourceURL TEXT, Title VARCHAR(255), PublishDate VARCHAR(10) NOT NULL DEFAULT '0000-00-00', Description TEXT, Enabled INT NOT NULL DEFAULT '0', Status INT NOT NULL DEFAULT '0', PermissionValue INT NOT NULL DEFAULT '0');"
-        Dim val = DbUpgradeUtilities.ExecuteNonQueryUnsafe(dbConn, createTableQuery)
-        Return val >= 0
+        Return DbUpgradeUtilities.ExecuteNonQueryUnsafe(dbConn, createTableQuery) >= 0
     End Function
 
 End Class

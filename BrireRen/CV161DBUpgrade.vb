@@ -36,8 +36,7 @@ Class CV161DBUpgrade
     ''' </summary>
     Public Function EnsureCV_ResourceChecksumExistsInDatabase(ByVal dbConn As OleDbConnection) As Boolean
         Dim testQuery = "SELECT Checksum FROM CV_Resources;"
-        Dim val = DbUpgradeUtilities.ExecuteNonQueryUnsafe(dbConn, testQuery)
-        Return val >= 0
+        Return DbUpgradeUtilities.ExecuteNonQueryUnsafe(dbConn, testQuery) >= 0
     End Function
 
     Private Function AddCV_ResourceChecksumColumn(ByVal dbConn As OleDbConnection) As Boolean
