@@ -1221,15 +1221,15 @@ Public Class Service1
             Dim servNicIndex As Integer = GetMainServerNic()
             Dim serviceProvider As IServiceProvider = LibraryComponentServiceProvider
 
-            Dim server1 As New SyncServer() With {.LibraryServiceHealthManager = _healthStatusManager}
-            server1.InitializeServices(serviceProvider)
+            Dim server As New SyncServer() With {.LibraryServiceHealthManager = _healthStatusManager}
+            server.InitializeServices(serviceProvider)
 
-            Dim serverState As New SyncServerState() With {.MainServer = servIsMain, .NicIndex = servNicIndex, .Server = server1}
+            Dim serverState As New SyncServerState() With {.MainServer = servIsMain, .NicIndex = servNicIndex, .Server = server}
             serverStates.Add(serverState)
 
             ' The lambda captures this server's own state. The thread name is also what
             ' StopServerThreads logs when a shutdown fails.
-            Dim sThread As New Thread(Sub() server1.StartListening(serverState)) With {.Name = "Server Network Thread (Main Server)"}
+            Dim sThread As New Thread(Sub() server.StartListening(serverState)) With {.Name = "Server Network Thread (Main Server)"}
             serverState.ServerThread = sThread
             sThread.Start()
         Catch ex As Exception
@@ -1244,13 +1244,13 @@ Public Class Service1
             Dim servIsMain As Boolean = False
             Dim serviceProvider As IServiceProvider = LibraryComponentServiceProvider
 
-            Dim server1 As New SyncServer() With {.LibraryServiceHealthManager = _healthStatusManager}
-            server1.InitializeServices(serviceProvider)
+            Dim server As New SyncServer() With {.LibraryServiceHealthManager = _healthStatusManager}
+            server.InitializeServices(serviceProvider)
 
-            Dim serverState As New SyncServerState() With {.MainServer = servIsMain, .NicIndex = nicIndex, .Server = server1}
+            Dim serverState As New SyncServerState() With {.MainServer = servIsMain, .NicIndex = nicIndex, .Server = server}
             serverStates.Add(serverState)
 
-            Dim sThread As New Thread(Sub() server1.StartListening(serverState)) With {.Name = String.Format("Server Network Thread (NIC #{0})", nicIndex)}
+            Dim sThread As New Thread(Sub() server.StartListening(serverState)) With {.Name = String.Format("Server Network Thread (NIC #{0})", nicIndex)}
             serverState.ServerThread = sThread
             sThread.Start()
         Catch ex As Exception
