@@ -752,7 +752,7 @@ Public Class CvdbReaderFromDataSet
         InitializePaths()
 
         ' When no video row has this ID, clkPkg is returned unchanged.
-        If LoadRecordMainInfo(id, CType(clkPkg, ICvdbRecord)) Then
+        If LoadRecordMainInfo(id, clkPkg) Then
 
             If clkPkg.CategoryID > 0 Then
                 clkPkg.Category = GetCategoryInfo(Of CvCategory)(clkPkg.CategoryID)
