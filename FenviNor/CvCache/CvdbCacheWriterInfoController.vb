@@ -394,7 +394,7 @@ Namespace CvCache
 
 					Try
 						' Writes back the edited row through the table that was filled above.
-						lpDataProc.Update(CType(lpDbTransferCopy, DataSet), .CV_Videos.TableName)
+						lpDataProc.Update(lpDbTransferCopy, .CV_Videos.TableName)
 					Catch ex As System.Threading.ThreadAbortException
 						Throw
 					Catch ex As Exception
