@@ -123,7 +123,7 @@ Friend Class ClkWriter
             ' The footer is written last as a length-prefixed string. Each entry is
             ' "tag|start|name|size|", with tags v, vs, ic, r, i and x. PadRight only fills up to
             ' 1024 characters and never truncates, so a longer footer is written in full.
-            writerInfo.ClkFileWriter.Write(writerInfo.Footer.PadRight(1024, "."c))
+            writerInfo.ClkFileWriter.Write(writerInfo.Footer.PadRight(ClkReader.DEFAULT_FOOTER_LENGTH, "."c))
         Catch ex As ThreadAbortException
             Throw
         Catch ex As Exception
