@@ -556,44 +556,44 @@ Namespace Controller.Conversion
                                     ' uploadedFileList holds checksums already confirmed as
                                     ' synced, sparing repeated IsDataSync calls; entries are never
                                     ' removed for the life of this controller.
-                                    If Not uploadedFileList.Contains(CType(curChapter, ClkPackage.AttachedFile).Checksum) Then
-                                        If fileSyncMgr.IsDataSync(CType(curChapter, ClkPackage.AttachedFile).Checksum, True, ConversionDestination) Then
-                                            If Not (Me.uploadedFileList.Contains(CType(curChapter, ClkPackage.AttachedFile).Checksum)) Then
-                                                Me.uploadedFileList.Add(CType(curChapter, ClkPackage.AttachedFile).Checksum)
+                                    If Not uploadedFileList.Contains(curChapter.Checksum) Then
+                                        If fileSyncMgr.IsDataSync(curChapter.Checksum, True, ConversionDestination) Then
+                                            If Not (Me.uploadedFileList.Contains(curChapter.Checksum)) Then
+                                                Me.uploadedFileList.Add(curChapter.Checksum)
                                             End If
                                         Else
                                             ' The checksum is already queued for conversion, so
                                             ' the record is not complete yet and is not linked
                                             ' below.
-                                            If syncState.RequestedUploadFiles.Contains(CType(curChapter, ClkPackage.AttachedFile).Checksum) Then
+                                            If syncState.RequestedUploadFiles.Contains(curChapter.Checksum) Then
                                                 ' Current working file is not in Library yet. Don't need to do checking.
                                                 hasPendingFile = True
                                             Else
                                                 ' Check if the file is a valid file.
                                                 If Not FileChecksumStatusValid(curChapter) Then
                                                     blSkip = True
-                                                    RemoveFromProcessingQueue(CType(curChapter, ClkPackage.AttachedFile).RecordID)
+                                                    RemoveFromProcessingQueue(curChapter.RecordID)
                                                     Exit For
                                                 End If
 
                                                 ' Checked before the disk test, so a chapter already
                                                 ' found missing is not looked up on disk again while
                                                 ' the list is valid.
-                                                If skipChapterIdList.Contains(CType(curChapter, ClkPackage.AttachedFile).ID) Then
+                                                If skipChapterIdList.Contains(curChapter.ID) Then
                                                     blSkip = True
 
                                                     ' This is a file cannot be found in disk. Don't need to process the file.
-                                                    RemoveFromProcessingQueue(CType(curChapter, ClkPackage.AttachedFile).RecordID)
+                                                    RemoveFromProcessingQueue(curChapter.RecordID)
                                                     Exit For
                                                 End If
 
                                                 If Not PhysicalFileStatusValid(curChapter) Then
                                                     blSkip = True
 
-                                                    RemoveFromProcessingQueue(CType(curChapter, ClkPackage.AttachedFile).RecordID)
+                                                    RemoveFromProcessingQueue(curChapter.RecordID)
                                                     ' Kept for the list's valid period of seven days, so
                                                     ' later scans stop at the check above.
-                                                    skipChapterIdList.Add(CType(curChapter, ClkPackage.AttachedFile).ID)
+                                                    skipChapterIdList.Add(curChapter.ID)
                                                     Exit For
                                                 End If
 
@@ -601,7 +601,7 @@ Namespace Controller.Conversion
                                                 ' makes later scans treat this file as pending
                                                 ' instead of selecting it again.
                                                 SyncLock syncState.RequestedUploadFiles
-                                                    syncState.RequestedUploadFiles.Add(CType(curChapter, ClkPackage.AttachedFile).Checksum)
+                                                    syncState.RequestedUploadFiles.Add(curChapter.Checksum)
                                                 End SyncLock
 
                                                 hasPendingFile = True
@@ -609,53 +609,53 @@ Namespace Controller.Conversion
                                                 ' Only the first chapter needing conversion is
                                                 ' returned; the record's other chapters are handled
                                                 ' on later calls.
-                                                Return New CvChapterInfo With {.ChapterId = CType(curChapter, ClkPackage.AttachedFile).ID, .RecordChecksum = recordChecksumID.Key, .RecordId = nextRecID}
+                                                Return New CvChapterInfo With {.ChapterId = curChapter.ID, .RecordChecksum = recordChecksumID.Key, .RecordId = nextRecID}
                                             End If
                                         End If
                                     End If
                                 Next
                             ElseIf curPkg.Package_Type = ClkPackage.ObjectType.Audio Then
                                 For Each curChapter As ClkPackage.Audio In curPkg.Audios
-                                    If Not uploadedFileList.Contains(CType(curChapter, ClkPackage.AttachedFile).Checksum) Then
-                                        If fileSyncMgr.IsDataSync(CType(curChapter, ClkPackage.AttachedFile).Checksum, True, ConversionDestination) Then
-                                            If Not (Me.uploadedFileList.Contains(CType(curChapter, ClkPackage.AttachedFile).Checksum)) Then
-                                                Me.uploadedFileList.Add(CType(curChapter, ClkPackage.AttachedFile).Checksum)
+                                    If Not uploadedFileList.Contains(curChapter.Checksum) Then
+                                        If fileSyncMgr.IsDataSync(curChapter.Checksum, True, ConversionDestination) Then
+                                            If Not (Me.uploadedFileList.Contains(curChapter.Checksum)) Then
+                                                Me.uploadedFileList.Add(curChapter.Checksum)
                                             End If
                                         Else
-                                            If syncState.RequestedUploadFiles.Contains(CType(curChapter, ClkPackage.AttachedFile).Checksum) Then
+                                            If syncState.RequestedUploadFiles.Contains(curChapter.Checksum) Then
                                                 ' Current working file is not in Library yet. Don't need to do checking.
                                                 hasPendingFile = True
                                             Else
                                                 ' Check if the file is a valid file.
                                                 If Not FileChecksumStatusValid(curChapter) Then
                                                     blSkip = True
-                                                    RemoveFromProcessingQueue(CType(curChapter, ClkPackage.AttachedFile).RecordID)
+                                                    RemoveFromProcessingQueue(curChapter.RecordID)
                                                     Exit For
                                                 End If
 
-                                                If _skipAudioChapterIdList.Contains(CType(curChapter, ClkPackage.AttachedFile).ID) Then
+                                                If _skipAudioChapterIdList.Contains(curChapter.ID) Then
                                                     blSkip = True
 
                                                     ' This is a file cannot be found in disk. Don't need to process the file.
-                                                    RemoveFromProcessingQueue(CType(curChapter, ClkPackage.AttachedFile).RecordID)
+                                                    RemoveFromProcessingQueue(curChapter.RecordID)
                                                     Exit For
                                                 End If
 
                                                 If Not PhysicalFileStatusValid(curChapter) Then
                                                     blSkip = True
 
-                                                    RemoveFromProcessingQueue(CType(curChapter, ClkPackage.AttachedFile).RecordID)
-                                                    _skipAudioChapterIdList.Add(CType(curChapter, ClkPackage.AttachedFile).ID)
+                                                    RemoveFromProcessingQueue(curChapter.RecordID)
+                                                    _skipAudioChapterIdList.Add(curChapter.ID)
                                                     Exit For
                                                 End If
 
                                                 SyncLock syncState.RequestedUploadFiles
-                                                    syncState.RequestedUploadFiles.Add(CType(curChapter, ClkPackage.AttachedFile).Checksum)
+                                                    syncState.RequestedUploadFiles.Add(curChapter.Checksum)
                                                 End SyncLock
 
                                                 hasPendingFile = True
 
-                                                Return New CvChapterInfo With {.ChapterId = CType(curChapter, ClkPackage.AttachedFile).ID, .RecordChecksum = recordChecksumID.Key, .RecordId = nextRecID}
+                                                Return New CvChapterInfo With {.ChapterId = curChapter.ID, .RecordChecksum = recordChecksumID.Key, .RecordId = nextRecID}
                                             End If
                                         End If
                                     End If
