@@ -43,7 +43,7 @@ Namespace Controller.DatabaseAccess
                 Try
                     ' Each disposal is guarded on its own so a failing connection cleanup does not
                     ' stop the container from being disposed.
-                    DirectCast(hdlDbConn, FenviNor.CvConnection).Dispose()
+                    hdlDbConn.Dispose()
                 Catch
                 End Try
 

@@ -60,7 +60,7 @@ Namespace Controller.DatabaseAccess
                     ' HomeStatus onto its new videos. A video in a category that is still NULL
                     ' would only receive NULL again.
                     strSQL = String.Format("UPDATE CV_Categories SET HomeStatus={0} WHERE HomeStatus IS NULL;", CInt(FenviNor.CvDbConstants.HomeStatus.Uploadable))
-                    intRecordsUpdated = DirectCast(Me.hdlDbConn, FenviNor.CvAccessConnetion).ExecuteNonQuery(strSQL)
+                    intRecordsUpdated = Me.hdlDbConn.ExecuteNonQuery(strSQL)
 
                     If intRecordsUpdated > 0 Then
 
@@ -82,7 +82,7 @@ Namespace Controller.DatabaseAccess
                     ' Only videos that are still NULL and have a matching category are changed, so
                     ' a status already set on a video is never overwritten.
                     strSQL = "UPDATE CV_Categories a, CV_Videos b SET b.HomeStatus=a.HomeStatus WHERE a.ID=b.CategoryID AND b.HomeStatus IS NULL "
-                    intRecordsUpdated = DirectCast(Me.hdlDbConn, FenviNor.CvAccessConnetion).ExecuteNonQuery(strSQL)
+                    intRecordsUpdated = Me.hdlDbConn.ExecuteNonQuery(strSQL)
 
                     If intRecordsUpdated > 0 Then
 
@@ -168,7 +168,7 @@ Namespace Controller.DatabaseAccess
                 ' not only the DVR error. The next UpdateNewLocalVideoSyncStatus then treats the
                 ' video as new and copies its category's HomeStatus.
                 strSQL = String.Format("UPDATE CV_Videos SET HomeStatus = NULL WHERE ((HomeStatus \ {0}) MOD 2) = 1", CInt(FenviNor.CvDbConstants.HomeStatus.DvrError))
-                intRecordsUpdated = DirectCast(Me.hdlDbConn, FenviNor.CvAccessConnetion).ExecuteNonQuery(strSQL)
+                intRecordsUpdated = Me.hdlDbConn.ExecuteNonQuery(strSQL)
 
                 If intRecordsUpdated > 0 Then
 
@@ -303,7 +303,7 @@ Namespace Controller.DatabaseAccess
 
                 End If
 
-                intRecordsUpdated = DirectCast(Me.hdlDbConn, FenviNor.CvAccessConnetion).ExecuteNonQuery(strSQL)
+                intRecordsUpdated = Me.hdlDbConn.ExecuteNonQuery(strSQL)
 
                 ' For an Integer, Nothing is 0, so this logs only when exactly one row changed. A
                 ' run that changes no row (unknown ID, or flag already in the requested state)
@@ -343,7 +343,7 @@ Namespace Controller.DatabaseAccess
                 ' bit to be set, so the subtraction clears only that bit.
                 strSQL = "UPDATE CV_Videos SET [HomeStatus] = [HomeStatus] - {0} WHERE ObjectTypeID IN(1, 3) AND ([HomeStatus] \ {0}) MOD 2 = 1 AND ([HomeStatus] \ {1}) MOD 2 = 1 AND ([HomeURL] = '' OR [HomeURL] IS NULL OR [HomeEmbeddedLink] = '' OR [HomeEmbeddedLink] IS NULL) "
                 strSQL = String.Format(strSQL, CInt(FenviNor.CvDbConstants.HomeStatus.Compressed), CInt(FenviNor.CvDbConstants.HomeStatus.Uploadable))
-                intRecordsUpdated = DirectCast(Me.hdlDbConn, FenviNor.CvAccessConnetion).ExecuteNonQuery(strSQL)
+                intRecordsUpdated = Me.hdlDbConn.ExecuteNonQuery(strSQL)
 
                 If intRecordsUpdated > 0 Then
 
@@ -374,7 +374,7 @@ Namespace Controller.DatabaseAccess
                 ' Same rule as UnsetCompressedStatus, applied to the Uploaded bit.
                 strSQL = "UPDATE CV_Videos SET [HomeStatus] = [HomeStatus] - {0} WHERE ObjectTypeID IN(1, 3) AND ([HomeStatus] \ {0}) MOD 2 = 1 AND ([HomeStatus] \ {1}) MOD 2 = 1 AND ([HomeURL] = '' OR [HomeURL] IS NULL OR [HomeEmbeddedLink] = '' OR [HomeEmbeddedLink] IS NULL) "
                 strSQL = String.Format(strSQL, CInt(FenviNor.CvDbConstants.HomeStatus.Uploaded), CInt(FenviNor.CvDbConstants.HomeStatus.Uploadable))
-                intRecordsUpdated = DirectCast(Me.hdlDbConn, FenviNor.CvAccessConnetion).ExecuteNonQuery(strSQL)
+                intRecordsUpdated = Me.hdlDbConn.ExecuteNonQuery(strSQL)
 
                 If intRecordsUpdated > 0 Then
 
@@ -406,7 +406,7 @@ Namespace Controller.DatabaseAccess
                 ' steps, both links must be empty here.
                 strSQL = "UPDATE CV_Videos SET [HomeStatus] = [HomeStatus] + {0} WHERE ObjectTypeID = {1} AND ([HomeStatus] \ {2}) MOD 2 = 1 AND ([HomeStatus] \ {3}) MOD 2 = 0 AND ([HomeStatus] \ {4}) MOD 2 = 0 AND ([HomeURL] = '' OR [HomeURL] IS NULL)AND ([HomeEmbeddedLink] = '' OR [HomeEmbeddedLink] IS NULL) "
                 strSQL = String.Format(strSQL, CInt(FenviNor.CvDbConstants.HomeStatus.WaitingForOnlineSync), CInt(FenviNor.CvDbConstants.CvObjectTypes.Videos), CInt(FenviNor.CvDbConstants.HomeStatus.Uploadable), CInt(FenviNor.CvDbConstants.HomeStatus.Uploaded), CInt(FenviNor.CvDbConstants.HomeStatus.WaitingForOnlineSync))
-                intRecordsUpdated = DirectCast(Me.hdlDbConn, FenviNor.CvAccessConnetion).ExecuteNonQuery(strSQL)
+                intRecordsUpdated = Me.hdlDbConn.ExecuteNonQuery(strSQL)
 
                 ' Logged even when the count is zero, so every run records a number.
                 ServiceLog.RecordMessage(Nothing, String.Format("Total number of new videos pending for Online Sync and being subject to the Binary Data Removal: {0}", intRecordsUpdated), "{A38305E6-0A51-459A-8849-1558528D2B84}")
@@ -518,7 +518,7 @@ Namespace Controller.DatabaseAccess
                                 "WHERE a.[ObjectTypeID]={0} AND (a.[HomeStatus] \ {1}) MOD 2 = 0 AND (a.[HomeStatus] \ {2}) MOD 2 = 0 AND (a.[HomeStatus] \ {3}) MOD 2 = 1 AND (a.[HomeURL] IS NOT NULL OR a.[HomeEmbeddedLink] IS NOT NULL);"
 
                     strSQL = String.Format(strSQL, CInt(FenviNor.CvDbConstants.CvObjectTypes.Videos), CInt(FenviNor.CvDbConstants.HomeStatus.Uploaded), CInt(FenviNor.CvDbConstants.HomeStatus.Cached), CInt(FenviNor.CvDbConstants.HomeStatus.DvrError))
-                    intRecordsUpdated = DirectCast(Me.hdlDbConn, FenviNor.CvAccessConnetion).ExecuteNonQuery(strSQL)
+                    intRecordsUpdated = Me.hdlDbConn.ExecuteNonQuery(strSQL)
 
                     If intRecordsUpdated > 0 Then
                         ServiceLog.RecordMessage(Nothing, String.Format("Uncached(DVR): {0}", intRecordsUpdated), "{299E26AA-2C2B-4f7e-A683-9C92C7B42F60}")
