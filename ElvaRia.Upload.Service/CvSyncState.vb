@@ -432,7 +432,7 @@ Friend Class CvSyncState
 
            If hdlListSyncResourceNeedUpload.Count > 0 Then
                ' Get the next record.
-               id = CType(hdlListSyncResourceNeedUpload.Item(0), Integer)
+               id = hdlListSyncResourceNeedUpload.Item(0)
 
                ' Remove the target record from list by its ID.
                Call hdlListSyncResourceNeedUpload.Remove(id)

@@ -162,10 +162,10 @@ Namespace Controller.FileAccess
             ' Registration order matters. The calculator uses homeUser, homeAdmin shares
             ' homeUser's proxy, and FileSyncManager receives the container holding everything
             ' registered above it.
-            Dim calculator As New CvHomeCalculator(CType(homeUser, CvHomeUser))
+            Dim calculator As New CvHomeCalculator(homeUser)
             Me.services.AddService(GetType(CvHomeCalculator), calculator)
             'add proxy for home user
-            Dim iProxy = CType(homeUser, CvHomeUser).Proxy
+            Dim iProxy = homeUser.Proxy
             ' A proxy is registered only when the home user has one; otherwise IWebProxy lookups
             ' fall through to the parent.
             If iProxy IsNot Nothing Then
