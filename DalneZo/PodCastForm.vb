@@ -1586,7 +1586,7 @@ reurn:
                     ' after it. For example, 3,145,728 of 10,485,760 bytes gives 30. When
                     ' contentLength is 0 the quotient is not a finite number, the conversion below
                     ' throws, and the catch shows cycling dots instead of a percentage.
-                    percentage = (CType(totalBytesRead, Double) / CType(Convert.ToInt32(contentLength), Double)) * 100
+                    percentage = (CType(totalBytesRead, Double) / CType(contentLength, Double)) * 100
                     ' only refresh view every percent
                     If CInt(Format(percentage, "0")) > percentDownloaded Then
                         ' The row is updated only when the rounded percentage rises, so it changes
