@@ -116,9 +116,7 @@ Namespace Controller.FileAccess
                 currentSyncProfile = CvProfileManager.GetConversionProfile(srcFilePath, CvProfileManager.ProfileType.ProfileSyncCnv)
 
                 ' The comparison ignores case, and two empty profiles compare as equal.
-                Dim result = String.Compare(currentLocalProfile, currentSyncProfile, True) = 0
-
-                Return result
+                Return String.Compare(currentLocalProfile, currentSyncProfile, True) = 0
             Catch ex0 As Threading.ThreadAbortException
                 Throw
             Catch ex As Exception
