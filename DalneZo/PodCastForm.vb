@@ -2546,8 +2546,7 @@ notFound:
                         episodeItem.SubItems.Add("Downloaded")
                         downloadedEpisodeView.Items.Add(episodeItem)
                     Else
-                        Dim newRow As DataRow = dr
-                        deleteList.Add(newRow)
+                        deleteList.Add(dr)
                     End If
                 Next
             End If
