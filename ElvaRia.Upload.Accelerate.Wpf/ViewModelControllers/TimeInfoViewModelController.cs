@@ -203,8 +203,7 @@ namespace ElvaRia.Upload.Accelerate.Wpf.ViewModelControllers
         private int GetRecordId(int chapterId)
         {
             ILibraryInfoManager localLibrary = this.GetService<ILibraryInfoManager>();
-            int remainedRecordId = localLibrary.GetRecordId(chapterId);
-            return remainedRecordId;
+            return localLibrary.GetRecordId(chapterId);
         }
 
         /// <summary>
