@@ -39,7 +39,7 @@ Friend Class ServiceConstants
     Public Const HOME_SERVICE_UPLOAD_LOG_FILE As String = "ElvaRiaOnlineUploadLog.txt"
     Public Const HOME_SERVICE_LOG_CATE_NAME As String = "ElvaRia Online Upload Service"
     ''' <summary>
-    ''' 2^20 = 1048576 bytes (1 MiB). CleanUpLog uses the same value as a literal.
+    ''' 2^20 = 1048576 bytes (1 MiB): ServiceBriefLog.CleanUpLog rotates a log larger than this.
     ''' </summary>
     Public Const HOME_SERVICE_LOG_MAX_SIZE As Long = 2 ^ 20
     ''' <summary>

@@ -64,7 +64,7 @@ Namespace Log
             Dim lpFiLog As FileInfo = Nothing
             Try
                 lpFiLog = New FileInfo(logFilePath)
-                If lpFiLog.Exists AndAlso lpFiLog.Length > 1048576L Then
+                If lpFiLog.Exists AndAlso lpFiLog.Length > ServiceConstants.HOME_SERVICE_LOG_MAX_SIZE Then
                     Dim oNewFileName As String = String.Format("{0} {1}{2}", Path.GetFileNameWithoutExtension(lpFiLog.Name), DateTime.Now.ToString(ServiceConstants.HOME_SERVICE_LOG_TIME_STAMP_FORMAT), ServiceConstants.TEXT_FILE_EXTENSION)
                     Dim lpStrDestFilePath As String = Path.Combine(lpFiLog.DirectoryName, oNewFileName)
                     Try
