@@ -490,7 +490,7 @@ Namespace Controller.Conversion
                 ServiceLog.RecordMessage(ex, Nothing, "{26428EA3-AAE6-41A6-B777-6016A3811758}")
             End Try
 
-            Return 2
+            Return ServiceConstants.MAX_NUM_CONVERTERS
         End Function
 
         Protected Sub DisposeConverter(ByVal converter As CvMediaConverter)

@@ -655,12 +655,12 @@ Namespace Controller.FileAccess
                     End If
                 End Using
 
-                Return 2
+                Return ServiceConstants.MAX_NUM_UPLOADERS
             Catch ex As ThreadAbortException
                 Throw
             Catch ex As Exception
                 ServiceLog.RecordMessage(ex, , "{26428EA3-AAE6-41A6-B777-6016A3811758}")
-                Return 2
+                Return ServiceConstants.MAX_NUM_UPLOADERS
             End Try
         End Function
 
