@@ -317,9 +317,9 @@ Namespace Controller.FileAccess
                         ' exclusive).
                         If Not noRecordResourceToUpload Then
                             If Not noFileToConvert Then
-                                Thread.Sleep(random.Next(100, 4000))
+                                Thread.Sleep(random.Next(ServiceConstants.THREAD_WAIT_TIME_MIN, ServiceConstants.THREAD_WAIT_TIME_MAX))
                             Else
-                                Thread.Sleep(2000)
+                                Thread.Sleep(ServiceConstants.THREAD_WAIT_TIME_NORMAL)
                             End If
                         End If
                         ' Temp files are cleared after each pass and again when Run ends.
