@@ -688,7 +688,7 @@ Public Class PodCastForm
 
             ' Get the PodcastNode being dragged 
             Dim tvMy As TreeView = CType(sender, TreeView)
-            Dim podcatsNode As PodcastNode = CType(e.Data.GetData _
+            Dim draggedNode As PodcastNode = CType(e.Data.GetData _
                     ("DalneZo.PodcastNode"), TreeNode)
 
             ' Gets the target/parent node.
