@@ -1036,9 +1036,9 @@ Namespace Controller.Conversion
             Dim errorStates As List(Of ProcessError) = Me.GetErrorStateByIdentifier(chapterChecksum)
             If errorStates IsNot Nothing AndAlso errorStates.Count > 0 Then
 
-                Dim coressId As ProcessError = errorStates.FirstOrDefault(Function(s As ProcessError) s.ID = chapterId)
-                If coressId IsNot Nothing Then
-                    Return coressId.ID
+                Dim chapterErrState As ProcessError = errorStates.FirstOrDefault(Function(s As ProcessError) s.ID = chapterId)
+                If chapterErrState IsNot Nothing Then
+                    Return chapterErrState.ID
 
                 Else
                     ' "Latest" means last in the list: directory enumeration order plus any copies

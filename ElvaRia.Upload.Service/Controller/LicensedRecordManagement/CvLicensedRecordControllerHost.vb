@@ -89,9 +89,9 @@ Namespace Controller.LicensedRecordManagement
 
                     dataSource.LoadAllLibraryVideos()
 
-                    Dim unsyncVidoes As Dictionary(Of Integer, CvdbRecord) = dataSource.GetLicensedUnsyncVideoList()
+                    Dim unsyncVideos As Dictionary(Of Integer, CvdbRecord) = dataSource.GetLicensedUnsyncVideoList()
 
-                    library = dataSource.SortRecordList(Of CvCategory, CvdbRecord)(unsyncVidoes)
+                    library = dataSource.SortRecordList(Of CvCategory, CvdbRecord)(unsyncVideos)
                 End Using
 
                 If library IsNot Nothing AndAlso library.Count > 0 Then

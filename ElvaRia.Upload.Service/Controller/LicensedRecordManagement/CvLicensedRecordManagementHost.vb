@@ -43,8 +43,8 @@ Namespace Controller.LicensedRecordManagement
 
                 ' StopMonitoring disposes the invokers recorded in controllerList. The change
                 ' monitor below is created directly and recorded there as well.
-                Dim scheduleCongfigMonitor = Me.CreateScheduleInvoker(Of CvScheduleConfigMonitor)()
-                scheduleCongfigMonitor.StartMonitoring()
+                Dim scheduleConfigMonitor = Me.CreateScheduleInvoker(Of CvScheduleConfigMonitor)()
+                scheduleConfigMonitor.StartMonitoring()
 
                 Dim logChangeMonitor As New CvLicensedRecordChangeMonitor(BasicServiceProvider.Services) With {
                     .ProcessHost = Me.ProcessHost, .ScheduleConfig = Me.ScheduleConfig}
