@@ -63,8 +63,8 @@ Namespace Controller.LibraryStructureUpdate
             services.AddService(GetType(RecordSyncManager), recordSyncManager)
 
             'Create local data store directly (for compatible with new process as a temporary method)
-            Dim mongoDbDataStore As New DataStore.LiteDbDataStore(parentProvider.GetService(Of DataStore.ILiteDbRepositoryFactory), DataStore.Models.DataStoreContext.SyncProcess)
-            services.AddService(GetType(DataStore.IDataStore), mongoDbDataStore)
+            Dim localDataStore As New DataStore.LiteDbDataStore(parentProvider.GetService(Of DataStore.ILiteDbRepositoryFactory), DataStore.Models.DataStoreContext.SyncProcess)
+            services.AddService(GetType(DataStore.IDataStore), localDataStore)
 
             'Add custom service to perform Library Touch (Refresh) process
             Dim libraryTouchController As New CvLibraryTouchController(Me)
