@@ -123,7 +123,7 @@ Namespace Controller.DatabaseAccess
                 Return Nothing
             Finally
                 If Not cvData Is Nothing Then
-                    CType(cvData, IDisposable).Dispose()
+                    cvData.Dispose()
                 End If
             End Try
         End Function
@@ -235,7 +235,7 @@ Namespace Controller.DatabaseAccess
                 Return False
             Finally
                 If Not cvData Is Nothing Then
-                    CType(cvData, IDisposable).Dispose()
+                    cvData.Dispose()
                 End If
             End Try
         End Function
@@ -324,7 +324,7 @@ Namespace Controller.DatabaseAccess
                 End Try
             Finally
                 If Not cvData Is Nothing Then
-                    CType(cvData, IDisposable).Dispose()
+                    cvData.Dispose()
                 End If
             End Try
         End Sub
