@@ -78,7 +78,7 @@ Namespace Controller.DatabaseAccess
                                             & "b.HomeStatus IS NOT NULL " _
                                             & "ORDER BY b.ID ASC; " _
                                             , dsSource.CV_Videos.TableName _
-                                            , CInt(libInfo.RecordHomeBitMaskIsActive) _
+                                            , libInfo.RecordHomeBitMaskIsActive _
                                             , 8)
                     ' Each (HomeStatus \ mask) MOD 2 test reads one bit when the mask is a single
                     ' bit. With HomeStatus 13 and mask 4, 13 \ 4 = 3 and 3 MOD 2 = 1, so that bit
@@ -233,9 +233,9 @@ Namespace Controller.DatabaseAccess
                     ' The pattern has no wildcard, so NOT LIKE excludes only rows whose SourceURL
                     ' equals the home address exactly.
                     strSql = String.Format(strSql _
-                                            , CInt(libInfo.RecordHomeBitMaskIsActive) _
-                                            , CInt(libInfo.RecordHomeBitMaskIsResourceChecksumAvailable) _
-                                            , CInt(libInfo.RecordHomeBitMaskIsCategoryDeleted) _
+                                            , libInfo.RecordHomeBitMaskIsActive _
+                                            , libInfo.RecordHomeBitMaskIsResourceChecksumAvailable _
+                                            , libInfo.RecordHomeBitMaskIsCategoryDeleted _
                                             , "http://home.elvaria.com.au/" _
                                             )
 
@@ -264,8 +264,8 @@ Namespace Controller.DatabaseAccess
                     ' This query has three placeholders: the active bit, the checksum-available
                     ' bit (which must be clear) and the home address.
                     strSql = String.Format(strSql _
-                                            , CInt(libInfo.RecordHomeBitMaskIsActive) _
-                                            , CInt(libInfo.RecordHomeBitMaskIsResourceChecksumAvailable) _
+                                            , libInfo.RecordHomeBitMaskIsActive _
+                                            , libInfo.RecordHomeBitMaskIsResourceChecksumAvailable _
                                             , "http://home.elvaria.com.au/" _
                                             )
 
