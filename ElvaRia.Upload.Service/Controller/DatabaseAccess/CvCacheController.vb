@@ -97,10 +97,10 @@ Namespace Controller.DatabaseAccess
                             "OR  ( (b.[HomeStatus] \ {3}) MOD 2 = 1 " &
                             "AND   (b.[HomeURL] = '' OR b.[HomeURL] IS NULL) ))" &
                             "ORDER BY b.ID ASC;",
-                            1,
-                            1,
-                            4,
-                            32)
+                            CInt(FenviNor.CvDbConstants.CvObjectTypes.Videos),
+                            CInt(FenviNor.CvDbConstants.HomeStatus.Synchronized),
+                            CInt(FenviNor.CvDbConstants.HomeStatus.Uploaded),
+                            CInt(FenviNor.CvDbConstants.HomeStatus.Cached))
 
                     ' Getting the video list from the library database.
                     hdlDbConn.Fill(CType(cvData, DataSet), cvData.CV_Videos.TableName, strSQL)
@@ -175,7 +175,7 @@ Namespace Controller.DatabaseAccess
                 Try
                     ' Getting the specified record by using its ID
                     hdlDbConn.Fill(CType(cvData, DataSet), cvData.CV_Videos.TableName, _
-                                   String.Format("SELECT * FROM CV_Videos WHERE ID={0} AND ObjectTypeID={1};", intRecordId, 1))
+                                   String.Format("SELECT * FROM CV_Videos WHERE ID={0} AND ObjectTypeID={1};", intRecordId, CInt(FenviNor.CvDbConstants.CvObjectTypes.Videos)))
                 Catch tae As Threading.ThreadAbortException
                     Throw
                 Catch ex As Exception
@@ -190,10 +190,10 @@ Namespace Controller.DatabaseAccess
                     cvVideoRow = CType(cvData.CV_Videos.Rows(0), CVDb.CV_VideosRow)
                     ' Bit 32 is set before the bit 4 test, so the row is written back with bit 32
                     ' even when no links are built.
-                    cvVideoRow.HomeStatus = cvVideoRow.HomeStatus Or 32
+                    cvVideoRow.HomeStatus = cvVideoRow.HomeStatus Or CInt(FenviNor.CvDbConstants.HomeStatus.Cached)
 
                     ' Creating cache links
-                    If (cvVideoRow.HomeStatus And 4) = 0 AndAlso Not String.IsNullOrEmpty(strCacheServerAddress) Then
+                    If (cvVideoRow.HomeStatus And CInt(FenviNor.CvDbConstants.HomeStatus.Uploaded)) = 0 AndAlso Not String.IsNullOrEmpty(strCacheServerAddress) Then
                         ' Create cache link only if the cache server address is not empty and it is not internal provider.
                         Dim strCachePlayerLink As String = Nothing
                         Dim strCacheEmbeddedLink As String = Nothing
@@ -274,8 +274,8 @@ Namespace Controller.DatabaseAccess
                             "AND (HomeStatus \ {2}) MOD 2 = 0 " & _
                             "AND (HomeStatus \ {3}) MOD 2 = 1 " & _
                             "AND ((HomeURL IS NULL OR HomeURL NOT LIKE '*{4}*')OR (HomeEmbeddedLink IS NULL OR HomeEmbeddedLink NOT LIKE '*{5}*'))", _
-                            1, 1, 4, _
-                            32, strCacheServerAddress.Replace("'", "''"), strCacheServerAddress.Replace("'", "''"))
+                            CInt(FenviNor.CvDbConstants.CvObjectTypes.Videos), CInt(FenviNor.CvDbConstants.HomeStatus.Synchronized), CInt(FenviNor.CvDbConstants.HomeStatus.Uploaded), _
+                            CInt(FenviNor.CvDbConstants.HomeStatus.Cached), strCacheServerAddress.Replace("'", "''"), strCacheServerAddress.Replace("'", "''"))
                     hdlDbConn.Fill(dsData, cvData.CV_Videos.TableName, strSQL)
                 Catch tae As Threading.ThreadAbortException
                     Throw
