@@ -79,7 +79,7 @@ Namespace Controller.DatabaseAccess
                                             & "ORDER BY b.ID ASC; " _
                                             , dsSource.CV_Videos.TableName _
                                             , libInfo.RecordHomeBitMaskIsActive _
-                                            , 8)
+                                            , CInt(CvDbConstants.HomeStatus.ResourceUploaded))
                     ' Each (HomeStatus \ mask) MOD 2 test reads one bit when the mask is a single
                     ' bit. With HomeStatus 13 and mask 4, 13 \ 4 = 3 and 3 MOD 2 = 1, so that bit
                     ' counts as set.
