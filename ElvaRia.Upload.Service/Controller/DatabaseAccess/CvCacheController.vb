@@ -190,10 +190,10 @@ Namespace Controller.DatabaseAccess
                     cvVideoRow = CType(cvData.CV_Videos.Rows(0), CVDb.CV_VideosRow)
                     ' Bit 32 is set before the bit 4 test, so the row is written back with bit 32
                     ' even when no links are built.
-                    cvVideoRow.HomeStatus = cvVideoRow.HomeStatus Or CInt(FenviNor.CvDbConstants.HomeStatus.Cached)
+                    cvVideoRow.HomeStatus = cvVideoRow.HomeStatus Or FenviNor.CvDbConstants.HomeStatus.Cached
 
                     ' Creating cache links
-                    If (cvVideoRow.HomeStatus And CInt(FenviNor.CvDbConstants.HomeStatus.Uploaded)) = 0 AndAlso Not String.IsNullOrEmpty(strCacheServerAddress) Then
+                    If (cvVideoRow.HomeStatus And FenviNor.CvDbConstants.HomeStatus.Uploaded) = 0 AndAlso Not String.IsNullOrEmpty(strCacheServerAddress) Then
                         ' Create cache link only if the cache server address is not empty and it is not internal provider.
                         Dim strCachePlayerLink As String = Nothing
                         Dim strCacheEmbeddedLink As String = Nothing
