@@ -49,7 +49,7 @@ Namespace Controller.CacheProcess
 				Dim syncState As CvSyncState = CvSyncState.GetSyncState
 				Dim uploadRecordIdList As List(Of Long)
 				Using datasource As DirectLibraryOnlineServiceDataSource = CvLibraryData.GetLibraryOnlineServiceDataSource(Me)
-					datasource.LoadAllLibraryVideos(1, True)
+					datasource.LoadAllLibraryVideos(ClkPackage.ObjectType.Video, True)
 					Dim recordList As Dictionary(Of Integer, CvdbRecord) = datasource.GetSyncUploadedVideoList
 					Dim cachedManager As CacheDataManager = Me.GetService(Of CacheDataManager)()
 					Dim accelerManager As Accelerate.ICacheDataManager = Me.GetService(Of Accelerate.ICacheDataManager)()

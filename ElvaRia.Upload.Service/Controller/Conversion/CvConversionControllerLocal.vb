@@ -464,7 +464,7 @@ Friend Class CvConversionControllerLocal
 
         Try
             source = CvLibraryData.GetLibraryOnlineServiceDataSource(Me)
-            source.LoadAllLibraryVideos(1, True)
+            source.LoadAllLibraryVideos(ClkPackage.ObjectType.Video, True)
             Dim completedVideoList As Dictionary(Of Integer, CvdbRecord) = source.GetCompletedVideoList()
 
             ' Returns when there are no completed records, so no process state is cleared.

@@ -45,7 +45,7 @@ Friend Class CvSyncRecordMobileControllerHost
             ' This context is used only to build syncRecordQueue. It is disposed before the loop,
             ' so each later database step opens its own context.
             Using libraryContext As ElvaRia.Data.Local.DirectLibraryOnlineServiceDataSource = DatabaseAccess.CvLibraryData.GetLibraryOnlineServiceDataSource(Nothing)
-                libraryContext.LoadAllLibraryVideos(1, True)
+                libraryContext.LoadAllLibraryVideos(FenviNor.ClkPackage.ObjectType.Video, True)
                 Me.SortSyncOrder(libraryContext, mobileSyncQueue, 0, syncRecordQueue)
             End Using
 

@@ -120,7 +120,7 @@ Namespace Controller.SubtitleData
 
                 Dim onlineVideosWithSubtitle As List(Of CvVideo) = Nothing
                 Using cvLibraryDs = Service.Controller.DatabaseAccess.CvLibraryData.GetLibraryOnlineServiceDataSource(Me)
-                    cvLibraryDs.LoadAllLibraryVideos(1, True)
+                    cvLibraryDs.LoadAllLibraryVideos(FenviNor.ClkPackage.ObjectType.Video, True)
                     onlineVideosWithSubtitle = cvLibraryDs.GetOnlineSyncedVideos()
                 End Using
 

@@ -32,7 +32,7 @@ Namespace Controller.SyncProcess
             Dim newStampList As Dictionary(Of Integer, String) = Nothing
             Try
                 Using datasource As DirectLibraryOnlineServiceDataSource = CvLibraryData.GetLibraryOnlineServiceDataSource(Me)
-                    datasource.LoadAllLibraryVideos(1, True)
+                    datasource.LoadAllLibraryVideos(ClkPackage.ObjectType.Video, True)
 
                     ' Collected inside the Using because reading each record's package goes
                     ' through datasource.

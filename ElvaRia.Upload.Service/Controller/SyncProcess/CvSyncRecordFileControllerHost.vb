@@ -128,7 +128,7 @@ Friend Class CvSyncRecordFileControllerHost
     Private Function GetSyncRecordList() As List(Of Integer)
         Try
             Using datasource As DirectLibraryOnlineServiceDataSource = CvLibraryData.GetLibraryOnlineServiceDataSource(Me)
-                datasource.LoadAllLibraryVideos(1, True)
+                datasource.LoadAllLibraryVideos(ClkPackage.ObjectType.Video, True)
 
                 Dim videoList As Dictionary(Of Integer, CvdbRecord).KeyCollection = datasource.GetSyncVideoList().Keys
                 ' Ascending id order, so records are processed in a fixed sequence.
@@ -147,7 +147,7 @@ Friend Class CvSyncRecordFileControllerHost
     Private Sub SyncRecordFiles(ByVal sortedRecordList As List(Of Integer))
         Dim recordWebFailureCount As Integer = 0
         Using datasource As DirectLibraryOnlineServiceDataSource = CvLibraryData.GetLibraryOnlineServiceDataSource(Me)
-            datasource.LoadAllLibraryVideos(1, True)
+            datasource.LoadAllLibraryVideos(ClkPackage.ObjectType.Video, True)
 
             Dim recordList As New YieldList(Of Integer)(sortedRecordList)
             Dim recordId As Integer = recordList.GetNextItem()

@@ -461,7 +461,7 @@ Namespace Controller.SyncProcess
 			Try
 				Dim allVideoList As Dictionary(Of Integer, CvdbRecord) = Nothing
 				Using srcLibraryData As ElvaRia.Data.Local.DirectLibraryOnlineServiceDataSource = CvLibraryData.GetLibraryOnlineServiceDataSource(Me)
-					srcLibraryData.LoadAllLibraryVideos(1, True)
+					srcLibraryData.LoadAllLibraryVideos(ClkPackage.ObjectType.Video, True)
 					allVideoList = srcLibraryData.GetUnlicensedUnSyncVideoList()
 				End Using
 
