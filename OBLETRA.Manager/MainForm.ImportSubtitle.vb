@@ -384,22 +384,22 @@ Partial Public Class MainForm
             sw = New StreamWriter(fs)
 
             sw.WriteLine(ControlChars.NewLine & ControlChars.NewLine & "Log started at: " & Now.ToString & ControlChars.NewLine)
-            sw.WriteLine("State: " & CType(obj, TCQTag).EqTag.OBLETRA.LastConfigObj.State)
-            sw.WriteLine("Show ID: " & CType(obj, TCQTag).ID)
-            sw.WriteLine("Channel Name: " & CType(obj, TCQTag).Source)
-            sw.WriteLine("Show Title: " & CType(obj, TCQTag).VideoTitle)
-            sw.WriteLine("Show Submitter: " & CType(obj, TCQTag).Customer)
+            sw.WriteLine("State: " & obj.EqTag.OBLETRA.LastConfigObj.State)
+            sw.WriteLine("Show ID: " & obj.ID)
+            sw.WriteLine("Channel Name: " & obj.Source)
+            sw.WriteLine("Show Title: " & obj.VideoTitle)
+            sw.WriteLine("Show Submitter: " & obj.Customer)
             sw.WriteLine("Transcoding Started at: " & cnvStartTime.ToString)
             sw.WriteLine("Transcoding Stoped at: " & cnvStopTime.ToString)
             sw.WriteLine("Transcoding Elapsed Duration: " & elapsedDuration.ToString & " [" & elapsedDuration.ToString & "]")
-            sw.WriteLine("Edit Status: " & GetVideoStatusStr(CType(obj, TCQTag).VideoEditStatus))
+            sw.WriteLine("Edit Status: " & GetVideoStatusStr(obj.VideoEditStatus))
 
             sw.Write("Splice Point List: ")
             Dim spLine As String = ""
             ' Splice points are written only when there are two or more. Otherwise no line break
             ' is written, and "Desired Chapter List:" follows on the same line.
-            If CType(obj, TCQTag).SplicePointList.Count > 1 Then
-                For Each numerator As Int64 In CType(obj, TCQTag).SplicePointList
+            If obj.SplicePointList.Count > 1 Then
+                For Each numerator As Int64 In obj.SplicePointList
                     Try
                         spLine = spLine & numerator.ToString & " | "
                     Catch ex As Exception
@@ -414,7 +414,7 @@ Partial Public Class MainForm
 
             sw.Write("Desired Chapter List: ")
             Dim dcLine As String = ""
-            For Each bool As Boolean In CType(obj, TCQTag).DesiredChapterList
+            For Each bool As Boolean In obj.DesiredChapterList
                 dcLine = dcLine & bool.ToString & " | "
             Next
             dcLine = dcLine.TrimEnd(spliter)
