@@ -344,7 +344,7 @@ Partial Class MainForm
         ' this base directory.
         Dim baseDir = ElvaRia.IO.LongPath.Combine(Envt.DataPath, "Shared", DirectCast(_247Folder.Instance, IFolder).Path)
         Dim folderName As String = CStr(GetUniqueFolderName(newClk.Title, baseDir))
-        targetFolder = ElvaRia.IO.LongPath.Combine(baseDir, CStr(folderName))
+        targetFolder = ElvaRia.IO.LongPath.Combine(baseDir, folderName)
         ElvaRia.IO.LongPathDirectory.Create(targetFolder)
         Dim clkPath = targetFolder + ".xml"
 
@@ -494,7 +494,7 @@ Partial Class MainForm
             Catch ex As FFMpegProcessLoadException
                 ' If the stitcher cannot load its process, the user is told and False is returned.
                 ' The source chapters are kept.
-                MessageBox.Show(DirectCast(Me, IWin32Window), ex.Message, Me.Text, MessageBoxButtons.OK, MessageBoxIcon.[Error])
+                MessageBox.Show(Me, ex.Message, Me.Text, MessageBoxButtons.OK, MessageBoxIcon.[Error])
                 Return success
             End Try
 
@@ -518,7 +518,7 @@ Partial Class MainForm
                             Thread.Sleep(150)
                         End While
                     Catch ex As OperationFailedException
-                        MessageBox.Show(DirectCast(Me, IWin32Window), ex.Message, Me.Text, MessageBoxButtons.OK, MessageBoxIcon.[Error])
+                        MessageBox.Show(Me, ex.Message, Me.Text, MessageBoxButtons.OK, MessageBoxIcon.[Error])
                         Return success
                     End Try
 
@@ -532,7 +532,7 @@ Partial Class MainForm
                         Thread.Sleep(150)
                     End While
                 Catch ex As OperationFailedException
-                    MessageBox.Show(DirectCast(Me, IWin32Window), ex.Message, Me.Text, MessageBoxButtons.OK, MessageBoxIcon.[Error])
+                    MessageBox.Show(Me, ex.Message, Me.Text, MessageBoxButtons.OK, MessageBoxIcon.[Error])
                     Return success
                 End Try
 
