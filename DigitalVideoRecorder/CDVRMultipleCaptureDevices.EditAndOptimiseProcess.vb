@@ -36,7 +36,7 @@ Partial Public Class CDVRMultipleCaptureDevices
                         If Not pr.QueueItem.IsExternalFile Then
                             ' Captured items are looked up by file name alone in their tuner's
                             ' capture folder. Any directory stored in the metadata is ignored.
-                            fInfo = New FileInfo(Path.Combine(CaptureAndConvert.Utilities.DirectShowUtils.Instance.GetTunerCaptureDiretory(CType(FriendlyID, Byte)).FullName, fInfo.Name))
+                            fInfo = New FileInfo(Path.Combine(CaptureAndConvert.Utilities.DirectShowUtils.Instance.GetTunerCaptureDiretory(FriendlyID).FullName, fInfo.Name))
                         End If
                         Dim bDeleteMetadataFiles As Boolean = False
                         ' If neither the capture nor its temporary transcoding copy exists,
