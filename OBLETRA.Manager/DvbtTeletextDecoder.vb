@@ -192,19 +192,19 @@ Public Class DvbtTeletextDecoder
     Dim offset As Long
     Log("[" + CType(_srtFileIndex, String) + "] Start Time Stamp = [" + CType(startTimeStamp, String) + "] - " + ConvertDShowTimeToSrtTime(startTimeStamp))
     Log("[" + CType(_srtFileIndex, String) + "] Stop Time Stamp  = [" + CType(stopTimeStamp, String) + "] - " + ConvertDShowTimeToSrtTime(stopTimeStamp))
-    Log("[" + CType(_srtFileIndex, String) + "] Target srt file  = [" + CType(targetSrtFileName, String) + "]")
+    Log("[" + CType(_srtFileIndex, String) + "] Target srt file  = [" + targetSrtFileName + "]")
 
     If Not LocateSpliceRangeInSrtFile(startTimeStamp, stopTimeStamp, startSrtLine, stopSrtLine, offset, firstSrtLineNumber, startReadPos) Then
       Return False
     End If
 
     If startSrtLine.Trim.Equals(stopSrtLine) Then
-      Log(vbCrLf + "[" + CStr(_srtFileIndex) + "] Located srt start line is the same as the end srt line: " + CStr(startSrtLine))
+      Log(vbCrLf + "[" + CStr(_srtFileIndex) + "] Located srt start line is the same as the end srt line: " + startSrtLine)
       Return False
     End If
 
-    Log(vbCrLf + "[" + CStr(_srtFileIndex) + "] Located srt start line: [" + CStr(startSrtLine) + "]")
-    Log("[" + CStr(_srtFileIndex) + "] Located srt end line: [" + CStr(stopSrtLine) + "]")
+    Log(vbCrLf + "[" + CStr(_srtFileIndex) + "] Located srt start line: [" + startSrtLine + "]")
+    Log("[" + CStr(_srtFileIndex) + "] Located srt end line: [" + stopSrtLine + "]")
     Log("[" + CStr(_srtFileIndex) + "] time stamp offset: " + CType(offset, String) + ", " + ConvertDShowTimeToSrtTime(offset))
 
     Dim found As Boolean = False
@@ -299,7 +299,7 @@ Public Class DvbtTeletextDecoder
             ElseIf nextSrtLine.IndexOf("-->") <> -1 Then
               Exit Do
             Else
-              previousLine += CStr(currentSrtLine) + vbCrLf
+              previousLine += currentSrtLine + vbCrLf
               currentSrtLine = nextSrtLine
             End If
           Loop While Not IsNothing(srcline)
@@ -355,7 +355,7 @@ Public Class DvbtTeletextDecoder
               If reader.Peek >= 0 Then
                 nextLinePeeked = reader.ReadLine()
               End If
-              Log("[" + CStr(_srtFileIndex) + "] nextLinePeeked = " + CStr(nextLinePeeked))
+              Log("[" + CStr(_srtFileIndex) + "] nextLinePeeked = " + nextLinePeeked)
               skipReadLine = True ' set this flag to skip the normal read line at the beginning of do-loop
               ' now we need to test the next line for a time signature
 
