@@ -319,7 +319,7 @@ Partial Public Class AccessManagerForm
         For Each video In videoPermissionTable
             Try
                 ' A failure on one video is traced, and the remaining videos are still processed.
-                PropagatePermissionsFromVideoToChapters(CInt(video(0)), CInt(permissionvalue), CInt(video(2)))
+                PropagatePermissionsFromVideoToChapters(CInt(video(0)), permissionvalue, CInt(video(2)))
                 PropagatePermissionsFromVideoToResources(CInt(video(0)), permissionvalue)
             Catch ex As Exception
                 Trace.WriteLine(ex.Message & ex.StackTrace)
@@ -365,8 +365,8 @@ Partial Public Class AccessManagerForm
                 ' Chapters and resources receive the category value itself, not each video's
                 ' combined value. A failure for one video is traced and the loop moves on to the
                 ' next one.
-                PropagatePermissionsFromVideoToChaptersRemove(CInt(video(0)), CInt(permissionvalue), CInt(video(2)))
-                PropagatePermissionsFromVideoToResourcesRemove(CInt(video(0)), CInt(permissionvalue))
+                PropagatePermissionsFromVideoToChaptersRemove(CInt(video(0)), permissionvalue, CInt(video(2)))
+                PropagatePermissionsFromVideoToResourcesRemove(CInt(video(0)), permissionvalue)
             Catch ex As Exception
                 Trace.WriteLine(ex.Message & ex.StackTrace)
             End Try
