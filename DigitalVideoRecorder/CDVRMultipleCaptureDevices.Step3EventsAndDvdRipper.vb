@@ -589,8 +589,7 @@ Partial Public Class CDVRMultipleCaptureDevices
             If String.IsNullOrEmpty(dateTimeValue) Then
                 Return Nothing
             Else
-                Dim broadcastDate As Date = Date.Parse(dateTimeValue)
-                Return broadcastDate
+                Return Date.Parse(dateTimeValue)
             End If
         Catch ex As Exception
             Log(String.Format("An error has occurred while converting the broadcast date. Details: {0}", ex.ToString()))

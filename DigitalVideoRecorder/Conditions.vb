@@ -73,7 +73,6 @@ Public Class NotCondition
     End Sub
 
     Public Function Execute(ByVal context As Hashtable, ByVal services As IServiceProvider) As Boolean Implements ICondition.Execute
-        Dim result As Boolean = Not Me._condition.Execute(context, services)
-        Return result
+        Return Not Me._condition.Execute(context, services)
     End Function
 End Class

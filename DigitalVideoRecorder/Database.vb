@@ -37,8 +37,7 @@ Public Class Database
 			"For more information please visit the ElvaRia Support website", MsgBoxStyle.Critical, "ElvaRia Library")
             Return Nothing
         End If
-        Dim cn As New OleDbConnection(getConnectionString())
-        Return cn
+        Return New OleDbConnection(getConnectionString())
 
     End Function
 
@@ -48,8 +47,7 @@ Public Class Database
     ''' <returns>returns connecion string on success. Errors otherwise</returns>
     Public Function getConnectionString() As String
         ' The Jet 4.0 provider exists only for 32-bit processes.
-        Dim connectionString As String = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & databasePath & ";Persist Security Info=False"
-        Return connectionString
+        Return "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & databasePath & ";Persist Security Info=False"
 
     End Function
 
