@@ -125,8 +125,7 @@ Public Class SubChannel
         Dim subChannelName As String = xml.SelectSingleNode(xpath).Value
         ' The streaming mode is always None here, so the output is ImportOnly unless the
         ' environment is standalone.
-        Dim sc As New SubChannel(subChannelName, tunerFriendlyID, m_OBLETRA, LiveStreamingModes.None)
-        Return sc
+        Return New SubChannel(subChannelName, tunerFriendlyID, m_OBLETRA, LiveStreamingModes.None)
     End Function
     Public Overrides Function Equals(ByVal obj As Object) As Boolean
         If obj Is Nothing OrElse Not (TypeOf obj Is SubChannel) Then
