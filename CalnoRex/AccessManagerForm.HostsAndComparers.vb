@@ -355,8 +355,7 @@ Partial Public Class AccessManagerForm
     ''' gives "CN=John".
     ''' </summary>
     Private Function convertDNtoCN(ByVal DN As String) As String
-        Dim tempUsername As String = DN
-        Return tempUsername.Split(",")(0)
+        Return DN.Split(",")(0)
     End Function
 
     Private Sub LDAPTools_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles LDAPTools.Click

@@ -16,8 +16,7 @@ Friend Class CvTransformer
         Dim permissionValue As Integer = 0
         TryToGetIntValue(categoryDataRow, "PermissionValue", permissionValue)
 
-        Dim categoryNode As New CategoryNode(categoryId, categoryTitle, permissionValue)
-        Return categoryNode
+        Return New CategoryNode(categoryId, categoryTitle, permissionValue)
     End Function
 
     Public Shared Function TransformToLessonNode(lessonDataRow As DataRow) As LessonNode
@@ -42,8 +41,7 @@ Friend Class CvTransformer
         Dim permissionValue As Integer = 0
         TryToGetIntValue(lessonDataRow, "PermissionValue", permissionValue)
 
-        Dim lessonNode As New LessonNode(lessonName, lessonOwner, lessonIPAddress, lessonMessage, categoryId, lessonId, permissionValue)
-        Return lessonNode
+        Return New LessonNode(lessonName, lessonOwner, lessonIPAddress, lessonMessage, categoryId, lessonId, permissionValue)
     End Function
 
     Public Shared Function TransformToLibraryObjectNode(recordDataRow As DataRow) As LibraryObjectNode
@@ -62,8 +60,7 @@ Friend Class CvTransformer
         Dim permissionValue As Integer = 0
         TryToGetIntValue(recordDataRow, "PermissionValue", permissionValue)
 
-        Dim libraryObjectNode As New LibraryObjectNode(libraryObjectId, libraryObjectTitle, objectTypeId, categoryId, permissionValue)
-        Return libraryObjectNode
+        Return New LibraryObjectNode(libraryObjectId, libraryObjectTitle, objectTypeId, categoryId, permissionValue)
     End Function
 
     Public Shared Function TransformToLibraryObjectChapterNode(chapterDataRow As DataRow, objectTypeId As FenviNor.ClkPackage.ObjectType) As LibraryObjectChapterNode
@@ -103,8 +100,7 @@ Friend Class CvTransformer
         Dim permissionValue As Integer = 0
         TryToGetIntValue(chapterDataRow, "PermissionValue", permissionValue)
 
-        Dim chapterNode As New LibraryObjectChapterNode(chapterId, chapterTitle, libraryObjectId, permissionValue, objectTypeId)
-        Return chapterNode
+        Return New LibraryObjectChapterNode(chapterId, chapterTitle, libraryObjectId, permissionValue, objectTypeId)
     End Function
 
     Public Shared Function TransformToResourceNode(resourceDataRow As DataRow) As LibraryObjectResourceNode
@@ -121,8 +117,7 @@ Friend Class CvTransformer
         Dim permissionValue As Integer = 0
         TryToGetIntValue(resourceDataRow, "PermissionValue", permissionValue)
 
-        Dim resourceNode As New LibraryObjectResourceNode(resourceId, resourceTitle, libraryObjectId, permissionValue)
-        Return resourceNode
+        Return New LibraryObjectResourceNode(resourceId, resourceTitle, libraryObjectId, permissionValue)
     End Function
 
     Public Shared Function TransformToLessonCategoryNode(lessonCategoryDataRow As DataRow) As LessonCategoryNode
@@ -138,8 +133,7 @@ Friend Class CvTransformer
         Dim permissionValue As Integer = 0
         TryToGetIntValue(lessonCategoryDataRow, "PermissionValue", permissionValue)
 
-        Dim lessonCategoryNode As New LessonCategoryNode(lessonCategoryId, lessonCategoryParentId, lessonCategoryTitle, permissionValue)
-        Return lessonCategoryNode
+        Return New LessonCategoryNode(lessonCategoryId, lessonCategoryParentId, lessonCategoryTitle, permissionValue)
     End Function
 
 #Region "Try To Get Value"
