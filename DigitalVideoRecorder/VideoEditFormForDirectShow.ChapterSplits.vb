@@ -578,7 +578,7 @@ Partial Public Class VideoEditFormForDirectShow
 		For chapterSplitNumber As Integer = 1 To NumOfChapters - 1
 			' New splits are appended after the end boundary, and DisplayChapterSplits sorts the
 			' list before using it.
-			Me.chapterRefTimes.Add(splitEverySeconds * chapterSplitNumber * 10000000L)
+			Me.chapterRefTimes.Add(splitEverySeconds * chapterSplitNumber * ONE_HUNDRED_NANO_SECS)
 		Next
 
 		DisplayChapterSplits()

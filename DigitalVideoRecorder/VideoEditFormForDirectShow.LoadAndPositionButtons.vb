@@ -345,7 +345,7 @@ Partial Public Class VideoEditFormForDirectShow
                     LeftFrameNavigate(-100000000L)
                 Case Keys.D
                     currentFrames = CType(navigateFrameList(2), Bitmap())
-                    LeftFrameNavigate(-10000000L)
+                    LeftFrameNavigate(-ONE_HUNDRED_NANO_SECS)
                 Case Keys.F
                     currentFrames = CType(navigateFrameList(3), Bitmap())
                     LeftFrameNavigate(-5000000L)
@@ -401,7 +401,7 @@ Partial Public Class VideoEditFormForDirectShow
                     LeftFrameNavigate(-100000000L)
                 Case Keys.D
                     currentFrames = CType(navigateFrameList(2), Bitmap())
-                    LeftFrameNavigate(-10000000L)
+                    LeftFrameNavigate(-ONE_HUNDRED_NANO_SECS)
                 Case Keys.F
                     currentFrames = CType(navigateFrameList(3), Bitmap())
                     LeftFrameNavigate(-5000000L)

@@ -204,10 +204,10 @@ Partial Public Class VideoEditFormForDirectShow
                 Dim jumpFrame As Double = Convert.ToDouble(IIf(((player.CurrentPosition + 1.0 / 2) < player.Duration), 1.0 / 2, -1.0 / 2))
 
                 ' Rewind video backward
-                LeftFrameNavigate(Convert.ToInt64((jumpFrame * 10000000)))
+                LeftFrameNavigate(Convert.ToInt64((jumpFrame * ONE_HUNDRED_NANO_SECS)))
 
                 ' Rewind video forward
-                LeftFrameNavigate(Convert.ToInt64(-jumpFrame * 10000000))
+                LeftFrameNavigate(Convert.ToInt64(-jumpFrame * ONE_HUNDRED_NANO_SECS))
 
             Else
                 ' Causes the player to start playing
