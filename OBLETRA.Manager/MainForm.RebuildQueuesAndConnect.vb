@@ -65,7 +65,7 @@ Partial Public Class MainForm
                     Dim node3 As Xml.XmlNode = Nothing
                     While enumerator11.MoveNext
                         node3 = CType(enumerator11.Current, Xml.XmlNode)
-                        Dim childOfNode2AttributeCollectionTmp As Xml.XmlAttributeCollection = CType(node3.Attributes, Xml.XmlAttributeCollection)
+                        Dim childOfNode2AttributeCollectionTmp As Xml.XmlAttributeCollection = node3.Attributes
                         ' Attributes are read by position: the file name must be first and the
                         ' subchannel second. The subchannel is used only if the second attribute
                         ' is really named SubChannel.
@@ -82,7 +82,7 @@ Partial Public Class MainForm
                             Dim node4 As Xml.XmlNode = Nothing
                             While enumerator15.MoveNext
                                 node4 = CType(enumerator15.Current, Xml.XmlNode)
-                                Dim TagAttributeCollectionTmp As Xml.XmlAttributeCollection = CType(node4.Attributes, Xml.XmlAttributeCollection)
+                                Dim TagAttributeCollectionTmp As Xml.XmlAttributeCollection = node4.Attributes
                                 Dim UniqIDAtt As Xml.XmlAttribute = CType(TagAttributeCollectionTmp.Item(0), Xml.XmlAttribute)
                                 Dim dummy2 As Boolean = UniqIDAtt.Name.Equals("ID")
                                 Dim titleAt As Xml.XmlAttribute = CType(TagAttributeCollectionTmp.Item(1), Xml.XmlAttribute)
