@@ -465,7 +465,7 @@ Partial Public Class MainForm
         Dim lock As Mutex = eqTag.OBLETRA.LocalCaptureFileMutexList(eqTag.TunerFriendlyID - 1)
         Dim lockTaken As Boolean = False
         Try
-            lockTaken = lock.WaitOne(6000, False)
+            lockTaken = lock.WaitOne(Constants.WAIT_FOR_LOCAL_CAPTURE_XML_TIME_OUT, False)
         Catch ex As AbandonedMutexException
             lockTaken = True
             LogException(ex)

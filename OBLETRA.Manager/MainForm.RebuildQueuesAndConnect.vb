@@ -38,7 +38,7 @@ Partial Public Class MainForm
             captureFileMutex = selectedEditQueueRowTag.OBLETRA.LocalCaptureFileMutexList(selectedEditQueueRowTag.TunerFriendlyID - 1)
             Try
                 ' Waits at most six seconds for the capture file of this tuner.
-                mutexOwned = captureFileMutex.WaitOne(6000, False)
+                mutexOwned = captureFileMutex.WaitOne(Constants.WAIT_FOR_LOCAL_CAPTURE_XML_TIME_OUT, False)
             Catch ex As AbandonedMutexException
                 mutexOwned = True
                 LogException(ex)
@@ -509,9 +509,9 @@ Partial Public Class MainForm
             sourceVideoFilePath = CConfig.TalmeNex.SourceVideoPath
             If sourceVideoFilePath = "" Then
                 sourceVideoFilePath = IO.Path.GetTempPath + "ElvaRia\247\"
-                Log("Registry key: 'ConversionFilePath' is empty, default to:".PadRight(45, CChar(" ")) + sourceVideoFilePath)
+                Log("Registry key: 'ConversionFilePath' is empty, default to:".PadRight(Constants.LOG_FILE_PADDING, CChar(" ")) + sourceVideoFilePath)
             Else
-                Log("Registry key: 'ConversionFilePath':".PadRight(45, CChar(" ")) + sourceVideoFilePath)
+                Log("Registry key: 'ConversionFilePath':".PadRight(Constants.LOG_FILE_PADDING, CChar(" ")) + sourceVideoFilePath)
             End If
             ' A trailing backslash is required because file names are appended to this path by
             ' plain concatenation.

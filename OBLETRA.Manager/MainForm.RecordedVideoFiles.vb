@@ -292,7 +292,7 @@ Partial Public Class MainForm
         Try
           ' WaitOne throws AbandonedMutexException when the previous owner ended without
           ' releasing. The exception is logged and reading continues.
-          ownsMutex = myMutex.WaitOne(6000, False)
+          ownsMutex = myMutex.WaitOne(Constants.WAIT_FOR_LOCAL_CAPTURE_XML_TIME_OUT, False)
         Catch exMutex As Exception
           LogException(exMutex)
           ownsMutex = TypeOf exMutex Is AbandonedMutexException

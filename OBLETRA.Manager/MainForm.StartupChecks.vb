@@ -61,7 +61,7 @@ Partial Public Class MainForm
             Else
                 version = GetDllOrAxFileVersion(Application.StartupPath & "\CaptureAndConvert.dll")
                 ' Padding to 45 characters lines the versions up in one log column.
-                Log("CaptureAndConvert.dll:".PadRight(45, " "c) & version)
+                Log("CaptureAndConvert.dll:".PadRight(Constants.LOG_FILE_PADDING, " "c) & version)
                 ' A negative result means the installed file is older than required; an equal or
                 ' newer version passes.
                 If CompareFileVersion(version, Convert_VERSION, ".") < 0 Then
@@ -75,7 +75,7 @@ Partial Public Class MainForm
                 missingFiles.Add("- [XPTable.dll]")
             Else
                 version = GetDllOrAxFileVersion(Application.StartupPath & "\XPTable.dll")
-                Log("XPTable.dll:".PadRight(45, " "c) & version)
+                Log("XPTable.dll:".PadRight(Constants.LOG_FILE_PADDING, " "c) & version)
                 If CompareFileVersion(version, XP_TBL_VERSION, ".") < 0 Then
                     wrongVersionFiles.Add("- [XPTable.dll] Current version is " & version & ". Expected version is 1.0.2.0 or high.")
                 End If
@@ -85,7 +85,7 @@ Partial Public Class MainForm
                 missingFiles.Add("- [ZalroNex.dll]")
             Else
                 version = GetDllOrAxFileVersion(Application.StartupPath & "\ZalroNex.dll")
-                Log("ZalroNex.dll:".PadRight(45, " "c) & version)
+                Log("ZalroNex.dll:".PadRight(Constants.LOG_FILE_PADDING, " "c) & version)
                 If CompareFileVersion(version, CV_PROXY_VERSION, ".") < 0 Then
                     wrongVersionFiles.Add("- [ZalroNex.dll] Current version is " & version & ". Expected version is 1.0.0.16 or high.")
                 End If
@@ -95,7 +95,7 @@ Partial Public Class MainForm
                 missingFiles.Add("- [ElvaRia.Components.DVRUtility.dll]")
             Else
                 version = GetDllOrAxFileVersion(Application.StartupPath & "\ElvaRia.Components.DVRUtility.dll")
-                Log("ElvaRia.Components.DVRUtility.dll:".PadRight(45, " "c) & version)
+                Log("ElvaRia.Components.DVRUtility.dll:".PadRight(Constants.LOG_FILE_PADDING, " "c) & version)
                 If CompareFileVersion(version, CV_247_TUILITY_VERSION, ".") < 0 Then
                     wrongVersionFiles.Add("- [ElvaRia.Components.DVRUtility.dll] Current version is " & version & ". Expected version is 1.2.1.6 or high.")
                 End If
@@ -105,7 +105,7 @@ Partial Public Class MainForm
                 missingFiles.Add("- [Lucene.Net.dll]")
             Else
                 version = GetDllOrAxFileVersion(Application.StartupPath & "\Lucene.Net.dll")
-                Log("Lucene.Net.dll:".PadRight(45, " "c) & version)
+                Log("Lucene.Net.dll:".PadRight(Constants.LOG_FILE_PADDING, " "c) & version)
                 If CompareFileVersion(version, CV_247_LUCENE_VERSION, ".") < 0 Then
                     wrongVersionFiles.Add("- [Lucene.Net.dll] Current version is " & version & ". Expected version is 1.3.3.1 or high.")
                 End If

@@ -166,7 +166,7 @@ Partial Public Class MainForm
 
             Try
                 ' Waits at most 6000 ms for the per-tuner lock that guards this XML file.
-                lockTaken = lock.WaitOne(6000, False)
+                lockTaken = lock.WaitOne(Constants.WAIT_FOR_LOCAL_CAPTURE_XML_TIME_OUT, False)
             Catch ex As AbandonedMutexException
                 lockTaken = True
                 LogException(ex)
@@ -225,7 +225,7 @@ Partial Public Class MainForm
             lock = equeueTag.OBLETRA.LocalCaptureFileMutexList(equeueTag.TunerFriendlyID - 1)
 
             Try
-                lockTaken = lock.WaitOne(6000, False)
+                lockTaken = lock.WaitOne(Constants.WAIT_FOR_LOCAL_CAPTURE_XML_TIME_OUT, False)
             Catch ex As AbandonedMutexException
                 lockTaken = True
                 LogException(ex)

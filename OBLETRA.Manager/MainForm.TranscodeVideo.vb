@@ -154,7 +154,7 @@ Partial Public Class MainForm
             End If
 
             ' Wait for Transcoding_Progress thread to start
-            retStatus = progressForAShowThreadStartedEvent.WaitOne(3000, False)
+            retStatus = progressForAShowThreadStartedEvent.WaitOne(Constants.WAIT_FOR_THREAD_START_TIME_OUT, False)
             Log("progressForAShowThreadStartedEvent received signal: " & retStatus)
 
             ' Transcode video
@@ -166,7 +166,7 @@ Partial Public Class MainForm
             transcodeForAShowThread.Start()
 
             ' Wait Transcoding thread to start
-            retStatus = convertThreadStartedEvent.WaitOne(3000, False)
+            retStatus = convertThreadStartedEvent.WaitOne(Constants.WAIT_FOR_THREAD_START_TIME_OUT, False)
             Log("convertThreadStartedEvent received signal: " & retStatus.ToString)
 
         Catch ex As Exception
