@@ -243,7 +243,7 @@ Partial Public Class ShowFinder
         ' existing chapter makes 3.
         Dim chapterCount As Integer = CInt(Ceiling(chapterDuration.TotalSeconds / range.TotalSeconds) - 1 + Controller.Media.Chapters.Count) ' total chapters needed.
 
-        If (chapterCount <= 50) Then
+        If (chapterCount <= Constants.MAXIMUM_AUTO_CHAPTER_NUMBERS) Then
             Dim InsertIndex = 0
             ' Insert positions shift by one when Media.StartTime is not zero; LoadChapterization
             ' uses the same offset.
@@ -274,7 +274,7 @@ Partial Public Class ShowFinder
                 Controller.Media.Chapters(chapterIndex - 1).Enabled = enabledPreviousChap
             End If
         Else
-            MessageBox.Show(String.Format("{0} does not support auto segment more than {1} chapters.", "ElvaRia 24-7 Show Finder", (50).ToString()), Me.Text, MessageBoxButtons.OK, MessageBoxIcon.Error)
+            MessageBox.Show(String.Format("{0} does not support auto segment more than {1} chapters.", "ElvaRia 24-7 Show Finder", Constants.MAXIMUM_AUTO_CHAPTER_NUMBERS.ToString()), Me.Text, MessageBoxButtons.OK, MessageBoxIcon.Error)
         End If
     End Sub
 

@@ -172,8 +172,8 @@ Partial Public Class ShowFinder
     '********************************************************
     Private Sub EventHandler(ByVal evCode As Integer, ByVal param1 As Integer, ByVal param2 As Integer)
         Try
-            If evCode = 1 Then
-                ' An evCode of 1 is EC_COMPLETE. MovieEnd touches controls, so it runs on the UI
+            If evCode = Constants.EC_COMPLETE Then
+                ' MovieEnd touches controls, so it runs on the UI
                 ' thread through BeginInvoke. It runs only when the position reads 0. Otherwise
                 ' pausing is enough to hold the position at the end.
                 If player.CurrentPositionIn100NanoSec = 0 Then 'EC_COMPLETE is returned from player while it's running
