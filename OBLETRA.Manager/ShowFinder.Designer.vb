@@ -156,7 +156,7 @@ Partial Class ShowFinder
         Me.txtBoxTimePoint.Anchor = CType((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Left), System.Windows.Forms.AnchorStyles)
         Me.txtBoxTimePoint.Location = New System.Drawing.Point(334, 613)
         Me.txtBoxTimePoint.Name = "txtBoxTimePoint"
-        Me.txtBoxTimePoint.Size = New System.Drawing.Size(171, RIGHT_BUTTON_LEFT)
+        Me.txtBoxTimePoint.Size = New System.Drawing.Size(171, 26)
         Me.txtBoxTimePoint.TabIndex = 11
         Me.txtBoxTimePoint.Visible = False
         '
@@ -178,7 +178,7 @@ Partial Class ShowFinder
         'pbLogo
         '
         Me.pbLogo.Image = My.Resources.Resources.elvaria_247_logo
-        Me.pbLogo.Location = New System.Drawing.Point(676, MINIMUM_BTN_DISTANCE)
+        Me.pbLogo.Location = New System.Drawing.Point(676, 12)
         Me.pbLogo.Name = "pbLogo"
         Me.pbLogo.Size = New System.Drawing.Size(215, 27)
         Me.pbLogo.SizeMode = System.Windows.Forms.PictureBoxSizeMode.AutoSize
@@ -200,7 +200,7 @@ Partial Class ShowFinder
         Me.pbGoToTime.Location = New System.Drawing.Point(508, 610)
         Me.pbGoToTime.Name = "pbGoToTime"
         Me.pbGoToTime.Size = New System.Drawing.Size(52, 32)
-        Me.pbGoToTime.TabIndex = MINIMUM_BTN_DISTANCE
+        Me.pbGoToTime.TabIndex = 12
         Me.pbGoToTime.Text = "Go to"
         Me.pbGoToTime.UseVisualStyleBackColor = False
         Me.pbGoToTime.Visible = False
@@ -330,7 +330,7 @@ Partial Class ShowFinder
         Me.VideoDetailsPage.Controls.Add(Me.plShowDetails)
         Me.VideoDetailsPage.Font = New System.Drawing.Font("Segoe UI", 14.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Pixel, CType(0, Byte))
         Me.VideoDetailsPage.ForeColor = System.Drawing.Color.FromArgb(CType(CType(72, Byte), Integer), CType(CType(72, Byte), Integer), CType(CType(72, Byte), Integer))
-        Me.VideoDetailsPage.Location = New System.Drawing.Point(4, WM_ACTIVATEAPP)
+        Me.VideoDetailsPage.Location = New System.Drawing.Point(4, 28)
         Me.VideoDetailsPage.Margin = New System.Windows.Forms.Padding(0)
         Me.VideoDetailsPage.Name = "VideoDetailsPage"
         Me.VideoDetailsPage.Size = New System.Drawing.Size(296, 468)
@@ -390,7 +390,7 @@ Partial Class ShowFinder
         Me.txtProductionYear.Location = New System.Drawing.Point(15, 87)
         Me.txtProductionYear.Margin = New System.Windows.Forms.Padding(3, 5, 3, 5)
         Me.txtProductionYear.Name = "txtProductionYear"
-        Me.txtProductionYear.Size = New System.Drawing.Size(266, RIGHT_BUTTON_LEFT)
+        Me.txtProductionYear.Size = New System.Drawing.Size(266, 26)
         Me.txtProductionYear.TabIndex = 4
         '
         'lblProductionYear
@@ -399,7 +399,7 @@ Partial Class ShowFinder
         Me.lblProductionYear.Location = New System.Drawing.Point(11, 68)
         Me.lblProductionYear.Name = "lblProductionYear"
         Me.lblProductionYear.Size = New System.Drawing.Size(118, 16)
-        Me.lblProductionYear.TabIndex = MINIMUM_BTN_DISTANCE
+        Me.lblProductionYear.TabIndex = 12
         Me.lblProductionYear.Text = "Production Year:"
         Me.lblProductionYear.TextAlign = System.Drawing.ContentAlignment.MiddleLeft
         '
@@ -434,7 +434,7 @@ Partial Class ShowFinder
         Me.txtSource.Location = New System.Drawing.Point(15, 196)
         Me.txtSource.Margin = New System.Windows.Forms.Padding(3, 5, 3, 5)
         Me.txtSource.Name = "txtSource"
-        Me.txtSource.Size = New System.Drawing.Size(266, RIGHT_BUTTON_LEFT)
+        Me.txtSource.Size = New System.Drawing.Size(266, 26)
         Me.txtSource.TabIndex = 6
         Me.ToolTipSource.SetToolTip(Me.txtSource, "Source field is readonly")
         '
@@ -458,7 +458,7 @@ Partial Class ShowFinder
         Me.lblSource.Location = New System.Drawing.Point(11, 177)
         Me.lblSource.Name = "lblSource"
         Me.lblSource.Size = New System.Drawing.Size(88, 16)
-        Me.lblSource.TabIndex = BAR_HEIGHT
+        Me.lblSource.TabIndex = 18
         Me.lblSource.Text = "Source:"
         Me.lblSource.TextAlign = System.Drawing.ContentAlignment.BottomLeft
         '
@@ -486,7 +486,7 @@ Partial Class ShowFinder
         '
         Me.ChaptersTabPage.Controls.Add(Me.pnlListEdit)
         Me.ChaptersTabPage.Controls.Add(Me.ChaptersListView1)
-        Me.ChaptersTabPage.Location = New System.Drawing.Point(4, WM_ACTIVATEAPP)
+        Me.ChaptersTabPage.Location = New System.Drawing.Point(4, 28)
         Me.ChaptersTabPage.Margin = New System.Windows.Forms.Padding(0)
         Me.ChaptersTabPage.Name = "ChaptersTabPage"
         Me.ChaptersTabPage.Size = New System.Drawing.Size(296, 468)
@@ -523,7 +523,7 @@ Partial Class ShowFinder
         Me.CV247Button1.ForeColor = System.Drawing.Color.FromArgb(CType(CType(72, Byte), Integer), CType(CType(72, Byte), Integer), CType(CType(72, Byte), Integer))
         Me.CV247Button1.Location = New System.Drawing.Point(178, 50)
         Me.CV247Button1.Name = "CV247Button1"
-        Me.CV247Button1.Size = New System.Drawing.Size(25, WM_ACTIVATEAPP)
+        Me.CV247Button1.Size = New System.Drawing.Size(25, 28)
         Me.CV247Button1.TabIndex = 102
         Me.CV247Button1.Text = "Merge Chapters"
         Me.CV247Button1.UseVisualStyleBackColor = False
@@ -544,7 +544,7 @@ Partial Class ShowFinder
         Me.btnMergeChapters.ForeColor = System.Drawing.Color.FromArgb(CType(CType(72, Byte), Integer), CType(CType(72, Byte), Integer), CType(CType(72, Byte), Integer))
         Me.btnMergeChapters.Location = New System.Drawing.Point(0, 50)
         Me.btnMergeChapters.Name = "btnMergeChapters"
-        Me.btnMergeChapters.Size = New System.Drawing.Size(144, WM_ACTIVATEAPP)
+        Me.btnMergeChapters.Size = New System.Drawing.Size(144, 28)
         Me.btnMergeChapters.TabIndex = 101
         Me.btnMergeChapters.Text = "Merge Chapters"
         Me.btnMergeChapters.UseVisualStyleBackColor = False
@@ -565,7 +565,7 @@ Partial Class ShowFinder
         Me.btnAutoSegment.ForeColor = System.Drawing.Color.FromArgb(CType(CType(72, Byte), Integer), CType(CType(72, Byte), Integer), CType(CType(72, Byte), Integer))
         Me.btnAutoSegment.Location = New System.Drawing.Point(0, 8)
         Me.btnAutoSegment.Name = "btnAutoSegment"
-        Me.btnAutoSegment.Size = New System.Drawing.Size(144, WM_ACTIVATEAPP)
+        Me.btnAutoSegment.Size = New System.Drawing.Size(144, 28)
         Me.btnAutoSegment.TabIndex = 99
         Me.btnAutoSegment.Text = "Auto Segment Into:"
         Me.btnAutoSegment.UseVisualStyleBackColor = False
@@ -575,7 +575,7 @@ Partial Class ShowFinder
         Me.autoInsertSecondsLabel.FlatStyle = System.Windows.Forms.FlatStyle.Flat
         Me.autoInsertSecondsLabel.Location = New System.Drawing.Point(240, 8)
         Me.autoInsertSecondsLabel.Name = "autoInsertSecondsLabel"
-        Me.autoInsertSecondsLabel.Size = New System.Drawing.Size(25, RIGHT_BUTTON_LEFT)
+        Me.autoInsertSecondsLabel.Size = New System.Drawing.Size(25, 26)
         Me.autoInsertSecondsLabel.TabIndex = 99
         Me.autoInsertSecondsLabel.Text = "ss"
         Me.autoInsertSecondsLabel.TextAlign = System.Drawing.ContentAlignment.MiddleLeft
@@ -590,7 +590,7 @@ Partial Class ShowFinder
         Me.autoInsertMinutesTextBox.Margin = New System.Windows.Forms.Padding(3, 5, 3, 5)
         Me.autoInsertMinutesTextBox.MaxLength = 2
         Me.autoInsertMinutesTextBox.Name = "autoInsertMinutesTextBox"
-        Me.autoInsertMinutesTextBox.Size = New System.Drawing.Size(24, RIGHT_BUTTON_LEFT)
+        Me.autoInsertMinutesTextBox.Size = New System.Drawing.Size(24, 26)
         Me.autoInsertMinutesTextBox.TabIndex = 100
         '
         'autoInsertMinutesLabel
@@ -598,7 +598,7 @@ Partial Class ShowFinder
         Me.autoInsertMinutesLabel.FlatStyle = System.Windows.Forms.FlatStyle.Flat
         Me.autoInsertMinutesLabel.Location = New System.Drawing.Point(174, 8)
         Me.autoInsertMinutesLabel.Name = "autoInsertMinutesLabel"
-        Me.autoInsertMinutesLabel.Size = New System.Drawing.Size(42, RIGHT_BUTTON_LEFT)
+        Me.autoInsertMinutesLabel.Size = New System.Drawing.Size(42, 26)
         Me.autoInsertMinutesLabel.TabIndex = 98
         Me.autoInsertMinutesLabel.Text = "mm"
         Me.autoInsertMinutesLabel.TextAlign = System.Drawing.ContentAlignment.MiddleLeft
@@ -613,7 +613,7 @@ Partial Class ShowFinder
         Me.autoInsertSecondsTextBox.Margin = New System.Windows.Forms.Padding(3, 5, 3, 5)
         Me.autoInsertSecondsTextBox.MaxLength = 2
         Me.autoInsertSecondsTextBox.Name = "autoInsertSecondsTextBox"
-        Me.autoInsertSecondsTextBox.Size = New System.Drawing.Size(24, RIGHT_BUTTON_LEFT)
+        Me.autoInsertSecondsTextBox.Size = New System.Drawing.Size(24, 26)
         Me.autoInsertSecondsTextBox.TabIndex = 101
         '
         'ChaptersListView1
@@ -780,7 +780,7 @@ Partial Class ShowFinder
         Me.showBarEndTimeLabel.BackColor = System.Drawing.Color.Transparent
         Me.showBarEndTimeLabel.FlatStyle = System.Windows.Forms.FlatStyle.Flat
         Me.showBarEndTimeLabel.Font = New System.Drawing.Font("Segoe UI", 12.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Pixel, CType(0, Byte))
-        Me.showBarEndTimeLabel.Location = New System.Drawing.Point(showBar_TOP, 443)
+        Me.showBarEndTimeLabel.Location = New System.Drawing.Point(467, 443)
         Me.showBarEndTimeLabel.Name = "showBarEndTimeLabel"
         Me.showBarEndTimeLabel.Size = New System.Drawing.Size(0, 15)
         Me.showBarEndTimeLabel.TabIndex = 110
@@ -853,7 +853,7 @@ Partial Class ShowFinder
         Me.lblOrangeBarEndTimeLabel.BackColor = System.Drawing.Color.Transparent
         Me.lblOrangeBarEndTimeLabel.Font = New System.Drawing.Font("Segoe UI", 12.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Pixel, CType(0, Byte))
         Me.lblOrangeBarEndTimeLabel.ForeColor = System.Drawing.Color.FromArgb(CType(CType(151, Byte), Integer), CType(CType(151, Byte), Integer), CType(CType(151, Byte), Integer))
-        Me.lblOrangeBarEndTimeLabel.Location = New System.Drawing.Point(showBar_TOP, 343)
+        Me.lblOrangeBarEndTimeLabel.Location = New System.Drawing.Point(467, 343)
         Me.lblOrangeBarEndTimeLabel.Name = "lblOrangeBarEndTimeLabel"
         Me.lblOrangeBarEndTimeLabel.Size = New System.Drawing.Size(0, 15)
         Me.lblOrangeBarEndTimeLabel.TabIndex = 106
