@@ -271,7 +271,7 @@ Partial Class VideoEditFormForDirectShow
         'LabelVideoCurFrameValue
         '
         Me.LabelVideoCurFrameValue.BackColor = System.Drawing.SystemColors.Control
-        Me.LabelVideoCurFrameValue.Location = New System.Drawing.Point(104, NAVIGATE_PIC_HEIGHT)
+        Me.LabelVideoCurFrameValue.Location = New System.Drawing.Point(104, 32)
         Me.LabelVideoCurFrameValue.Name = "LabelVideoCurFrameValue"
         Me.LabelVideoCurFrameValue.Size = New System.Drawing.Size(88, 16)
         Me.LabelVideoCurFrameValue.TabIndex = 12
@@ -287,7 +287,7 @@ Partial Class VideoEditFormForDirectShow
         'LabelVideoCurFrame
         '
         Me.LabelVideoCurFrame.BackColor = System.Drawing.SystemColors.Control
-        Me.LabelVideoCurFrame.Location = New System.Drawing.Point(8, NAVIGATE_PIC_HEIGHT)
+        Me.LabelVideoCurFrame.Location = New System.Drawing.Point(8, 32)
         Me.LabelVideoCurFrame.Name = "LabelVideoCurFrame"
         Me.LabelVideoCurFrame.Size = New System.Drawing.Size(88, 16)
         Me.LabelVideoCurFrame.TabIndex = 9
@@ -427,7 +427,7 @@ Partial Class VideoEditFormForDirectShow
         Me.totalSecondLabel.Location = New System.Drawing.Point(136, 449)
         Me.totalSecondLabel.Name = "totalSecondLabel"
         Me.totalSecondLabel.Size = New System.Drawing.Size(24, 16)
-        Me.totalSecondLabel.TabIndex = NAVIGATE_PIC_HEIGHT
+        Me.totalSecondLabel.TabIndex = 32
         Me.totalSecondLabel.Text = "00"
         '
         'totalMinuteLabel
@@ -913,7 +913,7 @@ Partial Class VideoEditFormForDirectShow
         Me.txtChannel.Location = New System.Drawing.Point(96, 180)
         Me.txtChannel.Name = "txtChannel"
         Me.txtChannel.Size = New System.Drawing.Size(150, 20)
-        Me.txtChannel.TabIndex = NAVIGATE_PIC_HEIGHT
+        Me.txtChannel.TabIndex = 32
         '
         'lblChannel
         '
