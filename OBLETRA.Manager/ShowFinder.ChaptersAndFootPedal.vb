@@ -397,12 +397,12 @@ Partial Public Class ShowFinder
                 UpdateCVPlayerCurrentPosition(data.EndTime.Ticks, VideoEditButtons.OrangeBarRightButton)
                 ' The button is placed by the position's fraction of VideoDuration. At half the
                 ' duration it sits at 26 + 504 * 0.5 = 278.
-                btnRightPosition.Left = 26 + 504 * player.CurrentPositionIn100NanoSec / VideoDuration
+                btnRightPosition.Left = RIGHT_BUTTON_LEFT + BAR_WIDTH2 * player.CurrentPositionIn100NanoSec / VideoDuration
                 UpdateRightDisplayControl()
                 SetEndPoint(True)
 
                 UpdateCVPlayerCurrentPosition(data.StartTime.Ticks, VideoEditButtons.OrangeBarLeftButton)
-                btnLeftPosition.Left = 14 + 504 * player.CurrentPositionIn100NanoSec / VideoDuration
+                btnLeftPosition.Left = LEFT_BUTTON_LEFT + BAR_WIDTH2 * player.CurrentPositionIn100NanoSec / VideoDuration
                 UpdateLeftDisplayControl()
                 SetStartPoint()
                 btnLeftPosition.Focus()
@@ -566,7 +566,7 @@ Partial Public Class ShowFinder
             ' The string is converted implicitly to Long. Text that is not a number throws here,
             ' outside the Try below.
             UpdateCVPlayerCurrentPosition(newPositionString, VideoEditButtons.OrangeBarRightButton)
-            btnRightPosition.Left = 26 + 504 * player.CurrentPositionIn100NanoSec / VideoDuration
+            btnRightPosition.Left = RIGHT_BUTTON_LEFT + BAR_WIDTH2 * player.CurrentPositionIn100NanoSec / VideoDuration
             Try
                 cntAction = CurrentAction.None
                 ButtonClicked = ButtonClickStatus.NoneButtonClicked

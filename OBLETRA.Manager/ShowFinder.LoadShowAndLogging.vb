@@ -137,7 +137,7 @@ Partial Public Class ShowFinder
                         UpdateCVPlayerCurrentPosition(VideoDuration, VideoEditButtons.OrangeBarRightButton, False)
                         ' Maps the player position onto the bar: Left = position / duration *
                         ' 504 + 26. Halfway through a recording this gives 252 + 26 = 278.
-                        btnRightPosition.Left = (CDbl(player.CurrentPositionIn100NanoSec) / CDbl(VideoDuration)) * 504 + 26
+                        btnRightPosition.Left = (CDbl(player.CurrentPositionIn100NanoSec) / CDbl(VideoDuration)) * BAR_WIDTH2 + RIGHT_BUTTON_LEFT
 
                         UpdateRightDisplayControl()
                         SetEndPointByCurrentPosition(True)
@@ -149,7 +149,7 @@ Partial Public Class ShowFinder
                             If i <> m_TCQTag.DesiredChapterList.Count - 1 Then
                                 If m_TCQTag.SplicePointList.Count > i Then
                                     UpdateCVPlayerCurrentPosition(m_TCQTag.SplicePointList(i), VideoEditButtons.OrangeBarRightButton, False)
-                                    btnRightPosition.Left = (CDbl(player.CurrentPositionIn100NanoSec) / CDbl(VideoDuration)) * 504 + 26
+                                    btnRightPosition.Left = (CDbl(player.CurrentPositionIn100NanoSec) / CDbl(VideoDuration)) * BAR_WIDTH2 + RIGHT_BUTTON_LEFT
 
                                     UpdateRightDisplayControl()
                                     SetEndPointByCurrentPosition(True)
@@ -165,7 +165,7 @@ Partial Public Class ShowFinder
                             Exit For
                         ElseIf m_TCQTag.SplicePointList.Count > i And m_TCQTag.SplicePointList.Count <> 1 Then
                             UpdateCVPlayerCurrentPosition(m_TCQTag.SplicePointList(i), VideoEditButtons.OrangeBarRightButton, False)
-                            btnRightPosition.Left = (CDbl(player.CurrentPositionIn100NanoSec) / CDbl(VideoDuration)) * 504 + 26
+                            btnRightPosition.Left = (CDbl(player.CurrentPositionIn100NanoSec) / CDbl(VideoDuration)) * BAR_WIDTH2 + RIGHT_BUTTON_LEFT
 
                             UpdateRightDisplayControl()
                             SetEndPointByCurrentPosition(True)
@@ -188,7 +188,7 @@ Partial Public Class ShowFinder
                             editButton = VideoEditButtons.OrangeBarLeftButton
                             UpdateCVPlayerCurrentPosition(0, VideoEditButtons.OrangeBarLeftButton, False)
                             orangeBarStartPos = player.CurrentPositionIn100NanoSec
-                            btnLeftPosition.Left = 14
+                            btnLeftPosition.Left = LEFT_BUTTON_LEFT
 
                             SetStartPointByCurrentPosition()
                             UpdateLeftDisplayControl()
@@ -197,7 +197,7 @@ Partial Public Class ShowFinder
                                 UpdateCVPlayerCurrentPosition(m_TCQTag.SplicePointList(j - 1), VideoEditButtons.OrangeBarLeftButton, False)
                                 ' The left button uses 14 + 504 * position / duration. At a
                                 ' quarter of the duration this is 14 + 126 = 140.
-                                btnLeftPosition.Left = 14 + (504 * player.CurrentPositionIn100NanoSec) / VideoDuration
+                                btnLeftPosition.Left = LEFT_BUTTON_LEFT + (BAR_WIDTH2 * player.CurrentPositionIn100NanoSec) / VideoDuration
                                 orangeBarStartPos = player.CurrentPositionIn100NanoSec
 
                                 SetStartPointByCurrentPosition()
@@ -215,7 +215,7 @@ Partial Public Class ShowFinder
                     ElseIf j <> 0 And m_TCQTag.SplicePointList.Count <> 1 Then
                         UpdateCVPlayerCurrentPosition(m_TCQTag.SplicePointList(j - 1), VideoEditButtons.OrangeBarLeftButton, False)
                         orangeBarStartPos = player.CurrentPositionIn100NanoSec
-                        btnLeftPosition.Left = 14 + (504 * player.CurrentPositionIn100NanoSec) / VideoDuration
+                        btnLeftPosition.Left = LEFT_BUTTON_LEFT + (BAR_WIDTH2 * player.CurrentPositionIn100NanoSec) / VideoDuration
 
                         SetStartPointByCurrentPosition()
                         UpdateLeftDisplayControl()

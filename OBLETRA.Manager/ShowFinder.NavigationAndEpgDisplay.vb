@@ -136,7 +136,7 @@ Partial Public Class ShowFinder
 
             Log("Movie End: " & player.State.ToString & " - " & player.CurrentPosition & ", duration: " & GetVideoDurationInSeconds() & ", durationInRef: " & VideoDuration)
             'WT-2134
-            btnRightPosition.Left = CInt(26 + (504 * player.CurrentPositionIn100NanoSec) / VideoDuration)
+            btnRightPosition.Left = CInt(RIGHT_BUTTON_LEFT + (BAR_WIDTH2 * player.CurrentPositionIn100NanoSec) / VideoDuration)
 
             UpdateRightDisplayControl()
             SetEndPoint(True)
@@ -222,7 +222,7 @@ Partial Public Class ShowFinder
             ' 3,000,000,000 ticks (300 s) in a 600 s video gives 14 + 252 = 266. VideoDuration
             ' must be non-zero: otherwise CInt receives an infinite value, and the exception is
             ' logged by the Catch below.
-            btnLeftPosition.Left = CInt(14 + (504 * player.CurrentPositionIn100NanoSec) / VideoDuration)
+            btnLeftPosition.Left = CInt(LEFT_BUTTON_LEFT + (BAR_WIDTH2 * player.CurrentPositionIn100NanoSec) / VideoDuration)
             UpdateLeftDisplayControl()
 
             ' Points are committed only while paused. While playing, the timer tracks the position
@@ -270,7 +270,7 @@ Partial Public Class ShowFinder
             End If
 
             UpdateCVPlayerCurrentPosition(posRight, VideoEditButtons.OrangeBarRightButton, False)
-            btnRightPosition.Left = CInt(26 + (504 * player.CurrentPositionIn100NanoSec) / VideoDuration)
+            btnRightPosition.Left = CInt(RIGHT_BUTTON_LEFT + (BAR_WIDTH2 * player.CurrentPositionIn100NanoSec) / VideoDuration)
             UpdateRightDisplayControl()
 
             If player.State <> PlayerState.Playing Then
@@ -323,9 +323,9 @@ Partial Public Class ShowFinder
                     ' (pos - start) / (end - start) - width / 2. For example, midway through the
                     ' range with a 20-pixel button, this gives 20 + 258 - 10 = 268. When start
                     ' equals end, the division is skipped and the button sits at the left end.
-                    leftPos = CInt(20 + (516 * (player.CurrentPositionIn100NanoSec - orangeBarStartPos)) / (orangeBarEndPos - orangeBarStartPos) - showBarBtn.Width / 2)
+                    leftPos = CInt(showBar_LEFT + (SHOW_BAR_WIDTH * (player.CurrentPositionIn100NanoSec - orangeBarStartPos)) / (orangeBarEndPos - orangeBarStartPos) - showBarBtn.Width / 2)
                 Else
-                    leftPos = CInt(20 - showBarBtn.Width / 2)
+                    leftPos = CInt(showBar_LEFT - showBarBtn.Width / 2)
                 End If
 
                 UpdateShowBarButtonLeftPosition(leftPos)
@@ -460,13 +460,13 @@ Partial Public Class ShowFinder
         ' recording does not shift them.
         UpdateCVPlayerCurrentPosition((endTime.ToUniversalTime.Ticks - orgStartTime.ToUniversalTime.Ticks), VideoEditButtons.OrangeBarRightButton, False)
 
-        btnRightPosition.Left = CInt(26 + (504 * player.CurrentPositionIn100NanoSec) / VideoDuration)
+        btnRightPosition.Left = CInt(RIGHT_BUTTON_LEFT + (BAR_WIDTH2 * player.CurrentPositionIn100NanoSec) / VideoDuration)
 
         UpdateRightDisplayControl()
         SetEndPoint(True)
 
         UpdateCVPlayerCurrentPosition((startTime.ToUniversalTime.Ticks - orgStartTime.ToUniversalTime.Ticks), VideoEditButtons.OrangeBarLeftButton, False)
-        btnLeftPosition.Left = CInt(14 + (504 * player.CurrentPositionIn100NanoSec) / VideoDuration)
+        btnLeftPosition.Left = CInt(LEFT_BUTTON_LEFT + (BAR_WIDTH2 * player.CurrentPositionIn100NanoSec) / VideoDuration)
         UpdateLeftDisplayControl()
         SetStartPoint()
         ' The left button takes focus after both points are set, so further steps act on the
@@ -632,36 +632,36 @@ Partial Public Class ShowFinder
 
             Dim positionMiddle As Integer = Me.GetOrangeBarLeftBtnMiddlePosition
             ' The time label is kept between x = 14 and x = 468.
-            If positionMiddle > 468 Then
-                lblOrangeBarStartTime.Left = 468
-            ElseIf positionMiddle < 14 Then
-                lblOrangeBarStartTime.Left = 14
+            If positionMiddle > orangeBarTimeLabel_RIGHT Then
+                lblOrangeBarStartTime.Left = orangeBarTimeLabel_RIGHT
+            ElseIf positionMiddle < orangeBarTimeLabel_LEFT Then
+                lblOrangeBarStartTime.Left = orangeBarTimeLabel_LEFT
             Else
                 lblOrangeBarStartTime.Left = btnLeftPosition.Left
             End If
 
             ' The label is greyed at the very start or the very end of the video.
             lblOrangeBarStartTime.ForeColor = If(player.CurrentPositionIn100NanoSec = 0 OrElse player.CurrentPositionIn100NanoSec >= VideoDuration, Color.FromArgb(151, 151, 151), Color.FromArgb(72, 72, 72))
-            If lblLeftCon3.Left < 20 Then
-                lblLeftCon3.Left = 20
-            ElseIf lblLeftCon3.Left > 536 Then
-                lblLeftCon3.Left = 536
+            If lblLeftCon3.Left < ORANGEBARPICTUREBOX_LEFT Then
+                lblLeftCon3.Left = ORANGEBARPICTUREBOX_LEFT
+            ElseIf lblLeftCon3.Left > ORANGEBARPICTUREBOX_RIGHT Then
+                lblLeftCon3.Left = ORANGEBARPICTUREBOX_RIGHT
             Else
                 lblLeftCon3.Left = Me.GetOrangeBarLeftBtnMiddlePosition
             End If
             lblLeftCon1.Width = lblLeftCon3.Left - lblLeftCon2.Left
 
-            If positionMiddle < 20 Then
-                positionMiddle = 20
-            ElseIf positionMiddle > 518 + btnLeftPosition.Width / 2 Then
-                positionMiddle = CInt(518 + btnLeftPosition.Width / 2)
+            If positionMiddle < ORANGEBARPICTUREBOX_LEFT Then
+                positionMiddle = ORANGEBARPICTUREBOX_LEFT
+            ElseIf positionMiddle > LEFT_BUTTON_RIGHT + btnLeftPosition.Width / 2 Then
+                positionMiddle = CInt(LEFT_BUTTON_RIGHT + btnLeftPosition.Width / 2)
             End If
 
             Dim orangeBarWidth As Integer = btnRightPosition.Left - btnLeftPosition.Left
 
-            ' The orange bar is kept between MINIMUM_BTN_DISTANCE (12) and 516 pixels wide.
-            If orangeBarWidth > 516 Then
-                orangeBarWidth = 516
+            ' The orange bar is kept between MINIMUM_BTN_DISTANCE (12) and MAXIMUM_BTN_DISTANCE (516) pixels wide.
+            If orangeBarWidth > MAXIMUM_BTN_DISTANCE Then
+                orangeBarWidth = MAXIMUM_BTN_DISTANCE
             ElseIf orangeBarWidth < MINIMUM_BTN_DISTANCE Then
                 orangeBarWidth = MINIMUM_BTN_DISTANCE
             End If
@@ -687,20 +687,20 @@ Partial Public Class ShowFinder
             showBarCurrentTimeLabel.Text = ""
 
             Dim positionMiddle As Integer = Me.GetOrangeBarRightBtnMiddlePosition
-            If positionMiddle > 468 Then
-                lblOrangeBarEndTimeLabel.Left = 468
-            ElseIf positionMiddle < 14 Then
-                lblOrangeBarEndTimeLabel.Left = 14
+            If positionMiddle > orangeBarTimeLabel_RIGHT Then
+                lblOrangeBarEndTimeLabel.Left = orangeBarTimeLabel_RIGHT
+            ElseIf positionMiddle < orangeBarTimeLabel_LEFT Then
+                lblOrangeBarEndTimeLabel.Left = orangeBarTimeLabel_LEFT
             Else
                 lblOrangeBarEndTimeLabel.Left = btnRightPosition.Left
             End If
 
             lblOrangeBarEndTimeLabel.ForeColor = If(player.CurrentPositionIn100NanoSec >= VideoDuration OrElse player.CurrentPositionIn100NanoSec <= 0, Color.FromArgb(151, 151, 151), Color.FromArgb(72, 72, 72))
 
-            If lblRightCon3.Left > 536 Then
-                lblRightCon3.Left = 536
-            ElseIf lblRightCon3.Left < 20 Then
-                lblRightCon3.Left = 20
+            If lblRightCon3.Left > ORANGEBARPICTUREBOX_RIGHT Then
+                lblRightCon3.Left = ORANGEBARPICTUREBOX_RIGHT
+            ElseIf lblRightCon3.Left < ORANGEBARPICTUREBOX_LEFT Then
+                lblRightCon3.Left = ORANGEBARPICTUREBOX_LEFT
             Else
                 lblRightCon3.Left = Me.GetOrangeBarRightBtnMiddlePosition
             End If
@@ -710,8 +710,8 @@ Partial Public Class ShowFinder
 
             Dim orangeBarWidth As Integer = btnRightPosition.Left - btnLeftPosition.Left
 
-            If orangeBarWidth > 516 Then
-                orangeBarWidth = 516
+            If orangeBarWidth > MAXIMUM_BTN_DISTANCE Then
+                orangeBarWidth = MAXIMUM_BTN_DISTANCE
             ElseIf orangeBarWidth < MINIMUM_BTN_DISTANCE Then
                 orangeBarWidth = MINIMUM_BTN_DISTANCE
             End If
@@ -737,10 +737,10 @@ Partial Public Class ShowFinder
             showBarCurrentTimeLabel.Text = ToDaylightTime(lpCurrentTime).ToString("hh:mm:ss tt")
 
             ' The current-time label is kept between x = 14 and x = 468.
-            If GetShowBarBtnMiddlePosition() > 468 Then
-                showBarCurrentTimeLabel.Left = 468
-            ElseIf GetShowBarBtnMiddlePosition() < 14 Then
-                showBarCurrentTimeLabel.Left = 14
+            If GetShowBarBtnMiddlePosition() > showBarCurrentTimeLabel_RIGHT Then
+                showBarCurrentTimeLabel.Left = showBarCurrentTimeLabel_RIGHT
+            ElseIf GetShowBarBtnMiddlePosition() < showBarCurrentTimeLabel_LEFT Then
+                showBarCurrentTimeLabel.Left = showBarCurrentTimeLabel_LEFT
             Else
                 showBarCurrentTimeLabel.Left = showBarBtn.Left
             End If

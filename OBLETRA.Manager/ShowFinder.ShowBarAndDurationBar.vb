@@ -143,7 +143,7 @@ Partial Public Class ShowFinder
 
             Dim xPosInClientArea As Integer = pnlBackground.PointToClient(MousePosition).X
             Dim yPosInClientArea As Integer = Cursor.Position.Y - Top
-            If (xPosInClientArea >= 20 And xPosInClientArea <= 536) And (yPosInClientArea >= showBar_TOP And yPosInClientArea >= showBar_BOTTOM) Then
+            If (xPosInClientArea >= showBar_LEFT And xPosInClientArea <= showBar_RIGHT) And (yPosInClientArea >= showBar_TOP And yPosInClientArea >= showBar_BOTTOM) Then
                 InsertSelectedChapter(xPosInClientArea)
             End If
 
@@ -184,7 +184,7 @@ Partial Public Class ShowFinder
             ' A drag box lying wholly left of 20, right of 536, above the bar or below it
             ' selects nothing. The bar's form-space band is converted into pbDuration
             ' coordinates by subtracting pbDuration.Top.
-            If ((ziX1 < 20 AndAlso ziX2 < 20) Or (ziX1 > 536 AndAlso ziX2 > 536)) Then
+            If ((ziX1 < showBar_LEFT AndAlso ziX2 < showBar_LEFT) Or (ziX1 > showBar_RIGHT AndAlso ziX2 > showBar_RIGHT)) Then
                 Invalidate()
                 Return
             ElseIf ((ziY1 < showBar_TOP - pbDuration.Top And ziY2 < showBar_TOP - pbDuration.Top) _
@@ -238,7 +238,7 @@ Partial Public Class ShowFinder
 
             Dim xPosInClientArea As Integer = pnlBackground.PointToClient(MousePosition).X
             Dim yPosInClientArea As Integer = pnlBackground.PointToClient(MousePosition).Y
-            If (xPosInClientArea >= 20 And xPosInClientArea <= 536) And (yPosInClientArea >= showBar_TOP And yPosInClientArea <= showBar_BOTTOM) Then
+            If (xPosInClientArea >= showBar_LEFT And xPosInClientArea <= showBar_RIGHT) And (yPosInClientArea >= showBar_TOP And yPosInClientArea <= showBar_BOTTOM) Then
                 ShowToolTipGreenbar(sender, showBar_TOP)
             End If
         Catch ex As Exception
@@ -450,10 +450,10 @@ Partial Public Class ShowFinder
             Me.ResetSelectedSplicePointLabels()
             selectedSplicePointAutoAdded = False
         End If
-        If newPos < 14 Then
-            newPos = 14
-        ElseIf newPos > 530 Then
-            newPos = 530
+        If newPos < showBarBtn_LEFT Then
+            newPos = showBarBtn_LEFT
+        ElseIf newPos > showBarBtn_RIGHT Then
+            newPos = showBarBtn_RIGHT
         End If
         showBarBtn.Left = newPos
         Update()
@@ -543,14 +543,14 @@ Partial Public Class ShowFinder
                 ' Maps position to pixels over a 504 px track. Halfway through gives 26 + 252
                 ' = 278 for the right button and 14 + 252 = 266 for the left. The right button
                 ' spans 26..530, so 530 means the end of the video.
-                btnRightPosition.Left = CInt(26 + 504 * player.CurrentPositionIn100NanoSec / VideoDuration)
+                btnRightPosition.Left = CInt(RIGHT_BUTTON_LEFT + BAR_WIDTH2 * player.CurrentPositionIn100NanoSec / VideoDuration)
                 Me.UpdateRightDisplayControl()
                 SetEndPoint(True)
 
                 ' The start is set after the end, which leaves the player on the show start
                 ' when the left button takes focus.
                 Me.UpdateCVPlayerCurrentPosition((dateTimeStart.ToUniversalTime.Ticks - orgStartTime.ToUniversalTime.Ticks), VideoEditButtons.OrangeBarLeftButton, False)
-                btnLeftPosition.Left = CInt(14 + 504 * player.CurrentPositionIn100NanoSec / VideoDuration)
+                btnLeftPosition.Left = CInt(LEFT_BUTTON_LEFT + BAR_WIDTH2 * player.CurrentPositionIn100NanoSec / VideoDuration)
                 Me.UpdateLeftDisplayControl()
                 SetStartPoint()
 
@@ -693,7 +693,7 @@ Partial Public Class ShowFinder
 
             Next
 
-            If btnRightPosition.Left = 530 Then
+            If btnRightPosition.Left = RIGHT_BUTTON_RIGHT Then
                 ' #7838 if the position of the last splicer is at the end, then it will NOT plus 2 seconds when the video is processed
                 arrSplicePointRefTimes.Add(VideoDuration)
                 ' The appended end point is marked as not a desired chapter, so it bounds the

@@ -228,8 +228,8 @@ Partial Public Class ShowFinder
             lb.Size = New Size(1, BAR_HEIGHT)
             lb.BackColor = clrBreakPoint
             lb.FlatStyle = Windows.Forms.FlatStyle.System
-            ' Top 467 matches showBar_TOP; AutoCorrectSplitPoints counts only labels at this Top.
-            lb.Location = New Point(newSplicePointLabelLeft, 467)
+            ' AutoCorrectSplitPoints counts only labels at this Top.
+            lb.Location = New Point(newSplicePointLabelLeft, showBar_TOP)
             pnlBackground.Controls.Add(lb)
             lb.Show()
             ' Drawn over the blue segments so the marker stays visible.
@@ -389,10 +389,10 @@ Partial Public Class ShowFinder
                 temp.Add(Me.orangeBarStartPos)
             End If
             For Each item As Label In Me.splicePointLabels
-                If item.Top = 467 Then
+                If item.Top = showBar_TOP Then
                     ' Inverse of the pixel mapping. Example: start 0, end 1,000,000,000, Left 278
                     ' gives 1,000,000,000 * 258 / 516 = 500,000,000 ticks.
-                    temp.Add(Me.orangeBarStartPos + CLng(((Me.orangeBarEndPos - Me.orangeBarStartPos) * (item.Left - 20)) / 516))
+                    temp.Add(Me.orangeBarStartPos + CLng(((Me.orangeBarEndPos - Me.orangeBarStartPos) * (item.Left - showBar_LEFT)) / SHOW_BAR_WIDTH))
                 End If
             Next
             If Me.orangeBarEndPos <> Me.VideoDuration Then
@@ -615,10 +615,10 @@ Partial Public Class ShowFinder
                     If i = arrSpLength - 1 Then
                         If item.Left <= location Then
                             Dim pbSection As PictureBox = New PictureBox()
-                            pbSection.Location = New Point(item.Left + 1, 467)
+                            pbSection.Location = New Point(item.Left + 1, showBar_TOP)
                             ' Last segment runs from one pixel right of the last label to the
                             ' right edge.
-                            pbSection.Size = New Size(chapter_selection_RIGHT - pbSection.Left, 18)
+                            pbSection.Size = New Size(chapter_selection_RIGHT - pbSection.Left, BAR_HEIGHT)
                             pbSection.BackgroundImage = My.Resources.bluebar_centre
                             Me.selectedChapters.Add(pbSection)
                             CalbeVex.Instance().AddControl(pnlBackground, pbSection)

@@ -138,8 +138,8 @@ Partial Public Class ShowFinder
                     ' Order matters: touching the right button is checked before the fixed right
                     ' limit, so the left button never overlaps it. Otherwise the button is centred
                     ' on the pointer.
-                    If newBarLeftPosition < 20 Then
-                        btnLeftPosition.Left = 14
+                    If newBarLeftPosition < ORANGEBARPICTUREBOX_LEFT Then
+                        btnLeftPosition.Left = LEFT_BUTTON_LEFT
                     ElseIf newBarLeftPosition > btnRightPosition.Left - (btnLeftPosition.Width / 2) Then
 
                         btnLeftPosition.Left = btnRightPosition.Left - btnLeftPosition.Width
@@ -155,15 +155,15 @@ Partial Public Class ShowFinder
                     ' Pixel to ticks over a 504 px track starting at x = 20. For example, x = 272
                     ' gives barPos 252, which is half of VideoDuration. Pinned at the far left
                     ' means 0, and touching the right button means the end marker.
-                    If btnLeftPosition.Left = 14 Then
+                    If btnLeftPosition.Left = LEFT_BUTTON_LEFT Then
                         UpdateCVPlayerCurrentPosition(0, VideoEditButtons.OrangeBarLeftButton, False)
                     ElseIf btnLeftPosition.Left + btnLeftPosition.Width >= btnRightPosition.Left Then
                         UpdateCVPlayerCurrentPosition(Me.orangeBarEndPos, VideoEditButtons.OrangeBarLeftButton, False)
                     Else
-                        Dim barPos As Integer = newBarLeftPosition - 20
+                        Dim barPos As Integer = newBarLeftPosition - ORANGEBARPICTUREBOX_LEFT
                         If barPos < 0 Then barPos = 0
 
-                        UpdateCVPlayerCurrentPosition(Me.VideoDuration * barPos / 504, VideoEditButtons.OrangeBarLeftButton, False)
+                        UpdateCVPlayerCurrentPosition(Me.VideoDuration * barPos / BAR_WIDTH2, VideoEditButtons.OrangeBarLeftButton, False)
 
                     End If
                     UpdateLeftDisplayControl()
@@ -173,8 +173,8 @@ Partial Public Class ShowFinder
                     newBarRightPosition = Me.pnlBackground.PointToClient(MousePosition).X
 
 
-                    If newBarRightPosition > 536 Then
-                        newBarRightPosition = 536
+                    If newBarRightPosition > ORANGEBARPICTUREBOX_RIGHT Then
+                        newBarRightPosition = ORANGEBARPICTUREBOX_RIGHT
                     End If
 
                     If Me._btnRightPositionLastXPosition > 0 Then
@@ -186,8 +186,8 @@ Partial Public Class ShowFinder
                         End If
                     End If
 
-                    If newBarRightPosition > 536 Then
-                        btnRightPosition.Left = 530
+                    If newBarRightPosition > ORANGEBARPICTUREBOX_RIGHT Then
+                        btnRightPosition.Left = RIGHT_BUTTON_RIGHT
                     ElseIf newBarRightPosition < GetOrangeBarLeftBtnMiddlePosition() + MINIMUM_BTN_DISTANCE Then
                         btnRightPosition.Left = btnLeftPosition.Left + MINIMUM_BTN_DISTANCE
                     ElseIf newBarRightPosition < (RIGHT_BUTTON_LEFT + btnRightPosition.Width / 2) Then
@@ -204,7 +204,7 @@ Partial Public Class ShowFinder
                         UpdateCVPlayerCurrentPosition(orangeBarStartPos, VideoEditButtons.OrangeBarRightButton, False)
                     Else
                         UpdateCVPlayerCurrentPosition( _
-                            VideoDuration * (newBarRightPosition - (RIGHT_BUTTON_LEFT + (btnRightPosition.Width / 2))) / 504, _
+                            VideoDuration * (newBarRightPosition - (RIGHT_BUTTON_LEFT + (btnRightPosition.Width / 2))) / BAR_WIDTH2, _
                             VideoEditButtons.OrangeBarRightButton, _
                             False _
                         )
@@ -245,7 +245,7 @@ Partial Public Class ShowFinder
 
                     ' Ticks back to pixels. With the playhead at a quarter of the duration, Left =
                     ' 14 + 126 = 140.
-                    btnLeftPosition.Left = CInt(14 + 504 * player.CurrentPositionIn100NanoSec / VideoDuration)
+                    btnLeftPosition.Left = CInt(LEFT_BUTTON_LEFT + BAR_WIDTH2 * player.CurrentPositionIn100NanoSec / VideoDuration)
                     UpdateLeftDisplayControl()
 
                 ElseIf editButton = VideoEditButtons.OrangeBarRightButton Then
@@ -257,7 +257,7 @@ Partial Public Class ShowFinder
                     ' the end of the video.
                     If player.CurrentPositionIn100NanoSec > 0 AndAlso player.CurrentPositionIn100NanoSec >= orangeBarStartPos Then
                         If player.CurrentPositionIn100NanoSec < VideoDuration Then
-                            btnRightPosition.Left = CInt(26 + 504 * player.CurrentPositionIn100NanoSec / VideoDuration)
+                            btnRightPosition.Left = CInt(RIGHT_BUTTON_LEFT + BAR_WIDTH2 * player.CurrentPositionIn100NanoSec / VideoDuration)
                         End If
                     End If
 
@@ -295,7 +295,7 @@ Partial Public Class ShowFinder
 
                     ' The green bar spans 516 px from x = 20 over the range between the markers.
                     ' Halfway through that range, the button middle is at 20 + 258 = 278.
-                    UpdateShowBarButtonLeftPosition(CInt(20 + 516 * (player.CurrentPositionIn100NanoSec - orangeBarStartPos) / (orangeBarEndPos - orangeBarStartPos) - showBarBtn.Width / 2))
+                    UpdateShowBarButtonLeftPosition(CInt(showBar_LEFT + SHOW_BAR_WIDTH * (player.CurrentPositionIn100NanoSec - orangeBarStartPos) / (orangeBarEndPos - orangeBarStartPos) - showBarBtn.Width / 2))
 
                     UpdateShowBarDisplayTime()
 
@@ -325,7 +325,7 @@ Partial Public Class ShowFinder
 
                 ' This is the inverse of the mapping above: a button middle at 278 gives the start
                 ' marker plus half the range.
-                UpdateCVPlayerCurrentPosition(CLng(Me.orangeBarStartPos + (Me.orangeBarEndPos - Me.orangeBarStartPos) * (Me.GetShowBarBtnMiddlePosition() - 20) / 516), VideoEditButtons.GreenBarButton, False)
+                UpdateCVPlayerCurrentPosition(CLng(Me.orangeBarStartPos + (Me.orangeBarEndPos - Me.orangeBarStartPos) * (Me.GetShowBarBtnMiddlePosition() - showBar_LEFT) / SHOW_BAR_WIDTH), VideoEditButtons.GreenBarButton, False)
 
             End If
         Catch ex As Exception
