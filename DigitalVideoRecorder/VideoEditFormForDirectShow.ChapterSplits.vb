@@ -789,9 +789,9 @@ Partial Public Class VideoEditFormForDirectShow
 					blueProgress = 0
 				End If
 
-				' 16 is the fixed left offset of the bar. The fraction is clamped to 0..1 so the
+				' POS_BUTTON_LEFT is the fixed left offset of the bar. The fraction is clamped to 0..1 so the
 				' button stays on the bar.
-				currentPosButton.Location = New Point(16 + Convert.ToInt32(blueProgress * LabelCurrentFrameFill.Width), currentPosButton.Location.Y)
+				currentPosButton.Location = New Point(POS_BUTTON_LEFT + Convert.ToInt32(blueProgress * LabelCurrentFrameFill.Width), currentPosButton.Location.Y)
 			End If
 
 			If updateYellowBar Then
@@ -810,7 +810,7 @@ Partial Public Class VideoEditFormForDirectShow
 					yellowProgress = 0
 				End If
 
-				chapterCurrentPosButton.Location = New Point(16 + CInt(yellowProgress * ChapterLabelCurrentFrameFill.Width), chapterCurrentPosButton.Location.Y)
+				chapterCurrentPosButton.Location = New Point(POS_BUTTON_LEFT + CInt(yellowProgress * ChapterLabelCurrentFrameFill.Width), chapterCurrentPosButton.Location.Y)
 			End If
 		Catch ex As Exception
 			Log(String.Format("An error occurred while updating the slider. Details: {0}", ex.ToString()))
