@@ -389,7 +389,7 @@ Partial Public Class CDVRMultipleCaptureDevices
                                 CalbeVex.Instance.UpdateListViewItemBackgroundColor(step3ListView, optiomiseLVI, dvrColor, False)
                             End If
                             For Each ToBeDeleted As String In avoidDeleteList
-                                'Handle the exception case (CDVR-322 !!)
+                                'delete video
                                 Dim VideoFile As FileInfo = New FileInfo(ToBeDeleted)
                                 If VideoFile.Exists Then
                                     VideoFile.Delete()
@@ -405,7 +405,7 @@ Partial Public Class CDVRMultipleCaptureDevices
                                     VideoFile.Delete()
                                 End If
 
-                                'CDVR-1971 delete idx
+                                'delete idx
                                 VideoFile = New FileInfo(Path.ChangeExtension(ToBeDeleted, ".idx"))
                                 If VideoFile.Exists Then
                                     VideoFile.Delete()

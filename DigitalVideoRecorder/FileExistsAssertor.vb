@@ -19,7 +19,6 @@ Public Class FileExistsAssertor
     End Property
 
     #Region "IAssertor Members"
-    ''' <remarks>REQ-1518</remarks>
     Public Sub Assert(context As Hashtable, services As IServiceProvider) Implements IAssertor.Assert
         ' The prefix is removed before the empty check, so a value of just "context:" fails as
         ' a missing file name. The remainder is used directly as the path.
