@@ -60,7 +60,7 @@ Partial Public Class ShowFinder
                     StopOrangebarTimer()
                     SetStartPoint()
 
-                    'Fix CN-118, the Timer should be disabled when PlayerState is paused
+                    'The Timer should be disabled when PlayerState is paused
                 ElseIf editButton = VideoEditButtons.OrangeBarRightButton Then
                     StopOrangebarTimer()
                     SetEndPoint(True)
@@ -135,7 +135,6 @@ Partial Public Class ShowFinder
             UpdateCVPlayerCurrentPosition(VideoDuration, VideoEditButtons.OrangeBarRightButton, False)
 
             Log("Movie End: " & player.State.ToString & " - " & player.CurrentPosition & ", duration: " & GetVideoDurationInSeconds() & ", durationInRef: " & VideoDuration)
-            'WT-2134
             btnRightPosition.Left = CInt(RIGHT_BUTTON_LEFT + (BAR_WIDTH2 * player.CurrentPositionIn100NanoSec) / VideoDuration)
 
             UpdateRightDisplayControl()

@@ -694,7 +694,7 @@ Partial Public Class ShowFinder
             Next
 
             If btnRightPosition.Left = RIGHT_BUTTON_RIGHT Then
-                ' #7838 if the position of the last splicer is at the end, then it will NOT plus 2 seconds when the video is processed
+                ' if the position of the last splicer is at the end, then it will NOT plus 2 seconds when the video is processed
                 arrSplicePointRefTimes.Add(VideoDuration)
                 ' The appended end point is marked as not a desired chapter, so it bounds the
                 ' last chapter without creating a new one.
