@@ -287,8 +287,7 @@ Public Class AccessManager
         Return True
       End If
     Next
-    Dim tempBool As Boolean
-    Return tempBool
+    Return False
   End Function
 
   'Function to check if the searched entry is a group
