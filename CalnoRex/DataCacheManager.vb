@@ -704,15 +704,15 @@ Class DataCacheManager
     ''' <returns></returns>
     ''' <remarks></remarks>
     Private Function IsInExcludeList(ByVal dn As String, ByVal IgnoreList As String) As Boolean
-        Dim le1 As String
-        Dim larr As String()
+        Dim ignoredEntry As String
+        Dim ignoredEntries As String()
         ' Entries are not trimmed and are matched as substrings of the DN. Because the list is
         ' split on commas, an entry cannot itself contain a comma. For example,
         ' "CN=Builtin,OU=Old" excludes any DN containing "CN=Builtin" or "OU=Old". Empty entries
         ' are ignored, so an empty list excludes nothing.
-        larr = IgnoreList.Split(CChar(","))
-        For Each le1 In larr
-            If dn.Contains(le1) And le1.Length > 0 Then Return True
+        ignoredEntries = IgnoreList.Split(CChar(","))
+        For Each ignoredEntry In ignoredEntries
+            If dn.Contains(ignoredEntry) And ignoredEntry.Length > 0 Then Return True
         Next
         Return False
     End Function
