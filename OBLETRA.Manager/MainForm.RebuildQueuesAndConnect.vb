@@ -52,7 +52,7 @@ Partial Public Class MainForm
 
             Dim xmlDoc As New Xml.XmlDocument
             xmlDoc.Load(errInfo)
-            Dim ele3 As Xml.XmlNodeList
+            Dim chapterNodes As Xml.XmlNodeList
 
             'Starting of finding the RTC tag for the EQ tag.
             Dim node1Enumerator As System.Collections.IEnumerator = xmlDoc.ChildNodes.GetEnumerator
@@ -65,13 +65,13 @@ Partial Public Class MainForm
                     Dim node3 As Xml.XmlNode = Nothing
                     While enumerator11.MoveNext
                         node3 = CType(enumerator11.Current, Xml.XmlNode)
-                        Dim childOfNode2AttributeCollectionTmp As Xml.XmlAttributeCollection = node3.Attributes
+                        Dim fileAttributes As Xml.XmlAttributeCollection = node3.Attributes
                         ' Attributes are read by position: the file name must be first and the
                         ' subchannel second. The subchannel is used only if the second attribute
                         ' is really named SubChannel.
-                        Dim sourceFileNameAtt As Xml.XmlAttribute = CType(childOfNode2AttributeCollectionTmp.Item(0), Xml.XmlAttribute)
+                        Dim sourceFileNameAtt As Xml.XmlAttribute = CType(fileAttributes.Item(0), Xml.XmlAttribute)
                         Dim dummy1 As Boolean = sourceFileNameAtt.Name.Equals("FileName")
-                        Dim subChannelAt As Xml.XmlAttribute = CType(childOfNode2AttributeCollectionTmp.Item(1), Xml.XmlAttribute)
+                        Dim subChannelAt As Xml.XmlAttribute = CType(fileAttributes.Item(1), Xml.XmlAttribute)
                         Dim subChannel As String = ""
                         If subChannelAt.Name.Equals("SubChannel") Then
                             subChannel = subChannelAt.Value
@@ -82,24 +82,24 @@ Partial Public Class MainForm
                             Dim node4 As Xml.XmlNode = Nothing
                             While enumerator15.MoveNext
                                 node4 = CType(enumerator15.Current, Xml.XmlNode)
-                                Dim TagAttributeCollectionTmp As Xml.XmlAttributeCollection = node4.Attributes
-                                Dim UniqIDAtt As Xml.XmlAttribute = CType(TagAttributeCollectionTmp.Item(0), Xml.XmlAttribute)
+                                Dim tagAttributes As Xml.XmlAttributeCollection = node4.Attributes
+                                Dim UniqIDAtt As Xml.XmlAttribute = CType(tagAttributes.Item(0), Xml.XmlAttribute)
                                 Dim dummy2 As Boolean = UniqIDAtt.Name.Equals("ID")
-                                Dim titleAt As Xml.XmlAttribute = CType(TagAttributeCollectionTmp.Item(1), Xml.XmlAttribute)
+                                Dim titleAt As Xml.XmlAttribute = CType(tagAttributes.Item(1), Xml.XmlAttribute)
                                 Dim dummy3 As Boolean = titleAt.Name.Equals("Title")
                                 ' Attributes three and four hold the start and end times as
                                 ' DateTime tick counts.
-                                Dim recordStartTimeBinaryTicks As Long = Convert.ToInt64(CType(TagAttributeCollectionTmp.Item(2), Xml.XmlAttribute).Value)
+                                Dim recordStartTimeBinaryTicks As Long = Convert.ToInt64(CType(tagAttributes.Item(2), Xml.XmlAttribute).Value)
                                 Dim recordStartTime As Date = New DateTime(recordStartTimeBinaryTicks)
-                                Dim recordEndTimeBinaryTicks As Long = Convert.ToInt64(CType(TagAttributeCollectionTmp.Item(3), Xml.XmlAttribute).Value)
+                                Dim recordEndTimeBinaryTicks As Long = Convert.ToInt64(CType(tagAttributes.Item(3), Xml.XmlAttribute).Value)
                                 Dim recordEndTime As Date = New DateTime(recordEndTimeBinaryTicks)
                                 Dim earlyEndRec As Boolean = False
                                 Try
                                     ' An eighth attribute equal to "1" marks an early-ended
                                     ' recording. With fewer attributes, or an unreadable one, the
                                     ' recording counts as not ended early.
-                                    If TagAttributeCollectionTmp.Count >= 8 Then
-                                        If TagAttributeCollectionTmp.Item(7).InnerText.Trim.Equals("1") Then
+                                    If tagAttributes.Count >= 8 Then
+                                        If tagAttributes.Item(7).InnerText.Trim.Equals("1") Then
                                             earlyEndRec = True
                                         End If
                                     End If
@@ -153,15 +153,15 @@ Partial Public Class MainForm
                                         ' order. A missing or non-boolean customNamed attribute
                                         ' throws, which ends the whole rebuild through the outer
                                         ' handler.
-                                        ele3 = node5.SelectNodes("chapter")
-                                        If ele3.Count > 0 Then
-                                            ReDim chapterNames(ele3.Count - 1)
-                                            ReDim isCustomChapters(ele3.Count - 1)
-                                            ReDim virtualChapterNames(ele3.Count - 1)
-                                            For chapterIndex As Integer = 0 To ele3.Count - 1
-                                                chapterNames(chapterIndex) = CType(ele3(chapterIndex), Xml.XmlElement).GetAttribute("caption")
-                                                isCustomChapters(chapterIndex) = Boolean.Parse(CType(ele3(chapterIndex), Xml.XmlElement).GetAttribute("customNamed"))
-                                                virtualChapterNames(chapterIndex) = CType(ele3(chapterIndex), Xml.XmlElement).GetAttribute("virtualChapter")
+                                        chapterNodes = node5.SelectNodes("chapter")
+                                        If chapterNodes.Count > 0 Then
+                                            ReDim chapterNames(chapterNodes.Count - 1)
+                                            ReDim isCustomChapters(chapterNodes.Count - 1)
+                                            ReDim virtualChapterNames(chapterNodes.Count - 1)
+                                            For chapterIndex As Integer = 0 To chapterNodes.Count - 1
+                                                chapterNames(chapterIndex) = CType(chapterNodes(chapterIndex), Xml.XmlElement).GetAttribute("caption")
+                                                isCustomChapters(chapterIndex) = Boolean.Parse(CType(chapterNodes(chapterIndex), Xml.XmlElement).GetAttribute("customNamed"))
+                                                virtualChapterNames(chapterIndex) = CType(chapterNodes(chapterIndex), Xml.XmlElement).GetAttribute("virtualChapter")
                                             Next
                                         End If
                                     End If
