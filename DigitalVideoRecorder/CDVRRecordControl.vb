@@ -1856,8 +1856,8 @@ Partial Public Class CDVRRecordControl
                     timeShiftSourceGraph.SetPreviewMute(IsTunerMute())
 
                     ' Set before Start so events from the running graph reach OnDShowEvent.
-                    CType(timeShiftSourceGraph, Graph).EventCallback = AddressOf OnDShowEvent
-                    CType(timeShiftSourceGraph, Graph).FailureCallback = AddressOf OnDShowFatalError
+                    timeShiftSourceGraph.EventCallback = AddressOf OnDShowEvent
+                    timeShiftSourceGraph.FailureCallback = AddressOf OnDShowFatalError
                     timeShiftSourceGraph.Start()
                 Else
                     ' Do not rebuild SBE graph
@@ -2032,7 +2032,7 @@ Partial Public Class CDVRRecordControl
         Try
             If Not IsNothing(timeShiftSourceGraph) Then
                 timeShiftSourceGraph.Stop()
-                CType(timeShiftSourceGraph, Graph).Dispose()
+                timeShiftSourceGraph.Dispose()
                 timeShiftSourceGraph = Nothing
                 ' Clear preview panel winodw
                 CalbeVex.Instance.UpdateComponentBackColor(Me.previewPanel, Color.Black)
