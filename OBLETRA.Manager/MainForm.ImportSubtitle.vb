@@ -297,9 +297,9 @@ Partial Public Class MainForm
             Dim nodeEnum As IEnumerator = pXmlNodeList.GetEnumerator()
             Do While nodeEnum.MoveNext
                 With CType(nodeEnum.Current, XmlNode)
-                    Dim attrColl As XmlAttributeCollection = CType(.Attributes, XmlAttributeCollection)
-                    If Not CType(attrColl.ItemOf(0), XmlAttribute).Value.Equals(String.Empty) Then
-                        If id.ToUpper.Equals(CType(attrColl.ItemOf(0), XmlAttribute).Value.ToUpper) Then
+                    Dim attrColl As XmlAttributeCollection = .Attributes
+                    If Not attrColl.ItemOf(0).Value.Equals(String.Empty) Then
+                        If id.ToUpper.Equals(attrColl.ItemOf(0).Value.ToUpper) Then
                             Return True
                         End If
                     End If
