@@ -395,7 +395,7 @@ Partial Public Class AccessManagerForm
 
             If selectedNodeList.Contains(tempNode.CategoryID) Then
 
-                Dim tempTreeNode As TreeNode = CType(currentNode, TreeNode)
+                Dim tempTreeNode As TreeNode = currentNode
 
                 elvariaCategoriesView.SelectedNode = tempTreeNode
                 elvariaCategoriesView.SelectedNode.EnsureVisible()
@@ -547,7 +547,7 @@ Partial Public Class AccessManagerForm
 
             If selectedNodeList.Contains(tempNode.CategoryID) Then
 
-                Dim tempTreeNode As TreeNode = CType(currentNode, TreeNode)
+                Dim tempTreeNode As TreeNode = currentNode
 
                 LessonTreeView.SelectedNode = tempTreeNode
                 LessonTreeView.SelectedNode.EnsureVisible()
@@ -631,7 +631,7 @@ Partial Public Class AccessManagerForm
 
             If selectedNodeList.Contains(tempNode.LessonID) Then
 
-                Dim tempTreeNode As TreeNode = CType(currentNode, TreeNode)
+                Dim tempTreeNode As TreeNode = currentNode
 
                 LessonTreeView.SelectedNode = tempTreeNode
                 LessonTreeView.SelectedNode.EnsureVisible()
@@ -724,7 +724,7 @@ Partial Public Class AccessManagerForm
 
             If selectedNodeList.Contains(tempNode.VideoID) Then
 
-                Dim tempTreeNode As TreeNode = CType(currentNode, TreeNode)
+                Dim tempTreeNode As TreeNode = currentNode
 
                 elvariaCategoriesView.SelectedNode = tempTreeNode
                 elvariaCategoriesView.SelectedNode.EnsureVisible()
