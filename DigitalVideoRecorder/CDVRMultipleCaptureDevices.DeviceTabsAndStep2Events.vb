@@ -88,7 +88,7 @@ Partial Public Class CDVRMultipleCaptureDevices
 
             If seek_dur >= duration Then
 
-                Dim temp As Long = duration * 10000000
+                Dim temp As Long = duration * CaptureAndConvert.Constants.ONE_HUNDRED_NANO_SECONDS
 
                 chapterList.Add(temp)
 
@@ -96,7 +96,7 @@ Partial Public Class CDVRMultipleCaptureDevices
 
             Else
 
-                Dim temp As Long = seek_dur * 10000000
+                Dim temp As Long = seek_dur * CaptureAndConvert.Constants.ONE_HUNDRED_NANO_SECONDS
 
                 chapterList.Add(temp)
 

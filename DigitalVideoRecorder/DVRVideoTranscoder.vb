@@ -87,7 +87,7 @@ Public Class DVRVideoTranscoder
                     ' This converts seconds to 100-nanosecond ticks, which is the unit
                     ' SpliceSubtitle reads back with TimeSpan.FromTicks. For example, 90.5 s
                     ' becomes 905000000, so the reference points are "0|905000000".
-                    videoDuration = CType(videoTotalSeconds * 10000000.0, Long)
+                    videoDuration = CType(videoTotalSeconds * CaptureAndConvert.Constants.ONE_HUNDRED_NANO_SECONDS, Long)
                     ' This describes one enabled segment covering the whole file. TranscodeVideo
                     ' turns "1|2" and "0|<ticks>" into no split points and a single True flag.
                     ' SplitRefTimePoints is not empty, so time-based splitting is used.
