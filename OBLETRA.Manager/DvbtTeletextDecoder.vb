@@ -890,13 +890,13 @@ Public Class DvbtTeletextDecoder
 
     ' For example, 32612400000 splits into 0 hours, 54 minutes, 21 seconds and 240 ms, written
     ' 00:54:21,240.
-    If pts >= 10000000 Then
-      q = CInt(pts \ 10000000)
+    If pts >= Constants.ONE_HUNDRED_NANO_SECS Then
+      q = CInt(pts \ Constants.ONE_HUNDRED_NANO_SECS)
       If q < 10 Then
         secStr = "0"
       End If
       secStr += q.ToString()
-      pts = pts Mod 10000000
+      pts = pts Mod Constants.ONE_HUNDRED_NANO_SECS
     Else
       secStr = "00"
     End If

@@ -54,9 +54,9 @@ Public Class FootpedalSettings
             FootPedalLeftRightSwap = rbLeftPedalFwd.Checked
             ' The reader returns ticks at 10,000,000 per second, so dividing converts back to
             ' seconds. For example, 2.5 becomes 25,000,000 ticks and then 2.5 again.
-            My.Settings.QuickJumpPeriod = CType(ReadFootpedalQuickJumpPeriod() / 10000000, Double) '  TicksPerSecond
-            My.Settings.RewindPausePeriod = CType(ReadFootpedalRewindAndPausePeriod() / 10000000, Double) '  TicksPerSecond
-            My.Settings.PlayPeriod = CType(ReadFootpedalPlayPeriod() / 10000000, Double) '  TicksPerSecond
+            My.Settings.QuickJumpPeriod = CType(ReadFootpedalQuickJumpPeriod() / Constants.ONE_HUNDRED_NANO_SECS, Double) '  TicksPerSecond
+            My.Settings.RewindPausePeriod = CType(ReadFootpedalRewindAndPausePeriod() / Constants.ONE_HUNDRED_NANO_SECS, Double) '  TicksPerSecond
+            My.Settings.PlayPeriod = CType(ReadFootpedalPlayPeriod() / Constants.ONE_HUNDRED_NANO_SECS, Double) '  TicksPerSecond
             ' The stored value must be compared before the assignment below overwrites it, or the
             ' restart notice would never appear.
             If My.Settings.LefRightSwap <> FootPedalLeftRightSwap Then
@@ -230,7 +230,7 @@ Public Class FootpedalSettings
         End If
         ' Converting to Long rounds to the nearest tick, so precision finer than 100 nanoseconds
         ' is lost.
-        Return CType(CDbl(FootpedalQuickJumpPeriod * 10000000), Long)  '  Return TicksPerSecond periods
+        Return CType(CDbl(FootpedalQuickJumpPeriod * Constants.ONE_HUNDRED_NANO_SECS), Long)  '  Return TicksPerSecond periods
     End Function
 
     ''' <summary>
@@ -247,7 +247,7 @@ Public Class FootpedalSettings
                 RewindAndPausePeriod = MaximumRewindPausePeriod
             End If
         End If
-        Return CType(CDbl(RewindAndPausePeriod * 10000000), Long)  '  Return TicksPerSecond periods
+        Return CType(CDbl(RewindAndPausePeriod * Constants.ONE_HUNDRED_NANO_SECS), Long)  '  Return TicksPerSecond periods
     End Function
 
     ''' <summary>
@@ -264,7 +264,7 @@ Public Class FootpedalSettings
                 PlayPeriod = MaximumPlayPeriod
             End If
         End If
-        Return CType(CDbl(PlayPeriod * 10000000), Long)  '  Return TicksPerSecond periods
+        Return CType(CDbl(PlayPeriod * Constants.ONE_HUNDRED_NANO_SECS), Long)  '  Return TicksPerSecond periods
     End Function
 
     ''' <summary>

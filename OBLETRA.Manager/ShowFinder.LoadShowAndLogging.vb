@@ -410,8 +410,8 @@ Partial Public Class ShowFinder
                 Dim secondStart As Int64 = 0
                 Dim secondEnd As Int64 = 0
                 Try
-                    secondStart = Convert.ToInt64(row.StartTimeStamp) * 10000000
-                    secondEnd = Convert.ToInt64(row.StopTimeStamp) * 10000000
+                    secondStart = Convert.ToInt64(row.StartTimeStamp) * Constants.ONE_HUNDRED_NANO_SECS
+                    secondEnd = Convert.ToInt64(row.StopTimeStamp) * Constants.ONE_HUNDRED_NANO_SECS
                     tmpStartTime = New DateTime(secondStart)
                     tmpStopTime = New DateTime(secondEnd)
 

@@ -425,7 +425,7 @@ Partial Public Class ShowFinder
         Dim ret As Bitmap()
         ' Spans are in 100-nanosecond ticks, 10,000,000 per second. For example, -600,000,000
         ' gives -60 s and frame set 0. Any span other than ±0.5, ±1, ±10 or ±60 s returns Nothing.
-        Dim spanSeconds As Double = fSpan / 10000000
+        Dim spanSeconds As Double = fSpan / Constants.ONE_HUNDRED_NANO_SECS
         If spanSeconds = -60 Then
             ret = CType(navigateFrameList.Item(0), Bitmap())
         ElseIf spanSeconds = -10 Then
