@@ -384,37 +384,37 @@ Partial Public Class ShowFinder
         ' Expected count is one per label plus the start and end markers when set; any mismatch
         ' rebuilds both lists from the label positions.
         If Me.arrSplicePointRefTimes.Count <> res Then
-            Dim temp As New List(Of Long)
+            Dim splicePointRefTimes As New List(Of Long)
             If Me.orangeBarStartPos <> 0 Then
-                temp.Add(Me.orangeBarStartPos)
+                splicePointRefTimes.Add(Me.orangeBarStartPos)
             End If
             For Each item As Label In Me.splicePointLabels
                 If item.Top = showBar_TOP Then
                     ' Inverse of the pixel mapping. Example: start 0, end 1,000,000,000, Left 278
                     ' gives 1,000,000,000 * 258 / 516 = 500,000,000 ticks.
-                    temp.Add(Me.orangeBarStartPos + CLng(((Me.orangeBarEndPos - Me.orangeBarStartPos) * (item.Left - showBar_LEFT)) / SHOW_BAR_WIDTH))
+                    splicePointRefTimes.Add(Me.orangeBarStartPos + CLng(((Me.orangeBarEndPos - Me.orangeBarStartPos) * (item.Left - showBar_LEFT)) / SHOW_BAR_WIDTH))
                 End If
             Next
             If Me.orangeBarEndPos <> Me.VideoDuration Then
-                temp.Add(Me.orangeBarEndPos)
+                splicePointRefTimes.Add(Me.orangeBarEndPos)
             End If
-            Me.arrSplicePointRefTimes = New List(Of Long)(temp)
+            Me.arrSplicePointRefTimes = New List(Of Long)(splicePointRefTimes)
 
-            Dim temp2 As New List(Of Boolean)
+            Dim desiredChapterFlags As New List(Of Boolean)
             ' Runs to Count inclusive, giving one flag per segment: ref times + 1.
             For i As Integer = 0 To Me.arrSplicePointRefTimes.Count
-                temp2.Add(True)
+                desiredChapterFlags.Add(True)
             Next
             ' Segments before the start marker and after the end marker are outside the kept
             ' range, so they are unselected.
             If Me.orangeBarStartPos <> 0 Then
-                temp2(0) = False
+                desiredChapterFlags(0) = False
             End If
             If Me.orangeBarEndPos <> Me.VideoDuration Then
-                temp2(temp2.Count - 1) = False
+                desiredChapterFlags(desiredChapterFlags.Count - 1) = False
             End If
 
-            Me.arrDesiredChapters = New List(Of Boolean)(temp2)
+            Me.arrDesiredChapters = New List(Of Boolean)(desiredChapterFlags)
         End If
     End Sub
 
