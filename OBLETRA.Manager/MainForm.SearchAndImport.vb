@@ -795,22 +795,22 @@ Partial Public Class MainForm
         Next
 
 
-        Dim st1 As New DateTime
-        Dim et1 As New DateTime
+        Dim showStart As New DateTime
+        Dim showStop As New DateTime
 
         Dim dateinf As DateTimeFormatInfo = _culture._247CultureInfo.DateTimeFormat
 
-        st1 = DateTime.Parse(result.BroadcastDate, dateinf)
-        Dim str1 As String = st1.ToShortDateString & " " & result.BroadcastStartTime
+        showStart = DateTime.Parse(result.BroadcastDate, dateinf)
+        Dim startText As String = showStart.ToShortDateString & " " & result.BroadcastStartTime
 
-        Dim etxt As String = st1.ToShortDateString & " " & result.BroadcastStopTime
+        Dim stopText As String = showStart.ToShortDateString & " " & result.BroadcastStopTime
 
-        st1 = DateTime.Parse(str1, dateinf)
-        et1 = DateTime.Parse(etxt, dateinf)
+        showStart = DateTime.Parse(startText, dateinf)
+        showStop = DateTime.Parse(stopText, dateinf)
         ' A stop time earlier than the start means the show crosses midnight. For 23:30 to 00:30
         ' the stop moves to 00:30 the next day.
-        If st1.Subtract(et1).TotalSeconds > 0 Then
-            et1 = et1.AddDays(1)
+        If showStart.Subtract(showStop).TotalSeconds > 0 Then
+            showStop = showStop.AddDays(1)
         End If
 
 
@@ -821,7 +821,7 @@ Partial Public Class MainForm
                 Dim rowTag As EQTag = tableRow.Tag
                 ' The recording row must fully contain the show's start and stop. hittingRowCount
                 ' tracks the row index so the matching row can be selected.
-                If st1.Ticks >= rowTag.StartTimeStamp AndAlso et1.Ticks <= rowTag.StopTimeStamp Then
+                If showStart.Ticks >= rowTag.StartTimeStamp AndAlso showStop.Ticks <= rowTag.StopTimeStamp Then
                     editingQueueTable.TableModel.Selections.SelectCell(hittingRowCount, 0)
                     hittingEQTag = tableRow.Tag
                     Exit For
@@ -866,9 +866,9 @@ Partial Public Class MainForm
 
             ' The segment is written as start and stop offsets in ticks from the recording's
             ' start. A show beginning 5 minutes into the recording starts at 3,000,000,000.
-            tmp = New TCQTag(showTitle, st1.Year, "Unrated", showDescription, result.Channel, _
-                                      st1.Ticks - hittingEQTag.StartTimeStamp & "-" & et1.Ticks - hittingEQTag.StartTimeStamp, _
-                                      "false-true-false", st1.Ticks, et1.Ticks, "LOCAL", New List(Of String), _
+            tmp = New TCQTag(showTitle, showStart.Year, "Unrated", showDescription, result.Channel, _
+                                      showStart.Ticks - hittingEQTag.StartTimeStamp & "-" & showStop.Ticks - hittingEQTag.StartTimeStamp, _
+                                      "false-true-false", showStart.Ticks, showStop.Ticks, "LOCAL", New List(Of String), _
                                       targetDirectory, VideoEditingStatus.NotImported, _
                                       hittingEQTag, "", -1, False, TCQTransCodeMode.Default)
 
