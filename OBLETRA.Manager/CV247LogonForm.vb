@@ -145,12 +145,12 @@ Partial Public Class CV247LogonForm
     Private _serverRegex As New System.Text.RegularExpressions.Regex("^[^\~\!\@\#\$\%\^\&\*\(\)\+\=\[\]\{\}\|\;\:\'\""\,\<\>\/\?\s]+$")
     Private _userNameRegex As New System.Text.RegularExpressions.Regex("^[^\/\[\]\""\:\;\|\<\>\+\=\,\?\*]+$")
     Private Sub ValidateInputs(ByVal sender As Object, ByVal e As EventArgs) Handles ServersComboBox.TextChanged, ReqAuthCheckBox.CheckedChanged, UserTextBox.TextChanged
-        Dim flag As Boolean = _serverRegex.IsMatch(ServersComboBox.Text)
+        Dim isValid As Boolean = _serverRegex.IsMatch(ServersComboBox.Text)
         ErrorLabel.Text = ""
-        If flag Then
+        If isValid Then
             If RequestAuthentication Then
-                flag = _userNameRegex.IsMatch(UserTextBox.Text)
-                If Not flag _
+                isValid = _userNameRegex.IsMatch(UserTextBox.Text)
+                If Not isValid _
                     AndAlso Not String.IsNullOrEmpty(UserTextBox.Text) Then
                     ErrorLabel.Text = "User name is not allowed include \" & Chr(34) & "[]:|<>+=;,?*"
                 End If
@@ -161,7 +161,7 @@ Partial Public Class CV247LogonForm
                     "<>/? " & vbCr & vbLf & "and space"
             End If
         End If
-        Button1.Enabled = flag
+        Button1.Enabled = isValid
     End Sub
 
     Private Sub ServersComboBox_ItemRemoved(ByVal sender As Object, ByVal e As ElvaRia.Components.MediaEditor.Controls.ItemRemovedEventArgs) Handles ServersComboBox.ItemRemoved
