@@ -36,19 +36,19 @@ Partial Public Class MainForm
             End If
 
             Dim m As Integer = 0
-            Dim flag As Boolean = False
+            Dim anySrtFileFound As Boolean = False
             ' One existing file is enough to continue. Missing ones are skipped in the loop below
             ' and make the import incomplete.
             While m < fileArray.Count
                 Log("srt file for importation: " & fileArray.Item(m))
                 Dim fileName As String = CType(fileArray.Item(m), String)
                 If IO.File.Exists(fileName) Then
-                    flag = True
+                    anySrtFileFound = True
                 End If
                 m += 1
             End While
 
-            If flag = False Then
+            If anySrtFileFound = False Then
                 Log("Could not find any srt file to import into the Vidora Library")
                 tcTag.ErrorMsg = "Vidora 24-7 Manager could not find any subtitle file to import into the Vidora Library." & ControlChars.NewLine _
                             & ControlChars.NewLine & "Selected chapters contain no subtitle."
