@@ -108,32 +108,32 @@ Partial Public Class ShowFinder
                 End If
 
                 ' Skips a split at a ref time that already exists.
-                If arrSplicePointRefTimes.Contains(CLng(player.CurrentPositionIn100NanoSec)) Then Return
+                If arrSplicePointRefTimes.Contains(player.CurrentPositionIn100NanoSec) Then Return
 
                 ' At the left edge the strict comparison below would miss a segment starting at
                 ' chapter_selection_LEFT, so the edges are checked on their own.
                 If showBarBtnMiddlePosition = chapter_selection_LEFT Then
                     If Me.selectedChapters(0).Left = chapter_selection_LEFT Then
                         Dim checkList As New ArrayList(Me.arrSplicePointRefTimes)
-                        checkList.Add(CLng(player.CurrentPositionIn100NanoSec))
+                        checkList.Add(player.CurrentPositionIn100NanoSec)
                         checkList.Sort()
-                        prvDSRIndex = checkList.IndexOf(CLng(player.CurrentPositionIn100NanoSec))
+                        prvDSRIndex = checkList.IndexOf(player.CurrentPositionIn100NanoSec)
                     End If
                 ElseIf showBarBtnMiddlePosition = 532 Then
                     Dim lastSelectedChapter As PictureBox = Me.selectedChapters(Me.selectedChapters.Count - 1)
                     If lastSelectedChapter.Left + lastSelectedChapter.Width = chapter_selection_RIGHT Then
                         Dim checkList As New ArrayList(Me.arrSplicePointRefTimes)
-                        checkList.Add(CLng(player.CurrentPositionIn100NanoSec))
+                        checkList.Add(player.CurrentPositionIn100NanoSec)
                         checkList.Sort()
-                        prvDSRIndex = checkList.IndexOf(CLng(player.CurrentPositionIn100NanoSec))
+                        prvDSRIndex = checkList.IndexOf(player.CurrentPositionIn100NanoSec)
                     End If
                 Else
                     For Each pbSection As PictureBox In Me.selectedChapters
                         If Not IsNothing(pbSection) AndAlso showBarBtnMiddlePosition > pbSection.Left AndAlso showBarBtnMiddlePosition < pbSection.Left + pbSection.Width Then
                             Dim checkList As New ArrayList(Me.arrSplicePointRefTimes)
-                            checkList.Add(CLng(player.CurrentPositionIn100NanoSec))
+                            checkList.Add(player.CurrentPositionIn100NanoSec)
                             checkList.Sort()
-                            prvDSRIndex = checkList.IndexOf(CLng(player.CurrentPositionIn100NanoSec))
+                            prvDSRIndex = checkList.IndexOf(player.CurrentPositionIn100NanoSec)
                             Exit For
                         End If
                     Next
