@@ -66,13 +66,13 @@ Partial Public Class MainForm
           sc.CapturedShowList = New List(Of EQTag)
           sc.CapturedShowList.Add(Nothing)
           m_obletra.SubChannelList.Add(sc)
-          LnLog("Could not locate local " + CStr(local247CaptureXmlFileName) _
+          LnLog("Could not locate local " + local247CaptureXmlFileName _
                 + ". No recorded videos can be displayed on Tuner " + CStr(i) + "!!!")
           Continue For
         End If
-        Log("Found " + CStr(local247CaptureXmlFileName))
+        Log("Found " + local247CaptureXmlFileName)
         Try
-          Dim el247Capture As XElement = XElement.Load(CStr(local247CaptureXmlFileName))
+          Dim el247Capture As XElement = XElement.Load(local247CaptureXmlFileName)
           Dim captureList As IEnumerable
 
           ' If any Program element exists, only Program elements are read and QItem elements are
@@ -270,9 +270,9 @@ Partial Public Class MainForm
       capturedPath = IO.Path.GetDirectoryName(m_obletra.Get247CaptureXmlFileName(sc.TunerFriendlyID)) + "\"
 
       If Not System.IO.File.Exists(local247CaptureXmlFileName) Then
-        LnLog("Could not locate " + CStr(local247CaptureXmlFileName) _
+        LnLog("Could not locate " + local247CaptureXmlFileName _
               + ", No recorded videos can be displayed on Tuner" + CStr(sc.TunerFriendlyID) + "!!!")
-        MsgBox("ElvaRia 24-7 Manager could not find the " + CStr(local247CaptureXmlFileName) _
+        MsgBox("ElvaRia 24-7 Manager could not find the " + local247CaptureXmlFileName _
               + " on the ElvaRia 24-7. " + vbNewLine + vbNewLine _
               + "Some possible reasons are:" + vbNewLine + vbNewLine _
               + "1. C:\TalmeNex folder on the 24-7 is not accessible." + vbNewLine _
@@ -298,7 +298,7 @@ Partial Public Class MainForm
           ownsMutex = TypeOf exMutex Is AbandonedMutexException
         End Try
         If Not ownsMutex Then
-          Log("Could not obtain the capture file lock for " + CStr(local247CaptureXmlFileName))
+          Log("Could not obtain the capture file lock for " + local247CaptureXmlFileName)
           Exit Sub
         End If
 
@@ -336,7 +336,7 @@ Partial Public Class MainForm
               ' channel are kept.
               If sc.SubChannelName.Equals(nd_subchannel.Value) Then
                 If sc Is Nothing Then
-                  Log("SubChannel object [" + CStr(nd_subchannel.Value) + "] has a NULL reference.")
+                  Log("SubChannel object [" + nd_subchannel.Value + "] has a NULL reference.")
                   Exit Sub
                 End If
                 If sc.CapturedShowList Is Nothing Then
