@@ -97,14 +97,12 @@ Partial Public Class CDVRMultipleCaptureDevices : Inherits System.Windows.Forms.
     ''' This is a fixed list that does not follow PlaybackInfo.GetCVSupportedFileList.
     ''' </summary>
     Private Function GetOpenVideoFileDialogFilterTextInFixGroup() As String
-        Dim s As String = Nothing
         'use this list so that user will be
         'able to watch the video file that he dragged from external source
         'dragging an external MPG into Edit, then view it
-        s = "AVI Video Files|*.avi|MPEG Video Files|*.mpg;*.mpeg;*.mpe;*.m1v;*.m2v;*.vob|" & _
+        Return "AVI Video Files|*.avi|MPEG Video Files|*.mpg;*.mpeg;*.mpe;*.m1v;*.m2v;*.vob|" & _
         "DivX Video Files|*.divx|DVR-MS Video Files|*.dvr-ms|Windows Video Files|*.wmv;*.asf|" & _
         "Common Video Formats|*.avi;*.mpg;*.divx;*.dvr-ms;*.mpeg;*.mpe;*.m1v;*.m2v;*.wmv;*.asf;*.mp4;*.mov"
-        Return s
     End Function
 
 #Region " Windows Form Designer generated code "
