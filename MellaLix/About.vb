@@ -24,7 +24,7 @@ Public Class About
 
             ' The shadow style is only added on NT-based systems at version 5.1 or later.
             If About.IsWindowsXPOrAbove Then
-                cp.ClassStyle = CType((cp.ClassStyle Or About.CS_DROPSHADOW), Integer)
+                cp.ClassStyle = cp.ClassStyle Or About.CS_DROPSHADOW
             End If
 
             Return cp

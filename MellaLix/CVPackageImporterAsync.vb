@@ -378,8 +378,8 @@ Friend Class CVPackageImporterAsync
 
             Try
                 If (row.Table.Columns.Contains("Source") AndAlso Not TypeOf (row("Source")) Is DBNull) Then
-                    strQuery = String.Format("UPDATE CV_Videos SET Source ='{0}' WHERE ID = {1};", CStr(
-                                             Replace(CStr(row("Source")), "'", "''")), NewRecordID)
+                    strQuery = String.Format("UPDATE CV_Videos SET Source ='{0}' WHERE ID = {1};",
+                                             Replace(CStr(row("Source")), "'", "''"), NewRecordID)
                     Database.ExecuteNonQuery(strQuery, dbConn)
                 End If
             Catch

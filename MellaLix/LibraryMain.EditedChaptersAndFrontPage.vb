@@ -606,7 +606,7 @@ Partial Public Class LibraryMain
                 If Not _customerInfo Is Nothing Then
                     ' An empty GUID is treated as no customer. So Nothing means a missing service,
                     ' a failed call, or an unidentified customer.
-                    If CBool(_customerInfo.CustomerGuid = Guid.Empty) Then
+                    If _customerInfo.CustomerGuid = Guid.Empty Then
                         _customerInfo = Nothing
                     End If
                 End If

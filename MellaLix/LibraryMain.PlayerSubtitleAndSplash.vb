@@ -82,7 +82,7 @@ Partial Public Class LibraryMain
                 Dim sourceProvider As PlayerComponent.IDataSourceProvider
 
                 If videoModel.DataProvider IsNot Nothing AndAlso TypeOf (videoModel.DataProvider) Is PlayerComponent.IDataSourceProvider Then
-                    sourceProvider = CType(videoModel.DataProvider, PlayerComponent.IDataSourceProvider)
+                    sourceProvider = videoModel.DataProvider
 
                     If e.NextClipIndex >= 0 AndAlso e.NextClipIndex < sourceProvider.DataList.Count Then
                         Dim canPlay As Boolean = False

@@ -225,12 +225,12 @@ Partial Public Class LibraryMain
                     ' backup and clear the existing data provider first before release the mutex
                     ' Then randomly release cause deadlock on the mutex
                     If videoView.DataController.DataModel IsNot Nothing AndAlso _
-                        CType(videoView.DataController.DataModel, ElvaRia.PlayerComponent.Model.DataModel).DataProvider IsNot Nothing Then
+                        videoView.DataController.DataModel.DataProvider IsNot Nothing Then
                         ' The provider is taken before LoadDataProvider(Nothing) detaches it,
                         ' so it is disposed only after the controller no longer holds it.
-                        existingDataProvider = CType(videoView.DataController.DataModel, ElvaRia.PlayerComponent.Model.DataModel).DataProvider
+                        existingDataProvider = videoView.DataController.DataModel.DataProvider
                     End If
-                    CType(videoView.DataController, ElvaRia.PlayerComponent.IDataController).LoadDataProvider(Nothing)
+                    videoView.DataController.LoadDataProvider(Nothing)
 
                     ' Dispose the existing data provider
                     If existingDataProvider IsNot Nothing Then

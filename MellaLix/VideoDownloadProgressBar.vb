@@ -94,7 +94,7 @@ Public Class VideoDownloadProgressBar
         End If
 
         fileLengthLabel.Text = value & "KB" & " / " & filelength & "KB"
-        Me.Text = " Loading - " & CInt(CDbl(value / filelength) * 100).ToString & "% Complete"
+        Me.Text = " Loading - " & CInt(value / filelength * 100).ToString & "% Complete"
 
     End Sub
     Dim continueDownload As Boolean
@@ -305,7 +305,7 @@ Public Class VideoDownloadProgressBar
                 file.Write(readBuffer, 0, numBytesRead)
                 ' The fraction is taken before this chunk is added, so it trails by one read. For
                 ' 1024 of 4096 bytes it is 0.25.
-                currentDownloadEpisodeProgress = CDbl(totalBytesRead / Convert.ToInt32(length))
+                currentDownloadEpisodeProgress = totalBytesRead / Convert.ToInt32(length)
                 totalBytesRead += numBytesRead
 
                 ' The file is closed before deleting it, since the delete fails while it is open.
@@ -359,7 +359,7 @@ Public Class VideoDownloadProgressBar
         lastTransferRate += Format((totalBytesRead - lastBytesRead) / 1024, "0.0")
         secondsPassed += 1
         lastBytesRead = totalBytesRead
-        fileLengthLabel.Text = Format(CDbl(lastTransferRate / secondsPassed), "0.0") & " KB/s"
+        fileLengthLabel.Text = Format(lastTransferRate / secondsPassed, "0.0") & " KB/s"
 
         If currentEpisodeIndex = 0 Then
             currentEpisodeIndex = 1
@@ -370,7 +370,7 @@ Public Class VideoDownloadProgressBar
             ' Bar width is finished episodes plus the current one's fraction, scaled to 334
             ' pixels. For episode 3 of 4 at half done: (3-1)/4*334 = 167, plus 0.5/4*334 ≈ 42,
             ' giving 209.
-            backgroundProgressBarPosition = CInt(CDbl((currentEpisodeIndex - 1) / totalNum * 334))
+            backgroundProgressBarPosition = CInt((currentEpisodeIndex - 1) / totalNum * 334)
             progressBarImage.Size = New Drawing.Size(CInt(1 * currentDownloadEpisodeProgress / totalNum * 334) + backgroundProgressBarPosition, 46)
         Catch ex As Exception
             Trace.WriteLine(ex.Message & ex.StackTrace)

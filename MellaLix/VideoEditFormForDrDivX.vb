@@ -303,9 +303,9 @@ Retry:
                 Return False
             End If
 
-            Dim nextSplit As Double = CDbl(chapterRefTimes.Item(chapterRefTimes.IndexOf(CDbl(player.CurrentPosition)) + 1).ToString)
-            Dim prevSplit As Double = CDbl(chapterRefTimes.Item(chapterRefTimes.IndexOf(CDbl(player.CurrentPosition)) - 1).ToString)
-            Dim currentSplit As Double = CDbl(chapterRefTimes.Item(chapterRefTimes.IndexOf(CDbl(player.CurrentPosition))).ToString)
+            Dim nextSplit As Double = CDbl(chapterRefTimes.Item(chapterRefTimes.IndexOf(player.CurrentPosition) + 1).ToString)
+            Dim prevSplit As Double = CDbl(chapterRefTimes.Item(chapterRefTimes.IndexOf(player.CurrentPosition) - 1).ToString)
+            Dim currentSplit As Double = CDbl(chapterRefTimes.Item(chapterRefTimes.IndexOf(player.CurrentPosition)).ToString)
 
             'Check if there is less than 0.5 of a second between the inserted break and another video break
             If currentSplit + 0.5 > nextSplit Or currentSplit - 0.5 < prevSplit Then
