@@ -44,7 +44,7 @@ Friend Class EditCLKVideoAdvancedForm
     Private category As CvCategory
 
     '----------Property---------------------------------
-    Private intObjectType As Integer = 1
+    Private intObjectType As Integer = ClkPackage.ObjectType.Video
     ''' <summary>
     ''' Group box title, replaced by SetEditFormAttributes.
     ''' </summary>
@@ -687,7 +687,7 @@ Friend Class EditCLKVideoAdvancedForm
             ' ID 7 is handled the same as no selection.
             If cmbRating.SelectedItem Is Nothing OrElse DirectCast(cmbRating.SelectedItem, Rating).ID = 7 Then
                 msgNoRating = String.Format("The video rating is not classified.{0}Would you like to rate this video?", Environment.NewLine)
-                If (intObjectType = 3) Then
+                If (intObjectType = ClkPackage.ObjectType.Audio) Then
                     msgNoRating = String.Format("The audio rating is not classified.{0}Would you like to rate this audio?", Environment.NewLine)
                 End If
                 ' Answering Yes reopens the rating list and stops the save. No carries on and
@@ -738,9 +738,9 @@ Friend Class EditCLKVideoAdvancedForm
     ''' </summary>
     Public Sub SetEditFormAttributes(ByVal intNewObjectType As Integer)
         Select Case intNewObjectType
-            Case 1
+            Case ClkPackage.ObjectType.Video
                 'Item - Video
-                intObjectType = 1
+                intObjectType = ClkPackage.ObjectType.Video
                 strGrbTitle = "Video Details"
                 showTitle = True
                 showSeries = True
@@ -761,9 +761,9 @@ Friend Class EditCLKVideoAdvancedForm
                 showScreenrightsNotice = True
                 showPasswordProtect = True
                 showExportable = True
-            Case 3
+            Case ClkPackage.ObjectType.Audio
                 'Item - Audio
-                intObjectType = 3
+                intObjectType = ClkPackage.ObjectType.Audio
                 strGrbTitle = "Audio Details"
                 showTitle = True
                 showSeries = True
@@ -784,9 +784,9 @@ Friend Class EditCLKVideoAdvancedForm
                 showScreenrightsNotice = True
                 showPasswordProtect = True
                 showExportable = False
-            Case 4
+            Case ClkPackage.ObjectType.ImageCollection
                 'Item - Image
-                intObjectType = 4
+                intObjectType = ClkPackage.ObjectType.ImageCollection
                 strGrbTitle = "Image Collection Details"
                 showTitle = True
                 showSeries = True
@@ -807,9 +807,9 @@ Friend Class EditCLKVideoAdvancedForm
                 showScreenrightsNotice = False
                 showPasswordProtect = True
                 showExportable = False
-            Case 5
+            Case ClkPackage.ObjectType.LearningObject
                 'Item - Learning Object
-                intObjectType = 5
+                intObjectType = ClkPackage.ObjectType.LearningObject
                 strGrbTitle = "Learning Object Details"
                 showTitle = True
                 showSeries = True
@@ -833,9 +833,9 @@ Friend Class EditCLKVideoAdvancedForm
 
             ' showDistributor is not assigned for podcasts, so it keeps its earlier value,
             ' True by default.
-            Case 6
+            Case ClkPackage.ObjectType.PodcastEpisodes
                 ' Podcast
-                intObjectType = 6
+                intObjectType = ClkPackage.ObjectType.PodcastEpisodes
                 strGrbTitle = "Podcast Details"
                 showTitle = True
                 showSeries = True

@@ -40,7 +40,7 @@ Partial Friend Class EditVideoAdvancedForm
     Private showExportable As Boolean = True
 
     Private category As CvCategory
-    Private intObjectType As Integer = 1
+    Private intObjectType As Integer = ClkPackage.ObjectType.Video
     Private strGrbTitle As String = "Video Details"
     Private cntExePath As String = System.IO.Path.GetDirectoryName(LibraryMain.LibraryDatabasePath) & "\"
 
@@ -511,7 +511,7 @@ Partial Friend Class EditVideoAdvancedForm
                         ' read-only box laid over txtSource. txtSource stays underneath and is
                         ' what the save reads. The overlay is a copy made once and does not follow
                         ' later changes.
-                        If Me.intObjectType = 6 Then
+                        If Me.intObjectType = ClkPackage.ObjectType.PodcastEpisodes Then
                             Dim tmpPodcastTxtBox As New TextBox
 
                             grpRecordDetails.Controls.Add(tmpPodcastTxtBox)
@@ -546,15 +546,15 @@ Partial Friend Class EditVideoAdvancedForm
                     MsgBox(ex.ToString, MsgBoxStyle.Exclamation, "ElvaRia")
                 End Try
             Else
-                ' Type 6 and unlisted numbers keep the window text from the form's resources.
+                ' Podcasts and unlisted numbers keep the window text from the form's resources.
                 Select Case intObjectType
-                    Case 1
+                    Case ClkPackage.ObjectType.Video
                         Me.Text = "ElvaRia - New Video"
-                    Case 3
+                    Case ClkPackage.ObjectType.Audio
                         Me.Text = "ElvaRia - New Audio"
-                    Case 4
+                    Case ClkPackage.ObjectType.ImageCollection
                         Me.Text = "ElvaRia - New Image Collection"
-                    Case 5
+                    Case ClkPackage.ObjectType.LearningObject
                         Me.Text = "ElvaRia - New Learning Object"
                 End Select
 
@@ -760,7 +760,7 @@ Partial Friend Class EditVideoAdvancedForm
             ' stops the save; No goes on with the save as it stands.
             If (Me.cmbRating.SelectedItem Is Nothing OrElse DirectCast(Me.cmbRating.SelectedItem, ElvaRia.Rating).ID = 7) Then
                 Dim message As String = String.Format("The video rating is not classified.{0}Would you like to rate this video?", System.Environment.NewLine)
-                If (intObjectType = 3) Then
+                If (intObjectType = ClkPackage.ObjectType.Audio) Then
                     message = String.Format("The audio rating is not classified.{0}Would you like to rate this audio?", System.Environment.NewLine)
                 End If
 
@@ -825,8 +825,8 @@ Partial Friend Class EditVideoAdvancedForm
     ''' </summary>
     Public Sub SetEditFormAttributes(ByVal intNewObjectType As Integer)
         Select Case intNewObjectType
-            Case 1 'if video
-                intObjectType = 1
+            Case ClkPackage.ObjectType.Video
+                intObjectType = ClkPackage.ObjectType.Video
                 strGrbTitle = "Video Details"
                 showTitle = True
                 showSeries = True
@@ -845,8 +845,8 @@ Partial Friend Class EditVideoAdvancedForm
                 showScreenrightsNotice = True
                 showPasswordProtect = True
                 showExportable = True
-            Case 3 'if audio
-                intObjectType = 3
+            Case ClkPackage.ObjectType.Audio
+                intObjectType = ClkPackage.ObjectType.Audio
                 strGrbTitle = "Audio Details"
                 showTitle = True
                 showSeries = True
@@ -865,8 +865,8 @@ Partial Friend Class EditVideoAdvancedForm
                 showScreenrightsNotice = True
                 showPasswordProtect = True
                 showExportable = False
-            Case 4 'if image collection item
-                intObjectType = 4
+            Case ClkPackage.ObjectType.ImageCollection
+                intObjectType = ClkPackage.ObjectType.ImageCollection
                 strGrbTitle = "Image Collection Details"
                 showTitle = True
                 showSeries = True
@@ -885,8 +885,8 @@ Partial Friend Class EditVideoAdvancedForm
                 showScreenrightsNotice = False
                 showPasswordProtect = True
                 showExportable = False
-            Case 5 'if learning object
-                intObjectType = 5
+            Case ClkPackage.ObjectType.LearningObject
+                intObjectType = ClkPackage.ObjectType.LearningObject
                 strGrbTitle = "Learning Object Details"
                 showTitle = True
                 showSeries = True
@@ -907,8 +907,8 @@ Partial Friend Class EditVideoAdvancedForm
                 showExportable = False
             ' showDistributor is not set in this case, so the distributor row keeps the value the
             ' flag had before the call, True unless an earlier call changed it.
-            Case 6 'if podcast
-                intObjectType = 6
+            Case ClkPackage.ObjectType.PodcastEpisodes
+                intObjectType = ClkPackage.ObjectType.PodcastEpisodes
                 strGrbTitle = "Podcast Details"
                 showTitle = True
                 showSeries = True

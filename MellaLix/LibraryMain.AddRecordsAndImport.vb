@@ -67,7 +67,7 @@ Partial Public Class LibraryMain
 
             ' The new node's title and package type come from the stored record, not from the
             ' dialog.
-            ds.LoadRecordContent(recordId, CType(0, ClkPackage.ObjectType))
+            ds.LoadRecordContent(recordId, ClkPackage.ObjectType.Undefined)
             Dim recordInfo As New CvdbRecord
             ds.LoadRecordMainInfo(recordId, recordInfo)
             newRecordNode = AddRecordNode(contentNodeList, selectedNode.Parent, recordId, recordInfo.Title, recordInfo.Package_Type)
@@ -87,7 +87,7 @@ Partial Public Class LibraryMain
                 Exit Sub
             End If
 
-            ds.LoadRecordContent(recordId, CType(0, ClkPackage.ObjectType))
+            ds.LoadRecordContent(recordId, ClkPackage.ObjectType.Undefined)
             Dim recordInfo As New CvdbRecord
             ds.LoadRecordMainInfo(recordId, recordInfo)
             newRecordNode = AddRecordNode(contentNodeList, selectedNode, recordId, recordInfo.Title, recordInfo.Package_Type)

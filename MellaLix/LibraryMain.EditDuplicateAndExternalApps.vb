@@ -51,7 +51,7 @@ Partial Public Class LibraryMain
             Using evaf As New EditVideoAdvancedForm(selectedRecordId, selectedRecordParentId, Me)
                 ' Passes the same value as the image index that EditItemButton_Click
                 ' dispatches on for this branch.
-                evaf.SetEditFormAttributes(4)
+                evaf.SetEditFormAttributes(ClkPackage.ObjectType.ImageCollection)
                 evaf.ShowDialog(Me)
                 ' Read the results while the form is still in scope. The Using block disposes
                 ' it on the next line.
@@ -110,7 +110,7 @@ Partial Public Class LibraryMain
             Using evaf As New EditVideoAdvancedForm(selectedRecordId, selectedRecordParentId, Me)
                 ' Passes the same value as the image index that EditItemButton_Click
                 ' dispatches on for this branch.
-                evaf.SetEditFormAttributes(5)
+                evaf.SetEditFormAttributes(ClkPackage.ObjectType.LearningObject)
                 evaf.ShowDialog(Me)
                 recordExists = evaf.DoesExist
                 recordTitle = evaf.Title
@@ -165,7 +165,7 @@ Partial Public Class LibraryMain
             Using evaf As New EditVideoAdvancedForm(selectedRecordId, selectedRecordParentId, Me)
                 ' Passes the same value as the image index that EditItemButton_Click
                 ' dispatches on for this branch.
-                evaf.SetEditFormAttributes(6)
+                evaf.SetEditFormAttributes(ClkPackage.ObjectType.PodcastEpisodes)
                 evaf.ShowDialog(Me)
                 recordExists = evaf.DoesExist
                 recordTitle = evaf.Title
@@ -482,11 +482,11 @@ Partial Public Class LibraryMain
     Private Sub InvokeAdvancedCLKEditForm(ByVal clk As ElvaRia.Components.CommonFolder.CLK)
         Try
             Using EditForm As New EditCLKVideoAdvancedForm(clk, Me)
-                ' Audio CLKs use attribute set 3. Every other object type uses 1.
+                ' Audio CLKs use the audio attributes. Every other object type uses the video ones.
                 If clk.ObjectTypeValue = FenviNor.ClkPackage.ObjectType.Audio Then
-                    EditForm.SetEditFormAttributes(3)
+                    EditForm.SetEditFormAttributes(ClkPackage.ObjectType.Audio)
                 Else
-                    EditForm.SetEditFormAttributes(1)
+                    EditForm.SetEditFormAttributes(ClkPackage.ObjectType.Video)
                 End If
                 EditForm.ShowDialog(Me)
                 ' The form's Result is Nothing when nothing is to be saved. An empty id text

@@ -40,7 +40,7 @@ Partial Public Class LibraryMain
             If txtSelectedRecordId.Text <> "" And libraryTreeView.SelectedNode.ImageIndex = 6 Then
                 ' The id text must parse as Integer; otherwise the Catch shows error -1220.
                 Dim editAdvancedForm As New EditVideoAdvancedForm(CType(txtSelectedRecordId.Text, Integer), 0, Me)
-                editAdvancedForm.SetEditFormAttributes(6)
+                editAdvancedForm.SetEditFormAttributes(ClkPackage.ObjectType.PodcastEpisodes)
                 editAdvancedForm.ShowDialog(Me)
                 Dim directSource As DirectLibraryDataSource = Me.GetService(Of DirectLibraryDataSource)()
                 ' A deleted record triggers a full tree reload instead of a single-node
@@ -84,7 +84,7 @@ Partial Public Class LibraryMain
         Try
             If txtSelectedRecordId.Text <> "" And libraryTreeView.SelectedNode.ImageIndex = 4 Then
                 Dim editAdvancedForm As New EditVideoAdvancedForm(CType(txtSelectedRecordId.Text, Integer), 0, Me)
-                editAdvancedForm.SetEditFormAttributes(4)
+                editAdvancedForm.SetEditFormAttributes(ClkPackage.ObjectType.ImageCollection)
                 editAdvancedForm.ShowDialog(Me)
                 Dim directSource As DirectLibraryDataSource = Me.GetService(Of DirectLibraryDataSource)()
                 If Not editAdvancedForm.DoesExist Then
@@ -107,7 +107,7 @@ Partial Public Class LibraryMain
         Try
             If txtSelectedRecordId.Text <> "" And libraryTreeView.SelectedNode.ImageIndex = 5 Then
                 Dim editAdvancedForm As New EditVideoAdvancedForm(CType(txtSelectedRecordId.Text, Integer), 0, Me)
-                editAdvancedForm.SetEditFormAttributes(5)
+                editAdvancedForm.SetEditFormAttributes(ClkPackage.ObjectType.LearningObject)
                 editAdvancedForm.ShowDialog(Me)
                 Dim directSource As DirectLibraryDataSource = Me.GetService(Of DirectLibraryDataSource)()
                 If Not editAdvancedForm.DoesExist Then

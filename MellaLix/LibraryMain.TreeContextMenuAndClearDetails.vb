@@ -135,11 +135,11 @@ Partial Public Class LibraryMain
             datasource.LoadRecordHomeStatus(id)
             datasource.LoadRecordHomeDirectLink(id)
 
-            ' Index 0 loads content as object type 1, and index 3 loads it as object type 3.
+            ' Index 0 loads content as a video, and index 3 loads it as audio.
             If imageindex = 0 Then
-                datasource.LoadRecordContent(id, CType(1, ClkPackage.ObjectType))
+                datasource.LoadRecordContent(id, ClkPackage.ObjectType.Video)
             Else
-                datasource.LoadRecordContent(id, CType(3, ClkPackage.ObjectType))
+                datasource.LoadRecordContent(id, ClkPackage.ObjectType.Audio)
             End If
 
             recordInfo = GetRecordInfo(Of CvdbRecord)(id, datasource)
