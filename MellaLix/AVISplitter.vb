@@ -819,8 +819,7 @@ Partial  Public Class AVISplitter
 
         ' Frame must be a FrameIndex in the list; otherwise FindKeyFrameAtAVIFrame returns Nothing
         ' and reading AudioFrameOffset throws.
-        Dim retValue As Long = Me.FindKeyFrameAtAVIFrame(Frame, index).AudioFrameOffset
-        Return retValue
+        Return Me.FindKeyFrameAtAVIFrame(Frame, index).AudioFrameOffset
 
     End Function
 

@@ -104,9 +104,8 @@ Friend Class CvUiUtil
             ' Null paths print "Not available". Each path line is followed by two line breaks,
             ' e.g. "Input video file path: a.mp4", blank line, "Output video file path: Not
             ' available", blank line, "Error: ...".
-            Dim errorString As String = String.Format("Input {0} file path: {1}{2}" & vbCrLf & "Output {3} file path: {4}{5}" & vbCrLf & "Error: {6}", fileType, If(Not IsNothing(srcFile), srcFile, "Not available"), vbCrLf, _
+            Return String.Format("Input {0} file path: {1}{2}" & vbCrLf & "Output {3} file path: {4}{5}" & vbCrLf & "Error: {6}", fileType, If(Not IsNothing(srcFile), srcFile, "Not available"), vbCrLf, _
                                                       fileType, If(Not IsNothing(destFile), destFile, "Not available"), vbCrLf, e.Message)
-            Return errorString
         Catch ex As Exception
             ' Any formatting failure, including a null exception argument, yields an empty
             ' string rather than throwing.

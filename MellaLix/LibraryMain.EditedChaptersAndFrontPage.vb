@@ -446,7 +446,6 @@ Partial Public Class LibraryMain
 
 
     Private Function GetFrontPagePanelContainerDimension() As Dimension
-        Dim returnObj As Dimension = Nothing
         ' The panel starts 14 pixels left of the video details box.
         Dim videoDetailGroupBoxLeftAdj As Integer = -1 * 7 - 7
         Dim playerToVideoDetailTopAdj As Integer = -1 * 6
@@ -478,15 +477,12 @@ Partial Public Class LibraryMain
             defaultHeight = videoLibraryGroupBox.Top + videoLibraryGroupBox.Height - (embeddedMediaPlayer.Top + embeddedMediaPlayer.Height) - playerToVideoDetailTopAdj
         End If
 
-        returnObj = New Dimension With {
+        Return New Dimension With {
             .X = defaultX,
             .Y = defaultY,
             .Width = defaultWidth,
             .Height = defaultHeight
         }
-
-
-        Return returnObj
     End Function
 
     Private Function TryToAddFrontPagePanel() As Boolean

@@ -107,8 +107,7 @@ Class RegistryKeyReader
             If queryResult <> 0 Then
                 Return Nothing
             End If
-            Dim returnValue As String = sb.ToString()
-            Return returnValue
+            Return sb.ToString()
         Finally
             ' hkey stays 0 when the open failed, so only keys that were actually opened get
             ' closed. Finally also runs on the early Return.

@@ -364,9 +364,7 @@ Retry:
         Dim min As String = minute.ToString
         Dim hr As String = hour.ToString
 
-        Dim formattedTime As String = hr.PadLeft(2, "0") + ":" + min.PadLeft(2, "0") + ":" + sec.PadLeft(2, "0")
-
-        Return formattedTime
+        Return hr.PadLeft(2, "0") + ":" + min.PadLeft(2, "0") + ":" + sec.PadLeft(2, "0")
     End Function
 
     Private Function TimeNotationInArray(ByVal seconds As String) As String()

@@ -224,9 +224,7 @@ Friend Class VerificationController
 
 
     Private Function GetTotalNumberOfResources() As Integer
-        Dim totalNumberOfResources As Integer = 0
-        totalNumberOfResources = Result.ResourceList.Count
-        Return totalNumberOfResources
+        Return Result.ResourceList.Count
     End Function
 
 
