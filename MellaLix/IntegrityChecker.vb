@@ -97,33 +97,33 @@ Public Class IntegrityChecker
         Dim SQL As String
         Dim ResourceFileName As String
         SQL = "SELECT * FROM CV_Resources;"
-        Dim getVideoChapters As New Global.System.Data.OleDb.OleDbCommand(SQL, cn)
-        getVideoChapters.CommandTimeout = 30
-        Dim adpVideoChapters As New Global.System.Data.OleDb.OleDbDataAdapter
-        adpVideoChapters.SelectCommand = getVideoChapters
+        Dim getResources As New Global.System.Data.OleDb.OleDbCommand(SQL, cn)
+        getResources.CommandTimeout = 30
+        Dim adpResources As New Global.System.Data.OleDb.OleDbDataAdapter
+        adpResources.SelectCommand = getResources
 
-        Dim dsVideoChapters As New Global.System.Data.DataSet
-        adpVideoChapters.Fill(dsVideoChapters, "Resources")
+        Dim dsResources As New Global.System.Data.DataSet
+        adpResources.Fill(dsResources, "Resources")
 
-        Dim dtVideoChapters As DataTable = dsVideoChapters.Tables("Resources")
+        Dim dtResources As DataTable = dsResources.Tables("Resources")
 
         ' The loop walks rows already copied into the DataTable, so deleting from CV_Resources
         ' inside it does not disturb the enumeration.
-        For Each ResourceEntry As DataRow In dtVideoChapters.Rows
+        For Each ResourceEntry As DataRow In dtResources.Rows
             ResourceFileName = ResourceEntry("ID") & ResourceEntry("Filename")
             Dim ResourceFileLocation As String
             ResourceFileLocation = LibraryMain.DataPath + "Resources/" + ResourceFileName
             If Not System.IO.File.Exists(ResourceFileLocation) Then
                 Dim SQLDelete As String
                 SQLDelete = "DELETE FROM CV_Resources WHERE ID = " & ResourceEntry("ID") & ";"
-                Dim getVideoChapters2 As New Global.System.Data.OleDb.OleDbCommand(SQLDelete, cn)
-                getVideoChapters2.Connection.Open()
-                getVideoChapters2.ExecuteNonQuery()
-                getVideoChapters2.Connection.Close()
+                Dim deleteResource As New Global.System.Data.OleDb.OleDbCommand(SQLDelete, cn)
+                deleteResource.Connection.Open()
+                deleteResource.ExecuteNonQuery()
+                deleteResource.Connection.Close()
             End If
         Next
-        dsVideoChapters.Dispose()
-        adpVideoChapters.Dispose()
+        dsResources.Dispose()
+        adpResources.Dispose()
         Return True
     End Function
     Public Function ResourceFilesCheck(ByVal cn As OleDbConnection)
@@ -138,29 +138,29 @@ Public Class IntegrityChecker
             ' The ID is the name up to the first space, so "42 notes.pdf" and "42.pdf" both look
             ' up ID 42 with Filename ".pdf".
             splitLine = Split(ResourceFileName, " ")
-            Dim FileIDString As Integer
+            Dim FileID As Integer
             Try
                 ' Converting a non-numeric first token to Integer throws, and the handler then
                 ' uses -1 for the lookup.
-                FileIDString = splitLine(0)
+                FileID = splitLine(0)
             Catch ex As Exception
-                FileIDString = "-1"
+                FileID = "-1"
             End Try
 
             Dim SQL As String
             SQL = "SELECT ID FROM CV_Resources WHERE Filename = ?" & _
-            " AND ID=" & FileIDString & ";"
-            Dim getVideoChapters As New Global.System.Data.OleDb.OleDbCommand(SQL, cn)
+            " AND ID=" & FileID & ";"
+            Dim getResource As New Global.System.Data.OleDb.OleDbCommand(SQL, cn)
             ' Path.GetExtension keeps the leading dot, which matches how Filename is stored, since
             ' ResourceFileCheck builds the file name as ID & Filename.
-            getVideoChapters.Parameters.AddWithValue("@Filename", Path.GetExtension(ResourceFileFullName))
-            getVideoChapters.CommandTimeout = 30
-            Dim adpVideoChapters As New Global.System.Data.OleDb.OleDbDataAdapter
-            adpVideoChapters.SelectCommand = getVideoChapters
-            Dim dsVideoChapters As New Global.System.Data.DataSet
-            adpVideoChapters.Fill(dsVideoChapters, "ResourceFile")
-            Dim dtVideoChapters As DataTable = dsVideoChapters.Tables("ResourceFile")
-            If dtVideoChapters.Rows.Count < 1 Then
+            getResource.Parameters.AddWithValue("@Filename", Path.GetExtension(ResourceFileFullName))
+            getResource.CommandTimeout = 30
+            Dim adpResource As New Global.System.Data.OleDb.OleDbDataAdapter
+            adpResource.SelectCommand = getResource
+            Dim dsResource As New Global.System.Data.DataSet
+            adpResource.Fill(dsResource, "ResourceFile")
+            Dim dtResource As DataTable = dsResource.Tables("ResourceFile")
+            If dtResource.Rows.Count < 1 Then
                 'Delete file from user's folder, since it is not in the database
                 Try
                     ' File.Delete refuses read-only files, so the attribute is cleared first.
@@ -202,10 +202,10 @@ Public Class IntegrityChecker
             If Not System.IO.File.Exists(VideoChapterLocation) Then
                 Dim SQLDelete As String
                 SQLDelete = "DELETE FROM CV_VideoChapters WHERE ID=" & VideoChapterEntry("ID") & ";"
-                Dim getVideoChapters2 As New Global.System.Data.OleDb.OleDbCommand(SQLDelete, cn)
-                getVideoChapters2.Connection.Open()
-                getVideoChapters2.ExecuteNonQuery()
-                getVideoChapters2.Connection.Close()
+                Dim deleteChapter As New Global.System.Data.OleDb.OleDbCommand(SQLDelete, cn)
+                deleteChapter.Connection.Open()
+                deleteChapter.ExecuteNonQuery()
+                deleteChapter.Connection.Close()
             End If
         Next
         dsVideoChapters.Dispose()
@@ -221,17 +221,17 @@ Public Class IntegrityChecker
             Dim VideoChapterFileName As String = Path.GetFileNameWithoutExtension(VideoChapterFileFullName)
             Dim splitLine()
             splitLine = Split(VideoChapterFileName, " ")
-            Dim FileIDString As Integer = 0
+            Dim FileID As Integer = 0
             Try
-                ' Unlike ResourceFilesCheck, a non-numeric first token leaves FileIDString at 0,
+                ' Unlike ResourceFilesCheck, a non-numeric first token leaves FileID at 0,
                 ' so the lookup uses ID 0.
-                FileIDString = splitLine(0)
+                FileID = splitLine(0)
             Catch ex As Exception
             End Try
 
             Dim SQL As String
             SQL = "SELECT ID FROM CV_VideoChapters WHERE FileExtension = ?" & _
-            " AND ID=" & FileIDString & ";"
+            " AND ID=" & FileID & ";"
             Dim getVideoChapters As New Global.System.Data.OleDb.OleDbCommand(SQL, cn)
             getVideoChapters.Parameters.AddWithValue("@FileExtension", Path.GetExtension(VideoChapterFileFullName))
             getVideoChapters.CommandTimeout = 30
