@@ -78,7 +78,7 @@ Partial Public Class LibraryMain
                 oAdapter.Fill(ds, "select")
                 Dim mtbl As DataTable = ds.Tables("select")
 
-                Dim x As Object = 0
+                Dim countOfRows As Object = 0
                 For Each sampleRow As DataRow In mtbl.Rows
                     Try
                         ' A null or non-numeric order is swallowed here and leaves the previous
@@ -86,7 +86,7 @@ Partial Public Class LibraryMain
                         newResourceOrder = CInt(sampleRow("ResourceOrder"))
                     Catch ex As Exception
                     End Try
-                    x += 1
+                    countOfRows += 1
                 Next
 
                 ds.Dispose()
@@ -183,13 +183,13 @@ Partial Public Class LibraryMain
             oAdapter.Fill(ds, "select")
             Dim mtbl As DataTable = ds.Tables("select")
 
-            Dim x As Object = 0
+            Dim countOfRows As Object = 0
             For Each sampleRow As DataRow In mtbl.Rows
                 Try
                     newResourceOrder = CInt(sampleRow("ResourceOrder"))
                 Catch ex As Exception
                 End Try
-                x += 1
+                countOfRows += 1
             Next
 
             ds.Dispose()
@@ -273,13 +273,13 @@ Partial Public Class LibraryMain
             oAdapter.Fill(ds, "select")
             Dim mtbl As DataTable = ds.Tables("select")
 
-            Dim x As Object = 0
+            Dim countOfRows As Object = 0
             For Each sampleRow As DataRow In mtbl.Rows
                 Try
                     newResourceOrder = CInt(sampleRow("ResourceOrder"))
                 Catch ex As Exception
                 End Try
-                x += 1
+                countOfRows += 1
             Next
 
             ds.Dispose()
