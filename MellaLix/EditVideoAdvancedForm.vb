@@ -965,8 +965,7 @@ Partial Friend Class EditVideoAdvancedForm
             clkPkg.Title = Me.txtRecordTitle.Text
 
             'Series 
-            Dim strSeries As String = Me.txtSeries.Text
-            Me.LoadSeriesDetails(strSeries)
+            Me.LoadSeriesDetails(Me.txtSeries.Text)
 
             'Tags 
             LoadTagDetails()

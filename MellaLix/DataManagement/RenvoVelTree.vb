@@ -412,8 +412,7 @@ Friend Class RenvoVelTree
                 End If
 
                 If isValidItem Then
-                    Dim chapterNodeText As String = chapter.Title
-                    Dim chapterNode As TreeNode = New TreeNode() With {.Text = chapterNodeText, .Tag = chapter, .ImageKey = imgKey, .SelectedImageKey = imgKey}
+                    Dim chapterNode As TreeNode = New TreeNode() With {.Text = chapter.Title, .Tag = chapter, .ImageKey = imgKey, .SelectedImageKey = imgKey}
                     'add subtitle file under corresponding video chapter
                     If hasSubtitle Then
                         Dim subtitleNode As TreeNode = New TreeNode() With {.Text = "subtitle file", .Tag = DirectCast(chapter, CvdvVideoChapter).Subtitle, .ImageKey = "subtitlebw", .SelectedImageKey = "subtitlebw"}
@@ -459,8 +458,7 @@ Friend Class RenvoVelTree
                         imgKey = "resourcebw"
                     End If
 
-                    Dim resourceNodeText As String = resource.Title
-                    Dim resourceNode As TreeNode = New TreeNode() With {.Text = resourceNodeText, .Tag = resource, .ImageKey = imgKey, .SelectedImageKey = imgKey}
+                    Dim resourceNode As TreeNode = New TreeNode() With {.Text = resource.Title, .Tag = resource, .ImageKey = imgKey, .SelectedImageKey = imgKey}
                     resourceNodeList.Add(resourceNode)
                 End If
             Next
