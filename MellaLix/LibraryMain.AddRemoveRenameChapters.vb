@@ -141,7 +141,7 @@ Partial Public Class LibraryMain
                     Try
                         Dim objAccessManager As New CalnoRex.AccessManager(objDatabase.DataConnection)
                         ' Copies the parent video record's permissions onto the new image row.
-                        objAccessManager.PropagatePermission(objImgInfPart.CV_Videos.TableName, CInt(CStr(intRecordId)), objImgInfPart.CV_ImageFiles.TableName, objInfRow.ID)
+                        objAccessManager.PropagatePermission(objImgInfPart.CV_Videos.TableName, intRecordId, objImgInfPart.CV_ImageFiles.TableName, objInfRow.ID)
                     Catch ex As Exception
                         Throw ex
                     End Try
