@@ -202,7 +202,7 @@ Partial Public Class LibraryMain
                 ' chapter. If none is selected, the exception is caught and logged below.
                 If TypeOf libraryTreeView.SelectedNode.Tag Is CLK Then
                     Dim baseUrl As String = CType(libraryTreeView.SelectedNode.Tag, CLK).BaseUrl
-                    Dim chapterChecksum As String = CType(CType(chaptersListView.SelectedItems(0).Tag, CLKChapter), CLKFileItem).Checksum
+                    Dim chapterChecksum As String = CType(chaptersListView.SelectedItems(0).Tag, CLKChapter).Checksum
                     Me.ctrlSubtitleEditor.StartProcess(baseUrl, chapterChecksum)
                 Else
                     ' Outside the CLK route, the tree node tag must convert to a positive

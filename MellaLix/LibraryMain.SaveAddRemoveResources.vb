@@ -346,7 +346,7 @@ Partial Public Class LibraryMain
         If clkPkg.Resources.Count > 0 Then
             ' The next order is one past the highest Number, e.g. numbers 1, 2 and 5 give 6. With
             ' no resources it stays 0 and falls through to Count + 1 = 1.
-            nextOrder = clkPkg.Resources.Max(Function(r) CType(r, ClkPackage.AttachedFile).Number) + 1
+            nextOrder = clkPkg.Resources.Max(Function(r) r.Number) + 1
         End If
         ' This covers a highest Number below zero, e.g. three resources all numbered -1 give 0
         ' above and then 4 here.
@@ -570,7 +570,7 @@ Partial Public Class LibraryMain
                 End If
                 'Delete file from OS
                 Try
-                    Dim resource As ClkPackage.AttachedFile = CType(clkPkg.Resources.FirstOrDefault(Function(r) CType(r, ClkPackage.AttachedFile).ID = tagId), ClkPackage.AttachedFile)
+                    Dim resource As ClkPackage.AttachedFile = clkPkg.Resources.FirstOrDefault(Function(r) r.ID = tagId)
                     If (resource IsNot Nothing) Then
                         DeleteFile(resource.Path)
                     End If
