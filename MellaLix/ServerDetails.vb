@@ -210,8 +210,8 @@ Public Class ServerDetails
             End Try
 
             Try
-                ' Port 9053 must match the port in ValidateData and in InitializeServerInfo.
-                renvoVelEndpoint = New IPEndPoint(mellaLixIPAddress, 9053)
+                ' The same library server port as in ValidateData and in InitializeServerInfo.
+                renvoVelEndpoint = New IPEndPoint(mellaLixIPAddress, CvWebConstants.LIBRARY_SERVER_SERVICE_PORT)
 
                 serviceSocket = New Socket(AddressFamily.InterNetwork, _
                   SocketType.Stream, ProtocolType.IP)
@@ -831,7 +831,7 @@ Public Class ServerDetails
                 Try
                     ' Must use the same port as updateStatus. No timeout is set, so an unreachable
                     ' host blocks the UI thread until the connect fails.
-                    Dim endpt As New IPEndPoint(ipaddr, 9053)
+                    Dim endpt As New IPEndPoint(ipaddr, CvWebConstants.LIBRARY_SERVER_SERVICE_PORT)
                     Dim tmpElvariaSocket As New Socket(AddressFamily.InterNetwork, _
                       SocketType.Stream, ProtocolType.IP)
                     Try
@@ -1355,7 +1355,7 @@ Public Class ServerDetails
                 ipAddress = addresses.ElementAtOrDefault(LibraryMain.NICindex)
             End If
 
-            localEndPoint = New IPEndPoint(ipAddress, 9053)
+            localEndPoint = New IPEndPoint(ipAddress, CvWebConstants.LIBRARY_SERVER_SERVICE_PORT)
 
             If LibraryMain.isLocalManager Then
                 ' Moves the check box from Y=30 (the designer value) to Y=55. BringToFront keeps
