@@ -1027,9 +1027,9 @@ Friend Class EditCLKVideoAdvancedForm
         If m_DataSource Is Nothing Then
             Using crc As New CvdbCollectionReader(LibraryMain.LibraryDatabasePath)
                 Dim tagList As Dictionary(Of Integer, CvTag) = Nothing
-                Dim tagClass As List(Of Integer) = Nothing
-                Dim tagClassRelationship As List(Of Integer) = Nothing
-                crc.GetLibraryRecordTagList(tagList, tagClass, tagClassRelationship)
+                Dim emptyTagList As List(Of Integer) = Nothing
+                Dim lostTagMapList As List(Of Integer) = Nothing
+                crc.GetLibraryRecordTagList(tagList, emptyTagList, lostTagMapList)
                 ' The database branch drops empty names and sorts by name, then ID. The data
                 ' source branch below keeps its list as given.
                 strTagList = (From tag As CvTag In tagList.Values Where Not String.IsNullOrEmpty(tag.Name) Order By tag.Name, tag.ID Select tag.Name).ToList()

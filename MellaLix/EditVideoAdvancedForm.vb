@@ -489,8 +489,8 @@ Partial Friend Class EditVideoAdvancedForm
                     End If
 
                     If showCoverImage Then
-                        Dim imgNotUsed As Image = GetImageFromPackage()
-                        SetNewCoverImageToUi(imgNotUsed)
+                        Dim coverImage As Image = GetImageFromPackage()
+                        SetNewCoverImageToUi(coverImage)
                     End If
 
                     If showDescription Then
@@ -672,8 +672,8 @@ Partial Friend Class EditVideoAdvancedForm
                     ' own errors, so this Catch sees failures from the first copy.
                     If (SetNewCoverImageToPackage(ctrlOpenFileDialog.FileName)) Then
                         'copy file to temp, avoid locking file
-                        Dim imgNotUsed As Image = GetImageFromPackage()
-                        SetNewCoverImageToUi(imgNotUsed)
+                        Dim coverImage As Image = GetImageFromPackage()
+                        SetNewCoverImageToUi(coverImage)
                     End If
                 Catch ex As Exception
                     MsgBox("The selected cover image file is not in a valid format.", MsgBoxStyle.Exclamation, "ElvaRia Publisher")
@@ -1176,9 +1176,9 @@ Partial Friend Class EditVideoAdvancedForm
             Using c As New CvdbCollectionReader(LibraryMain.LibraryDatabasePath)
                 Dim cvTagDic As Dictionary(Of Integer, FenviNor.CvTag) = Nothing
                 Dim unusedTagIDs As List(Of Integer) = Nothing
-                Dim otherOutput1 As List(Of Integer) = Nothing
+                Dim lostTagMapList As List(Of Integer) = Nothing
 
-                Call c.GetLibraryRecordTagList(cvTagDic, unusedTagIDs, otherOutput1)
+                Call c.GetLibraryRecordTagList(cvTagDic, unusedTagIDs, lostTagMapList)
                 ' This path drops tags with empty names and sorts by name, then ID. The data
                 ' source path below keeps every name in the order returned.
                 arrCntTags = (From tag As CvTag In cvTagDic.Values Where Not String.IsNullOrEmpty(tag.Name) Order By tag.Name, tag.ID Select tag.Name).ToList()
