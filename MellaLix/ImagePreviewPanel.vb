@@ -413,7 +413,7 @@ Public Class ImagePreviewPanel
 
     Private Sub PrintDocument1_PrintPage(ByVal sender As Object, ByVal e As System.Drawing.Printing.PrintPageEventArgs) Handles PrintDocument1.PrintPage
         Dim customImage As Image = image
-        Dim bounds As Integer
+        Dim height As Integer
         Dim width As Integer
         Dim left As Integer
         Dim top As Integer
@@ -443,7 +443,7 @@ Public Class ImagePreviewPanel
         With PrintDocument1.DefaultPageSettings
             ' Paper sizes and margins are in hundredths of an inch. A4 is 827 x 1169, so with 100
             ' on each margin the printable area is 627 wide and 969 high.
-            bounds = .PaperSize.Height - .Margins.Top - .Margins.Bottom
+            height = .PaperSize.Height - .Margins.Top - .Margins.Bottom
             width = .PaperSize.Width - .Margins.Left - .Margins.Right
             left = .Margins.Left
             top = .Margins.Top
@@ -451,21 +451,21 @@ Public Class ImagePreviewPanel
 
         ' In landscape the printable width and height trade places.
         If PrintDocument1.DefaultPageSettings.Landscape Then
-            Dim Temp As Integer = bounds
-            bounds = width
+            Dim Temp As Integer = height
+            height = width
             width = Temp
         End If
 
-        Dim a4Rectangle As RectangleF = New RectangleF(left, top, width, bounds)
+        Dim a4Rectangle As RectangleF = New RectangleF(left, top, width, height)
         If Not customImage Is Nothing Then
 
             ' The image is scaled only when it overflows, by the smaller of the width and height
             ' ratios. A 1200 x 800 image on A4 is drawn 627 wide and 800 * 627 / 1200 = 418
             ' high. A 600 x 2000 image is drawn 969 high and 600 * 969 / 2000 = 290.7 wide. The
             ' "/" operator divides in floating point, so the ratios are not truncated.
-            If customImage.Width > width Or customImage.Height > bounds Then
+            If customImage.Width > width Or customImage.Height > height Then
                 Dim drawWidth, drawHeight As Single
-                Dim scale As Double = Math.Min(width / customImage.Width, bounds / customImage.Height)
+                Dim scale As Double = Math.Min(width / customImage.Width, height / customImage.Height)
                 drawWidth = customImage.Width * scale
                 drawHeight = customImage.Height * scale
                 e.Graphics.DrawImage(customImage, left, top, drawWidth, drawHeight)
