@@ -160,7 +160,7 @@ Partial Public Class LibraryMain
 
     Private Sub AddAudioObject_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
         Dim recordName = "Audio"
-        Dim editAttribute = 3
+        Dim editAttribute = ClkPackage.ObjectType.Audio
         Try
             AddRecordByClick(recordName, editAttribute)
         Catch ex As Exception
@@ -172,7 +172,7 @@ Partial Public Class LibraryMain
 
     Private Sub AddImageObject_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
         Dim recordName = "Image Collections"
-        Dim editAttribute = 4
+        Dim editAttribute = ClkPackage.ObjectType.ImageCollection
         Try
             AddRecordByClick(recordName, editAttribute)
         Catch ex As Exception
@@ -182,7 +182,7 @@ Partial Public Class LibraryMain
 
     Private Sub AddVideoObject_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
         Dim recordName = "Videos"
-        Dim editAttribute = 1
+        Dim editAttribute = ClkPackage.ObjectType.Video
         Try
             AddRecordByClick(recordName, editAttribute)
         Catch ex As Exception
