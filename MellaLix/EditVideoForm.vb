@@ -27,7 +27,7 @@ Friend Class EditVideoForm
     ''' </summary>
     Private AppPath As String = IO.Path.GetDirectoryName(LibraryMain.LibraryDatabasePath) & "\"
     Private vidCover As String
-    Private ObjectTypeID As Integer = 1
+    Private ObjectTypeID As Integer = ClkPackage.ObjectType.Video
     Private GroupBoxTitle As String = "Video Details"
     Private showTitle As Boolean = True
     Private showDuration As Boolean = True
@@ -113,8 +113,8 @@ Friend Class EditVideoForm
     Public Sub SetEditFormAttributes(ByVal ObjectTypeID As Integer)
         Select Case ObjectTypeID
 
-            Case 1
-                Me.ObjectTypeID = 1
+            Case ClkPackage.ObjectType.Video
+                Me.ObjectTypeID = ClkPackage.ObjectType.Video
                 GroupBoxTitle = "Video Details"
                 showTitle = True
                 showDuration = True
@@ -131,8 +131,8 @@ Friend Class EditVideoForm
                 showScreenrightsNotice = True
                 showPasswordProtect = True
                 showExportable = True
-            Case 3
-                Me.ObjectTypeID = 3
+            Case ClkPackage.ObjectType.Audio
+                Me.ObjectTypeID = ClkPackage.ObjectType.Audio
                 GroupBoxTitle = "Audio Details"
                 showTitle = True
                 showDuration = True
@@ -149,8 +149,8 @@ Friend Class EditVideoForm
                 showScreenrightsNotice = True
                 showPasswordProtect = True
                 showExportable = False
-            Case 4
-                Me.ObjectTypeID = 4
+            Case ClkPackage.ObjectType.ImageCollection
+                Me.ObjectTypeID = ClkPackage.ObjectType.ImageCollection
                 GroupBoxTitle = "Image Collection Details"
                 showTitle = True
                 showDuration = False
@@ -167,8 +167,8 @@ Friend Class EditVideoForm
                 showScreenrightsNotice = False
                 showPasswordProtect = True
                 showExportable = False
-            Case 5
-                Me.ObjectTypeID = 5
+            Case ClkPackage.ObjectType.LearningObject
+                Me.ObjectTypeID = ClkPackage.ObjectType.LearningObject
                 GroupBoxTitle = "Learning Object Details"
                 showTitle = True
                 showDuration = False
@@ -187,8 +187,8 @@ Friend Class EditVideoForm
                 showExportable = False
             ' showDistributor is not assigned in this case, so it keeps its current value, True
             ' unless an earlier call cleared it.
-            Case 6
-                Me.ObjectTypeID = 6
+            Case ClkPackage.ObjectType.PodcastEpisodes
+                Me.ObjectTypeID = ClkPackage.ObjectType.PodcastEpisodes
                 GroupBoxTitle = "Podcast Details"
                 showTitle = True
                 showDuration = False
@@ -981,7 +981,7 @@ Friend Class EditVideoForm
                     Me.sourceTextBox.SetInitTextBoxValue( _
                             singlevideo.Item("Source").ToString)
                     'disable source textbox
-                    If Me.ObjectTypeID = 6 Then
+                    If Me.ObjectTypeID = ClkPackage.ObjectType.PodcastEpisodes Then
                         ' A read-only copy is laid over the predictive box for podcasts being
                         ' edited. The box underneath keeps the loaded value, and that value is the
                         ' one written on save.
@@ -1026,14 +1026,14 @@ Friend Class EditVideoForm
         Else
             'show content for new Object, depending on objecttype
             Select Case ObjectTypeID
-                ' Type 6 has no case here and keeps the caption set in the constructor.
-                Case 1
+                ' Podcasts have no case here and keep the caption set in the constructor.
+                Case ClkPackage.ObjectType.Video
                     Me.Text = "ElvaRia - New Video"
-                Case 3
+                Case ClkPackage.ObjectType.Audio
                     Me.Text = "ElvaRia - New Audio"
-                Case 4
+                Case ClkPackage.ObjectType.ImageCollection
                     Me.Text = "ElvaRia - New Image Collection"
-                Case 5
+                Case ClkPackage.ObjectType.LearningObject
                     Me.Text = "ElvaRia - New Learning Object"
             End Select
             ' New items start in the other audience input mode from the one the designer shows.
