@@ -607,7 +607,7 @@ Partial Public Class LibraryMain
             If srcClk Is Nothing Then Return False
             ' Only an ObjectTypeValue of 3 switches to Audio. Every other value is imported as
             ' Video, which is the default set above.
-            If srcClk.ObjectTypeValue = 3 Then
+            If srcClk.ObjectTypeValue = CLK.ObjectTypeID.Audio Then
                 objType = FenviNor.ClkPackage.ObjectType.Audio
             End If
 

@@ -232,7 +232,7 @@ Partial Public Class LibraryMain
             ' Type value 3 selects the audio chapter list; any other value goes to the video list.
             ' The same test picks the resource list in RefreshCLKResources and the panels in
             ' RefreshCLKDetails, so all three must agree.
-            If clk.ObjectTypeValue = 3 Then
+            If clk.ObjectTypeValue = CLK.ObjectTypeID.Audio Then
                 isAudio = True
                 currentListview = audioChaptersListView
             Else
@@ -301,7 +301,7 @@ Partial Public Class LibraryMain
 
             If clk Is Nothing Then Exit Sub
 
-            If clk.ObjectTypeValue = 3 Then
+            If clk.ObjectTypeValue = CLK.ObjectTypeID.Audio Then
                 isAudio = True
                 currentListview = audioResourcesListView
             Else
@@ -398,7 +398,7 @@ Partial Public Class LibraryMain
 
         ' clk must not be Nothing, because ObjectTypeValue is read here before the callees' own
         ' Nothing checks run.
-        If (clk.ObjectTypeValue = 3) Then
+        If (clk.ObjectTypeValue = CLK.ObjectTypeID.Audio) Then
             SetCLKAudioDetails(clk)
             RefreshCLKChapters(clk)
             RefreshCLKResources(clk)
