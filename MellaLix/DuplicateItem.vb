@@ -37,14 +37,14 @@ Friend Class DuplicateItem
     Private Sub MoveVideo_Load(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Load
         ' The icons share one spot over the PictureBox1 frame, and BringToFront puts the chosen
         ' one on top. Other typeIDs keep the designer label and show no icon.
-        If (typeID = 1) Then
+        If (typeID = ClkPackage.ObjectType.Video) Then
             descriptionLabel.Text = "Select a target folder to duplicate the following video to."
             objectName.Text = videoTitle
 
             videoIcon.Location = New System.Drawing.Point(73, 40)
             videoIcon.Visible = True
 
-        ElseIf (typeID = 3) Then
+        ElseIf (typeID = ClkPackage.ObjectType.Audio) Then
             descriptionLabel.Text = "Select a target folder to duplicate the following audio object to."
             objectName.Text = videoTitle
 
@@ -52,7 +52,7 @@ Friend Class DuplicateItem
             audioIcon.Visible = True
             audioIcon.BringToFront()
 
-        ElseIf (typeID = 4) Then
+        ElseIf (typeID = ClkPackage.ObjectType.ImageCollection) Then
             descriptionLabel.Text = "Select a target folder to duplicate the following image collection to."
             objectName.Text = videoTitle
 
@@ -60,7 +60,7 @@ Friend Class DuplicateItem
             imageIcon.Visible = True
             imageIcon.BringToFront()
 
-        ElseIf (typeID = 5) Then
+        ElseIf (typeID = ClkPackage.ObjectType.LearningObject) Then
             descriptionLabel.Text = "Select a target folder to duplicate the following learning object to."
             objectName.Text = videoTitle
 
@@ -68,7 +68,7 @@ Friend Class DuplicateItem
             loIcon.Visible = True
             loIcon.BringToFront()
 
-        ElseIf (typeID = 6) Then
+        ElseIf (typeID = ClkPackage.ObjectType.PodcastEpisodes) Then
             descriptionLabel.Text = "Select a target folder to duplicate the following Podcast to."
             objectName.Text = videoTitle
 
@@ -730,19 +730,19 @@ Friend Class DuplicateItem
 
                         Select Case typeID
 
-                            Case 1
+                            Case ClkPackage.ObjectType.Video
                                 query = "UPDATE CV_VideoChapters SET PermissionValue =" & permissionValue & " WHERE VideoID =" & newVideoID & ";"
 
-                            Case 3
+                            Case ClkPackage.ObjectType.Audio
                                 query = "UPDATE CV_AudioChapters SET PermissionValue =" & permissionValue & " WHERE AudioID =" & newVideoID & ";"
 
-                            Case 4
+                            Case ClkPackage.ObjectType.ImageCollection
                                 query = "UPDATE CV_ImageFiles SET PermissionValue =" & permissionValue & " WHERE ImageID =" & newVideoID & ";"
 
-                            Case 5
+                            Case ClkPackage.ObjectType.LearningObject
                                 query = "UPDATE CV_LearningObjectFiles SET PermissionValue =" & permissionValue & " WHERE LearningObjectID =" & newVideoID & ";"
 
-                            Case 6
+                            Case ClkPackage.ObjectType.PodcastEpisodes
                                 query = "UPDATE CV_PodcastEpisodes SET PermissionValue =" & permissionValue & " WHERE VideoID =" & newVideoID & ";"
 
                         End Select
