@@ -418,7 +418,7 @@ Partial Public Class LibraryMain
                 ' Catch.
                 SelectedRecordID = CInt(node.Tag)
 
-                Using DuplicateItem As New DuplicateItem(SelectedRecordID, libraryTreeView.SelectedNode.Text, 1, Me.Text)
+                Using DuplicateItem As New DuplicateItem(SelectedRecordID, libraryTreeView.SelectedNode.Text, ClkPackage.ObjectType.Video, Me.Text)
                     DuplicateItem.InitializeServices(Me)
                     DuplicateItem.ShowDialog()
                     DuplicatedID = DuplicateItem.DuplicateVideoID
