@@ -85,8 +85,7 @@ Public Class DataExporterOptionsForm
             myKey.Close()
 
             If changesMade Then
-                ' 48 is MsgBoxStyle.Exclamation.
-                MsgBox("Please restart ElvaRia Publisher Service to initialise these changes", 48, "ElvaRia Publisher")
+                MsgBox("Please restart ElvaRia Publisher Service to initialise these changes", MsgBoxStyle.Exclamation, "ElvaRia Publisher")
                 changesMade = False
             End If
 
