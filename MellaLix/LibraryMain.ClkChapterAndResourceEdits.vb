@@ -235,9 +235,9 @@ Partial Public Class LibraryMain
     Private Sub RemoveClkChapters(ByVal targetListView As ListView)
 
 
-        ' Starts at 2, the value of both DialogResult.Cancel and MsgBoxResult.Cancel, so the
+        ' Starts as DialogResult.Cancel, whose value MsgBoxResult.Cancel shares, so the
         ' OkCancel result of MsgBox can be compared with DialogResult.Cancel below.
-        Dim deleteResult As Integer = 2
+        Dim deleteResult As Integer = DialogResult.Cancel
 
         If targetListView.SelectedItems.Count <= 0 Then
             MsgBox("Please select the chapter you wish to delete and then click the Delete button", MsgBoxStyle.Information, Me.Text)
@@ -611,9 +611,9 @@ Partial Public Class LibraryMain
     ''' </summary>
     Private Sub RemoveCLKResource(ByVal targetListView As ListView)
 
-        ' Starts at 2, the value of both DialogResult.Cancel and MsgBoxResult.Cancel, so the
+        ' Starts as DialogResult.Cancel, whose value MsgBoxResult.Cancel shares, so the
         ' OkCancel result of MsgBox can be compared with DialogResult.Cancel below.
-        Dim deleteResult As Integer = 2
+        Dim deleteResult As Integer = DialogResult.Cancel
 
         If targetListView.SelectedItems.Count <= 0 Then
             MsgBox("Please select the resource which you wish to delete and then click the Delete button", MsgBoxStyle.Information, Me.Text)
