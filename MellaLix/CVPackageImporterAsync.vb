@@ -567,7 +567,7 @@ Friend Class CVPackageImporterAsync
                         ctrlPkg.CopyWithDisplayer(fileName, resourceFileLocation, displayer, title)
 
                         Dim localFileInfo As New System.IO.FileInfo(resourceFileLocation)
-                        strQuery = "UPDATE CV_Resources SET FileSize = " & CInt(localFileInfo.Length / 1024) _
+                        strQuery = "UPDATE CV_Resources SET FileSize = " & CInt(localFileInfo.Length / Div_Kb) _
                             & " WHERE ID =" & resourceId & ";"
                         Database.ExecuteNonQuery(strQuery, dbConn)
 
@@ -725,7 +725,7 @@ Friend Class CVPackageImporterAsync
     Private Sub UpdateFileSize(ByVal dbConn As OleDbConnection, ByVal chapterId As Integer,
                                ByVal filePath As String)
         Dim info As New System.IO.FileInfo(filePath)
-        Dim fileSize As Integer = CInt(info.Length / 1024)
+        Dim fileSize As Integer = CInt(info.Length / Div_Kb)
 
         Dim strQuery As String = String.Format("UPDATE CV_VideoChapters SET FileSize={0} WHERE ID={1};",
                                                fileSize, chapterId)

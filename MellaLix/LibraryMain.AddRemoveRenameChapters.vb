@@ -362,7 +362,7 @@ Partial Public Class LibraryMain
                 cmm2.Parameters.AddWithValue("@FileExtension", chapterFileExtension)
                 ' Size in kilobytes is rounded here, not truncated, e.g. 1,536 bytes gives 2
                 ' and 2,560 bytes gives 2 by banker's rounding.
-                cmm2.Parameters.AddWithValue("@FileSize", CInt(fInfo.Length / 1024))
+                cmm2.Parameters.AddWithValue("@FileSize", CInt(fInfo.Length / Div_Kb))
 
                 cmm2.Connection.Open()
 
