@@ -1,4 +1,4 @@
-// Stand-in for the XPTable grid control (continued): the focused cell, cell selections, row tags,
+// Stand-in for the XPTable grid control, its selection and layout members: the focused cell, cell selections, row tags,
 // column flags, cell padding and the progress-bar cell renderer the 24-7 Manager's tables use.
 using System;
 using System.Drawing;
