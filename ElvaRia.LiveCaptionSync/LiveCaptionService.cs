@@ -26,7 +26,7 @@ namespace ElvaRia.LiveCaptionSync
 
         public static Subtitles SyncAndCompress(Subtitles list)
         {
-            var originalSubs = new Subtitles(list); // Keep a copy of the original in case the input is independent from sync and compress.
+            var originalSubs = new Subtitles(list.Select(line => new Line(line.Index, line.Start, line.End, line.Text))); // Keep a copy of the original in case the input is independent from sync and compress.
             var sections = GetSections(originalSubs);
             var subs = new Subtitles();
 

@@ -101,6 +101,21 @@ namespace CsTests
         }
 
         [Fact]
+        public void SyncAndCompressLeavesTheCallersCaptionsAsTheyWere()
+        {
+            var srt = Path.GetTempFileName();
+            File.WriteAllText(srt,
+                "1\n00:00:01,000 --> 00:00:02,000\nHello\n\n" +
+                "2\n00:00:02,000 --> 00:00:03,000\nHello world\n\n" +
+                "3\n00:00:03,000 --> 00:00:04,000\nHello world again\n\n");
+            var captions = new Subtitles(srt);
+
+            LiveCaptionService.SyncAndCompress(captions);
+
+            Assert.Equal(TimeSpan.FromSeconds(3), captions[2].Start);
+        }
+
+        [Fact]
         public void CaptionFileCutOffAfterATimingLineKeepsTheEarlierCues()
         {
             var srt = Path.GetTempFileName();
