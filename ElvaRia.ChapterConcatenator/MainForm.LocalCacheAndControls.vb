@@ -323,6 +323,11 @@ Partial Public Class MainForm
         If Not silentMode Then
             Try
                 Dim sumDuration As TimeSpan
+                ' The new duration is the sum of the chapters the video still has (ChapterTime is
+                ' in seconds).
+                For Each chapter In directLibraryDS.RawData.CV_VideoChapters.Where(Function(r) r.RowState <> DataRowState.Deleted AndAlso r.VideoID = videoDBRecordID)
+                    sumDuration = sumDuration.Add(TimeSpan.FromSeconds(chapter.ChapterTime))
+                Next
                 Dim duration As String = ElvaRia.Components.MediaEditor.DurationUtils.ToReadableDuration(CInt(sumDuration.TotalSeconds))
 
                 ' The writer is disposed by the Using block even when UpdateVideoDuration
