@@ -137,7 +137,7 @@ Friend Class LibraryServerVersionVerifier
     ''' <returns></returns>
     ''' <remarks></remarks>
     Private Function VersionTableExists() As Boolean
-        Dim objDbConHelper As Database = New Database()
+        Dim objDbConHelper As Database = New Database(If(strDbFilePath, MainForm.LibraryDatabasePath))
 
         Using dbConnection As System.Data.OleDb.OleDbConnection = objDbConHelper.GetConnection()
             Dim dbTables As DataTable, dbVeriTbl As DataRow
@@ -166,7 +166,7 @@ Friend Class LibraryServerVersionVerifier
 
     Private Function GetServerVersion() As String
         Dim strCurrentServerVersion As String = Nothing
-        Dim objDbConHelper As Database = New Database()
+        Dim objDbConHelper As Database = New Database(If(strDbFilePath, MainForm.LibraryDatabasePath))
 
         Using dbConnection As System.Data.OleDb.OleDbConnection = objDbConHelper.GetConnection()
             ' The highest ID for the server component is taken as its current version, so older
