@@ -167,10 +167,9 @@ public partial class CVEditPlayerDShowUtils
         int hour = (value2 / 60) / 60;
         int msec;
 
-        // The millisecond field is value2 / 1000 % 1000, taken from the same count. With value2 =
-        // 3725 this gives hour 1, min 2, seconds 5 and msec 3, so "01:02:05.003".
-        msec = value2 / 1000;
-        msec = msec % 1000;
+        // The millisecond field is the part of value below one second. With value = 37,250,030,000
+        // (3725.003 s) this gives hour 1, min 2, seconds 5 and msec 3, so "01:02:05.003".
+        msec = (int)(value / (CVEditPlayerConstants.ONE_HUNDRED_NANO_SEC / 1000) % 1000);
 
         int min = (value2 / 60) % 60;
         value2 = value2 % 60;
