@@ -165,7 +165,7 @@ Friend Class LibraryServerVersionVerifier
     Private Function VersionTableExists() As Boolean
 
         ' Backward compatible code
-        Dim db As Database = New Database()
+        Dim db As Database = New Database(If(strDbFilePath, LibraryDatabasePath))
 
         Using connDb As OleDbConnection = db.GetConnection()
 
@@ -212,7 +212,7 @@ Friend Class LibraryServerVersionVerifier
         ' The value to return.
         Dim libraryServerVer As String = Nothing
         ' Backward compatible code
-        Dim db As Database = New Database()
+        Dim db As Database = New Database(If(strDbFilePath, LibraryDatabasePath))
 
         Using connDb As OleDbConnection = db.GetConnection()
 
