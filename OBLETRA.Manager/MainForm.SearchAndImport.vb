@@ -218,8 +218,9 @@ Partial Public Class MainForm
 
                         ' The first matching device is searched synchronously and its panel is
                         ' brought to the front. Every later device is handed to the thread pool,
-                        ' so its results arrive after this method returns. eqTagList keeps growing
-                        ' across devices and is never cleared between them.
+                        ' which runs its search on the form's thread, so its results arrive after
+                        ' this method returns. eqTagList keeps growing across devices and is never
+                        ' cleared between them.
                         For i As Integer = 0 To CV247HostList.Count - 1
 
                             'all device search: get array on first time device loop.
@@ -276,7 +277,7 @@ Partial Public Class MainForm
 
                                 Else
 
-                                    ThreadPool.QueueUserWorkItem(AddressOf OnSearchSubtitleOnDevice, New SubtitleSearchArgument(titleid, CV247HostList(i), eqTagList))
+                                    ThreadPool.QueueUserWorkItem(AddressOf BeginInvokeSearchSubtitleOnDevice, New SubtitleSearchArgument(titleid, CV247HostList(i), eqTagList))
 
                                 End If
 

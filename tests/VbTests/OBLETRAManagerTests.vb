@@ -265,4 +265,36 @@ Public Class OBLETRAManagerTests
         Assert.True(CBool(Run("IsVideoInTranscoding", recordings(1))))
     End Sub
 
+    <Fact>
+    Public Sub SecondDeviceIsSearchedOnTheFormsThread()
+        ' A second recorder connected as the first, then the search button clicked on the form's window.
+        Dim second As New CV247Host With {.HostIP = "127.0.0.2"}
+        RecorderShare.Share.Create(Environment.CurrentDirectory, second.HostIP, "SBS", {Path.Combine(folder, "News.ts")}, New DateTime(2026, 12, 14, 19, 0, 0))
+        CType(Field("_CV247HostList").GetValue(form), List(Of CV247Host)).Add(second)
+        Run("SetPathParams", second)
+        second.LoadConfigFile()
+        second.CVCulture = host.CVCulture
+        second.CheckSharedFoldersAccessible(Nothing)
+        second.SyncCaptureXmlFilesWith247()
+        Run("GetRecordedVideoFiles", second)
+        Run("AddChannelLabels", second)
+        Dim handle = form.Handle
+        Dim threads As New List(Of Integer)
+        AddHandler CType(Member("btnSearch2"), Button).EnabledChanged, Sub()
+                                                                       SyncLock threads
+                                                                           threads.Add(Threading.Thread.CurrentThread.ManagedThreadId)
+                                                                       End SyncLock
+                                                                   End Sub
+        CType(Member("txtSearch2"), TextBox).Text = "bushfire"
+        Run("btnSearch2_Click", Nothing, EventArgs.Empty)
+        Dim deadline = DateTime.Now.AddSeconds(10)
+        While threads.Count < 4 AndAlso DateTime.Now < deadline
+            Application.DoEvents()
+            Threading.Thread.Sleep(50)
+        End While
+        Directory.Delete(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "247", second.HostIP), True)
+        ' Each device's search disables the search button and enables it again.
+        Assert.Equal(Enumerable.Repeat(Threading.Thread.CurrentThread.ManagedThreadId, 4), threads)
+    End Sub
+
 End Class
