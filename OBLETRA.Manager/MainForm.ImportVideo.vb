@@ -224,8 +224,8 @@ Partial Public Class MainForm
                 Dim start As New Date()
                 start = start.Add(System.TimeSpan.FromTicks(tcTag.StartTimeStamp))
                 ' LocationRef is a random multiplier from 1 to 10, times 8379, times videoID. A
-                ' multiplier of 3 with videoID 12 gives 301644. BroadcastDateTime uses the current
-                ' culture's short date pattern inside Access # delimiters.
+                ' multiplier of 3 with videoID 12 gives 301644. BroadcastDateTime goes inside Access
+                ' # delimiters as month/day/year, the order Access reads there.
                 updateString = "UPDATE CV_Videos " & _
                                 "SET CoverImageFile     = '', " & _
                                     "Duration           = '" & DurationUtils.ToReadableDuration(totalDuration.TotalSeconds) & "'" & _
@@ -242,7 +242,7 @@ Partial Public Class MainForm
                                     "PermissionValue    = " & categoryDataSet.Tables(0).Rows(0).Item("PermissionValue") & ", " & _
                                     "AudienceRatingID   = " & ratingID.ToString() & ", " & _
                                     "source             = '" & tcTag.Source.Replace("'", "''") & "' ," & _
-                                    "BroadcastDateTime  = #" & start.ToString("d") & "# " & _
+                                    "BroadcastDateTime  = #" & start.ToString("d", Globalization.CultureInfo.InvariantCulture) & "# " & _
                                     "WHERE ID =" & videoID & ";"
 
                 AccessCommand = New OleDbCommand(updateString)
