@@ -77,7 +77,7 @@ Partial Friend Class EditVideoAdvancedForm
 
     ''' <summary>
     ''' Every public constructor runs this first. The data source is looked up once here and may be
-    ''' Nothing; the load code checks for that.
+    ''' Nothing; the load and save code check for that.
     ''' </summary>
     Private Sub New(ByVal parentProvider As IServiceProvider)
         InitializeComponent()
@@ -1079,10 +1079,13 @@ Partial Friend Class EditVideoAdvancedForm
             Using writer As New FenviNor.CvdbWriter(LibraryMain.LibraryDatabasePath)
                 writer.BinaryDataPath = LibraryMain.DataPath
 
-                ' Saving reads datasource.RawData directly, as do LoadSeriesDetails and
-                ' LoadTagDetails. A data source is therefore needed here, unlike the load paths
-                ' that fall back to reading the database file.
-                writer.AddRecordToLibrary(Me.clkPkg, Me.datasource.RawData)
+                ' Without a data source the record is written straight to the database file, as
+                ' the load paths read it from there.
+                If (Me.datasource Is Nothing) Then
+                    writer.AddRecordToLibrary(Me.clkPkg.CategoryID, Me.clkPkg)
+                Else
+                    writer.AddRecordToLibrary(Me.clkPkg, Me.datasource.RawData)
+                End If
             End Using
 
             ' Only a positive ID from the writer counts as added, and only then does HasAdded
@@ -1105,7 +1108,11 @@ Partial Friend Class EditVideoAdvancedForm
                 writer.AcceptConcurrencyIssue = True 'allow the editing on read only record 
                 writer.BinaryDataPath = LibraryMain.DataPath
 
-                writer.UpdateLibraryRecordMainDetails(clkPkg, Me.datasource.RawData)
+                If (Me.datasource Is Nothing) Then
+                    writer.UpdateLibraryRecordMainDetails(clkPkg)
+                Else
+                    writer.UpdateLibraryRecordMainDetails(clkPkg, Me.datasource.RawData)
+                End If
             End Using
 
             Try
@@ -1385,8 +1392,12 @@ Partial Friend Class EditVideoAdvancedForm
             If (Not String.IsNullOrEmpty(seriesName)) Then
                 ' Series are matched by title, ignoring case. A known title links the record to
                 ' that series by ID. A new title drops the old series link and leaves SeriesID 0
-                ' with just the name. An empty box drops the link.
-                Dim srseries As ElvaRiaVideo.CV_SeriesRow = (From sr As ElvaRiaVideo.CV_SeriesRow In datasource.RawData.CV_Series Where String.Compare(seriesName, sr.SeriesTitle, True) = 0).FirstOrDefault
+                ' with just the name. An empty box drops the link. Without a data source every
+                ' title counts as new, and the writer links it by name.
+                Dim srseries As ElvaRiaVideo.CV_SeriesRow = Nothing
+                If (Not datasource Is Nothing) Then
+                    srseries = (From sr As ElvaRiaVideo.CV_SeriesRow In datasource.RawData.CV_Series Where String.Compare(seriesName, sr.SeriesTitle, True) = 0).FirstOrDefault
+                End If
 
                 If Not srseries Is Nothing Then
                     clkPkg.SeriesID = srseries.ID
@@ -1403,7 +1414,8 @@ Partial Friend Class EditVideoAdvancedForm
     End Sub
 
     Private Sub LoadTagDetails()
-        If clkPkg IsNot Nothing Then
+        ' Without a data source the writer matches the tags by name itself.
+        If clkPkg IsNot Nothing AndAlso datasource IsNot Nothing Then
             For Each encomTag As CvTag In clkPkg.Tags
                 Dim strCurSTag As String = encomTag.Name
                 ' Tags whose name matches a stored tag, ignoring case, take its ID and stored

@@ -552,4 +552,19 @@ Public Class MellaLixTests
                      converter.GenerateSqlStatement("owl OR """"", fields, SearchSQLConverter.CvTables.Videos))
     End Sub
 
+    <Fact>
+    Public Sub EditVideoAdvanced_NewRecordWithoutDataSourceKeepsTheDetailsAfterItsSeries()
+        ' The form's own provider has no library data source; the record is then written to the database file directly.
+        Using form = CType(Activator.CreateInstance(GetType(LibraryMain).Assembly.GetType("MellaLix.EditVideoAdvancedForm"), New Object() {1, New ComponentModel.Design.ServiceContainer()}), Form)
+            form.Show()
+            CType(Member(form, "txtRecordTitle"), TextBox).Text = "Cells"
+            CType(Member(form, "txtSeries"), TextBox).Text = "Biology"
+            CType(Member(form, "txtDuration"), TextBox).Text = "12"
+            CyveTixTests.AnsweringDialogs(Sub() CType(Member(form, "btnSave"), Button).PerformClick())
+            Dim saved = CType(Member(form, "clkPkg"), ClkPackage)
+            Assert.Equal("12", saved.Duration)
+            Assert.Equal("Biology", saved.Series.Name)
+        End Using
+    End Sub
+
 End Class
