@@ -218,7 +218,7 @@ Partial  Public Class AVISplitter
         If searchString = "auds" Then finishPoint = 100 * 1024
         For i = 0 To finishPoint
             result += Convert.ToChar(open.ReadByte)
-            If searchString.StartsWith(result) = False Then
+            If searchString.StartsWith(result, StringComparison.Ordinal) = False Then
                 result = ""
             ElseIf searchString.Equals(result) Then
                 open.Close()
@@ -252,7 +252,7 @@ Partial  Public Class AVISplitter
 
         While (i >= 0)
             result = Convert.ToChar(open.ReadByte) + result
-            If searchString.EndsWith(result) = False Then
+            If searchString.EndsWith(result, StringComparison.Ordinal) = False Then
                 result = ""
             ElseIf searchString.Equals(result) Then
                 open.Close()
