@@ -646,7 +646,7 @@ Partial  Public Class AVISplitter
 
                     ' AudioFrameOffset is the end of the previous video chunk: its offset plus its
                     ' size.
-                    retVal.Add(New KeyFrameInfo(videoFrameCount, currentPage, Val("&H" + ReverseHexNumber(currentOffset)), Val("&H" + ReverseHexNumber(previousOffset)) + Val("&H" + ReverseHexNumber(previousSize))))
+                    retVal.Add(New KeyFrameInfo(videoFrameCount, currentPage, CLng("&H" + ReverseHexNumber(currentOffset)), CLng("&H" + ReverseHexNumber(previousOffset)) + CLng("&H" + ReverseHexNumber(previousSize))))
 
 
                 End If
