@@ -137,8 +137,9 @@ Partial  Public Class AVISplitter
         Dim endEntry As Long = If(CLng(endFrame) > lastKeyFrame.VideoFrameIndex, entryCount, GetKeyFrameAtVideoFrame(CLng(Math.Floor(endFrame)), keyFrames))
         Dim startKey As KeyFrameInfo = FindKeyFrameAtAVIFrame(startEntry, keyFrames)
         Dim startOffset As Long = If(noAudio, startKey.FrameOffset, startKey.AudioFrameOffset)
-        ' The end is the chunk before the next part's key frame, or the end of the movi list.
-        Dim endOffset As Long = If(endEntry >= entryCount, idx1IndexPosition - moviPosition - 4 - 8, getFinishOfChunkOffSet(endEntry, keyFrames) - 8)
+        ' The end is the chunk before the next part's key frame, or the end of the movi list, less
+        ' the 8 bytes getChunksinRange reads past it.
+        Dim endOffset As Long = If(endEntry >= entryCount, idx1IndexPosition - moviPosition - 8, getFinishOfChunkOffSet(endEntry, keyFrames))
 
         Dim header As Byte() = extractHeader(moviPosition)
         audioInitialisation = If(noAudio, Nothing, getAudioInitialisationChunks(moviPosition, index))
