@@ -721,7 +721,7 @@ Partial  Public Class AVISplitter
         aviFile.Close()
         newAVIFile.Seek(4, SeekOrigin.Begin)
         ' RIFF size excludes the 8 bytes of "RIFF" and the size field itself.
-        newAVI.Write(returnLittleEndianFromLong(header.Length + chunkSelection.Length + newindex.Length - 8))
+        newAVI.Write(returnLittleEndianFromLong(newAVIFile.Length - 8))
         newAVIFile.Seek(48, SeekOrigin.Begin)
         ' The header total-frame count (offset 48) becomes the number of index entries, audio and
         ' video alike.

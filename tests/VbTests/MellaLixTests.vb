@@ -567,4 +567,28 @@ Public Class MellaLixTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub AviSplit_ChapterIsAWholeRiffThatDecodesWithoutError()
+        ' An AVI whose index starts with audio chunks, split over its one chapter as the wizard does.
+        Dim dir As String = NewDir()
+        Dim avi As String = Path.Combine(dir, "clip.avi")
+        Using ffmpeg = Process.Start(New ProcessStartInfo("ffmpeg", "-v error -itsoffset 0.2 -f lavfi -i testsrc=size=32x32:rate=25 -f lavfi -i sine=sample_rate=8000 -t 1 -c:v mjpeg -c:a pcm_u8 """ & avi & """") With {.UseShellExecute = False})
+            ffmpeg.WaitForExit()
+        End Using
+        Try
+            Using editor As New VideoEditFormForDrDivX()
+                Assert.True(editor.LoadMovie(avi))
+                Assert.Empty(CyveTixTests.AnsweringDialogs(Sub() editor.SplitVideo(avi, dir, False)))
+                Dim chapter As String = Directory.GetFiles(dir, "clipChapter1-*.avi").Single()
+                Dim data() As Byte = File.ReadAllBytes(chapter)
+                Assert.Equal(data.Length - 8, BitConverter.ToInt32(data, 4))
+                Using ffmpeg = Process.Start(New ProcessStartInfo("ffmpeg", "-v error -i """ & chapter & """ -f null -") With {.UseShellExecute = False, .RedirectStandardError = True})
+                    Assert.Equal("", ffmpeg.StandardError.ReadToEnd())
+                End Using
+            End Using
+        Finally
+            Directory.Delete(dir, True)
+        End Try
+    End Sub
+
 End Class
