@@ -147,27 +147,27 @@ Namespace ElvaRia.Upload.Components.Net.Download
         Public Property ConnectionTimeout As Integer = 100
 
         Public Sub Execute()
-            Using done As New ManualResetEvent(False)
-                client = New TimeoutWebClient(ConnectionTimeout * 1000)
-                If Proxy IsNot Nothing Then client.Proxy = Proxy
-                AddHandler client.DownloadProgressChanged, Sub(s, e) RaiseEvent ProgressChanged(Me, e)
-                AddHandler client.DownloadFileCompleted, Sub(s, e)
-                                                             If e.Cancelled Then
-                                                                 RaiseEvent DownloadCancelled(Me, EventArgs.Empty)
-                                                             ElseIf e.Error IsNot Nothing Then
-                                                                 RaiseEvent DownloadExceptionThrown(Me, e)
-                                                             Else
-                                                                 RaiseEvent DownloadFinished(Me, EventArgs.Empty)
-                                                             End If
-                                                             done.Set()
-                                                         End Sub
-                Try
-                    client.DownloadFileAsync(New Uri(url), SavePath)
-                    done.WaitOne()
-                Finally
-                    client.Dispose()
-                End Try
-            End Using
+            ' Not disposed here: a cancel handler may abort this thread before the completion callback sets it.
+            Dim done As New ManualResetEvent(False)
+            client = New TimeoutWebClient(ConnectionTimeout * 1000)
+            If Proxy IsNot Nothing Then client.Proxy = Proxy
+            AddHandler client.DownloadProgressChanged, Sub(s, e) RaiseEvent ProgressChanged(Me, e)
+            AddHandler client.DownloadFileCompleted, Sub(s, e)
+                                                         If e.Cancelled Then
+                                                             RaiseEvent DownloadCancelled(Me, EventArgs.Empty)
+                                                         ElseIf e.Error IsNot Nothing Then
+                                                             RaiseEvent DownloadExceptionThrown(Me, e)
+                                                         Else
+                                                             RaiseEvent DownloadFinished(Me, EventArgs.Empty)
+                                                         End If
+                                                         done.Set()
+                                                     End Sub
+            Try
+                client.DownloadFileAsync(New Uri(url), SavePath)
+                done.WaitOne()
+            Finally
+                client.Dispose()
+            End Try
         End Sub
 
         Public Sub Abort()
