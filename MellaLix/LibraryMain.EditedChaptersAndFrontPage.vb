@@ -138,26 +138,32 @@ Partial Public Class LibraryMain
                     Catch uae As UnauthorizedAccessException
                         MsgBox("The current user account does not have permission to write to ElvaRia video folder:" & vbCrLf & vbCrLf & DataPath & "Files\" & vbCrLf & vbCrLf & "Please ensure that the current user can read and write to this folder and then try again.", _
                            MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, Me.Text)
-                        ' Each handler shows one message and stops the loop, so the remaining
-                        ' files are skipped. The chapters already added are still returned.
+                        ' Each handler shows one message, removes the row of the chapter that
+                        ' has no stored file and stops the loop, so the remaining files are
+                        ' skipped. The chapters already added are still returned.
+                        dbSource.RemoveVideoChapter(chapterId)
                         Exit For
                     Catch dne As DirectoryNotFoundException
                         MsgBox("ElvaRia binary data directory could not be located at the following path:" & vbCrLf & vbCrLf & DataPath & "Files\" & vbCrLf & vbCrLf & "Please ensure that this folder can be accessed and then try again.", _
                                MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, Me.Text)
+                        dbSource.RemoveVideoChapter(chapterId)
                         Exit For
                     Catch fne As FileNotFoundException
                         MsgBox("An error has occurred whilst trying to locate the following video file:" & vbCrLf & vbCrLf & fne.FileName, _
                                MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, Me.Text)
+                        dbSource.RemoveVideoChapter(chapterId)
                         Exit For
                     Catch ioe As IOException
                         MsgBox(String.Format("An I/O error has occurred whilst transferring the compressed video to ElvaRia file system. Error: -1511{0}" & vbCrLf & "{1}{2}" & vbCrLf & "Please try again.{3}{4}For more information please visit {5}", _
                                              Chr(13), CvUiUtil.GetIOExcpetionDesription(cvFI.FullName, dest, ioe, "video"), Chr(13), Chr(13), Chr(13), ElvaRia.Resources.HelpSupport), _
                                MsgBoxStyle.Critical + MsgBoxStyle.OkOnly, Me.Text)
+                        dbSource.RemoveVideoChapter(chapterId)
                         Exit For
                     Catch ex As Exception
                         MsgBox(String.Format("An error has occurred whilst copying the video chapter to ElvaRia file system. Error: -1511{0}" & vbCrLf & "{1}{2}" & vbCrLf & "Please restart ElvaRia Publisher and try again.{3}{4}For more information please visit {5}", _
                                              Chr(13), CvUiUtil.GetIOExcpetionDesription(cvFI.FullName, dest, ex, "video"), Chr(13), Chr(13), Chr(13), ElvaRia.Resources.HelpSupport), _
                                MsgBoxStyle.Critical + MsgBoxStyle.OkOnly, Me.Text)
+                        dbSource.RemoveVideoChapter(chapterId)
                         Exit For
                     End Try
                     ' The Tag holds the new chapter id, and the subitem holds the formatted
@@ -291,20 +297,25 @@ Partial Public Class LibraryMain
                         End If
                     Catch uae As UnauthorizedAccessException
                         MsgBox("The current user account does not have permission to write to ElvaRia audio folder:" & vbCrLf & vbCrLf & Path.Combine(DataPath, "Audio") & vbCrLf & vbCrLf & "Please ensure that the current user can read and write to this folder and then try again.", MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, Me.Text)
+                        dbSource.RemoveAudioChapter(chapterId)
                         Exit For
                     Catch dne As DirectoryNotFoundException
                         MsgBox("ElvaRia binary data directory could not be located at the following path:" & vbCrLf & vbCrLf & Path.Combine(DataPath, "Audio") & vbCrLf & vbCrLf & "Please ensure that this folder can be accessed and then try again.", MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, Me.Text)
+                        dbSource.RemoveAudioChapter(chapterId)
                         Exit For
                     Catch fne As FileNotFoundException
                         MsgBox("An error has occurred whilst trying to locate the following audio file:" & vbCrLf & vbCrLf & fne.FileName, MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, Me.Text)
+                        dbSource.RemoveAudioChapter(chapterId)
                         Exit For
                     Catch ioe As IOException
                         MsgBox(String.Format("An I/O error has occurred whilst transferring the compressed audio to ElvaRia file system. Error: -1511{0}" & vbCrLf & "{1}{2}" & vbCrLf & "Please try again.{3}{4}For more information please visit {5}", Chr(13), CvUiUtil.GetIOExcpetionDesription(cvFI.FullName, dest, ioe, "audio"), Chr(13), Chr(13), Chr(13), ElvaRia.Resources.HelpSupport), MsgBoxStyle.Critical + MsgBoxStyle.OkOnly, Me.Text)
+                        dbSource.RemoveAudioChapter(chapterId)
                         Exit For
                     Catch ex As Exception
                         ' The general handler shows ex.Message directly rather than the built
                         ' description.
                         MsgBox(String.Format("An error has occurred whilst copying the audio chapter to ElvaRia file system. Error: -1511{0}" & vbCrLf & "Error: {1}{2}" & vbCrLf & "Please restart ElvaRia Publisher and try again.{3}{4}" & vbCrLf & "For more information please visit {5}", Chr(13), ex.Message, Chr(13), Chr(13), Chr(13), ElvaRia.Resources.HelpSupport), MsgBoxStyle.Critical + MsgBoxStyle.OkOnly, Me.Text)
+                        dbSource.RemoveAudioChapter(chapterId)
                         Exit For
                     End Try
 

@@ -257,28 +257,34 @@ Public Class VideoImporterToLibrary
                             importError = String.Format("The file is not successfully added to the publisher: {0}", destFilePath)
                             ' Returns the function's default value, False, with importError set;
                             ' Finally still disposes the helpers.
+                            _dataSource.RemoveVideoChapter(chapId)
                             Exit Function
                         End If
                     Catch authError As UnauthorizedAccessException
                         ' User does not have write permissions to create new videos
                         importError = String.Format("The current user account does not have permission to write to ElvaRia video folder:{0}{0}{1}Files\{0}{0}Please ensure that the current user can read and write to this folder and then try again.", NewLine, LibraryMain.DataPath)
+                        _dataSource.RemoveVideoChapter(chapId)
                         Return False
                     Catch dirExc As DirectoryNotFoundException
                         ' Cound not find Files folder
                         importError = String.Format("ElvaRia binary data directory could not be located at the following path:{0}{0}{1}Files\{0}{0}Please ensure that this folder can be accessed and then try again.", NewLine, LibraryMain.DataPath)
+                        _dataSource.RemoveVideoChapter(chapId)
                         Return False
                     Catch fileNotFoundEx As FileNotFoundException
                         ' DirectoryNotFoundException and FileNotFoundException derive from
                         ' IOException, so they must stay above its catch.
                         importError = String.Format("An error has occurred whilst trying to locate the following video file: {0}{0}{1}", NewLine, fileNotFoundEx.FileName)
+                        _dataSource.RemoveVideoChapter(chapId)
                         Return False
                     Catch ioEx As IOException
                         ' The five line breaks fill {0} to {4}; {5} holds the detailed
                         ' description.
                         importError = String.Format("An I/O error has occurred whilst transferring the compressed video to ElvaRia file system. Error: -1511{0}{1}Please ensure the binary data repository is accessible and has enough disk space and then try again.{2}{3}If the problem persists, please contact ElvaRia.{4}" & vbCrLf & "{5}", vbCrLf, vbCrLf, vbCrLf, vbCrLf, vbCrLf, CvUiUtil.GetIOExcpetionDesription(videoFile.FullFilePath, destFilePath, ioEx, "video"))
+                        _dataSource.RemoveVideoChapter(chapId)
                         Return False
                     Catch ex As Exception
                         importError = String.Format("An error has occurred whilst copying the video chapter to your file system. Error: -1511{0}{1}Please try again.{2}" & vbCrLf & "{3}", vbCrLf, vbCrLf, vbCrLf, CvUiUtil.GetIOExcpetionDesription(videoFile.FullFilePath, destFilePath, ex, "video"))
+                        _dataSource.RemoveVideoChapter(chapId)
                         Return False
                     End Try
                 Catch ex As Exception
