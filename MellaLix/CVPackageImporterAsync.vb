@@ -105,6 +105,7 @@ Friend Class CVPackageImporterAsync
                                                                                                 "ElvaRia Publisher",
                                                                                                 MessageBoxButtons.OK, MessageBoxIcon.Error)
                                                                             End Sub)
+                                                 Throw ex
                                              End Try
 
                                              Dim displayer = CreateMainDisplayer(dsLib, CVMovieFile)

@@ -470,9 +470,10 @@ Partial Public Class LibraryMain
                                 Exit Sub
                             End Try
 
-                            ' The handler is attached before the copy starts, so the completion
-                            ' event cannot fire unobserved.
+                            ' The handlers are attached before the copy starts, so the completion
+                            ' and abort events cannot fire unobserved.
                             AddHandler packageImporterAsync.ImportCompleted, AddressOf OnFileCopyCompleteAsync
+                            AddHandler packageImporterAsync.ImportAborted, AddressOf OnFileCopyAbortedAsync
                             packageImporterAsync.CopyElvaRiaFilesAsync()
                         End If
                     Else

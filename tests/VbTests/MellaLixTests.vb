@@ -87,6 +87,45 @@ Public Class MellaLixTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub PackageImport_PackageThatFailsToLoadIsAbortedWithoutARecord()
+        ' The library database file is missing here, so the importer reaches the package without a connection.
+        Dim dir As String = NewDir()
+        Dim main As LibraryMain = MainWindow.Value
+        Dim uiInvoker = GetType(LibraryMain).Assembly.GetType("MellaLix.UiInvokeExtension").GetProperty("BaseForm", BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Static)
+        Dim previousDatabasePath As String = LibraryMain.LibraryDatabasePath
+        Dim importer As Object = NewImporter()
+        Dim outcomes As New List(Of String)
+        Dim completed As EventHandler = Sub(sender, e) outcomes.Add("completed")
+        Dim aborted As EventHandler = Sub(sender, e) outcomes.Add("aborted")
+        For Each handler In {New With {.Name = "ImportCompleted", .Target = completed}, New With {.Name = "ImportAborted", .Target = aborted}}
+            Dim importEvent = importer.GetType().GetEvent(handler.Name)
+            importEvent.AddEventHandler(importer, [Delegate].CreateDelegate(importEvent.EventHandlerType, handler.Target.Target, handler.Target.Method))
+        Next
+        Try
+            File.WriteAllText(Path.Combine(dir, "notes.clk"), "not a package")
+            LibraryMain.LibraryDatabasePath = Path.Combine(dir, "CVDB.mdb")
+            Dim windowHandle As IntPtr = main.Handle
+            uiInvoker.SetValue(Nothing, main)
+            importer.GetType().GetProperty("FileName").SetValue(importer, Path.Combine(dir, "notes.clk"))
+            importer.GetType().GetProperty("SelectedNode").SetValue(importer, New TreeNode("Science") With {.Tag = 1})
+            Dim told = CyveTixTests.AnsweringDialogs(Sub()
+                                                         Member(importer, "CopyElvaRiaFilesAsync")
+                                                         For attempt As Integer = 1 To 300
+                                                             If outcomes.Count > 0 Then Exit For
+                                                             Application.DoEvents()
+                                                             Threading.Thread.Sleep(50)
+                                                         Next
+                                                     End Sub)
+            Assert.Contains("Cannot copy video information to database.", String.Join(" ", told))
+            Assert.Equal({"aborted"}, outcomes)
+        Finally
+            uiInvoker.SetValue(Nothing, Nothing)
+            LibraryMain.LibraryDatabasePath = previousDatabasePath
+            Directory.Delete(dir, True)
+        End Try
+    End Sub
+
     <Theory>
     <InlineData("-servicename:ElvaRiaTest", 1)>
     <InlineData("-createShare:ElvaRiaTest", 0)>
