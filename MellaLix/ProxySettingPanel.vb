@@ -144,9 +144,9 @@ Public Class ProxySettingPanel
             proxySettings.ManualProxy = New ProxyServerInfo
             proxySettings.ManualProxy.BypassOnLocal = chkBypassLocal.Checked
             proxySettings.ManualProxy.Address = txtManualProxyAddress.Text
-            ' CInt throws on a non-numeric port. The catch below writes that error to the console,
-            ' so the XML is not saved while the other store already holds the text as typed.
-            proxySettings.ManualProxy.Port = CInt(txtManualProxyPort.Text)
+            ' An empty or non-numeric port (no proxy, or the auto script) is stored as 0; the
+            ' registry keeps the text as typed.
+            Integer.TryParse(txtManualProxyPort.Text, proxySettings.ManualProxy.Port)
             proxySettings.UseAutoConfiguredScript = rdoAutoProxyConfigure.Checked
             proxySettings.AutomaticConfigurationScriptInfo = New AutomaticConfigurationScriptInfo
             proxySettings.AutomaticConfigurationScriptInfo.BypassOnLocal = chkBypassLocal.Checked

@@ -630,4 +630,26 @@ Public Class MellaLixTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub ProxySettings_AutoScriptWithoutPortIsSavedForTheLibraryServer()
+        ' On the library server PC the settings also go to the proxy configuration file its services read.
+        Dim configPath As String = ElvaRia.Upload.Components.Net.ProxyManager.ConfigurationFilePath
+        Dim previous() As Byte = If(File.Exists(configPath), File.ReadAllBytes(configPath), Nothing)
+        Try
+            If previous IsNot Nothing Then File.Delete(configPath)
+            Using panel As New ProxySettingPanel()
+                CType(Member(panel, "chkRequireProxy"), CheckBox).Checked = True
+                CType(Member(panel, "rdoAutoProxyConfigure"), RadioButton).Checked = True
+                CType(Member(panel, "txtlAutoProxyConfigureFilePath"), TextBox).Text = "file:///etc/proxy.pac"
+                CType(Member(panel, "txtManualProxyPort"), TextBox).Text = ""
+                Member(panel, "SaveProxySettingsToXml")
+            End Using
+            Dim saved = ElvaRia.Upload.Components.Net.ProxyManager.LoadProxyConfiguration()
+            Assert.True(saved.UseAutoConfiguredScript)
+            Assert.Equal("file:///etc/proxy.pac", saved.AutomaticConfigurationScriptInfo.ScriptPath)
+        Finally
+            If previous IsNot Nothing Then File.WriteAllBytes(configPath, previous) Else File.Delete(configPath)
+        End Try
+    End Sub
+
 End Class
