@@ -670,6 +670,7 @@ Friend Class FileController
             Throw ex
         Catch ex As Exception
             CvLog.RecordMessage(ex, "Error occurred while saving subtitle file.", "{614358E9-AAC0-402e-90C9-26DFBAF8CF1B}")
+            Throw
         Finally
             If ctrlFileCopier IsNot Nothing Then ctrlFileCopier.Dispose()
             If strwSrcSubData IsNot Nothing Then strwSrcSubData.Close()

@@ -75,6 +75,23 @@ Public Class DorvoVelTests
     End Sub
 
     <Fact>
+    Public Sub FailedSaveLeavesTheEditsUnsaved()
+        Dim srcPath As String = Path.Combine(NewDir(), "in.srt")
+        File.WriteAllText(srcPath, "1" & vbCrLf & "00:00:01,000 --> 00:00:02,000" & vbCrLf & "One" & vbCrLf & vbCrLf)
+        Using ctrl As New FileController()
+            ctrl.SubtitleData = New CvSubtitleSet()
+            ctrl.SourceSubtitleFilePath = srcPath
+            ctrl.LoadCurrentSubtitleData()
+            ctrl.SubtitleData.CvSubtitleItem(0).Content = "Edited"
+            ' Another program holds the file open, so the save cannot write it.
+            Using lockStream As New FileStream(srcPath, FileMode.Open, FileAccess.ReadWrite, FileShare.None)
+                ctrl.SaveCurrentSubtitleData()
+            End Using
+            Assert.True(ctrl.SubtitleDataChanged())
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub AutoSaveWritesTheAutoSaveFileAndDisposeRemovesIt()
         Dim dirPath As String = NewDir()
         Dim oldDir As String = Environment.CurrentDirectory
