@@ -105,8 +105,13 @@ Public Class CDVRWorkingDirectoryForm
             Next
             For Each e In sourceDVRCaptureDirInfo.GetDirectories()
 
+                ' relocateData copies only the files of each subfolder, so only those are deleted, and a
+                ' subfolder that still holds folders stays.
                 Try
-                    e.Delete(True)
+                    For Each f In e.GetFiles()
+                        f.Delete()
+                    Next
+                    If e.GetDirectories().Length = 0 Then e.Delete()
                 Catch ex As Exception
                     LogException(ex)
                 End Try

@@ -249,4 +249,29 @@ Public Class DigitalVideoRecorderTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub ClearingTheOldRecordingFolderKeepsWhatRelocationDidNotCopy()
+        Dim root As String = Path.Combine(Path.GetTempPath(), "dvr_move_" & Guid.NewGuid().ToString("N"))
+        Dim oldFolder As String = Path.Combine(root, "old")
+        Dim newFolder As String = Path.Combine(root, "new")
+        Directory.CreateDirectory(Path.Combine(oldFolder, "T1", "Chapters"))
+        Directory.CreateDirectory(newFolder)
+        File.WriteAllText(Path.Combine(oldFolder, "show.ts"), "show")
+        File.WriteAllText(Path.Combine(oldFolder, "T1", "show.srt"), "subtitles")
+        File.WriteAllText(Path.Combine(oldFolder, "T1", "Chapters", "show(1).add"), "chapter")
+        Try
+            ' As Apply does when the user agrees to clear the previous recording folder.
+            Using form As New CDVRWorkingDirectoryForm()
+                form.relocateData(New DirectoryInfo(oldFolder), New DirectoryInfo(newFolder))
+                form.clearDirectory(New DirectoryInfo(oldFolder))
+            End Using
+            Assert.True(File.Exists(Path.Combine(newFolder, "T1", "show.srt")))
+            Assert.False(File.Exists(Path.Combine(oldFolder, "T1", "show.srt")))
+            Assert.True(File.Exists(Path.Combine(oldFolder, "T1", "Chapters", "show(1).add")) OrElse
+                        File.Exists(Path.Combine(newFolder, "T1", "Chapters", "show(1).add")))
+        Finally
+            Directory.Delete(root, True)
+        End Try
+    End Sub
+
 End Class
