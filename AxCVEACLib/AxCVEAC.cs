@@ -112,7 +112,7 @@ namespace AxCVEACLib
 			/// <summary>
 			/// The meaning of captureIndex and its valid range are decided by the control.
 			/// </summary>
-			public virtual bool SwitchCaptureMode(long captureIndex)
+			public virtual bool SwitchCaptureMode(int captureIndex)
 			{if (ocx==null) throw new System.Windows.Forms.AxHost.InvalidActiveXStateException("SwitchCaptureMode", System.Windows.Forms.AxHost.ActiveXInvokeKind.MethodInvoke);
 				return ocx.SwitchCaptureMode(captureIndex);
 			}

@@ -189,7 +189,7 @@ namespace CVEACLib
         /// </summary>
         [System.Runtime.CompilerServices.MethodImplAttribute(System.Runtime.CompilerServices.MethodImplOptions.PreserveSig | System.Runtime.CompilerServices.MethodImplOptions.InternalCall)]
         [System.Runtime.InteropServices.DispIdAttribute(34)]
-        public virtual extern bool SwitchCaptureMode(long captureIndex);
+        public virtual extern bool SwitchCaptureMode(int captureIndex);
         /// <summary>
         /// HRESULT CloseCOMLib()
         /// </summary>
