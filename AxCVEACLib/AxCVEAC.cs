@@ -90,7 +90,7 @@ namespace AxCVEACLib
 			/// The channel number is passed through unchanged; which values are accepted is decided
 			/// by the control.
 			/// </summary>
-			public virtual bool Put_TVChannel(ulong chnnelNumber)
+			public virtual bool Put_TVChannel(uint chnnelNumber)
 			{if (ocx==null) throw new System.Windows.Forms.AxHost.InvalidActiveXStateException("Put_TVChannel", System.Windows.Forms.AxHost.ActiveXInvokeKind.MethodInvoke);
 				return ocx.Put_TVChannel(chnnelNumber);
 			}

@@ -209,7 +209,7 @@ namespace CVEACLib
         /// </summary>
         [System.Runtime.CompilerServices.MethodImplAttribute(System.Runtime.CompilerServices.MethodImplOptions.PreserveSig | System.Runtime.CompilerServices.MethodImplOptions.InternalCall)]
         [System.Runtime.InteropServices.DispIdAttribute(37)]
-        public virtual extern bool Put_TVChannel(ulong chnnelNumber);
+        public virtual extern bool Put_TVChannel(uint chnnelNumber);
 
         /// <summary>
         /// BOOL DisplayWMProfileProp()
