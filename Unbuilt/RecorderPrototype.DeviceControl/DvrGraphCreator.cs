@@ -123,7 +123,7 @@ namespace RecorderPrototype.DeviceControl
 			
 			// Check for the PVR-150 
 			possibleVideo = DirectShowUtils.GetInstalledDevice(videoDevices, Pvr150CaptureGraph.PossibleVideoDeviceNames);
-			possibleAudio = DirectShowUtils.GetInstalledDevice(videoDevices, Pvr150CaptureGraph.PossibleVideoDeviceNames);
+			possibleAudio = DirectShowUtils.GetInstalledDevice(audioDevices, Pvr150CaptureGraph.PossibleAudioDeviceNames);
 			possibleCrossbar = DirectShowUtils.GetInstalledDevice(crossbarDevices, Pvr150CaptureGraph.PossibleCrossbarNames);
 			if (possibleVideo != null && possibleCrossbar != null && possibleAudio != null)
 			{
