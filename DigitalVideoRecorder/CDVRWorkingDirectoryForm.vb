@@ -122,8 +122,9 @@ Public Class CDVRWorkingDirectoryForm
         End Try
     End Sub
 
-    'Relocate capture folder to selected path
-    Public Sub relocateData(ByVal sourceDVRCaptureDirInfo As DirectoryInfo, ByVal targetFolderPath As DirectoryInfo)
+    'Relocate capture folder to selected path; returns False when a file could not be copied
+    Public Function relocateData(ByVal sourceDVRCaptureDirInfo As DirectoryInfo, ByVal targetFolderPath As DirectoryInfo) As Boolean
+        relocateData = True
         Try
 
 
@@ -133,6 +134,10 @@ Public Class CDVRWorkingDirectoryForm
             Dim f As FileInfo
             Dim di As DirectoryInfo
             Me.fileTransferProgressBar.Maximum = sourceDVRCaptureDirInfo.GetFiles().Length
+            ' The files of the subfolders step the bar too.
+            For Each d In sourceDVRCaptureDirInfo.GetDirectories()
+                Me.fileTransferProgressBar.Maximum += d.GetFiles().Length
+            Next
             Me.fileTransferProgressBar.Value = 0
 
             ' A failure while copying a top-level file is caught only by the outer handler, so the
@@ -161,14 +166,16 @@ Public Class CDVRWorkingDirectoryForm
                         Application.DoEvents()
                     Catch ex As Exception
                         LogException(ex)
+                        relocateData = False
                     End Try
 
                 Next
             Next
         Catch ex As Exception
             LogException(ex)
+            relocateData = False
         End Try
-    End Sub
+    End Function
 
 
     ''' <summary>
@@ -216,7 +223,8 @@ Public Class CDVRWorkingDirectoryForm
     ''' <summary>
     ''' Nothing changes if the user cancels the confirmation. The buttons stay disabled while
     ''' copying so the copy cannot be started again or the form closed. The new folder is written to
-    ''' the registry only after the copy and the optional clearing of the old folder.
+    ''' the registry only after the copy and the optional clearing of the old folder, which is offered
+    ''' only when every file was copied.
     ''' </summary>
     Private Sub applyBtn_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles applyBtn.Click
         Dim confirmRes As MsgBoxResult = MsgBox("Are you sure you wish to change your recording folder to: " & FolderBrowserDialog1.SelectedPath & "? ", MsgBoxStyle.OkCancel + MsgBoxStyle.Question, "ElvaRia Digital Video Recorder")
@@ -229,10 +237,13 @@ Public Class CDVRWorkingDirectoryForm
                 ' Repaints the disabled buttons and the wait cursor before the long copy starts.
                 Application.DoEvents()
                 Me.workingFoldTextBox.Text = FolderBrowserDialog1.SelectedPath
-                Me.relocateData(New DirectoryInfo(capturePath), New DirectoryInfo(FolderBrowserDialog1.SelectedPath))
-                Dim clearOldFolder As MsgBoxResult = MsgBox("The ElvaRia Digital Video Recorder recording folder is successfully changed to: " & vbNewLine & FolderBrowserDialog1.SelectedPath & vbNewLine & vbNewLine & "Do you wish to clear your previous recording folder: " & vbNewLine & capturePath & "? ", MsgBoxStyle.OkCancel + MsgBoxStyle.Question, "ElvaRia Digital Video Recorder")
-                If (clearOldFolder = MsgBoxResult.Ok) Then
-                    Me.clearDirectory(New DirectoryInfo(capturePath))
+                If Not Me.relocateData(New DirectoryInfo(capturePath), New DirectoryInfo(FolderBrowserDialog1.SelectedPath)) Then
+                    MsgBox("The ElvaRia Digital Video Recorder recording folder is changed to: " & vbNewLine & FolderBrowserDialog1.SelectedPath & vbNewLine & vbNewLine & "Some recordings could not be copied to it, so your previous recording folder is not cleared: " & vbNewLine & capturePath, MsgBoxStyle.Exclamation, "ElvaRia Digital Video Recorder")
+                Else
+                    Dim clearOldFolder As MsgBoxResult = MsgBox("The ElvaRia Digital Video Recorder recording folder is successfully changed to: " & vbNewLine & FolderBrowserDialog1.SelectedPath & vbNewLine & vbNewLine & "Do you wish to clear your previous recording folder: " & vbNewLine & capturePath & "? ", MsgBoxStyle.OkCancel + MsgBoxStyle.Question, "ElvaRia Digital Video Recorder")
+                    If (clearOldFolder = MsgBoxResult.Ok) Then
+                        Me.clearDirectory(New DirectoryInfo(capturePath))
+                    End If
                 End If
                 Me.browseButton.Enabled = True
                 Me.okBtn.Enabled = True
