@@ -85,7 +85,7 @@ Partial Public Class AccessManagerForm
 
         Try
             ' clear the nodes of the tree
-            Me.ldapGroupsTreeView.Nodes.Clear()
+            Invoke(New MethodInvoker(AddressOf Me.ldapGroupsTreeView.Nodes.Clear))
 
             ' Error checking here
             Dim errorMessage As String = Nothing
@@ -105,12 +105,14 @@ Partial Public Class AccessManagerForm
                 MsgBox(errorMessage, MsgBoxStyle.Exclamation, Text)
                 ' The controls were disabled by RefreshButton_Click, so they are re-enabled on
                 ' this early exit or they would stay locked.
+                Invoke(New MethodInvoker(Sub()
                 refreshButton.Enabled = True
                 HostComboBox.Enabled = True
                 AddHostButton.Enabled = True
                 EditHostButton.Enabled = True
                 RemoveHostButton.Enabled = True
                 ProgressBar1.Value = 0
+                End Sub))
 
                 Exit Sub
             End If
@@ -122,7 +124,7 @@ Partial Public Class AccessManagerForm
         Try
             Dim hostList As List(Of LdapHostInfo) = AccessManagerConfigurationManager.ReadLDAPHostsListFromXML()
             ' Each host gets a 100-tick share of the bar. Example: 3 hosts give a maximum of 300.
-            ProgressBar1.Maximum = hostList.Count * 100
+            Invoke(New MethodInvoker(Sub() ProgressBar1.Maximum = hostList.Count * 100))
 
             Dim curTick As Integer = 0
 
@@ -237,8 +239,8 @@ Partial Public Class AccessManagerForm
 
                 Catch ex As Exception
                     ' A failed host still moves the bar past its 100-tick share.
-                    ProgressBar1.Increment(100)
-                    ProgressBar1.Text = "testing"
+                    Invoke(New IncrementProgressBarDelegate(AddressOf ProgressBar1.Increment), 100)
+                    Invoke(New MethodInvoker(Sub() ProgressBar1.Text = "testing"))
                     MsgBox("Access Manager was unable to retrieve a list of LDAP groups from the server :" & vbCrLf & vbCrLf & host.Address & vbCrLf & vbCrLf & ex.Message & ex.StackTrace, MsgBoxStyle.Critical, Text)
                     FenviNor.Log.LoggerManager(Of AccessManagerLogger).RecordMessage(ex, Nothing, "{9958E255-05E1-4F00-B3DF-14BC2751CA6F}")
                 End Try
@@ -249,6 +251,7 @@ Partial Public Class AccessManagerForm
 
             ' Sorting is switched on after all hosts are added, so each host's nodes arrive in
             ' search order and are then ordered by the tree.
+            Invoke(New MethodInvoker(Sub()
             ldapGroupsTreeView.Sorted = True
             HostComboBox.Enabled = True
             AddHostButton.Enabled = True
@@ -257,6 +260,7 @@ Partial Public Class AccessManagerForm
             refreshButton.Enabled = True
 
             ProgressBar1.Value = ProgressBar1.Maximum
+            End Sub))
 
         Catch taex As Threading.ThreadAbortException
             ' The form is closing, as in the host loop.
@@ -264,11 +268,13 @@ Partial Public Class AccessManagerForm
         Catch ex As Exception
             Trace.WriteLine(ex.Message)
             MsgBox("Access Manager was unable to retrieve a list of LDAP groups" & vbCrLf & vbCrLf & ex.Message, MsgBoxStyle.Critical, Text)
+            Invoke(New MethodInvoker(Sub()
             HostComboBox.Enabled = True
             AddHostButton.Enabled = True
             EditHostButton.Enabled = True
             RemoveHostButton.Enabled = True
             refreshButton.Enabled = True
+            End Sub))
         End Try
 
     End Sub 'GetLDAPGroups
