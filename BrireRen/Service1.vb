@@ -142,7 +142,7 @@ Public Class Service1
                 sbExceptionDetail.AppendFormat(separator + "type: {0}", nextEx.GetType().AssemblyQualifiedName)
                 sbExceptionDetail.AppendFormat(separator + "message : {0}", nextEx.Message)
                 sbExceptionDetail.AppendFormat(separator + "source : {0}", nextEx.Source)
-                sbExceptionDetail.AppendFormat(separator + "targetSite : {0}", nextEx.TargetSite.ToString())
+                sbExceptionDetail.AppendFormat(separator + "targetSite : {0}", nextEx.TargetSite)
                 sbExceptionDetail.AppendFormat(separator + "stackTrace : {0}", nextEx.StackTrace)
                 sbExceptionDetail.AppendFormat(separator + "helpLink : {0}", nextEx.HelpLink)
 

@@ -187,6 +187,27 @@ Public Class BrireRenTests
     End Sub
 
     <Fact>
+    Public Sub UnhandledException_WithAnInnerExceptionNeverThrown_IsWrittenToTheLog()
+        Dim log As String = IO.Path.GetTempFileName()
+        Dim logPath = GetType(Service1).GetField("UnhandledExceptionLogFilePath", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)
+        Dim saved As Object = logPath.GetValue(Nothing)
+        logPath.SetValue(Nothing, log)
+        Try
+            Dim thrown As Exception = Nothing
+            Try
+                Throw New InvalidOperationException("outer", New TimeoutException("inner never thrown"))
+            Catch ex As InvalidOperationException
+                thrown = ex
+            End Try
+            GetType(Service1).GetMethod("AppDomainUnhandledException", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).Invoke(Nothing, {Nothing, New UnhandledExceptionEventArgs(thrown, False)})
+            Assert.Contains("message : inner never thrown", IO.File.ReadAllText(log))
+        Finally
+            logPath.SetValue(Nothing, saved)
+            IO.File.Delete(log)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub Update_ClientWithTheNewerMinorVersionTen_IsToldItIsUpToDate()
         Dim dir As String = IO.Path.Combine(IO.Path.GetTempPath(), "BrireRenTests_" & Guid.NewGuid().ToString("N")) & "/"
         Dim update As String = GetType(Object).Assembly.Location ' stands in for the player; its file version is 4.6 here
