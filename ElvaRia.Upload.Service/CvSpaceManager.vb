@@ -27,6 +27,7 @@ Class CvSpaceManager
         Dim syncLibraryInfo = CvSyncState.LibraryInfo
 
         Try
+            strDriverRoot = Path.GetPathRoot(syncLibraryInfo.LocalCacheDataPath)
             strDriverRoot = strDriverRoot.TrimEnd(Path.DirectorySeparatorChar)
             Return GetFreeSpace(strDriverRoot)
         Catch ex As Threading.ThreadAbortException
