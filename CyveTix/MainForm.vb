@@ -604,8 +604,10 @@ Public Class MainForm
         Catch ex As Exception
             FenviNor.Log.LoggerManager(Of ExchangeLoggerManager).RecordMessage(ex, "Failed to load the video file size and duration from database.", "{92703C93-AA77-4E44-9944-51AB96730A37}")
         Finally
-            dbConnection.Close()
-            dbConnection.Dispose()
+            If dbConnection IsNot Nothing Then
+                dbConnection.Close()
+                dbConnection.Dispose()
+            End If
         End Try
 
         Return basicLibraryVideo

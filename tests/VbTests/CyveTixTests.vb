@@ -120,6 +120,18 @@ Public Class CyveTixTests
     End Sub
 
     <Fact>
+    Public Sub ContributingWithoutTheLibraryDatabaseSaysTheVideoHasNoSizeOrDuration()
+        Dim main As New CyveTix.MainForm()
+        GetType(CyveTix.MainForm).GetField("_dbPath", BindingFlags.NonPublic Or BindingFlags.Static).SetValue(Nothing, IO.Path.Combine(IO.Path.GetTempPath(), "no-such-CVDB.mdb"))
+        Dim list = Member(Of ListView)(main, "localVideoListView")
+        list.Items.Add("").Tag = New CyveTix.LibraryVideo With {.VideoId = 9, .Title = "Atoms", .TrackingCode = "TC9"}
+        Dim handle = list.Handle
+        list.Items(0).Selected = True
+        Dim messages = AnsweringDialogs(Sub() GetType(CyveTix.MainForm).GetMethod("localVideoListView_DoubleClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(main, {list, EventArgs.Empty}))
+        Assert.Contains(messages, Function(m) m.Contains("zero video duration"))
+    End Sub
+
+    <Fact>
     Public Sub WrongPasswordIsRefusedWithTheServersReason()
         Dim auth As New AuthorizationManager With {.ServiceUrl = ExchangeServiceProvider.Instance.AuthorizationManager.ServiceUrl, .UserName = "teacher", .Password = "wrong"}
         Dim response = auth.ObtainAuthorizationTokenByPassword()
