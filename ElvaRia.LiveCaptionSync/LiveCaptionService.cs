@@ -44,14 +44,14 @@ namespace ElvaRia.LiveCaptionSync
                 if (sections[i].PercentageRemoved > LiveCaptionThreshold)
                 {
                     // The default formula gives, at 3 words per second and 0.75 removed, -(3 /
-                    // 0.75) * 1000 = -4000 ms, moving the section earlier.
+                    // 0.75) * 1000 = -4000 ms, moving the section earlier, but never before zero.
                     var expression = new Expression(OffsetFormula);
                     expression.Parameters["wps"] = sections[i].Wpm / 60.0;
                     expression.Parameters["percentage"] = sections[i].PercentageRemoved;
                     expression.Parameters["wordCount"] = sections[i].WordCount;
                     expression.Parameters["duration"] = sections[i].Duration.TotalMilliseconds;
                     offset = expression.Evaluate().ToString();
-                    sections[i].PhaseShift((int)Math.Round(Double.Parse(offset)));
+                    sections[i].PhaseShift((int)Math.Max(Math.Round(Double.Parse(offset)), -sections[i].Min(line => line.Start).TotalMilliseconds));
                 }
 
 

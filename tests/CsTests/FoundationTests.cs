@@ -116,6 +116,21 @@ namespace CsTests
         }
 
         [Fact]
+        public void SectionShiftedBeforeTheStartIsWrittenFromZero()
+        {
+            var srt = Path.GetTempFileName();
+            File.WriteAllText(srt,
+                "1\n00:00:02,000 --> 00:00:02,500\nWe\n\n" +
+                "2\n00:00:02,500 --> 00:00:03,000\nWe are\n\n" +
+                "3\n00:00:03,000 --> 00:00:03,500\nWe are live\n\n" +
+                "4\n00:00:03,500 --> 00:00:04,000\nWe are live today\n\n");
+
+            LiveCaptionService.SyncAndCompress(srt).Write(srt, true);
+
+            Assert.Equal("00:00:00,000 --> 00:00:02,000", File.ReadAllLines(srt)[1]);
+        }
+
+        [Fact]
         public void CaptionFileCutOffAfterATimingLineKeepsTheEarlierCues()
         {
             var srt = Path.GetTempFileName();
