@@ -90,11 +90,10 @@ Partial Public Class LibraryMain
         ' the data untouched.
         If targetCategoryID > 0 Then
 
-            ' The chosen id is matched against every node under the first root. SingleOrDefault
-            ' gives Nothing when no node matches and throws when two nodes carry the same id.
-            Dim globalTargetNode = libraryTreeView.Nodes(0).
-                Flatten(Function(n) n.Nodes.Cast(Of TreeNode)()).
-                SingleOrDefault(Function(n) CInt(n.Tag) = targetCategoryID)
+            ' The chosen id is looked up among the category nodes only (shared folders, packages
+            ' and records carry other tags and ids). Nothing when no category node has it.
+            Dim globalTargetNode As TreeNode = Nothing
+            contentNodeList.TryGetValue(GetLibraryTreeCategoryNodeKey(targetCategoryID), globalTargetNode)
 
             Dim ds = Me.GetService(Of DirectLibraryDataSource)()
 
@@ -130,9 +129,8 @@ Partial Public Class LibraryMain
         End Using
 
         If targetCategoryID > 0 Then
-            Dim globalTargetNode = libraryTreeView.Nodes(0).
-                Flatten(Function(n) n.Nodes.Cast(Of TreeNode)()).
-                SingleOrDefault(Function(n) CInt(n.Tag) = targetCategoryID)
+            Dim globalTargetNode As TreeNode = Nothing
+            contentNodeList.TryGetValue(GetLibraryTreeCategoryNodeKey(targetCategoryID), globalTargetNode)
 
             ' Moving a folder places it under a same-named subcategory of the target. Merging, by
             ' contrast, imports straight into the target.
@@ -217,9 +215,8 @@ Partial Public Class LibraryMain
         End Using
 
         If targetCategoryID > 0 Then
-            Dim globalTargetNode = libraryTreeView.Nodes(0).
-               Flatten(Function(n) n.Nodes.Cast(Of TreeNode)()).
-               SingleOrDefault(Function(n) CInt(n.Tag) = targetCategoryID)
+            Dim globalTargetNode As TreeNode = Nothing
+            contentNodeList.TryGetValue(GetLibraryTreeCategoryNodeKey(targetCategoryID), globalTargetNode)
 
             ImportBulkMediaStoreContentsToLibrary(srcNode, globalTargetNode)
         End If

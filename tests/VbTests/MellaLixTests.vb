@@ -468,6 +468,44 @@ Public Class MellaLixTests
     End Sub
 
     <Fact>
+    Public Sub MergeDownloads_IntoACategoryWhileTheTreeHoldsSharedFoldersAndPackagesImportsIntoIt()
+        ' Category 1 shares its number with the 24-7 folder and the downloads hold a package; without a
+        ' library database the import into category 1 ends in its error dialog.
+        Dim main As LibraryMain = MainWindow.Value
+        Dim tree As TreeView = FillLibraryTree(main, 2)
+        Dim categories = CType(Member(main, "contentNodeList"), Dictionary(Of String, TreeNode))
+        Dim previousDataPath As String = LibraryMain.DataPath
+        Dim dir As String = NewDir()
+        Dim sharedRoot As New TreeNode(RootFolder.Instance.Name) With {.Tag = RootFolder.Instance}
+        Dim downloads As New TreeNode("Media Store Downloads") With {.Tag = MediaStoreSubFolder.Instance}
+        sharedRoot.Nodes.Add(New TreeNode("24-7 Recordings") With {.Tag = _247Folder.Instance})
+        sharedRoot.Nodes.Add(downloads)
+        downloads.Nodes.Add(New TreeNode("Cells") With {.Tag = New CLK() With {.Title = "Cells"}})
+        tree.Nodes(0).Nodes.Insert(0, sharedRoot)
+        categories("Category_1") = tree.Nodes(0).Nodes(1)
+        Dim told As New List(Of String)
+        Try
+            LibraryMain.DataPath = dir & Path.DirectorySeparatorChar
+            tree.SelectedNode = downloads
+            Using timer As New Timer With {.Interval = 200}
+                AddHandler timer.Tick, Sub()
+                                           For Each dialog In Application.OpenForms.Cast(Of Form).ToList()
+                                               If TypeOf dialog Is SelectFolder Then CType(dialog, SelectFolder).folderID = 1 : dialog.Close()
+                                               If TypeOf dialog Is ElvaRia.ErrorDialogs.ErrorDialogForm Then told.Add(String.Join(" ", dialog.Controls.Cast(Of Control).Select(Function(c) c.Text))) : dialog.Close()
+                                           Next
+                                       End Sub
+                timer.Start()
+                Member(main, "MergeCLKToolStripMenuItem_Click", main, EventArgs.Empty)
+            End Using
+            Assert.Contains("Failed to import video into ElvaRia library.", String.Join(" ", told))
+        Finally
+            categories.Remove("Category_1")
+            LibraryMain.DataPath = previousDataPath
+            Directory.Delete(dir, True)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub ExpandTreeViewObject_FindsTheRecordWhenTheTreeIsScrolledPastTheRoot()
         Dim main As LibraryMain = MainWindow.Value
         Dim tree As TreeView = FillLibraryTree(main, 200)
