@@ -463,7 +463,7 @@ Public Class LessonMGT
 
     ''' <summary>
     ''' Swapping 2 and 3 keeps the folder icon in step with its state. Both count as a folder in the
-    ''' kind checks, but drag and drop only accepts 2. Lessons have no children, so only folders
+    ''' kind checks, but a drag starts only from 2. Lessons have no children, so only folders
     ''' reach here.
     ''' </summary>
     Private Sub lessonsTreeView_BeforeCollapse(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeViewCancelEventArgs) Handles lessonsTreeView.BeforeCollapse
@@ -780,16 +780,15 @@ Public Class LessonMGT
                                 Return
                             End If
 
-                            ' Only collapsed folders (index 2) match the branches below. A
-                            ' destination that is an expanded folder shows index 3, matches none
-                            ' of them, so moved stays False and nothing changes.
+                            ' A destination folder shows index 2 when collapsed and 3 when
+                            ' expanded; both take a dropped lesson or folder.
                             If (draggedNode.ImageIndex = 1) And (destinationNode.ImageIndex = 1) Then
                                 ' Can't move a lesson onto another lesson
                                 moved = False
                             ElseIf (draggedNode.ImageIndex = 2) And (destinationNode.ImageIndex = 1) Then
                                 ' Can't move a category onto a lesson
                                 moved = False
-                            ElseIf (draggedNode.ImageIndex = 1) And (destinationNode.ImageIndex = 2) Then
+                            ElseIf (draggedNode.ImageIndex = 1) And (destinationNode.ImageIndex = 2 Or destinationNode.ImageIndex = 3) Then
                                 ' Move a lesson into a category
                                 Dim sqlStatement As String = "UPDATE CV_Lessons SET CategoryID = ? WHERE LessonID = ?;"
                                 Dim db As Database = New Database()
@@ -850,7 +849,7 @@ Public Class LessonMGT
                                 cn.Close()
                                 cn.Dispose()
 
-                            ElseIf (draggedNode.ImageIndex = 2) And (destinationNode.ImageIndex = 2) Then
+                            ElseIf (draggedNode.ImageIndex = 2) And (destinationNode.ImageIndex = 2 Or destinationNode.ImageIndex = 3) Then
                                 ' Move a category into a category
                                 Dim sqlStatement As String = "UPDATE CV_LessonCategories SET ParentID = ? WHERE ID = ?;"
                                 Dim db As Database = New Database()

@@ -506,6 +506,35 @@ Public Class MellaLixTests
     End Sub
 
     <Fact>
+    Public Sub LessonDrop_OntoAnExpandedFolderWritesTheMove()
+        ' The library database file is missing here, so the move's write reports that it cannot reach it.
+        Dim dir As String = NewDir()
+        Dim previousDatabasePath As String = LibraryMain.LibraryDatabasePath
+        Try
+            LibraryMain.LibraryDatabasePath = Path.Combine(dir, "CVDB.mdb")
+            Using lessons As New LessonMGT()
+                Dim tree = CType(Member(lessons, "lessonsTreeView"), TreeView)
+                Dim windowHandle As IntPtr = lessons.Handle
+                Dim root As New TreeNode("ElvaRia Lessons") With {.ImageIndex = 0, .SelectedImageIndex = 0, .Tag = "0"}
+                Dim folder As New TreeNode("Biology") With {.ImageIndex = 2, .SelectedImageIndex = 2, .Tag = "5"}
+                Dim lesson As New TreeNode("Plants") With {.ImageIndex = 1, .SelectedImageIndex = 1, .Tag = "8"}
+                folder.Nodes.Add(New TreeNode("Cells") With {.ImageIndex = 1, .SelectedImageIndex = 1, .Tag = "7"})
+                root.Nodes.AddRange({folder, lesson})
+                tree.Nodes.Add(root)
+                root.Expand()
+                folder.Expand()
+                Assert.Equal(3, folder.ImageIndex)
+                Dim onFolder As Point = tree.PointToScreen(New Point(folder.Bounds.X + 2, folder.Bounds.Y + 2))
+                Dim told = CyveTixTests.AnsweringDialogs(Sub() Member(lessons, "lessonsTreeView_DragDrop", tree, New DragEventArgs(New DataObject(lesson), 0, onFolder.X, onFolder.Y, DragDropEffects.Move, DragDropEffects.Move)))
+                Assert.Contains("could not locate the ElvaRia database", String.Join(" ", told))
+            End Using
+        Finally
+            LibraryMain.LibraryDatabasePath = previousDatabasePath
+            Directory.Delete(dir, True)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub ExpandTreeViewObject_FindsTheRecordWhenTheTreeIsScrolledPastTheRoot()
         Dim main As LibraryMain = MainWindow.Value
         Dim tree As TreeView = FillLibraryTree(main, 200)
