@@ -243,13 +243,10 @@ Partial  Public Class AVISplitter
         aviFile = New FileStream(aviFileTextBox, FileMode.Open, FileAccess.Read)
         Dim open As New System.IO.BinaryReader(aviFile)
         Dim result As String = ""
-        Dim searchingBackwards As Long = CLng(aviFile.Length * 0.005)
-        ' Scanning starts searchingBackwards + 1 bytes before the end and moves toward the start,
-        ' so the last searchingBackwards bytes are never examined; e.g. a 1,000,000-byte file
-        ' gives searchingBackwards 5000 and a first byte at 994,999.
-        Dim i As Long = aviFile.Length - searchingBackwards - 1
+        ' Scanning starts at the last byte and moves toward the start.
+        Dim i As Long = aviFile.Length - 1
 
-        open.BaseStream.Seek(-(searchingBackwards + 1), SeekOrigin.End)
+        open.BaseStream.Seek(-1, SeekOrigin.End)
 
         While (i >= 0)
             result = Convert.ToChar(open.ReadByte) + result

@@ -698,6 +698,28 @@ Public Class MellaLixTests
     End Sub
 
     <Fact>
+    Public Sub AviSplit_HighBitrateFileWhoseIndexIsUnderHalfAPercentIsSplit()
+        ' The idx1 index of this AVI (one second of large frames) takes less than 0.5% of the file.
+        Dim dir As String = NewDir()
+        Dim avi As String = Path.Combine(dir, "clip.avi")
+        Using ffmpeg = Process.Start(New ProcessStartInfo("ffmpeg", "-v error -f lavfi -i testsrc=size=640x480:rate=25 -f lavfi -i sine=sample_rate=8000 -t 1 -c:v mjpeg -q:v 1 -c:a pcm_u8 """ & avi & """") With {.UseShellExecute = False})
+            ffmpeg.WaitForExit()
+        End Using
+        Try
+            Using editor As New VideoEditFormForDrDivX()
+                Assert.True(editor.LoadMovie(avi))
+                Assert.Empty(CyveTixTests.AnsweringDialogs(Sub() editor.SplitVideo(avi, dir, False)))
+                Dim chapter As String = Directory.GetFiles(dir, "clipChapter1-*.avi").Single()
+                Using ffmpeg = Process.Start(New ProcessStartInfo("ffmpeg", "-v error -i """ & chapter & """ -f null -") With {.UseShellExecute = False, .RedirectStandardError = True})
+                    Assert.Equal("", ffmpeg.StandardError.ReadToEnd())
+                End Using
+            End Using
+        Finally
+            Directory.Delete(dir, True)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub ProxySettings_AutoScriptWithoutPortIsSavedForTheLibraryServer()
         ' On the library server PC the settings also go to the proxy configuration file its services read.
         Dim configPath As String = ElvaRia.Upload.Components.Net.ProxyManager.ConfigurationFilePath
