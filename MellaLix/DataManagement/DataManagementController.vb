@@ -137,7 +137,7 @@ Friend Class DataManagementController
         xmlDoc = New XmlDocument()
         prefix = "cv"
         nsMgr = New XmlNamespaceManager(xmlDoc.NameTable)
-        nsMgr.AddNamespace(prefix, xmlDoc.DocumentElement.NamespaceURI)
+        nsMgr.AddNamespace(prefix, XML_NAMESPACE)
     End Sub
 
 End Class

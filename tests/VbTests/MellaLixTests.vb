@@ -442,6 +442,16 @@ Public Class MellaLixTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub DataManagementXml_DocumentOfTheControllerIsReadThroughTheCvPrefix()
+        Dim controller As Object = Activator.CreateInstance(GetType(LibraryMain).Assembly.GetType("MellaLix.DataManagement.DataManagementController"), True)
+        Dim args() As Object = {Nothing, Nothing, Nothing}
+        Member(controller, "LoadXmlDocument", args)
+        Dim xmlDoc = CType(args(0), Xml.XmlDocument)
+        xmlDoc.LoadXml(CType(Member(controller, "CreateXmlDocument"), Xml.XmlDocument).OuterXml)
+        Assert.NotNull(xmlDoc.SelectSingleNode("/" & CStr(args(2)) & ":MissingContent", CType(args(1), Xml.XmlNamespaceManager)))
+    End Sub
+
     ''' <summary>A library tree on the main window: the root (Tag 0) holding folders 1..count, folder 1 holding video 42.</summary>
     Private Shared Function FillLibraryTree(ByVal main As LibraryMain, ByVal count As Integer) As TreeView
         Dim tree = CType(Member(main, "libraryTreeView"), TreeView)
