@@ -33,13 +33,14 @@ Friend Class SubtitleManagerController
     End Property
 
     ''' <summary>
-    ''' Reads the state found at construction. Setting it writes only the registry value.
+    ''' Reads the state found at construction or last set. Setting it also writes the registry value.
     ''' </summary>
     Friend Property Enabled() As Boolean
         Get
             Return blEnabled
         End Get
         Set(ByVal blValue As Boolean)
+            blEnabled = blValue
             SetEditorFileEnableStatus(blValue)
         End Set
     End Property
@@ -305,8 +306,7 @@ Friend Class SubtitleManagerController
 #Region " Helper Methods "
 
     ''' <summary>
-    ''' The parameter hides the field of the same name. Only the registry value changes, and the
-    ''' Enabled property keeps returning the state found at construction.
+    ''' The parameter hides the field of the same name; the Enabled setter updates the field.
     ''' </summary>
     Private Sub SetEditorFileEnableStatus(ByVal blEnabled As Boolean)
         Dim hdlSubKey As Microsoft.Win32.RegistryKey = Nothing

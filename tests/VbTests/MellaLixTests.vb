@@ -241,6 +241,24 @@ Public Class MellaLixTests
     End Sub
 
     <Fact>
+    Public Sub SubtitleEditor_EnabledReadsWhatWasLastSet()
+        Dim previous As Object = Microsoft.Win32.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\ElvaRia\ElvaRia Subtitle", "Enabled", Nothing)
+        Dim controllerType As Type = GetType(LibraryMain).Assembly.GetType("MellaLix.SubtitleManagerController")
+        Dim enabled As PropertyInfo = controllerType.GetProperty("Enabled", BindingFlags.Instance Or BindingFlags.NonPublic)
+        Try
+            Dim controller As Object = Activator.CreateInstance(controllerType, True)
+            For Each value As Boolean In {True, False}
+                enabled.SetValue(controller, value)
+                Assert.Equal(value, CBool(enabled.GetValue(controller)))
+            Next
+        Finally
+            Using key = Microsoft.Win32.Registry.LocalMachine.CreateSubKey("SOFTWARE\ElvaRia\ElvaRia Subtitle")
+                If previous Is Nothing Then key.DeleteValue("Enabled", False) Else key.SetValue("Enabled", previous)
+            End Using
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub SearchPhrase_SplitsIntoLowercaseWordsAndQuotedPhrasesOnce()
         Using search As New SearchForm(Nothing, Nothing)
             Assert.Equal({"big cat", "dog", "red"}, CType(Member(search, "GetSearchKeywordList", "Red ""Big Cat"" dog red"), List(Of String)))
