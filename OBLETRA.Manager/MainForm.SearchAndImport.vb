@@ -442,6 +442,7 @@ Partial Public Class MainForm
 
             searchResultControls.Add(lblError)
 
+            searcher.Close()
 
             btnSearch1.Enabled = True
             btnSearch2.Enabled = True

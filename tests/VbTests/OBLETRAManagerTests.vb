@@ -152,6 +152,15 @@ Public Class OBLETRAManagerTests
     End Sub
 
     <Fact>
+    Public Sub SubtitleSearchWithoutHitsLeavesNoIndexFileOpen()
+        CType(Member("txtSearch2"), TextBox).Text = "volcano"
+        Run("SearchSubtitle", "", Nothing)
+        Dim pid = Process.GetCurrentProcess().Id
+        Dim held = Tool("ls", "-l /proc/" & pid & "/fd") & File.ReadAllText("/proc/" & pid & "/maps")
+        Assert.DoesNotContain(Path.Combine(folder, "share", host.HostIP, "TalmeNex", "IndexCache"), held)
+    End Sub
+
+    <Fact>
     Public Sub ConversionQueueKeepsOrderAndCancels()
         CutShow("First")
         CutShow("Second")
