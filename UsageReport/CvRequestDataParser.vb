@@ -273,8 +273,9 @@ Class CvRequestDataParser
         If Integer.TryParse(hourString, hour) And Integer.TryParse(minuteString, minute) Then
 
 
-            ' A "P" or "p" anywhere in the string adds 12 hours, e.g. "3:15 PM" gives hour 15.
-            If timeString.IndexOf("P") >= 0 Or timeString.IndexOf("p") >= 0 Then
+            ' A "P" or "p" anywhere in the string adds 12 hours to an hour below 12, e.g. "3:15 PM"
+            ' gives hour 15 and "12:30 PM" stays at hour 12.
+            If (timeString.IndexOf("P") >= 0 Or timeString.IndexOf("p") >= 0) And hour < 12 Then
                 hour += 12
             End If
 

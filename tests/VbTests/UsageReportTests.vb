@@ -23,7 +23,7 @@ Public Class UsageReportTests
         "99|10|SCHOOL\amy@PC1|2026-03-15|10:00",
         "not a request"}
 
-    Private Shared Sub ParseLog()
+    Private Shared Sub ParseLog(Optional ByVal lines As String() = Nothing)
         ' The server paths are read once from the registry; a database path is all they need here.
         ' (The key stays open: closing it here upsets other tests that hold it open meanwhile.)
         Dim dir = Path.Combine(Path.GetTempPath(), "UsageReportTests_" & Guid.NewGuid().ToString("N"))
@@ -41,7 +41,7 @@ Public Class UsageReportTests
                 If saved(i) Is Nothing Then key.DeleteValue(names(i), False) Else key.SetValue(names(i), saved(i))
             Next
         End Try
-        File.WriteAllLines(CvLibraryServerInfo.RequestLogFilePath, LogLines)
+        File.WriteAllLines(CvLibraryServerInfo.RequestLogFilePath, If(lines, LogLines))
         CvRequestData.LastWriteTime = 0
         CvRequestData.Refresh()
     End Sub
@@ -76,6 +76,12 @@ Public Class UsageReportTests
         Assert.Equal(New Date(2026, 3, 18), search.RequestDate)
         ' A time the culture cannot read is read by hand, PM adding 12 hours.
         Assert.Equal(New TimeSpan(15, 15, 0), CvRequestData.BinaryRequest(1).RequestTime.TimeOfDay)
+    End Sub
+
+    <Fact>
+    Public Sub ATimeOfTwelvePmReadByHandIsNoon()
+        ParseLog({"1|102.mp4|SCHOOL\amy@PC1|2026-03-16|12.30 PM"})
+        Assert.Equal(New TimeSpan(12, 30, 0), Assert.Single(CvRequestData.BinaryRequest).RequestTime.TimeOfDay)
     End Sub
 
     <Fact>
