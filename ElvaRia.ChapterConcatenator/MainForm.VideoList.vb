@@ -260,6 +260,7 @@ Partial Public Class MainForm
         Dim md5checkSum As String = Nothing
         Dim permission As Integer = 0
         Dim subtitleAvailable As Boolean = False
+        Dim mergedFileStored As Boolean = False
 
         Try
             ' The merged chapter takes the number of the first element in the list, so the list's
@@ -281,6 +282,7 @@ Partial Public Class MainForm
                 ' Encryption runs in place on the copy. The source file is left as it was.
                 If File.Exists(dstFilePath) Then
                     cvCrypto.EncryptFile(dstFilePath)
+                    mergedFileStored = True
                 Else
                     Throw New IOException(String.Concat("Cannot copy file to ElvaRia: ", dstFilePath))
                 End If
@@ -303,6 +305,14 @@ Partial Public Class MainForm
             Finally
                 Application.DoEvents()
             End Try
+
+            ' A merged chapter whose file was not stored loses its record again, and its video is
+            ' marked failed, not merged; the message above tells the user why.
+            If Not mergedFileStored Then
+                ds.RemoveVideoChapter(newRecordId)
+                DirectCast(dgvVideos.Rows.Cast(Of DataGridViewRow)().First(Function(row) DirectCast(row.DataBoundItem, CVVideoBinding).VideoObj.ID = oldVideoClkPkg.ID).DataBoundItem, CVVideoBinding).MergeStatus = MergeStates.MergeFailure
+                Return
+            End If
 
             If ignoreReplace Then
                 If oldVideoClkPkg IsNot Nothing AndAlso oldVideoClkPkg.Chapters IsNot Nothing Then
