@@ -37,8 +37,9 @@ Public Class CDVRWorkingDirectoryForm
 
     ''' <summary>
     ''' A folder is accepted only if its drive has more than 1024 MB free and the folder is empty.
-    ''' Apply is enabled only after such a choice. Cancelling the browser puts the current capture
-    ''' folder back in the text box.
+    ''' Apply is enabled only after such a choice. A refused choice puts the folder shown in the text
+    ''' box back as the dialog's selection, which Apply uses. Cancelling the browser puts the current
+    ''' capture folder back in the text box.
     ''' </summary>
     Private Sub browseButton_Click(ByVal sender As System.Object, _
     ByVal e As System.EventArgs) Handles browseButton.Click
@@ -52,9 +53,11 @@ Public Class CDVRWorkingDirectoryForm
 
                     Else
                         MsgBox("The ElvaRia Digital Video Recorder recording folder can only be relocated to an empty folder.", MsgBoxStyle.Exclamation, "ElvaRia Digital Video Recorder")
+                        FolderBrowserDialog1.SelectedPath = Me.workingFoldTextBox.Text
                     End If
                 Else
                     MsgBox("The target folder " & FolderBrowserDialog1.SelectedPath & " does not have enough disk space", MsgBoxStyle.Exclamation, "ElvaRia Digital Video Recorder")
+                    FolderBrowserDialog1.SelectedPath = Me.workingFoldTextBox.Text
                 End If
             Else
                 Me.workingFoldTextBox.Text = capturePath

@@ -274,4 +274,50 @@ Public Class DigitalVideoRecorderTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub ApplyMovesTheRecordingsToTheAcceptedFolderNotToALaterRejectedOne()
+        Dim root As String = Path.Combine(Path.GetTempPath(), "dvr_move_" & Guid.NewGuid().ToString("N"))
+        Dim oldFolder As String = Path.Combine(root, "old")
+        Dim chosen As String = Path.Combine(root, "chosen")
+        Dim rejected As String = Path.Combine(root, "rejected")
+        Directory.CreateDirectory(oldFolder)
+        Directory.CreateDirectory(chosen)
+        Directory.CreateDirectory(rejected)
+        File.WriteAllText(Path.Combine(oldFolder, "show.ts"), "show")
+        File.WriteAllText(Path.Combine(rejected, "notes.txt"), "not empty")
+        Microsoft.Win32.Registry.LocalMachine.CreateSubKey(CaptureAndConvert.Constants.REG_SUBKEY_CV_Library).Close()
+        ' The user picks an empty folder, then browses again and picks a non-empty one, which is refused; then
+        ' confirms Apply and keeps the old folder.
+        Dim picks As New Queue(Of String)({chosen, rejected})
+        Dim answers As New Queue(Of System.Windows.Forms.DialogResult)({System.Windows.Forms.DialogResult.OK, System.Windows.Forms.DialogResult.OK, System.Windows.Forms.DialogResult.Cancel})
+        Try
+            Using form As New CDVRWorkingDirectoryForm(), user As New System.Windows.Forms.Timer With {.Interval = 100}
+                Dim flags As BindingFlags = BindingFlags.Instance Or BindingFlags.NonPublic
+                ' As Load sets it from the configured capture folder.
+                GetType(CDVRWorkingDirectoryForm).GetField("capturePath", flags).SetValue(form, oldFolder)
+                Dim browser = DirectCast(GetType(CDVRWorkingDirectoryForm).GetProperty("FolderBrowserDialog1", flags).GetValue(form), System.Windows.Forms.FolderBrowserDialog)
+                ' Answers the folder browser and each message box as it opens, in the order above.
+                AddHandler user.Tick, Sub()
+                                          For Each shown As System.Windows.Forms.Form In System.Windows.Forms.Application.OpenForms.Cast(Of System.Windows.Forms.Form)().ToList()
+                                              If shown.GetType().Name = "DialogForm" AndAlso picks.Count > 0 Then
+                                                  browser.SelectedPath = picks.Dequeue()
+                                                  shown.DialogResult = System.Windows.Forms.DialogResult.OK
+                                              ElseIf shown.GetType().Name = "MessageBoxForm" AndAlso answers.Count > 0 Then
+                                                  shown.DialogResult = answers.Dequeue()
+                                              End If
+                                          Next
+                                      End Sub
+                user.Start()
+                For Each handler As String In {"browseButton_Click", "browseButton_Click", "applyBtn_Click"}
+                    GetType(CDVRWorkingDirectoryForm).GetMethod(handler, flags).Invoke(form, New Object() {form, EventArgs.Empty})
+                Next
+            End Using
+            Assert.Empty(answers)
+            Assert.False(File.Exists(Path.Combine(rejected, "show.ts")))
+            Assert.True(File.Exists(Path.Combine(chosen, "show.ts")))
+        Finally
+            Directory.Delete(root, True)
+        End Try
+    End Sub
+
 End Class
