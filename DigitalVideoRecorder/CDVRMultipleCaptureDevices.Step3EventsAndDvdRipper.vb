@@ -376,6 +376,8 @@ Partial Public Class CDVRMultipleCaptureDevices
             _dvdRipper.StartRun()
         Catch ex As Exception
             LogException(ex)
+            ' A rip that fails part way leaves a partial target file, which must not be queued.
+            _dvdRipper = Nothing
         Finally
             ' Runs on the UI thread whether the rip finishes or throws.
             Me.Invoke(New MethodInvoker(AddressOf EndRipDVD))
@@ -427,7 +429,7 @@ Partial Public Class CDVRMultipleCaptureDevices
         SetBuildControlEnable(True)
 
         CalbeVex.Instance().UpdateFormProgressBarValue(Me.optimiseProgressBar, 0)
-        ' Only a rip that produced its target file goes into the edit queue.
+        ' Only a rip that finished and produced its target file goes into the edit queue.
         If _dvdRipper IsNot Nothing AndAlso File.Exists(_dvdRipper.TargetFile) Then
             Dim targetFileInfo As New FileInfo(_dvdRipper.TargetFile)
             addVideoFileToEditQueue("External", _dvdRipper.TargetFile, targetFileInfo.Name, False, True, Date.MinValue, False)

@@ -320,4 +320,30 @@ Public Class DigitalVideoRecorderTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub DvdRipThatFailsPartWayPutsNoRecordingInTheEditQueue()
+        ' A disc whose second part of the main title cannot be read (a read error, as /proc/self/mem gives at its start).
+        Dim disc As String = Path.Combine(Path.GetTempPath(), "dvr_disc_" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(Path.Combine(disc, "VIDEO_TS"))
+        File.WriteAllBytes(Path.Combine(disc, "VIDEO_TS", "VTS_01_1.VOB"), New Byte(4095) {})
+        Process.Start("ln", "-s /proc/self/mem " & Path.Combine(disc, "VIDEO_TS", "VTS_01_2.VOB")).WaitForExit()
+        Dim volume As String = "DISC_" & Guid.NewGuid().ToString("N")
+        Dim captureFolder As String = CaptureAndConvert.Utilities.DirectShowUtils.Instance().GetFullPathToDefaultCaptureFolder(ApplicationSource.DvrCaptureAndEdit)
+        Try
+            ' As the Rip DVD menu item starts it for a drive with a disc in.
+            Using dvr As New CDVRMultipleCaptureDevices(Nothing, 0, disc, disc, False, "127.0.0.1")
+                ' The window the rip's end is handed to; Show would also run the start-up checks.
+                Assert.NotEqual(IntPtr.Zero, dvr.Handle)
+                Dim device As New ElvaRia.DVDRIP.Data.CDRomDevice With {.Drive = disc, .VolumeName = volume, .MediaLoaded = True}
+                GetType(CDVRMultipleCaptureDevices).GetMethod("RipDVD", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(dvr, New Object() {device})
+            End Using
+            Assert.False(File.Exists(Path.Combine(captureFolder, volume & ".edit")))
+        Finally
+            For Each leftover As String In Directory.GetFiles(captureFolder, volume & ".*")
+                File.Delete(leftover)
+            Next
+            Directory.Delete(disc, True)
+        End Try
+    End Sub
+
 End Class
