@@ -392,7 +392,7 @@ Friend Class PlayerEnvironmentScanner
     End Sub
 
     Private Function GetShouldShowNoSoundcardWarningValue() As Boolean?
-        Using KeyVideoScan As Microsoft.Win32.RegistryKey = Registry.LocalMachine.OpenSubKey("SOFTWARE\ElvaRia\ElvaRia Library", False)
+        Using KeyVideoScan As Microsoft.Win32.RegistryKey = Registry.CurrentUser.OpenSubKey("SOFTWARE\ElvaRia\ElvaRia Library", False)
             If KeyVideoScan IsNot Nothing Then
                 Dim objValue As Object = KeyVideoScan.GetValue(SHOW_NO_SOUNDCARD_WARNING)
                 If objValue IsNot Nothing Then
@@ -410,9 +410,10 @@ Friend Class PlayerEnvironmentScanner
     End Function
 
     Private Function SetShouldShowNoSoundcardWarningValue(ByVal showWarning As Boolean?) As Object
-        ' The key is created under the local machine hive, which needs write access there. If
-        ' writing fails, the exception propagates to the check that showed the dialog.
-        Using KeyVideoScan As Microsoft.Win32.RegistryKey = Registry.LocalMachine.CreateSubKey("SOFTWARE\ElvaRia\ElvaRia Library")
+        ' The key is created under the current user hive, so a user without administrator rights
+        ' can keep the choice. If writing fails, the exception propagates to the check that
+        ' showed the dialog.
+        Using KeyVideoScan As Microsoft.Win32.RegistryKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\ElvaRia\ElvaRia Library")
             If KeyVideoScan IsNot Nothing Then
                 If showWarning Is Nothing Then
                     ' Passing False means no error is raised when the value is already absent.
