@@ -341,13 +341,13 @@ Public Class ProxySettingPanel
     End Sub
 
     ''' <summary>
-    ''' This returns Nothing when no proxy is required, and also when the script address cannot be
-    ''' reached. In the second case IsAutoProxyServerAvailable has already shown its own message.
+    ''' This returns Nothing when no proxy is required. When the script address cannot be reached,
+    ''' IsAutoProxyServerAvailable has already shown its own message and the save is cancelled.
     ''' </summary>
     Private Function GetProxyFromUi() As IWebProxy
         If chkRequireProxy.Checked Then
             If rdoAutoProxyConfigure.Checked Then
-                If Not IsAutoProxyServerAvailable() Then Return Nothing
+                If Not IsAutoProxyServerAvailable() Then Throw New OperationCanceledException("The automatic configuration script is not accessible. Settings will not be saved.")
                 Dim requireAuth As Boolean = chkRequireAuthenticate.Checked
                 Dim bypassLocal As Boolean = chkBypassLocal.Checked
                 Dim autoProxyServerPath As String = txtlAutoProxyConfigureFilePath.Text

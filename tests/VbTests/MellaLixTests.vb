@@ -769,4 +769,17 @@ Public Class MellaLixTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub ProxySettings_UnreachableAutoScriptStopsTheSaveAfterItsOwnMessage()
+        Using panel As New ProxySettingPanel()
+            CType(Member(panel, "chkRequireProxy"), CheckBox).Checked = True
+            CType(Member(panel, "rdoAutoProxyConfigure"), RadioButton).Checked = True
+            CType(Member(panel, "txtlAutoProxyConfigureFilePath"), TextBox).Text = "http://127.0.0.1:9/proxy.pac"
+            Dim thrown As Exception = Nothing
+            Dim messages = CyveTixTests.AnsweringDialogs(Sub() thrown = Record.Exception(Sub() Member(panel, "ValidateProxySettings")))
+            Assert.IsType(Of OperationCanceledException)(thrown?.InnerException)
+            Assert.Contains("Auto proxy server is not accessible", Assert.Single(messages))
+        End Using
+    End Sub
+
 End Class
