@@ -5,7 +5,8 @@ Namespace Options
     ''' <summary>
     ''' The options window (Tools > Options): a list of pages on the left, the chosen page on the
     ''' right. OK saves every page that was opened; a page that throws OptionOperationException
-    ''' keeps the window open on that page.
+    ''' keeps the window open on that page, as does one that throws OperationCanceledException
+    ''' after its own message (the proxy page's save prompt answered No).
     ''' </summary>
     Public Class ConfigurationOptionForm
         Inherits Form
@@ -74,6 +75,9 @@ Namespace Options
                 Catch ex As OptionOperationException
                     pageList.SelectedIndex = index
                     MessageBox.Show(Me, ex.Message, Me.Text, MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                    Return
+                Catch ex As OperationCanceledException
+                    pageList.SelectedIndex = index
                     Return
                 End Try
             Next

@@ -782,4 +782,18 @@ Public Class MellaLixTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub Options_CancelledProxySaveKeepsTheWindowOpenOnTheNetworkPage()
+        Using form As New Options.ConfigurationOptionForm(False, "Network")
+            Dim page = CType(Member(form, "pages"), List(Of KeyValuePair(Of String, ElvaRia.Options.OptionPanelTemplate)))(0).Value
+            form.Show()
+            CType(Member(page, "chkRequireProxy"), CheckBox).Checked = True
+            CType(Member(page, "rdoAutoProxyConfigure"), RadioButton).Checked = True
+            CType(Member(page, "txtlAutoProxyConfigureFilePath"), TextBox).Text = "http://127.0.0.1:9/proxy.pac"
+            CyveTixTests.AnsweringDialogs(Sub() CType(Member(form, "btnOK"), Button).PerformClick())
+            Assert.Equal(DialogResult.None, form.DialogResult)
+            Assert.True(page.Loaded)
+        End Using
+    End Sub
+
 End Class
