@@ -95,13 +95,13 @@ Partial Public Class VideoEditFormForDirectShow
     Private Const NAVIGATE_PIC_WIDTH As Integer = 47
     Private Const NAVIGATE_PIC_HEIGHT As Integer = 32
     Private Const DEFAULT_BROADCAST_DATE_MESSAGE As String = "When did this video air?"
-    Private chapterRefTimes As List(Of Long)
+    Private chapterRefTimes As New List(Of Long)
 
     ''' <summary>
     ''' Holds items as Object, so every read needs a cast, and an item of the wrong type only fails
     ''' at that cast.
     ''' </summary>
-    Private splitMarkers As ArrayList
+    Private splitMarkers As New ArrayList
     Private outputLocation As String
     Private fileList() As String
 
@@ -156,7 +156,7 @@ Partial Public Class VideoEditFormForDirectShow
     'customNamedItems contains a mapping between the item name and a value 
     'to store in the database.  
 
-    Private customNamedItems As Hashtable
+    Private customNamedItems As New Hashtable
 
     Private _libraryDataPath As String   'contains a reference to the path of the library.  We'll read the 
     ' userandmachine.config file to obtain this.

@@ -199,6 +199,29 @@ Public Class DigitalVideoRecorderTests
     End Sub
 
     <Fact>
+    Public Sub EditedRecordingIsQueuedForImport()
+        Dim captureFolder As String = CaptureAndConvert.Utilities.DirectShowUtils.Instance().GetFullPathToDefaultCaptureFolder(ApplicationSource.DigitalVideoRecorder)
+        Dim name As String = "lecture_" & Guid.NewGuid().ToString("N")
+        Dim video As String = Path.Combine(Path.GetTempPath(), name & ".wmv")
+        File.WriteAllBytes(video, New Byte(1023) {})
+        Try
+            ' As the DVR's Edit opens the editor for a recording, and the user saves its chapters.
+            Using editor As New VideoEditFormForDirectShow(Path.GetTempPath(), 1, 1, True) With {.VideoTitle = "Lecture"}
+                Assert.True(editor.LoadMovie(video, 1, Nothing))
+                editor.Show()
+                DirectCast(editor.Controls.Find("ButtonSaveChapters", True)(0), System.Windows.Forms.Button).PerformClick()
+                Assert.Equal(video, editor.CVOptimiseQueue.Filename)
+                Assert.Equal("1", editor.CVOptimiseQueue.RequiredChapters)
+            End Using
+        Finally
+            For Each queueFile As String In Directory.GetFiles(captureFolder, name & "*")
+                File.Delete(queueFile)
+            Next
+            File.Delete(video)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub TunerSettingsKeepADisconnectedTunerDisabled()
         ' Tuner 2 was turned off in Tuner Settings and is not connected now, so only tuner 1 is listed.
         Dim dvr = ElvaRia.Components.Configuration.CConfig.DVR
