@@ -294,11 +294,10 @@ Partial Public Class VideoEditFormForDirectShow
         Dim comparer = New SimpleIntComparer
         Dim videoDestDirectory As String
 
-        videoDestDirectory = DirectShowUtils.Instance.GetFullPathToDefaultCaptureFolder(ApplicationSource.DigitalVideoRecorder)
+        videoDestDirectory = DirectShowUtils.Instance.GetFullPathToDefaultCaptureFolder(ApplicationSource.DigitalVideoRecorder) & Path.DirectorySeparatorChar
         Dim fileName As String = Path.GetFileNameWithoutExtension(videofilename)
 
-        ' videoDestDirectory is concatenated without a separator, so it must already end with
-        ' one.
+        ' videoDestDirectory is concatenated without a separator, so it ends with one.
         If Not File.Exists(String.Concat(videoDestDirectory, fileName, addFileExtension)) Then
             fileName = String.Concat(videoDestDirectory, fileName, addFileExtension)
         Else

@@ -204,6 +204,8 @@ Public Class DigitalVideoRecorderTests
         Dim name As String = "lecture_" & Guid.NewGuid().ToString("N")
         Dim video As String = Path.Combine(Path.GetTempPath(), name & ".wmv")
         File.WriteAllBytes(video, New Byte(1023) {})
+        ' The recording was edited once before.
+        File.WriteAllText(Path.Combine(captureFolder, name & ".add"), String.Empty)
         Try
             ' As the DVR's Edit opens the editor for a recording, and the user saves its chapters.
             Using editor As New VideoEditFormForDirectShow(Path.GetTempPath(), 1, 1, True) With {.VideoTitle = "Lecture"}
@@ -212,6 +214,7 @@ Public Class DigitalVideoRecorderTests
                 DirectCast(editor.Controls.Find("ButtonSaveChapters", True)(0), System.Windows.Forms.Button).PerformClick()
                 Assert.Equal(video, editor.CVOptimiseQueue.Filename)
                 Assert.Equal("1", editor.CVOptimiseQueue.RequiredChapters)
+                Assert.Equal(name & "(1)", editor.CVOptimiseQueue.ID)
             End Using
         Finally
             For Each queueFile As String In Directory.GetFiles(captureFolder, name & "*")
