@@ -306,6 +306,8 @@ Partial Public Class VideoEditFormForDirectShow
             ' "movie(3).add" becomes "movie(4).add". If no numbered file exists yet, "(1)" is
             ' used.
             Dim destFiles() As String = Directory.GetFiles(videoDestDirectory, fileName + "(*" + addFileExtension)
+            ' Only numbered copies count: "movie(Part 2).add" belongs to another recording.
+            destFiles = Array.FindAll(destFiles, Function(f) Integer.TryParse(Path.GetFileNameWithoutExtension(f).Substring(fileName.Length + 1).TrimEnd(")"c), Nothing))
             If destFiles.Length = 0 Then
                 fileName = String.Concat(videoDestDirectory, fileName, "(", 1.ToString(), ")", addFileExtension)
             Else

@@ -204,8 +204,9 @@ Public Class DigitalVideoRecorderTests
         Dim name As String = "lecture_" & Guid.NewGuid().ToString("N")
         Dim video As String = Path.Combine(Path.GetTempPath(), name & ".wmv")
         File.WriteAllBytes(video, New Byte(1023) {})
-        ' The recording was edited once before.
+        ' The recording was edited once before, and so was another recording named after it with "(Part 2)".
         File.WriteAllText(Path.Combine(captureFolder, name & ".add"), String.Empty)
+        File.WriteAllText(Path.Combine(captureFolder, name & "(Part 2).add"), String.Empty)
         Try
             ' As the DVR's Edit opens the editor for a recording, and the user saves its chapters.
             Using editor As New VideoEditFormForDirectShow(Path.GetTempPath(), 1, 1, True) With {.VideoTitle = "Lecture"}
