@@ -289,6 +289,7 @@ Public Class DVRVideoTranscoder
         Dim subtitleForProcessed() As String = Nothing
         Dim transcodeSuccess As Boolean = False
         Dim totalDuration As TimeSpan
+        Dim sourceVideoCopied As Boolean = False
 
         Try
             Dim sourceVideoFileExt As String = System.IO.Path.GetExtension(_sourceVideoFilePath)
@@ -302,9 +303,9 @@ Public Class DVRVideoTranscoder
                 IO.File.Delete(sourceVideoTempFilePath)
                 IO.File.Copy(_sourceVideoFilePath, sourceVideoTempFilePath)
                 _sourceVideoFilePath = sourceVideoTempFilePath
-                ' From here on, the source path is the temp copy. Cleanup therefore deletes the
-                ' copy, not the captured original, but it still deletes the source subtitle file.
-                _deleteSourceFilesRequired = True
+                ' From here on, the source path is the temp copy. Cleanup always deletes the
+                ' copy, never the captured original; the source subtitle file only when asked.
+                sourceVideoCopied = True
             End If
 
             If _skipTranscoding Then
@@ -610,6 +611,9 @@ Public Class DVRVideoTranscoder
                 DeleteTempFiles(_sourceVideoFilePath)
                 ' Delete Source Caption file
                 DeleteTempFiles(_sourceVideoSubtitleFilePath)
+            ElseIf sourceVideoCopied Then
+                ' Delete the temp copy of an MPEG source
+                DeleteTempFiles(_sourceVideoFilePath)
             End If
 
             ' Delete the processed subtitle files

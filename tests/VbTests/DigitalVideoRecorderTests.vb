@@ -226,6 +226,37 @@ Public Class DigitalVideoRecorderTests
     End Sub
 
     <Fact>
+    Public Sub ImportingAnMpegThatIsToBeKeptKeepsItsSubtitleFile()
+        Dim folder As String = Path.Combine(Path.GetTempPath(), "dvr_keep_" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(folder)
+        Dim video As String = Path.Combine(folder, "lecture_" & Guid.NewGuid().ToString("N") & ".mpg")
+        Dim srt As String = Path.ChangeExtension(video, ".srt")
+        File.WriteAllBytes(video, New Byte(1023) {})
+        File.WriteAllText(srt, "1" & vbCrLf & "00:00:10,000 --> 00:00:12,000" & vbCrLf & "first" & vbCrLf & vbCrLf)
+        Try
+            ' As the library's folder import hands a file on that needs no transcoding, keeping the source files.
+            Dim transcoder As New DVRVideoTranscoder(New FenviNor.ClkPackage With {.Package_Type = FenviNor.ClkPackage.ObjectType.Video}, folder, video, srt)
+            GetType(DVRVideoTranscoder).GetField("_skipTranscoding", BindingFlags.Instance Or BindingFlags.NonPublic).SetValue(transcoder, True)
+            Dim imported As New Threading.ManualResetEvent(False)
+            Dim worker As Threading.Thread = Nothing
+            AddHandler transcoder.TranscodingCompleted, Sub(source, transcoded, form)
+                                                            worker = Threading.Thread.CurrentThread
+                                                            imported.Set()
+                                                        End Sub
+            transcoder.BeginOptimizeVideo(False)
+            Assert.True(imported.WaitOne(30000))
+            Assert.True(worker.Join(30000))
+
+            Assert.True(File.Exists(video))
+            Assert.True(File.Exists(srt))
+            ' The temp copy the import read from is gone.
+            Assert.False(File.Exists(Path.Combine(Path.GetTempPath(), Path.GetFileName(video))))
+        Finally
+            Directory.Delete(folder, True)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub TunerSettingsKeepADisconnectedTunerDisabled()
         ' Tuner 2 was turned off in Tuner Settings and is not connected now, so only tuner 1 is listed.
         Dim dvr = ElvaRia.Components.Configuration.CConfig.DVR
