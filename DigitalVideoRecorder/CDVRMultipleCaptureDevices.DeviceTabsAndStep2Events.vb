@@ -170,6 +170,8 @@ Partial Public Class CDVRMultipleCaptureDevices
                 'Check for multiple file formats
 
                 Dim files As String() = Directory.GetFiles(capDir, title & "(*" & extension)
+                ' Only numbered copies count: "title(Part 2).add" belongs to another recording.
+                files = Array.FindAll(files, Function(f) Integer.TryParse(System.IO.Path.GetFileNameWithoutExtension(f).Substring(title.Length + 1).TrimEnd(")"c), Nothing))
 
                 If files.Length = 0 Then
 
