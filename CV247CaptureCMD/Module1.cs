@@ -162,7 +162,7 @@ namespace OBLETRA
                         tcDVBTTS.SID = iSID;
                     }
                 }
-                else if (TunerCaptureSource == CaptureAndConvert.TunerInput.DABT)
+                else if (TunerCaptureSource == CaptureAndConvert.TunerInput.DABT && !bTimeShift)
                 {
                     int iFrequency = Conversions.ToInteger(args[10]);
                     string sDABServiceName = args[11];
