@@ -158,7 +158,10 @@ Public Class PodcastChannelManager
         Try
             pcmSet.ReadXml(CvPodcastInfo.PcmFilePath)
         Catch ex As Exception
-            pcmSet.WriteXml(CvPodcastInfo.PcmFilePath)
+            Try
+                pcmSet.WriteXml(CvPodcastInfo.PcmFilePath)
+            Catch
+            End Try
             Log.addToLogFile("Podcast Manager could not parse the channel list, it may have been corrupted. Creating new channel list" & vbCrLf & vbCrLf & ex.Message)
         End Try
 
