@@ -704,10 +704,11 @@ Public Class MellaLixTests
 
     <Fact>
     Public Sub AviSplit_ChapterIsAWholeRiffThatDecodesWithoutError()
-        ' An AVI whose index starts with audio chunks, split over its one chapter as the wizard does.
+        ' An AVI whose index starts with audio chunks and, its frames being large, takes under 0.5% of the
+        ' file, split over its one chapter as the wizard does.
         Dim dir As String = NewDir()
         Dim avi As String = Path.Combine(dir, "clip.avi")
-        Using ffmpeg = Process.Start(New ProcessStartInfo("ffmpeg", "-v error -itsoffset 0.2 -f lavfi -i testsrc=size=32x32:rate=25 -f lavfi -i sine=sample_rate=8000 -t 1 -c:v mjpeg -c:a pcm_u8 """ & avi & """") With {.UseShellExecute = False})
+        Using ffmpeg = Process.Start(New ProcessStartInfo("ffmpeg", "-v error -itsoffset 0.2 -f lavfi -i testsrc=size=640x480:rate=25 -f lavfi -i sine=sample_rate=8000 -t 1 -c:v mjpeg -q:v 1 -c:a pcm_u8 """ & avi & """") With {.UseShellExecute = False})
             ffmpeg.WaitForExit()
         End Using
         Try
@@ -717,28 +718,6 @@ Public Class MellaLixTests
                 Dim chapter As String = Directory.GetFiles(dir, "clipChapter1-*.avi").Single()
                 Dim data() As Byte = File.ReadAllBytes(chapter)
                 Assert.Equal(data.Length - 8, BitConverter.ToInt32(data, 4))
-                Using ffmpeg = Process.Start(New ProcessStartInfo("ffmpeg", "-v error -i """ & chapter & """ -f null -") With {.UseShellExecute = False, .RedirectStandardError = True})
-                    Assert.Equal("", ffmpeg.StandardError.ReadToEnd())
-                End Using
-            End Using
-        Finally
-            Directory.Delete(dir, True)
-        End Try
-    End Sub
-
-    <Fact>
-    Public Sub AviSplit_HighBitrateFileWhoseIndexIsUnderHalfAPercentIsSplit()
-        ' The idx1 index of this AVI (one second of large frames) takes less than 0.5% of the file.
-        Dim dir As String = NewDir()
-        Dim avi As String = Path.Combine(dir, "clip.avi")
-        Using ffmpeg = Process.Start(New ProcessStartInfo("ffmpeg", "-v error -f lavfi -i testsrc=size=640x480:rate=25 -f lavfi -i sine=sample_rate=8000 -t 1 -c:v mjpeg -q:v 1 -c:a pcm_u8 """ & avi & """") With {.UseShellExecute = False})
-            ffmpeg.WaitForExit()
-        End Using
-        Try
-            Using editor As New VideoEditFormForDrDivX()
-                Assert.True(editor.LoadMovie(avi))
-                Assert.Empty(CyveTixTests.AnsweringDialogs(Sub() editor.SplitVideo(avi, dir, False)))
-                Dim chapter As String = Directory.GetFiles(dir, "clipChapter1-*.avi").Single()
                 Using ffmpeg = Process.Start(New ProcessStartInfo("ffmpeg", "-v error -i """ & chapter & """ -f null -") With {.UseShellExecute = False, .RedirectStandardError = True})
                     Assert.Equal("", ffmpeg.StandardError.ReadToEnd())
                 End Using
