@@ -160,7 +160,8 @@ Public Class PodcastChannelManager
         Catch ex As Exception
             Try
                 pcmSet.WriteXml(CvPodcastInfo.PcmFilePath)
-            Catch
+            Catch writeEx As Exception
+                Log.addToLogFile("RefreshChannelTree" & vbCrLf & vbCrLf & writeEx.Message)
             End Try
             Log.addToLogFile("Podcast Manager could not parse the channel list, it may have been corrupted. Creating new channel list" & vbCrLf & vbCrLf & ex.Message)
         End Try
