@@ -643,6 +643,7 @@ Friend Class FileController
                 Throw ex
             Catch ex As Exception
                 CvLog.RecordMessage(ex, "Error occurred while saving subtitle info to a tmp file", "{5D34B48D-E2F0-4b39-8306-58D5E8538BB9}")
+                Throw
             Finally
                 If strwSrcSubData IsNot Nothing Then strwSrcSubData.Close()
                 If strmSrcSubData IsNot Nothing Then strmSrcSubData.Close()

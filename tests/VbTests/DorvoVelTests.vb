@@ -92,6 +92,25 @@ Public Class DorvoVelTests
     End Sub
 
     <Fact>
+    Public Sub SaveThatCannotWriteItsTempFileLeavesTheFileAndTheEditsUnsaved()
+        Dim srcPath As String = Path.Combine(NewDir(), "in.srt")
+        File.WriteAllText(srcPath, "1" & vbCrLf & "00:00:01,000 --> 00:00:02,000" & vbCrLf & "One" & vbCrLf & vbCrLf)
+        Using ctrl As New FileController()
+            ctrl.SubtitleData = New CvSubtitleSet()
+            ctrl.SourceSubtitleFilePath = srcPath
+            ctrl.LoadCurrentSubtitleData()
+            ctrl.SubtitleData.CvSubtitleItem(0).Content = "Edited"
+            ' The temp folder the text is first written in cannot be made under a file.
+            Dim tempFiles As FenviNor.CvTempFileController = CType(Field(ctrl, "ctrlTempFile"), FenviNor.CvTempFileController)
+            tempFiles.RootTempDirPath = srcPath
+            ctrl.SaveCurrentSubtitleData()
+            tempFiles.RootTempDirPath = Nothing
+            Assert.True(ctrl.SubtitleDataChanged())
+        End Using
+        Assert.Equal({"1", "00:00:01,000 --> 00:00:02,000", "One", ""}, File.ReadAllLines(srcPath))
+    End Sub
+
+    <Fact>
     Public Sub AutoSaveWritesTheAutoSaveFileAndDisposeRemovesIt()
         Dim dirPath As String = NewDir()
         Dim oldDir As String = Environment.CurrentDirectory
