@@ -418,6 +418,7 @@ Friend Class CVPackageImporterAsync
             End Try
         Catch ex As Exception
             GeneralLog.RecordMessage(ex, Nothing, "{4A1866C6-A73B-4708-AE39-AD92BD723744}")
+            Throw
         End Try
     End Sub
 

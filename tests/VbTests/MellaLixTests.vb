@@ -87,8 +87,10 @@ Public Class MellaLixTests
         End Try
     End Sub
 
-    <Fact>
-    Public Sub PackageImport_PackageThatFailsToLoadIsAbortedWithoutARecord()
+    <Theory>
+    <InlineData("not a package")>
+    <InlineData("<ElvaRiaVideo><Note>Cells</Note></ElvaRiaVideo>x|0|metadata.xml|47|")> ' record XML without VideoDetails
+    Public Sub PackageImport_PackageThatFailsToLoadOrToRecordIsAbortedWithoutARecord(ByVal package As String)
         ' The library database file is missing here, so the importer reaches the package without a connection.
         Dim dir As String = NewDir()
         Dim main As LibraryMain = MainWindow.Value
@@ -103,7 +105,7 @@ Public Class MellaLixTests
             importEvent.AddEventHandler(importer, [Delegate].CreateDelegate(importEvent.EventHandlerType, handler.Target.Target, handler.Target.Method))
         Next
         Try
-            File.WriteAllText(Path.Combine(dir, "notes.clk"), "not a package")
+            File.WriteAllText(Path.Combine(dir, "notes.clk"), package)
             LibraryMain.LibraryDatabasePath = Path.Combine(dir, "CVDB.mdb")
             Dim windowHandle As IntPtr = main.Handle
             uiInvoker.SetValue(Nothing, main)
