@@ -483,6 +483,7 @@ Friend Class CVPackageImporterAsync
                 chapterTable.Dispose()
             Catch ex As Exception
                 Console.WriteLine(ex.Message)
+                Throw
             End Try
         Catch exOleDb As OleDbException
             MessageBox.Show("ElvaRia Publisher could not access the database while copying the video chapter data to " _
