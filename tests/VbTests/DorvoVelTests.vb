@@ -83,31 +83,19 @@ Public Class DorvoVelTests
             ctrl.SourceSubtitleFilePath = srcPath
             ctrl.LoadCurrentSubtitleData()
             ctrl.SubtitleData.CvSubtitleItem(0).Content = "Edited"
-            ' Another program holds the file open, so the save cannot write it.
-            Using lockStream As New FileStream(srcPath, FileMode.Open, FileAccess.ReadWrite, FileShare.None)
-                ctrl.SaveCurrentSubtitleData()
-            End Using
-            Assert.True(ctrl.SubtitleDataChanged())
-        End Using
-    End Sub
-
-    <Fact>
-    Public Sub SaveThatCannotWriteItsTempFileLeavesTheFileAndTheEditsUnsaved()
-        Dim srcPath As String = Path.Combine(NewDir(), "in.srt")
-        File.WriteAllText(srcPath, "1" & vbCrLf & "00:00:01,000 --> 00:00:02,000" & vbCrLf & "One" & vbCrLf & vbCrLf)
-        Using ctrl As New FileController()
-            ctrl.SubtitleData = New CvSubtitleSet()
-            ctrl.SourceSubtitleFilePath = srcPath
-            ctrl.LoadCurrentSubtitleData()
-            ctrl.SubtitleData.CvSubtitleItem(0).Content = "Edited"
             ' The temp folder the text is first written in cannot be made under a file.
             Dim tempFiles As FenviNor.CvTempFileController = CType(Field(ctrl, "ctrlTempFile"), FenviNor.CvTempFileController)
             tempFiles.RootTempDirPath = srcPath
             ctrl.SaveCurrentSubtitleData()
             tempFiles.RootTempDirPath = Nothing
             Assert.True(ctrl.SubtitleDataChanged())
+            Assert.Equal({"1", "00:00:01,000 --> 00:00:02,000", "One", ""}, File.ReadAllLines(srcPath))
+            ' Another program holds the file open, so the save cannot write it.
+            Using lockStream As New FileStream(srcPath, FileMode.Open, FileAccess.ReadWrite, FileShare.None)
+                ctrl.SaveCurrentSubtitleData()
+            End Using
+            Assert.True(ctrl.SubtitleDataChanged())
         End Using
-        Assert.Equal({"1", "00:00:01,000 --> 00:00:02,000", "One", ""}, File.ReadAllLines(srcPath))
     End Sub
 
     <Fact>
